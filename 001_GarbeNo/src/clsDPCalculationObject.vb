@@ -106,7 +106,7 @@ Partial Friend MustInherit Class clsDPCalculationObject
 
                     ' No fallback is passed, so the optional default of 0 applies when the
                     ' parameter is not available.
-                    dblTargetValue = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Target))
+                    dblTargetValue = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TargetValue))
                     blnSuccess = CalculateRow_GreaterThanValue(dblTargetValue)
                 Case clsDPProcessingDefinition.InternalProcessingEnum.HyperbolicCosecant : blnSuccess = CalculateRow_HyperbolicCosecant()
                 Case clsDPProcessingDefinition.InternalProcessingEnum.HyperbolicCosine : blnSuccess = CalculateRow_HyperbolicCosine()
@@ -118,7 +118,7 @@ Partial Friend MustInherit Class clsDPCalculationObject
                 Case clsDPProcessingDefinition.InternalProcessingEnum.LessThanValue
                     Dim dblTargetValue As Double
 
-                    dblTargetValue = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Target))
+                    dblTargetValue = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TargetValue))
                     blnSuccess = CalculateRow_LessThanValue(dblTargetValue)
                 Case clsDPProcessingDefinition.InternalProcessingEnum.Log : blnSuccess = CalculateRow_Log()
                 Case clsDPProcessingDefinition.InternalProcessingEnum.LogicalAnd : blnSuccess = CalculateRow_LogicalAnd()
@@ -131,14 +131,14 @@ Partial Friend MustInherit Class clsDPCalculationObject
 
                     ' The Offset parameter is passed as the band half-width. NearData takes
                     ' its centre from input 2, not from a parameter.
-                    dblTargetValue = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Offset))
+                    dblTargetValue = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TargetOffset))
                     blnSuccess = CalculateRow_NearData(dblTargetValue)
                 Case clsDPProcessingDefinition.InternalProcessingEnum.NearValue
                     Dim dblTargetValue As Double
                     Dim dblOffset As Double
 
-                    dblTargetValue = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Target))
-                    dblOffset = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Offset))
+                    dblTargetValue = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TargetValue))
+                    dblOffset = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TargetOffset))
                     blnSuccess = CalculateRow_NearValue(dblTargetValue, dblOffset)
                 Case clsDPProcessingDefinition.InternalProcessingEnum.PercentDifference : blnSuccess = CalculateRow_PercentDifference()
                 Case clsDPProcessingDefinition.InternalProcessingEnum.Product : blnSuccess = CalculateRow_Product()
@@ -148,38 +148,38 @@ Partial Friend MustInherit Class clsDPCalculationObject
                 Case clsDPProcessingDefinition.InternalProcessingEnum.SoftGreaterThanData
                     Dim dblOffset As Double
 
-                    dblOffset = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Offset))
+                    dblOffset = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TargetOffset))
                     blnSuccess = CalculateRow_SoftGreaterThanData(dblOffset)
                 Case clsDPProcessingDefinition.InternalProcessingEnum.SoftGreaterThanValue
                     Dim dblTargetValue As Double
                     Dim dblOffset As Double
 
-                    dblTargetValue = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Target))
-                    dblOffset = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Offset))
+                    dblTargetValue = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TargetValue))
+                    dblOffset = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TargetOffset))
                     blnSuccess = CalculateRow_SoftGreaterThanValue(dblTargetValue, dblOffset)
                 Case clsDPProcessingDefinition.InternalProcessingEnum.SoftLessThanData
                     Dim dblOffset As Double
 
-                    dblOffset = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Offset))
+                    dblOffset = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TargetOffset))
                     blnSuccess = CalculateRow_SoftLessThanData(dblOffset)
                 Case clsDPProcessingDefinition.InternalProcessingEnum.SoftLessThanValue
                     Dim dblTargetValue As Double
                     Dim dblOffset As Double
 
-                    dblTargetValue = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Target))
-                    dblOffset = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Offset))
+                    dblTargetValue = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TargetValue))
+                    dblOffset = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TargetOffset))
                     blnSuccess = CalculateRow_SoftLessThanValue(dblTargetValue, dblOffset)
                 Case clsDPProcessingDefinition.InternalProcessingEnum.SoftNearData
                     Dim dblOffset As Double
 
-                    dblOffset = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Offset))
+                    dblOffset = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TargetOffset))
                     blnSuccess = CalculateRow_SoftNearData(dblOffset)
                 Case clsDPProcessingDefinition.InternalProcessingEnum.SoftNearValue
                     Dim dblTargetValue As Double
                     Dim dblOffset As Double
 
-                    dblTargetValue = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Target))
-                    dblOffset = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Offset))
+                    dblTargetValue = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TargetValue))
+                    dblOffset = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TargetOffset))
                     blnSuccess = CalculateRow_SoftNearValue(dblTargetValue, dblOffset)
                 Case clsDPProcessingDefinition.InternalProcessingEnum.Square : blnSuccess = CalculateRow_Square()
                 Case clsDPProcessingDefinition.InternalProcessingEnum.SquareRoot : blnSuccess = CalculateRow_SquareRoot()
@@ -1249,8 +1249,8 @@ Partial Friend MustInherit Class clsDPCalculationObject
         ' A value of -1 marks a missing count. Both counts are read even after an earlier
         ' failure, but they are only used while everything before has succeeded. A count of 0
         ' is valid and skips that layer loop.
-        intNumberOfHidLayers = CInt(Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.HiddenLayerCount), -1))
-        intNumberOfMemLayers = CInt(Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.MemoryLayerCount), -1))
+        intNumberOfHidLayers = CInt(Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfPES_Count), -1))
+        intNumberOfMemLayers = CInt(Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfTaps_Count), -1))
         If blnSuccess Then
             If intNumberOfHidLayers = -1 OrElse intNumberOfMemLayers = -1 Then
                 blnSuccess = False
@@ -1261,7 +1261,7 @@ Partial Friend MustInherit Class clsDPCalculationObject
                         ' Per-layer parameters are looked up by brief name followed by the
                         ' 1-based layer number. For the second hidden layer the name is the
                         ' brief name & "2".
-                        intLayerSize = CInt(Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.HiddenLayerSize) & intLayerIndex, -1))
+                        intLayerSize = CInt(Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfPES_Prefix) & intLayerIndex, -1))
                         If intLayerSize = -1 Then
                             blnSuccess = False
                             errorMessage = "Could not access count for layer #" & intLayerIndex
@@ -1278,7 +1278,7 @@ Partial Friend MustInherit Class clsDPCalculationObject
                     For intLayerIndex = 1 To intNumberOfMemLayers
                         ' Tap counts use the same naming scheme, brief name plus the 1-based
                         ' memory layer number.
-                        intMemLayerSize = CInt(Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TapCount) & intLayerIndex, -1))
+                        intMemLayerSize = CInt(Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfTaps_Prefix) & intLayerIndex, -1))
                         If intMemLayerSize = -1 Then
                             blnSuccess = False
                             errorMessage = "Could not access count for memory layer #" & intLayerIndex
@@ -1298,7 +1298,7 @@ Partial Friend MustInherit Class clsDPCalculationObject
                 Dim dblValue As Double
                 Dim dblBeta As Double
 
-                dblValue = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.PNNSigma), -1)
+                dblValue = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.PNNSmoothing), -1)
                 If dblValue > 0 Then
                     ' Beta = 1 / (2σ²), so σ 0.5 gives 2 and σ 2 gives 0.125. A σ that is
                     ' missing or not above 0 fails initialization.
@@ -1309,7 +1309,7 @@ Partial Friend MustInherit Class clsDPCalculationObject
                     End If
                 Else
                     blnSuccess = False
-                    errorMessage = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.PNNSigma) & " parameter not found."
+                    errorMessage = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.PNNSmoothing) & " parameter not found."
                 End If
             ElseIf networkType = clsDPProcessingDefinition.InternalNeuralNetworkEnum.SVM Then
                 Dim dblValue As Double
@@ -1328,7 +1328,7 @@ Partial Friend MustInherit Class clsDPCalculationObject
                 End If
             Else
                 Dim transferFunction As clsDPProcessingDefinitionParameter.NeuralOutputFunctionEnum
-                transferFunction = CType(Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.OutputTransferFunction), -1), clsDPProcessingDefinitionParameter.NeuralOutputFunctionEnum)
+                transferFunction = CType(Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.OutputFunction), -1), clsDPProcessingDefinitionParameter.NeuralOutputFunctionEnum)
                 If transferFunction <> clsDPProcessingDefinitionParameter.NeuralOutputFunctionEnum.Unset Then
                     Dim internalTransferFunction As clsNDCSWNetwork.TransferFunctionEnum
                     internalTransferFunction = clsNDCSWNetwork.TransferFunctionEnum.Unset
@@ -1359,7 +1359,7 @@ Partial Friend MustInherit Class clsDPCalculationObject
                     End If
                 Else
                     blnSuccess = False
-                    errorMessage = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.OutputTransferFunction) & " parameter not found."
+                    errorMessage = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.OutputFunction) & " parameter not found."
                 End If
 
 
@@ -1412,7 +1412,7 @@ Partial Friend MustInherit Class clsDPCalculationObject
                         ' hidden count + 1 layers.
                         intLastLayer = intNumberOfHidLayers + 1
                         For intLayer = 1 To intLastLayer
-                            dblStepSize = CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.StepSize) & intLayer, -1)
+                            dblStepSize = CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.MomentumStepSize_Prefix) & intLayer, -1)
                             If dblStepSize = -1 Then
                                 ' This is the fallback when a layer's step size is missing:
                                 ' 0.1^(layer-1), giving 1, 0.1 and 0.01 for layers 1 to 3.

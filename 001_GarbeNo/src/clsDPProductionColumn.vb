@@ -42,7 +42,7 @@ Friend Class clsDPProductionColumn
 #Region " Non-stored Variables "
 
     ''' <summary>
-    ''' Nothing stands for a null value. Otherwise holds a Double, or a String for EncodeGroup.
+    ''' Nothing stands for a null value. Otherwise holds a Double, or a String for Classification.
     ''' </summary>
     Protected m_Value As Object 'Local Value of this column. 
     Protected m_Inputs As List(Of clsDPProductionColumnInput)
@@ -336,9 +336,9 @@ Friend Class clsDPProductionColumn
                     ' each larger group including the smaller ones.
                     Return (outputGroup > clsDPProductionDefinition.OutputColumnGroupEnum.FinalOutputsOnly)
                 Case ColumnUsageEnum.CalculatedValue
-                    Return (outputGroup >= clsDPProductionDefinition.OutputColumnGroupEnum.CalculatedAndCleanedInputValues)
+                    Return (outputGroup >= clsDPProductionDefinition.OutputColumnGroupEnum.AllCalculatedValues)
                 Case ColumnUsageEnum.CleanedInput
-                    Return (outputGroup >= clsDPProductionDefinition.OutputColumnGroupEnum.CleanedInputsOnly)
+                    Return (outputGroup >= clsDPProductionDefinition.OutputColumnGroupEnum.AdjustedInputsAndCalculatedValues)
                 Case Else
                     ' Source columns and other usages appear only in the widest group, and then
                     ' only if they count as inputs for inputGroup.
@@ -827,7 +827,7 @@ Friend Class clsDPProductionColumn
         Try
             internalID = m_InternalID
             Select Case internalID
-                Case clsDPProcessingDefinition.InternalProductionProcessingEnum.EncodeBoolean
+                Case clsDPProcessingDefinition.InternalProductionProcessingEnum.UnaryEncoding
 
                     ' Needs exactly one input. The raw column value is read instead of
                     ' CalcData_InputValue so it can be compared as text with the value part of
@@ -848,7 +848,7 @@ Friend Class clsDPProductionColumn
                         returnValue = False
                     End If
 
-                Case clsDPProcessingDefinition.InternalProductionProcessingEnum.EncodeGroup
+                Case clsDPProcessingDefinition.InternalProductionProcessingEnum.Classification
 
                     'First, check for null values.
                     bestPriorString = ""
@@ -891,10 +891,10 @@ Friend Class clsDPProductionColumn
                     End If
 
                 ' Inputs come in pairs, one pair per output: input 2i-1 is the base and input 2i
-                ' is the final value. MathFromScalar gives final + base. MathFromDeltaScalar gives
+                ' is the final value. ResultOfChange gives final + base. ResultOfPercentChange gives
                 ' final * (1 + base), so base 0.1 and final 200 give 220. A null in either member
                 ' of a pair makes that output null.
-                Case clsDPProcessingDefinition.InternalProductionProcessingEnum.MathFromScalar, clsDPProcessingDefinition.InternalProductionProcessingEnum.MathFromDeltaScalar
+                Case clsDPProcessingDefinition.InternalProductionProcessingEnum.ResultOfChange, clsDPProcessingDefinition.InternalProductionProcessingEnum.ResultOfPercentChange
                     'Base Scalar and Delta scalar.
 
                     If m_Inputs Is Nothing OrElse Me.NumberOfInputs <> (NumberOfOutputs * 2) Then
@@ -910,7 +910,7 @@ Friend Class clsDPProductionColumn
                                 baseValue = CalcData_InputValue(i * 2 - 1)
                                 finalValue = CalcData_InputValue(i * 2)
 
-                                If internalID = clsDPProcessingDefinition.InternalProductionProcessingEnum.MathFromScalar Then
+                                If internalID = clsDPProcessingDefinition.InternalProductionProcessingEnum.ResultOfChange Then
                                     'Processing by adding base and scalar
                                     returnValue = CalcData_SetOutputValue(i, finalValue + baseValue)
                                 Else
@@ -920,7 +920,7 @@ Friend Class clsDPProductionColumn
                             End If
                         Next i
                     End If
-                Case clsDPProcessingDefinition.InternalProductionProcessingEnum.PassThroughValues
+                Case clsDPProcessingDefinition.InternalProductionProcessingEnum.PartialModelCombiner
                     ' Input i is copied to output i, so the counts must be equal. A null input
                     ' gives a null output rather than 0.
                     If m_Inputs Is Nothing OrElse Me.NumberOfInputs <> Me.NumberOfOutputs Then

@@ -982,7 +982,7 @@ Friend Class clsDPProductionDefinition
                     Exit Try
                 End If
 
-                Dim decodedVersionKeyText As String = Decrypt(versionKeyText, checkSum.ToString() & "ENCRYPTION_KEY_PLACEHOLDER")
+                Dim decodedVersionKeyText As String = Decrypt(versionKeyText, checkSum.ToString() & "VERSION-KEY-MASK-PLACEHOLDER")
 
                 Dim versionKeySequence() As String = decodedVersionKeyText.Split("|"c)
 
@@ -1081,7 +1081,7 @@ Friend Class clsDPProductionDefinition
             versionKeyDecoded &= "|" & CInt(Me.DeploymentLevel(forExportOnly)).ToString()
             versionKeyDecoded &= "|" & Now.ToString(XML_DATEFORMAT, CultureInfo.InvariantCulture)
 
-            versionKeyValue = Encrypt(versionKeyDecoded, checkSum.ToString() & "ENCRYPTION_KEY_PLACEHOLDER")
+            versionKeyValue = Encrypt(versionKeyDecoded, checkSum.ToString() & "VERSION-KEY-MASK-PLACEHOLDER")
 
             'Create version key node
             Dim keyNode As XmlNode = XML_CreateNewNode(xmlDocument, XML_VERSIONKEYNODENAME)

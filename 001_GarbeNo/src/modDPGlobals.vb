@@ -290,7 +290,7 @@ Module modDPGlobals
     Dim message As String
 
     message = clsDPMessage.GenerateExceptionMessageText(ex, methodBase, duringAction, subclassName)
-    Call General_GenerateMessage(message, clsDPMessage.MessageSeverity.Severity_ApplicationError)
+    Call General_GenerateMessage(message, clsDPMessage.MessageSeverity.Severity_Error)
   End Sub
 
   Public Sub General_GenerateFailMessage(ByVal success As Boolean, _
@@ -302,7 +302,7 @@ Module modDPGlobals
     ' Nothing is reported on success, so callers can pass a result flag straight in.
     If success = False Then
       message = clsDPMessage.GenerateFailMessageText(methodBase, note, subclassName)
-      Call General_GenerateMessage(message, clsDPMessage.MessageSeverity.Severity_ApplicationError)
+      Call General_GenerateMessage(message, clsDPMessage.MessageSeverity.Severity_Error)
     End If
   End Sub
 
@@ -314,7 +314,7 @@ Module modDPGlobals
 
     If success = False Then
       message = clsDPMessage.GenerateFailMessageText(methodName, note, subclassName)
-      Call General_GenerateMessage(message, clsDPMessage.MessageSeverity.Severity_ApplicationError)
+      Call General_GenerateMessage(message, clsDPMessage.MessageSeverity.Severity_Error)
     End If
   End Sub
 

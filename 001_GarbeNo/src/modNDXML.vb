@@ -101,7 +101,7 @@ Module modNDXML
 
         ' An element with this name takes precedence over an attribute with the same name.
         child = parentNode.Item(name)
-        If child Is Nothing Then child = parentNode.Attributes.Item(name)
+        If child Is Nothing Then child = parentNode.Attributes.GetNamedItem(name)
 
         If Not (child Is Nothing) Then
             ' CBool reads the True/False text written by XML_SetValue. Text it cannot convert
@@ -127,7 +127,7 @@ Module modNDXML
         Dim node As System.Xml.XmlNode
 
         node = parentNode.Item(name)
-        If node Is Nothing Then node = parentNode.Attributes.Item(name)
+        If node Is Nothing Then node = parentNode.Attributes.GetNamedItem(name)
 
         If Not (node Is Nothing) Then
             ' A missing or unparseable value becomes the OLE Automation base date, 30 Dec 1899
@@ -156,7 +156,7 @@ Module modNDXML
         Dim child As System.Xml.XmlNode
 
         child = parentNode.Item(name)
-        If child Is Nothing Then child = parentNode.Attributes.Item(name)
+        If child Is Nothing Then child = parentNode.Attributes.GetNamedItem(name)
 
         If Not (child Is Nothing) Then
             ' Parsing is invariant to match the writer. Malformed text throws FormatException and
@@ -175,7 +175,7 @@ Module modNDXML
         Dim child As System.Xml.XmlNode
 
         child = parentNode.Item(name)
-        If child Is Nothing Then child = parentNode.Attributes.Item(name)
+        If child Is Nothing Then child = parentNode.Attributes.GetNamedItem(name)
 
         If Not (child Is Nothing) Then
             ' CInt is used here, not an invariant parse as in the Double reader. Non-numeric text
@@ -194,7 +194,7 @@ Module modNDXML
         Dim child As System.Xml.XmlNode
 
         child = parentNode.Item(name)
-        If child Is Nothing Then child = parentNode.Attributes.Item(name)
+        If child Is Nothing Then child = parentNode.Attributes.GetNamedItem(name)
 
         If Not (child Is Nothing) Then
             ' InnerText of an element joins the text of all its descendants.

@@ -25,6 +25,27 @@ Friend Class clsDPDataAllocation
         SetAside
         All
         TrainingAndCrossVal
+        ''' <summary>
+        ''' Names the callers use. Validation is the cross validation set. The model and column
+        ''' statistics hold the sets Training to SetAside, and the loops that run "Training To
+        ''' Production/Total/Break" cover all of them, so those three end at SetAside (Total also
+        ''' gives the project score, on the project's set-aside data). Predicted rows are the
+        ''' model outputs of all rows.
+        ''' </summary>
+        Validation = CrossVal
+        Production = SetAside
+        Total = SetAside
+        Break = SetAside
+        Predicted = All
+    End Enum
+
+    ''' <summary>
+    ''' The rows of the allocation display that DisplayValue takes (1 to 3).
+    ''' </summary>
+    Public Enum DataSetTypeEnum
+        Training = 1
+        CrossValidation = 2
+        Testing = 3
     End Enum
 
     ''' <summary>
@@ -1810,9 +1831,9 @@ Friend Class clsDPDataAllocation
                 End If
             End If
         End If
-        ' The failure message is also skipped when threadController(False) returns True.
+        ' The failure message is also skipped when threadController.StopRequested(False) returns True.
         GenerateFailMessage(success OrElse (threadController IsNot Nothing AndAlso _
-                            threadController(False)), System.Reflection.MethodBase.GetCurrentMethod, failMessage)
+                            threadController.StopRequested(False)), System.Reflection.MethodBase.GetCurrentMethod, failMessage)
         Return success
     End Function
 

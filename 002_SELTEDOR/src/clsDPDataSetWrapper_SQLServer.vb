@@ -78,7 +78,7 @@ Class clsDPDataSetWrapper_SQLServer
             ElseIf Not m_Connection Is Nothing Then
                 m_Adapter = New System.Data.SqlClient.SqlDataAdapter(m_Query, m_Connection.Connection)
             Else
-                m_Adapter = New System.Data.SqlClient.SqlDataAdapter(m_Query, databaseAccess())
+                m_Adapter = New System.Data.SqlClient.SqlDataAdapter(m_Query, databaseAccess.ConnectionString())
             End If
         Catch ex As Exception
             ' Ignore any errors
@@ -171,7 +171,7 @@ Class clsDPDataSetWrapper_SQLServer
             Dim paramValue As Object = e.Command.Parameters(m_IdentityFieldName).Value
             ' Writes the database-assigned key into the in-memory row, so that later updates to it
             ' find the row.
-            Me.Item(m_IdentityFieldName, False) = paramValue
+            Me.Value(m_IdentityFieldName, False) = paramValue
 
         End If
 

@@ -411,12 +411,12 @@ Module modDPDatabase_MigrateDB
       ' The emergency message is not raised when an immediate stop was requested, so a deliberate
       ' stop does not report a failure.
       If Not mayContinue And Not Status_StopImmediately(False) Then
-        General_GenerateMessage("Failed during database migration step - " & currentStep, clsDPMessage.MessageSeverity.msEmergency, Nothing)
+        General_GenerateMessage("Failed during database migration step - " & currentStep, clsDPMessage.MessageSeverity.Severity_Error, Nothing)
       End If
 
     Catch ex As Exception
       mayContinue = False
-      General_GenerateMessage("Exception during database migration step - " & currentStep & ": " & ex.Message, clsDPMessage.MessageSeverity.msEmergency, Nothing)
+      General_GenerateMessage("Exception during database migration step - " & currentStep & ": " & ex.Message, clsDPMessage.MessageSeverity.Severity_Error, Nothing)
 
     End Try
 

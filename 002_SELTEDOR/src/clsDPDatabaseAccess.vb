@@ -11,6 +11,22 @@ Friend MustInherit Class clsDPDatabaseAccess
     End Enum
 
 #Region "Enum Definitions"
+    ''' <summary>
+    ''' Index numbers that Storage_VerifyIndices passes to Database_VerifyIndexWithCheck. The
+    ''' number names the index (table_number) and 0 would make the primary key, so the indexes of
+    ''' one table take different numbers from 1 on.
+    ''' </summary>
+    Public Enum IndexEnum
+        UniqueIndex = 1
+        NonunqueIndex = 2
+    End Enum
+    ''' <summary>
+    ''' The index number of a table's only index, whose verification drops and recreates an index
+    ''' of that name on other columns.
+    ''' </summary>
+    Public Enum DuplicateIndexMode
+        IndexDuplicateIndexDropOthers = 1
+    End Enum
     Public Enum DatabaseMaintenanceStageEnum
         NotUnderway = 0 'Not currently known to be underway
         RequestedOnTimer = 1 'A maintenance process is requested on the side that has the Database_Maintenance semaphore (typically the server, requested on a timer)
@@ -546,7 +562,7 @@ Friend MustInherit Class clsDPDatabaseAccess
     End Function
     Public Overridable Function ReportSemaphoreUsage() As String
         Dim returnValue As String = ""
-        returnValue &= m_Semaphore_AddIdentityRow("")
+        returnValue &= m_Semaphore_AddIdentityRow.ReportUsage("")
         Return returnValue
     End Function
     Public Overridable Function ReportString() As String
@@ -757,7 +773,7 @@ Friend MustInherit Class clsDPDatabaseAccess
             Dim message As String = "Setting " & tableName & "." & columnName
             If whereClause <> "" Then message &= " where " & whereClause
             message = message & " to " & valueString & " failed: " & errorMessage
-            GenerateMessage(message, clsDPMessage.MessageSeverity.Severity_StackTrace)
+            GenerateMessage(message, clsDPMessage.MessageSeverity.Severity_Debug_Error)
         End If
         Return success
     End Function
@@ -2329,7 +2345,7 @@ Friend MustInherit Class clsDPDatabaseAccess
             success = CreateIndex(tableName, columnArray, makePrimaryKey, indexNumber, True, rebuildFragmentationThreshold, connection, errorMessage)
         Catch ex As Exception
             success = False
-            GenerateMessage("Exception during VerifyIndex for " & tableName & ": " & ex.Message, clsDPMessage.MessageSeverity.Severity_StackTrace)
+            GenerateMessage("Exception during VerifyIndex for " & tableName & ": " & ex.Message, clsDPMessage.MessageSeverity.Severity_Debug_Error)
         End Try
         Return success
     End Function
@@ -2377,7 +2393,7 @@ Friend MustInherit Class clsDPDatabaseAccess
                 loopCount += 1
                 ' A closed connection is only logged, and the attempt still goes ahead with it.
                 If connection IsNot Nothing AndAlso connection.State = ConnectionState.Closed Then
-                    GenerateMessage("MF_GetSemaphore connection closed with loopCount=" & loopCount, clsDPMessage.MessageSeverity.Severity_StackTrace)
+                    GenerateMessage("MF_GetSemaphore connection closed with loopCount=" & loopCount, clsDPMessage.MessageSeverity.Severity_Debug_Error)
                 End If
                 gotSemaphore = GetSemaphoreWithCatch(semaphoreName, connection, maxMinutes, ownerComputerID, ownerThreadID, errorReporting <> clsDPDatabaseSemaphore.SemaphoreErrorReportingEnum.ReportNone, errorMessage)
                 If Not gotSemaphore Then
@@ -2559,7 +2575,7 @@ Friend MustInherit Class clsDPDatabaseAccess
             Dim generalError As Boolean = False
             Dim errorMessage As String = ""
             If connection IsNot Nothing AndAlso connection.State = ConnectionState.Closed Then
-                GenerateMessage("MF_ReleaseSemaphore called with closed connection.", clsDPMessage.MessageSeverity.Severity_StackTrace)
+                GenerateMessage("MF_ReleaseSemaphore called with closed connection.", clsDPMessage.MessageSeverity.Severity_Debug_Error)
             End If
             success = ReleaseSemaphoreWithCatch(semaphoreName, connection, generateMessageOnNotHeld, generalError, allowErrorMessages, errorMessage)
             If Not success And allowErrorMessages Then

@@ -115,7 +115,7 @@ Friend Class clsDPDatabaseAccess_SQLServer
             blnSuccess = ExecuteSQL(strSql, errorMessage, connection, False, 14400)
 
             If blnSuccess = False Then
-                GenerateMessage("BackupDatabase failed (with timeout " & 14400 & "): " & errorMessage, clsDPMessage.MessageSeverity.ErrorStop)
+                GenerateMessage("BackupDatabase failed (with timeout " & 14400 & "): " & errorMessage, clsDPMessage.MessageSeverity.Severity_Error)
             End If
         End If
 
@@ -276,7 +276,7 @@ Friend Class clsDPDatabaseAccess_SQLServer
             ' A message is generated only for create requests. A plain existence check that fails
             ' just returns False.
             If createIfNotFound Then
-                GenerateMessage(errorMessage, clsDPMessage.MessageSeverity.ErrorStop)
+                GenerateMessage(errorMessage, clsDPMessage.MessageSeverity.Severity_Error)
             End If
         End If
 
@@ -460,7 +460,7 @@ Friend Class clsDPDatabaseAccess_SQLServer
 
         If blnSuccess = False Then
             ' Failures are logged as ErrorContinue, so processing carries on after this call.
-            GenerateMessage("CreateIndex failed: " & errorMessage, clsDPMessage.MessageSeverity.ErrorContinue)
+            GenerateMessage("CreateIndex failed: " & errorMessage, clsDPMessage.MessageSeverity.Severity_Error)
         End If
 
         Return blnSuccess
@@ -714,7 +714,7 @@ Friend Class clsDPDatabaseAccess_SQLServer
                 ' once, just below.
                 blnSuccess = ExecuteSQL(strSql, strErrorMessage, connection, False)
                 If blnSuccess = False Then
-                    GenerateMessage("RebuildIndex for " & tableName & ":" & indexName & " failed: " & strErrorMessage, clsDPMessage.MessageSeverity.ErrorStop)
+                    GenerateMessage("RebuildIndex for " & tableName & ":" & indexName & " failed: " & strErrorMessage, clsDPMessage.MessageSeverity.Severity_Error)
                 End If
                 Status_ClearGeneralStatusText()
             Else
@@ -904,7 +904,7 @@ Friend Class clsDPDatabaseAccess_SQLServer
                         End If
                         ' Don't generate a message here - the sizecheck will extrapolate.
                     Else
-                        General_GenerateMessage("Could not parse SQL Server product version: '" & databaseVersionString & "'", clsDPMessage.MessageSeverity.ErrorContinue)
+                        General_GenerateMessage("Could not parse SQL Server product version: '" & databaseVersionString & "'", clsDPMessage.MessageSeverity.Severity_Error)
                     End If
 
                     ' Limit the max size to the Express edition limit for this version.
@@ -1188,7 +1188,7 @@ Friend Class clsDPDatabaseAccess_SQLServer
         End If
 
         If blnSuccess = False Then
-            GenerateMessage("ShrinkDatabase failed (with timeout " & 3600 & "): " & errorMessage, clsDPMessage.MessageSeverity.ErrorStop)
+            GenerateMessage("ShrinkDatabase failed (with timeout " & 3600 & "): " & errorMessage, clsDPMessage.MessageSeverity.Severity_Error)
         End If
 
         Return blnSuccess
@@ -1725,7 +1725,7 @@ Friend Class clsDPDatabaseAccess_SQLServer
         End Try
 
         If errorMessage <> "" Then
-            GenerateMessage("PercentFragmentationOfIndex encountered error: " & errorMessage, clsDPMessage.MessageSeverity.ErrorContinue)
+            GenerateMessage("PercentFragmentationOfIndex encountered error: " & errorMessage, clsDPMessage.MessageSeverity.Severity_Error)
         End If
 
         Return valueReturned

@@ -214,7 +214,7 @@ Class clsDPDatabaseConnectionWrapper
 
         If Not m_Connection Is Nothing AndAlso Not m_DBAccess Is Nothing Then
             Try
-                m_Connection.ConnectionString = m_DBAccess(connectionPath, m_ExcludeDatabaseReference, connectionTimeoutSeconds, False)
+                m_Connection.ConnectionString = m_DBAccess.ConnectionString(connectionPath, m_ExcludeDatabaseReference, connectionTimeoutSeconds, False)
 
                 If Not Me.State = System.Data.ConnectionState.Open Then
                     'Open the connection
@@ -226,7 +226,7 @@ Class clsDPDatabaseConnectionWrapper
                 m_SPID = CInt(m_DBAccess.GetSingleValueAsLong("SELECT @@SPID", Me, 0, 60, True, "Open.SPID", False, False, False, ""))
             Catch ex As Exception
                 result = False
-                HandleException(ex, "Open w/ String=" & m_DBAccess(connectionPath, m_ExcludeDatabaseReference, connectionTimeoutSeconds, True))
+                HandleException(ex, "Open w/ String=" & m_DBAccess.ConnectionString(connectionPath, m_ExcludeDatabaseReference, connectionTimeoutSeconds, True))
             End Try
         Else
             m_LastErrorMessage = "Open called in incorrect state."

@@ -529,6 +529,17 @@ Partial Class clsDPExperiment
         End Get
     End Property
 
+    ''' <summary>
+    ''' True in the states QueryStringForActiveExperiments selects (Processing up to Halted), in
+    ''' which the engine processes the experiment. The state is the one loaded, so connection is
+    ''' not read.
+    ''' </summary>
+    ReadOnly Property IsProcessing(Optional ByVal connection As clsDPDatabaseConnectionWrapper = Nothing) As Boolean
+        Get
+            Return (m_State >= ExperimentStateEnum.Processing AndAlso m_State < ExperimentStateEnum.Halted)
+        End Get
+    End Property
+
     ReadOnly Property IsStopped() As Boolean
         Get
             Return (m_State = ExperimentStateEnum.Paused OrElse m_State = ExperimentStateEnum.Halted OrElse m_State = ExperimentStateEnum.PendingProcessor)

@@ -417,8 +417,8 @@ Partial Friend Class clsDPExperiment
                     End If
 
                     ' Each move out of Halted raises the halt trigger level by one step, stopping
-                    ' at Strong. This relies on the enum values being ordered from weak to strong.
-                    If m_State = ExperimentStateEnum.Halted AndAlso m_HaltExperimentTriggerLevel < TriggerLevelEnum.Strong Then
+                    ' at Delayed. This relies on the enum values being ordered from weak to strong.
+                    If m_State = ExperimentStateEnum.Halted AndAlso m_HaltExperimentTriggerLevel < TriggerLevelEnum.Delayed Then
                         m_HaltExperimentTriggerLevel += 1
                     End If
 
@@ -603,7 +603,7 @@ Partial Friend Class clsDPExperiment
                         ' Calculate pending neural potentials.
                         For Each exCol In colInputs
                             ' Did we fail last time through? Time to bail.
-                            If Not blnReturn OrElse threadController(False) Then Exit For
+                            If Not blnReturn OrElse threadController.StopRequested(False) Then Exit For
 
                             ' The list is reused, so it must be emptied so that each task holds
                             ' exactly one input column.
@@ -636,9 +636,9 @@ Partial Friend Class clsDPExperiment
                                         blnReturn = False
                                         strFailMessage = "Perform work failed."
                                         ' The column is marked Unavailable only when
-                                        ' threadController(False) is False, so a run that was
+                                        ' threadController.StopRequested(False) is False, so a run that was
                                         ' interrupted does not mark the column.
-                                        If Not threadController(False) Then
+                                        If Not threadController.StopRequested(False) Then
                                             exCol.SetState(clsDPExperimentColumn.ColumnStateEnum.Unavailable, Nothing, False)
                                             strFailMessage &= " " & exCol.DisplayName & " marked unavailable."
                                         End If
@@ -680,8 +680,8 @@ Partial Friend Class clsDPExperiment
 
         threadController.SetStatusText("", "", clsDPThreadController.StateEnum.Running)
 
-        ' This passes True when the run succeeded or when threadController(False) is True.
-        GenerateFailMessage(blnReturn OrElse threadController(False), MethodBase.GetCurrentMethod(), strFailMessage, "")
+        ' This passes True when the run succeeded or when threadController.StopRequested(False) is True.
+        GenerateFailMessage(blnReturn OrElse threadController.StopRequested(False), MethodBase.GetCurrentMethod(), strFailMessage, "")
 
         CalculatePendingNeuralPotentials = blnReturn
 

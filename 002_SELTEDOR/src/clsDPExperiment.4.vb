@@ -249,7 +249,7 @@ Partial Friend Class clsDPExperiment
 
                     strStep = "CanCreate"
                     ' Evolve tasks with results
-                    If threadController(False) = False AndAlso ExpandTasks_CanCreateNewTasks() = True Then
+                    If threadController.StopRequested(False) = False AndAlso ExpandTasks_CanCreateNewTasks() = True Then
                         strStep = "EvolveWithResults"
                         If ExpandTasks_EvolveTasksWithResults(threadController, tasksAdded, connection) = False Then
                             blnSuccess = False
@@ -339,7 +339,7 @@ Partial Friend Class clsDPExperiment
                         Dim strStatusText As String = ""
                         threadController.SetStatusText("Generate Tasks for " & Name, strStatusText)
 
-                        If threadController(False) = False AndAlso ExpandTasks_CanCreateNewTasks() = True Then
+                        If threadController.StopRequested(False) = False AndAlso ExpandTasks_CanCreateNewTasks() = True Then
                             If ExpandTasks_GenerateBaseTasksFromCurrentInputs(performedWork, threadController, tasksAdded, connection) = False Then
                                 blnSuccess = False
                                 strMessage = "ExpandTasks_GenerateBaseTasksFromCurrentInputs failed."
@@ -422,7 +422,7 @@ Partial Friend Class clsDPExperiment
                         For Each objDesired As clsDPExperimentColumn In desiredList
                             ' A cancelled thread skips the remaining desired columns, and their
                             ' indexes are not consumed.
-                            If threadController Is Nothing OrElse threadController(False) = False Then
+                            If threadController Is Nothing OrElse threadController.StopRequested(False) = False Then
 
                                 ' Define the list of desired outputs for this partial model
                                 inputColumnList.Clear()
@@ -681,7 +681,7 @@ Partial Friend Class clsDPExperiment
                                     Try
                                         Dim blnAllowNewTasks As Boolean = True
                                         Dim intRecords As Integer = 0
-                                        While objDS.EOF = False AndAlso blnAllowNewTasks = True AndAlso threadController(False) = False AndAlso CanExpand(True, connection)
+                                        While objDS.EOF = False AndAlso blnAllowNewTasks = True AndAlso threadController.StopRequested(False) = False AndAlso CanExpand(True, connection)
                                             Dim objTask As New clsDPTask(objDS)
 
                                             threadController.SetStatusText("Evolve " & objTask.ReportString)

@@ -73,7 +73,7 @@ Partial Friend Class clsDPExperiment
             ' loop. A failing input does not stop later ones; the last failure's message is kept.
             ' After any failure, no later input counts toward stateAdvancedAnyInput.
             For inputIndex As Integer = 0 To inputColumnList.Count - 1
-                If Not threadController.TimeoutElapsed(False) Then
+                If Not threadController.HasTimedOut Then
                     If CanExpand(False, connection) Then
                         Dim inputIndexStateAdvanced As Boolean = False
                         If Not ExpandTasks_GenerateBaseTasksForInput(inputIndex, inputColumnList, desiredColumnList, processingColumnList, threadController, tasksAdded, inputIndexStateAdvanced, connection) Then
@@ -193,7 +193,7 @@ Partial Friend Class clsDPExperiment
                     Try
                         ' The loop stops at the first failed list item, at timeout, or when
                         ' CanExpand refuses.
-                        Do While Not dataSet.EOF AndAlso (returnValue AndAlso (Not threadController.TimeoutElapsed(False) AndAlso Me.CanExpand(False, connection)))
+                        Do While Not dataSet.EOF AndAlso (returnValue AndAlso (Not threadController.HasTimedOut AndAlso Me.CanExpand(False, connection)))
                             Dim listItem As New clsDPProcessingListItem(dataSet)
                             If Not ExpandTasks_GenerateMinimumBaseTasksForInput_ForListItem(listItem, inputIndex, inputColumnList, desiredColumnList, processingColumnList, threadController, tasksAdded, connection) Then
                                 returnValue = False
@@ -207,7 +207,7 @@ Partial Friend Class clsDPExperiment
                         ' The input is also left unmarked while base-task variations still require
                         ' processing. inputStateAdvanced becomes True only when this call sets the
                         ' flag.
-                        If returnValue AndAlso Not inputColumn1.BaseTasksGenerated AndAlso Not inputColumn1.BaseTaskVariationsRequiredProcessing AndAlso Not threadController.TimeoutElapsed(False) AndAlso Me.CanExpand(False, connection) Then
+                        If returnValue AndAlso Not inputColumn1.BaseTasksGenerated AndAlso Not inputColumn1.BaseTaskVariationsRequiredProcessing AndAlso Not threadController.HasTimedOut AndAlso Me.CanExpand(False, connection) Then
                             If Not inputColumn1.SetBaseTasksGenerated(True, connection) Then
                                 returnValue = False
                                 failMessageLocal = "Could not set base tasks generated flag."
@@ -304,7 +304,7 @@ Partial Friend Class clsDPExperiment
 
                 For inputIndex2 As Integer = inputIndex2Start To inputColumnList.Count - 1
                     If inputIndex2 <> inputIndex1 Then
-                        If Not threadController.TimeoutElapsed(False) Then
+                        If Not threadController.HasTimedOut Then
                             Dim inputColumn2 As clsDPExperimentColumn = inputColumnList(inputIndex2)
                             If inputColumn2.IsAvailable Then
                                 ' Once the first input has its base tasks, it is still paired with
@@ -352,7 +352,7 @@ Partial Friend Class clsDPExperiment
 
                                             For inputIndex3 As Integer = inputIndex3Start To inputColumnList.Count - 1
                                                 If inputIndex3 <> inputIndex1 AndAlso inputIndex3 <> inputIndex2 Then
-                                                    If Not threadController.TimeoutElapsed(False) Then
+                                                    If Not threadController.HasTimedOut Then
                                                         Dim inputColumn3 As clsDPExperimentColumn = inputColumnList(inputIndex3)
                                                         If inputColumn3.IsAvailable Then
                                                             Dim defIsApplicableToInputColumn3 As Boolean

@@ -284,7 +284,7 @@ Partial Friend Class clsDPExperiment
             failureText = "Storage_LoadDataAllocation failed."
         End If
 
-        Me.GenerateFailMessage(returnFlag OrElse (threadController IsNot Nothing AndAlso threadController()), _
+        Me.GenerateFailMessage(returnFlag OrElse (threadController IsNot Nothing AndAlso threadController.StopRequested()), _
                        MethodBase.GetCurrentMethod, failureText)
 
         GenerateDataRouting = returnFlag
@@ -724,7 +724,7 @@ Partial Friend Class clsDPExperiment
                         End If
                     End If
 
-                    If returnFlag AndAlso (threadController Is Nothing OrElse Not threadController()) Then
+                    If returnFlag AndAlso (threadController Is Nothing OrElse Not threadController.StopRequested()) Then
 
                         Dim tempModelThreshold As Integer = minModelThreshold
                         Dim tempConnectionThreshold As Integer = minConnectionThreshold
@@ -744,7 +744,7 @@ Partial Friend Class clsDPExperiment
 
                                 ' A stop request from threadController ends the scan at the next
                                 ' row, so the counts cover only the rows seen.
-                                Do Until dataWrapper.EOF OrElse Not returnFlag OrElse (threadController IsNot Nothing AndAlso threadController())
+                                Do Until dataWrapper.EOF OrElse Not returnFlag OrElse (threadController IsNot Nothing AndAlso threadController.StopRequested())
                                     modelTotal += 1
 
                                     ' The first tempInt rows are kept without inspection, so the
@@ -846,7 +846,7 @@ Partial Friend Class clsDPExperiment
                         modelSkipped = 0
                         modelCollected = 0
 
-                        Do Until dataWrapper.EOF OrElse Not returnFlag OrElse (threadController IsNot Nothing AndAlso threadController())
+                        Do Until dataWrapper.EOF OrElse Not returnFlag OrElse (threadController IsNot Nothing AndAlso threadController.StopRequested())
 
                             modelTotal += 1
 
@@ -932,7 +932,7 @@ Partial Friend Class clsDPExperiment
         End Try
 
         ' When a stop was requested, True is passed here, the same value as success.
-        Me.GenerateFailMessage(returnFlag OrElse (threadController IsNot Nothing AndAlso threadController()), _
+        Me.GenerateFailMessage(returnFlag OrElse (threadController IsNot Nothing AndAlso threadController.StopRequested()), _
                         MethodBase.GetCurrentMethod, failureText)
 
         HandleGarbageCollection = returnFlag

@@ -105,10 +105,10 @@ Partial Friend Class clsDPExperiment
             dataChanged = setInputsToTotalRaw
 
             m_ConditionInformation = New clsDPProcessingListItemParameter.ConditionInformationClass()
-            m_ConditionInformation.Item(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.AcceleratorAvailable) = Engine_HaveActiveAcceleratorOnServer()
-            m_ConditionInformation.Item(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.ForClassificationProject) = (ProjectType(connection) = clsDPProject.ProjectTypeEnum.Classification)
-            m_ConditionInformation.Item(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.ForProjectProcessing) = 0
-            m_ConditionInformation.Item(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.ForTemporalProject) = IsPrediction(connection)
+            m_ConditionInformation.Value(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.AcceleratorAvailable) = Engine_HaveActiveAcceleratorOnServer()
+            m_ConditionInformation.Value(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.ForClassificationProject) = (ProjectType(connection) = clsDPProject.ProjectTypeEnum.Classification)
+            m_ConditionInformation.Value(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.ForProjectProcessing) = 0
+            m_ConditionInformation.Value(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.ForTemporalProject) = IsPrediction(connection)
 
             ' Without an allocation ID, no row counts are recorded and this step does not fail.
             If m_DataAllocationID > 0 Then
@@ -121,10 +121,10 @@ Partial Friend Class clsDPExperiment
 
                     If success AndAlso m_DataAllocation.TrainingSetRows > 0 Then
 
-                        m_ConditionInformation.Item(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.TrainingRows) = m_DataAllocation.TrainingSetRows
+                        m_ConditionInformation.Value(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.TrainingRows) = m_DataAllocation.TrainingSetRows
                         ' TCVRows counts training plus cross-validation rows. For example, 700
                         ' training rows and 150 cross-validation rows give 850.
-                        m_ConditionInformation.Item(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.TCVRows) = m_DataAllocation.TrainingSetRows + m_DataAllocation.CrossValidationSetRows
+                        m_ConditionInformation.Value(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.TCVRows) = m_DataAllocation.TrainingSetRows + m_DataAllocation.CrossValidationSetRows
 
                     Else
 
@@ -150,7 +150,7 @@ Partial Friend Class clsDPExperiment
 
                 inputColumns = Columns(clsDPExperimentColumn.ColumnUsageTypeEnum.Input, , , , connection)
                 If Not inputColumns Is Nothing Then
-                    m_ConditionInformation.Item(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.Inputs) = inputColumns.Count
+                    m_ConditionInformation.Value(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.Inputs) = inputColumns.Count
                 Else
                     success = False
                 End If
@@ -158,7 +158,7 @@ Partial Friend Class clsDPExperiment
 
                 outputColumns = Columns(clsDPExperimentColumn.ColumnUsageTypeEnum.Desired, , , , connection)
                 If Not outputColumns Is Nothing Then
-                    m_ConditionInformation.Item(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.Outputs) = outputColumns.Count
+                    m_ConditionInformation.Value(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.Outputs) = outputColumns.Count
                 Else
                     success = False
                 End If
@@ -401,7 +401,7 @@ Partial Friend Class clsDPExperiment
                 ' released. A single failed delete does not stop the others.
                 For Each task As clsDPTask In tasks
 
-                    If Not threadController Is Nothing AndAlso threadController.Canceled Then
+                    If Not threadController Is Nothing AndAlso threadController.StopRequested Then
                         success = False
                     Else
 
@@ -469,7 +469,7 @@ Partial Friend Class clsDPExperiment
 
                 For Each Column As clsDPExperimentColumn In columns
 
-                    If Not threadController Is Nothing AndAlso threadController.Canceled Then
+                    If Not threadController Is Nothing AndAlso threadController.StopRequested Then
                         success = False
                     Else
 
@@ -537,7 +537,7 @@ Partial Friend Class clsDPExperiment
 
                 For Each table As clsDPProjectDataTable In tables
 
-                    If Not threadController Is Nothing AndAlso threadController.Canceled Then
+                    If Not threadController Is Nothing AndAlso threadController.StopRequested Then
                         success = False
                     Else
 
@@ -563,7 +563,7 @@ Partial Friend Class clsDPExperiment
         ' The flag is True when deletion succeeded or when it stopped because the thread
         ' controller was canceled. A canceled delete therefore raises no failure message, while
         ' any other failure reports errorMessage.
-        GenerateFailMessage(Not (Not success AndAlso (threadController Is Nothing OrElse Not threadController.Canceled)), System.Reflection.MethodInfo.GetCurrentMethod(), errorMessage)
+        GenerateFailMessage(Not (Not success AndAlso (threadController Is Nothing OrElse Not threadController.StopRequested)), System.Reflection.MethodInfo.GetCurrentMethod(), errorMessage)
 
         Return success
 
@@ -703,42 +703,42 @@ Partial Friend Class clsDPExperiment
 
         ' Copies every persisted field from the current row. A new stored member has to be added
         ' here as well, or it keeps its old value after a reload.
-        m_Name = dataWrapper.Item(s_Name)
-        m_ProjectID = dataWrapper.Item(s_ProjectID)
-        m_ProcessingListID = dataWrapper.Item(s_ProcessingListID)
-        m_State = dataWrapper.Item(s_State)
-        m_DataAllocationID = dataWrapper.Item(s_DataAllocationID)
-        m_LastTaskGeneration_Time = dataWrapper.Item(s_LastTaskGeneration_Time)
-        m_LastTaskGeneration_SecondsAllocated = dataWrapper.Item(s_LastTaskGeneration_SecondsAllocated)
-        m_LastTaskGeneration_MaximumInputs = dataWrapper.Item(s_LastTaskGeneration_MaximumInputs)
-        m_LastTaskGeneration_Flags = dataWrapper.Item(s_LastTaskGeneration_Flags)
-        m_LastTaskEvolution_Time = dataWrapper.Item(s_LastTaskEvolution_Time)
-        m_LastTaskEvolution_SecondsAllocated = dataWrapper.Item(s_LastTaskEvolution_SecondsAllocated)
-        m_LastTaskEvolution_MaximumInputs = dataWrapper.Item(s_LastTaskEvolution_MaximumInputs)
-        m_LastTaskEvolution_Flags = dataWrapper.Item(s_LastTaskEvolution_Flags)
-        m_FirstProcessingTime = dataWrapper.Item(s_FirstProcessingTime)
-        m_LastPauseStartTime = dataWrapper.Item(s_LastPauseStartTime)
-        m_LastWorkUnitClaimedTime = dataWrapper.Item(s_LastWorkUnitClaimedTime)
-        m_TotalPreviousPauseSeconds = dataWrapper.Item(s_TotalPreviousPauseSeconds)
-        m_NotificationEmail = dataWrapper.Item(s_NotificationEmail)
-        m_Notes = dataWrapper.Item(s_Notes)
-        m_LocalExperimentNumber = dataWrapper.Item(s_LocalExperimentNumber)
-        m_LastLocalModelNumber = dataWrapper.Item(s_LastLocalModelNumber)
-        m_LastLocalPartialModelNumber = dataWrapper.Item(s_LastLocalPartialModelNumber)
-        m_HaltedReason = dataWrapper.Item(s_HaltedReason)
-        m_NeuralProcessingLevel = dataWrapper.Item(s_NeuralProcessingLevel)
-        m_PreprocessingLevel = dataWrapper.Item(s_PreprocessingLevel)
-        m_TemporalProcessingLevel = dataWrapper.Item(s_TemporalProcessingLevel)
-        m_NeuralPotentialRatio = dataWrapper.Item(s_NeuralPotentialRatio)
-        m_NeuralPotentialRatioUpdateTime = dataWrapper.Item(s_NeuralPotentialRatioUpdateTime)
-        m_EvolveNNTopologyPriority = dataWrapper.Item(s_EvolveNNTopologyPriority)
-        m_EvolveNNParameterPriority = dataWrapper.Item(s_EvolveNNParameterPriority)
-        m_HaltExperimentTriggerLevel = dataWrapper.Item(s_HaltExperimentTriggerLevel)
-        m_AdjustExperimentTriggerLevel = dataWrapper.Item(s_AdjustExperimentTriggerLevel)
-        m_AdjustExperimentState = dataWrapper.Item(s_AdjustExperimentState)
-        m_AdjustExperimentContributionCountThreshold = dataWrapper.Item(s_AdjustExperimentContributionCountThreshold)
-        m_FailCount = dataWrapper.Item(s_FailCount)
-        m_PendingTaskPriorityUpdate = dataWrapper.Item(s_PendingTaskPriorityUpdate)
+        m_Name = dataWrapper.Value(s_Name)
+        m_ProjectID = dataWrapper.Value(s_ProjectID)
+        m_ProcessingListID = dataWrapper.Value(s_ProcessingListID)
+        m_State = dataWrapper.Value(s_State)
+        m_DataAllocationID = dataWrapper.Value(s_DataAllocationID)
+        m_LastTaskGeneration_Time = dataWrapper.Value(s_LastTaskGeneration_Time)
+        m_LastTaskGeneration_SecondsAllocated = dataWrapper.Value(s_LastTaskGeneration_SecondsAllocated)
+        m_LastTaskGeneration_MaximumInputs = dataWrapper.Value(s_LastTaskGeneration_MaximumInputs)
+        m_LastTaskGeneration_Flags = dataWrapper.Value(s_LastTaskGeneration_Flags)
+        m_LastTaskEvolution_Time = dataWrapper.Value(s_LastTaskEvolution_Time)
+        m_LastTaskEvolution_SecondsAllocated = dataWrapper.Value(s_LastTaskEvolution_SecondsAllocated)
+        m_LastTaskEvolution_MaximumInputs = dataWrapper.Value(s_LastTaskEvolution_MaximumInputs)
+        m_LastTaskEvolution_Flags = dataWrapper.Value(s_LastTaskEvolution_Flags)
+        m_FirstProcessingTime = dataWrapper.Value(s_FirstProcessingTime)
+        m_LastPauseStartTime = dataWrapper.Value(s_LastPauseStartTime)
+        m_LastWorkUnitClaimedTime = dataWrapper.Value(s_LastWorkUnitClaimedTime)
+        m_TotalPreviousPauseSeconds = dataWrapper.Value(s_TotalPreviousPauseSeconds)
+        m_NotificationEmail = dataWrapper.Value(s_NotificationEmail)
+        m_Notes = dataWrapper.Value(s_Notes)
+        m_LocalExperimentNumber = dataWrapper.Value(s_LocalExperimentNumber)
+        m_LastLocalModelNumber = dataWrapper.Value(s_LastLocalModelNumber)
+        m_LastLocalPartialModelNumber = dataWrapper.Value(s_LastLocalPartialModelNumber)
+        m_HaltedReason = dataWrapper.Value(s_HaltedReason)
+        m_NeuralProcessingLevel = dataWrapper.Value(s_NeuralProcessingLevel)
+        m_PreprocessingLevel = dataWrapper.Value(s_PreprocessingLevel)
+        m_TemporalProcessingLevel = dataWrapper.Value(s_TemporalProcessingLevel)
+        m_NeuralPotentialRatio = dataWrapper.Value(s_NeuralPotentialRatio)
+        m_NeuralPotentialRatioUpdateTime = dataWrapper.Value(s_NeuralPotentialRatioUpdateTime)
+        m_EvolveNNTopologyPriority = dataWrapper.Value(s_EvolveNNTopologyPriority)
+        m_EvolveNNParameterPriority = dataWrapper.Value(s_EvolveNNParameterPriority)
+        m_HaltExperimentTriggerLevel = dataWrapper.Value(s_HaltExperimentTriggerLevel)
+        m_AdjustExperimentTriggerLevel = dataWrapper.Value(s_AdjustExperimentTriggerLevel)
+        m_AdjustExperimentState = dataWrapper.Value(s_AdjustExperimentState)
+        m_AdjustExperimentContributionCountThreshold = dataWrapper.Value(s_AdjustExperimentContributionCountThreshold)
+        m_FailCount = dataWrapper.Value(s_FailCount)
+        m_PendingTaskPriorityUpdate = dataWrapper.Value(s_PendingTaskPriorityUpdate)
 
         Return success
 

@@ -50,6 +50,21 @@ Partial Class clsDPExperiment
         ''' NumberOfStates (11) is a count used as a loop bound, never a stored state.
         ''' </summary>
         NumberOfStates
+        ''' <summary>
+        ''' Names the queries compare with. SwitchingDataSet takes the retired position 5 inside
+        ''' the active range (QueryStringForActiveExperiments). ProcessingCompleted is Halted, the
+        ''' state of an experiment whose processing has ended. No state marks an experiment as
+        ''' failed, running under another name, scoring its desired output or broken, so
+        ''' FailedToProcess, Running and NeuralScoringDesiredOutput take the retired position 9,
+        ''' which no row holds ("=" never matches, "&lt;&gt;" always does), and
+        ''' IncorrectPartialState is that position too, so "&lt;" keeps every state but Deleted.
+        ''' </summary>
+        SwitchingDataSet = _Unused0_
+        ProcessingCompleted = Halted
+        FailedToProcess = _Unused2_
+        Running = _Unused2_
+        NeuralScoringDesiredOutput = _Unused2_
+        IncorrectPartialState = _Unused2_
     End Enum
     ''' <summary>
     ''' Unset (0) is the column default, but the combo list starts at LimitedSettings, so Unset can
@@ -94,6 +109,12 @@ Partial Class clsDPExperiment
         NoStatesAdvanced = 4
         LessThanMaxInputs = 16
         LessThanMaxTasks = 32
+        ''' <summary>
+        ''' The names task generation and evolution set these flags under.
+        ''' </summary>
+        NoTasksAdded = NoNewTasks
+        NoInputStatesAdvanced = NoStatesAdvanced
+        LessThanMaxTasksEvolved = LessThanMaxTasks
     End Enum
     ''' <summary>
     ''' Unset (0) and None (1) are different stored values: Unset is the column default, and None is
@@ -182,41 +203,41 @@ Partial Class clsDPExperiment
         dataWrapper.SetStringValue(s_Name, m_Name, 255)
         ' The second argument is True only for the three ID columns (ProjectID, ProcessingListID
         ' and DataAllocationID).
-        dataWrapper.SetValueInteger(s_ProjectID, True, m_ProjectID)
-        dataWrapper.SetValueInteger(s_ProcessingListID, True, m_ProcessingListID)
-        dataWrapper.SetValueInteger(s_State, False, m_State)
-        dataWrapper.SetValueInteger(s_DataAllocationID, True, m_DataAllocationID)
-        dataWrapper.SetValueDate(s_LastTaskGeneration_Time, False, m_LastTaskGeneration_Time)
-        dataWrapper.SetValueInteger(s_LastTaskGeneration_SecondsAllocated, False, m_LastTaskGeneration_SecondsAllocated)
-        dataWrapper.SetValueInteger(s_LastTaskGeneration_MaximumInputs, False, m_LastTaskGeneration_MaximumInputs)
-        dataWrapper.SetValueInteger(s_LastTaskGeneration_Flags, False, m_LastTaskGeneration_Flags)
-        dataWrapper.SetValueDate(s_LastTaskEvolution_Time, False, m_LastTaskEvolution_Time)
-        dataWrapper.SetValueInteger(s_LastTaskEvolution_SecondsAllocated, False, m_LastTaskEvolution_SecondsAllocated)
-        dataWrapper.SetValueInteger(s_LastTaskEvolution_MaximumInputs, False, m_LastTaskEvolution_MaximumInputs)
-        dataWrapper.SetValueInteger(s_LastTaskEvolution_Flags, False, m_LastTaskEvolution_Flags)
-        dataWrapper.SetValueDate(s_FirstProcessingTime, False, m_FirstProcessingTime)
-        dataWrapper.SetValueDate(s_LastPauseStartTime, False, m_LastPauseStartTime)
-        dataWrapper.SetValueDate(s_LastWorkUnitClaimedTime, False, m_LastWorkUnitClaimedTime)
-        dataWrapper.SetValueDouble(s_TotalPreviousPauseSeconds, False, m_TotalPreviousPauseSeconds)
+        dataWrapper.Value(s_ProjectID, True) = m_ProjectID
+        dataWrapper.Value(s_ProcessingListID, True) = m_ProcessingListID
+        dataWrapper.Value(s_State, False) = m_State
+        dataWrapper.Value(s_DataAllocationID, True) = m_DataAllocationID
+        dataWrapper.Value(s_LastTaskGeneration_Time, False) = m_LastTaskGeneration_Time
+        dataWrapper.Value(s_LastTaskGeneration_SecondsAllocated, False) = m_LastTaskGeneration_SecondsAllocated
+        dataWrapper.Value(s_LastTaskGeneration_MaximumInputs, False) = m_LastTaskGeneration_MaximumInputs
+        dataWrapper.Value(s_LastTaskGeneration_Flags, False) = m_LastTaskGeneration_Flags
+        dataWrapper.Value(s_LastTaskEvolution_Time, False) = m_LastTaskEvolution_Time
+        dataWrapper.Value(s_LastTaskEvolution_SecondsAllocated, False) = m_LastTaskEvolution_SecondsAllocated
+        dataWrapper.Value(s_LastTaskEvolution_MaximumInputs, False) = m_LastTaskEvolution_MaximumInputs
+        dataWrapper.Value(s_LastTaskEvolution_Flags, False) = m_LastTaskEvolution_Flags
+        dataWrapper.Value(s_FirstProcessingTime, False) = m_FirstProcessingTime
+        dataWrapper.Value(s_LastPauseStartTime, False) = m_LastPauseStartTime
+        dataWrapper.Value(s_LastWorkUnitClaimedTime, False) = m_LastWorkUnitClaimedTime
+        dataWrapper.Value(s_TotalPreviousPauseSeconds, False) = m_TotalPreviousPauseSeconds
         dataWrapper.SetStringValue(s_NotificationEmail, m_NotificationEmail, 255)
-        dataWrapper.SetValueMemo(s_Notes, False, m_Notes)
-        dataWrapper.SetValueInteger(s_LocalExperimentNumber, False, m_LocalExperimentNumber)
-        dataWrapper.SetValueInteger(s_LastLocalModelNumber, False, m_LastLocalModelNumber)
-        dataWrapper.SetValueInteger(s_LastLocalPartialModelNumber, False, m_LastLocalPartialModelNumber)
+        dataWrapper.Value(s_Notes, False) = m_Notes
+        dataWrapper.Value(s_LocalExperimentNumber, False) = m_LocalExperimentNumber
+        dataWrapper.Value(s_LastLocalModelNumber, False) = m_LastLocalModelNumber
+        dataWrapper.Value(s_LastLocalPartialModelNumber, False) = m_LastLocalPartialModelNumber
         dataWrapper.SetStringValue(s_HaltedReason, m_HaltedReason, 255)
-        dataWrapper.SetValueInteger(s_NeuralProcessingLevel, False, m_NeuralProcessingLevel)
-        dataWrapper.SetValueInteger(s_PreprocessingLevel, False, m_PreprocessingLevel)
-        dataWrapper.SetValueInteger(s_TemporalProcessingLevel, False, m_TemporalProcessingLevel)
-        dataWrapper.SetValueDouble(s_NeuralPotentialRatio, False, m_NeuralPotentialRatio)
-        dataWrapper.SetValueDate(s_NeuralPotentialRatioUpdateTime, False, m_NeuralPotentialRatioUpdateTime)
-        dataWrapper.SetValueInteger(s_EvolveNNTopologyPriority, False, m_EvolveNNTopologyPriority)
-        dataWrapper.SetValueInteger(s_EvolveNNParameterPriority, False, m_EvolveNNParameterPriority)
-        dataWrapper.SetValueInteger(s_HaltExperimentTriggerLevel, False, m_HaltExperimentTriggerLevel)
-        dataWrapper.SetValueInteger(s_AdjustExperimentTriggerLevel, False, m_AdjustExperimentTriggerLevel)
-        dataWrapper.SetValueInteger(s_AdjustExperimentState, False, m_AdjustExperimentState)
-        dataWrapper.SetValueDouble(s_AdjustExperimentContributionCountThreshold, False, m_AdjustExperimentContributionCountThreshold)
-        dataWrapper.SetValueInteger(s_FailCount, False, m_FailCount)
-        dataWrapper.SetValueInteger(s_PendingTaskPriorityUpdate, False, m_PendingTaskPriorityUpdate)
+        dataWrapper.Value(s_NeuralProcessingLevel, False) = m_NeuralProcessingLevel
+        dataWrapper.Value(s_PreprocessingLevel, False) = m_PreprocessingLevel
+        dataWrapper.Value(s_TemporalProcessingLevel, False) = m_TemporalProcessingLevel
+        dataWrapper.Value(s_NeuralPotentialRatio, False) = m_NeuralPotentialRatio
+        dataWrapper.Value(s_NeuralPotentialRatioUpdateTime, False) = m_NeuralPotentialRatioUpdateTime
+        dataWrapper.Value(s_EvolveNNTopologyPriority, False) = m_EvolveNNTopologyPriority
+        dataWrapper.Value(s_EvolveNNParameterPriority, False) = m_EvolveNNParameterPriority
+        dataWrapper.Value(s_HaltExperimentTriggerLevel, False) = m_HaltExperimentTriggerLevel
+        dataWrapper.Value(s_AdjustExperimentTriggerLevel, False) = m_AdjustExperimentTriggerLevel
+        dataWrapper.Value(s_AdjustExperimentState, False) = m_AdjustExperimentState
+        dataWrapper.Value(s_AdjustExperimentContributionCountThreshold, False) = m_AdjustExperimentContributionCountThreshold
+        dataWrapper.Value(s_FailCount, False) = m_FailCount
+        dataWrapper.Value(s_PendingTaskPriorityUpdate, False) = m_PendingTaskPriorityUpdate
 
     End Function
     REM --------------------------------------------------------------------------------------------
@@ -397,13 +418,13 @@ Partial Class clsDPExperiment
     REM
     REM --------------------------------------------------------------------------------------------
     Public Shared Function QueryStringForPendingRouting() As String
-        ' The inner join keeps only experiments whose project exists and is Active. SELECT * over
+        ' The inner join keeps only experiments whose project exists and is DataCleaned. SELECT * over
         ' the join returns the columns of both tables, and both have ID and State columns.
         Return "SELECT * " & _
                "FROM (" & clsDPExperiment.Storage_TableNameConst & " " & _
                     "INNER JOIN Projects ON " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPExperiment.Storage_TableNameConst, clsDPExperiment.s_ProjectID) & " = " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "Projects", s_ID) & ") " & _
                     "WHERE (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPExperiment.Storage_TableNameConst, clsDPExperiment.s_State) & " = " & CStr(ExperimentStateEnum.PendingRouting) & ") " & _
-                    "AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "Projects", s_State) & " = " & CStr(clsDPProject.ProjectStateEnum.Active) & ")"
+                    "AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "Projects", s_State) & " = " & CStr(clsDPProject.ProjectStateEnum.DataCleaned) & ")"
 
     End Function
     REM --------------------------------------------------------------------------------------------
@@ -417,7 +438,7 @@ Partial Class clsDPExperiment
                "FROM (" & clsDPExperiment.Storage_TableNameConst & " " & _
                     "INNER JOIN Projects ON " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPExperiment.Storage_TableNameConst, clsDPExperiment.s_ProjectID) & " = " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "Projects", s_ID) & ") " & _
                "WHERE (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPExperiment.Storage_TableNameConst, clsDPExperiment.s_State) & " = " & CStr(ExperimentStateEnum.Processing) & ") " & _
-               "AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "Projects", s_State) & " = " & CStr(clsDPProject.ProjectStateEnum.Active) & ") " & _
+               "AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "Projects", s_State) & " = " & CStr(clsDPProject.ProjectStateEnum.DataCleaned) & ") " & _
                "ORDER BY " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPExperiment.Storage_TableNameConst, clsDPExperiment.s_LastTaskEvolution_Time)
 
     End Function
@@ -432,7 +453,7 @@ Partial Class clsDPExperiment
                "FROM (" & clsDPExperiment.Storage_TableNameConst & " " & _
                     "INNER JOIN Projects ON " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPExperiment.Storage_TableNameConst, clsDPExperiment.s_ProjectID) & " = " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "Projects", s_ID) & ") " & _
                "WHERE (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPExperiment.Storage_TableNameConst, clsDPExperiment.s_State) & " = " & CStr(ExperimentStateEnum.Processing) & ") " & _
-               "AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "Projects", s_State) & " = " & CStr(clsDPProject.ProjectStateEnum.Active) & ") " & _
+               "AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "Projects", s_State) & " = " & CStr(clsDPProject.ProjectStateEnum.DataCleaned) & ") " & _
                "ORDER BY " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPExperiment.Storage_TableNameConst, clsDPExperiment.s_LastTaskGeneration_Time)
 
     End Function

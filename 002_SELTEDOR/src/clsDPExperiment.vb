@@ -571,7 +571,7 @@ Partial Friend Class clsDPExperiment
                                             ' same variation key already exists in this experiment
                                             ' and project, and its state is Complete or later.
                                             ' Pending or running variants do not count.
-                                            If task.TaskState >= TaskStateEnum.Complete Then
+                                            If task.TaskState >= clsDPTask.TaskStateEnum.Completed Then
                                                 inputsTried += 1
                                             End If
                                         Else

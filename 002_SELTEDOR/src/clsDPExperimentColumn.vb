@@ -2408,7 +2408,7 @@ Friend Class clsDPExperimentColumn
     If Success Then
       Dim NeuralModelContribution As clsDPNeuralModelContribution
       For Each NeuralModelContribution In NeuralModelContributionList
-        If Not threadController Is Nothing AndAlso threadController.AbortRequested Then
+        If Not threadController Is Nothing AndAlso threadController.StopRequested Then
           Success = False
           Exit For
         ElseIf NeuralModelContribution.Storage_Delete(errorMessage, connection, threadController) = False Then
@@ -2452,7 +2452,7 @@ Friend Class clsDPExperimentColumn
     If Success Then
       Dim NeuralOutputContribution As clsDPNeuralOutputContribution
       For Each NeuralOutputContribution In NeuralOutputContributionList
-        If Not threadController Is Nothing AndAlso threadController.AbortRequested Then
+        If Not threadController Is Nothing AndAlso threadController.StopRequested Then
           Success = False
           Exit For
         ElseIf NeuralOutputContribution.Storage_Delete(errorMessage, connection, threadController) = False Then
@@ -2496,7 +2496,7 @@ Friend Class clsDPExperimentColumn
     If Success Then
       Dim NeuralPotential As clsDPNeuralPotential
       For Each NeuralPotential In NeuralPotentialList
-        If Not threadController Is Nothing AndAlso threadController.AbortRequested Then
+        If Not threadController Is Nothing AndAlso threadController.StopRequested Then
           Success = False
           Exit For
         ElseIf NeuralPotential.Storage_Delete(errorMessage, connection, threadController) = False Then
@@ -2546,7 +2546,7 @@ Friend Class clsDPExperimentColumn
     If Success Then
       Dim TaskColumn As clsDPTaskColumn
       For Each TaskColumn In TaskColumnList
-        If Not threadController Is Nothing AndAlso threadController.AbortRequested Then
+        If Not threadController Is Nothing AndAlso threadController.StopRequested Then
           Success = False
           Exit For
         ElseIf TaskColumn.Storage_Delete(errorMessage, connection, threadController) = False Then
@@ -2590,7 +2590,7 @@ Friend Class clsDPExperimentColumn
     If Success Then
       Dim ModelInput As clsDPModelInput
       For Each ModelInput In ModelInputList
-        If Not threadController Is Nothing AndAlso threadController.AbortRequested Then
+        If Not threadController Is Nothing AndAlso threadController.StopRequested Then
           Success = False
           Exit For
         ElseIf ModelInput.Storage_Delete(errorMessage, connection, threadController) = False Then
@@ -2605,7 +2605,7 @@ Friend Class clsDPExperimentColumn
 
       Dim SetIndex As DataAllocationSetEnum
       For SetIndex = DataAllocationSetEnum.Training To DataAllocationSetEnum.SetAside
-        If Not threadController Is Nothing AndAlso threadController.AbortRequested Then
+        If Not threadController Is Nothing AndAlso threadController.StopRequested Then
           Success = False
         ElseIf m_Statistics(SetIndex).Storage_Delete(errorMessage, connection, threadController) = False Then
           Success = False
@@ -2615,7 +2615,7 @@ Friend Class clsDPExperimentColumn
     End If
 
     'Return result
-    GenerateFailMessage(Success OrElse (Not threadController Is Nothing AndAlso threadController.AbortRequested), [MethodBase].GetCurrentMethod, errorMessage)
+    GenerateFailMessage(Success OrElse (Not threadController Is Nothing AndAlso threadController.StopRequested), [MethodBase].GetCurrentMethod, errorMessage)
 
     Return Success
 
@@ -2844,29 +2844,29 @@ Friend Class clsDPExperimentColumn
 
     Dim Success As Boolean = True
 
-    m_ColumnName = dataWrapper.GetValue(s_ColumnName)
-    m_DisplayName = dataWrapper.GetValue(s_DisplayName)
-    m_UsageType = dataWrapper.GetValue(s_UsageType)
-    m_ValueType = dataWrapper.GetValue(s_ValueType)
-    m_ExperimentID = dataWrapper.GetValue(s_ExperimentID)
-    m_ProjectDataTableID = dataWrapper.GetValue(s_ProjectDataTableID)
-    m_ProcessingListID = dataWrapper.GetValue(s_ProcessingListID)
-    m_State = dataWrapper.GetValue(s_State)
-    m_BaseTasksGenerated = dataWrapper.GetValue(s_BaseTasksGenerated)
-    m_SourceTaskID = dataWrapper.GetValue(s_SourceTaskID)
-    m_SourceSubtaskNumber = dataWrapper.GetValue(s_SourceSubtaskNumber)
-    m_RawInputPriority = dataWrapper.GetValue(s_RawInputPriority)
-    m_Score = dataWrapper.GetValue(s_Score)
-    m_ScoreBasisString = dataWrapper.GetValue(s_ScoreBasisString)
-    m_ScorePropagated = dataWrapper.GetValue(s_ScorePropagated)
-    m_ProcessingDepth = dataWrapper.GetValue(s_ProcessingDepth)
-    m_NeuralContributionCount = dataWrapper.GetValue(s_NeuralContributionCount)
-    m_BestNeuralContributionModelID = dataWrapper.GetValue(s_BestNeuralContributionModelID)
-    m_OverallPotential = dataWrapper.GetValue(s_OverallPotential)
-    m_ImprovementChainColumnID = dataWrapper.GetValue(s_ImprovementChainColumnID)
-    m_ImprovementChainScore = dataWrapper.GetValue(s_ImprovementChainScore)
-    m_ImprovementChainState = dataWrapper.GetValue(s_ImprovementChainState)
-    m_LastScoreUpdateTime = dataWrapper.GetValue(s_LastScoreUpdateTime)
+    m_ColumnName = dataWrapper.Value(s_ColumnName)
+    m_DisplayName = dataWrapper.Value(s_DisplayName)
+    m_UsageType = dataWrapper.Value(s_UsageType)
+    m_ValueType = dataWrapper.Value(s_ValueType)
+    m_ExperimentID = dataWrapper.Value(s_ExperimentID)
+    m_ProjectDataTableID = dataWrapper.Value(s_ProjectDataTableID)
+    m_ProcessingListID = dataWrapper.Value(s_ProcessingListID)
+    m_State = dataWrapper.Value(s_State)
+    m_BaseTasksGenerated = dataWrapper.Value(s_BaseTasksGenerated)
+    m_SourceTaskID = dataWrapper.Value(s_SourceTaskID)
+    m_SourceSubtaskNumber = dataWrapper.Value(s_SourceSubtaskNumber)
+    m_RawInputPriority = dataWrapper.Value(s_RawInputPriority)
+    m_Score = dataWrapper.Value(s_Score)
+    m_ScoreBasisString = dataWrapper.Value(s_ScoreBasisString)
+    m_ScorePropagated = dataWrapper.Value(s_ScorePropagated)
+    m_ProcessingDepth = dataWrapper.Value(s_ProcessingDepth)
+    m_NeuralContributionCount = dataWrapper.Value(s_NeuralContributionCount)
+    m_BestNeuralContributionModelID = dataWrapper.Value(s_BestNeuralContributionModelID)
+    m_OverallPotential = dataWrapper.Value(s_OverallPotential)
+    m_ImprovementChainColumnID = dataWrapper.Value(s_ImprovementChainColumnID)
+    m_ImprovementChainScore = dataWrapper.Value(s_ImprovementChainScore)
+    m_ImprovementChainState = dataWrapper.Value(s_ImprovementChainState)
+    m_LastScoreUpdateTime = dataWrapper.Value(s_LastScoreUpdateTime)
 
     Return Success
 
@@ -2981,29 +2981,29 @@ Friend Class clsDPExperimentColumn
 
     Dim Success As Boolean = True
 
-    dataWrapper.SetStringValue(s_ColumnName, m_ColumnName)
-    dataWrapper.SetStringValue(s_DisplayName, m_DisplayName)
-    dataWrapper.SetValue(s_UsageType, m_UsageType)
-    dataWrapper.SetValue(s_ValueType, m_ValueType)
-    dataWrapper.SetValue(s_ExperimentID, m_ExperimentID)
-    dataWrapper.SetValue(s_ProjectDataTableID, m_ProjectDataTableID)
-    dataWrapper.SetValue(s_ProcessingListID, m_ProcessingListID)
-    dataWrapper.SetValue(s_State, m_State)
-    dataWrapper.SetValue(s_BaseTasksGenerated, m_BaseTasksGenerated)
-    dataWrapper.SetValue(s_SourceTaskID, m_SourceTaskID)
-    dataWrapper.SetValue(s_SourceSubtaskNumber, m_SourceSubtaskNumber)
-    dataWrapper.SetValue(s_RawInputPriority, m_RawInputPriority)
-    dataWrapper.SetValue(s_Score, m_Score)
-    dataWrapper.SetStringValue(s_ScoreBasisString, m_ScoreBasisString)
-    dataWrapper.SetValue(s_ScorePropagated, m_ScorePropagated)
-    dataWrapper.SetValue(s_ProcessingDepth, m_ProcessingDepth)
-    dataWrapper.SetValue(s_NeuralContributionCount, m_NeuralContributionCount)
-    dataWrapper.SetValue(s_BestNeuralContributionModelID, m_BestNeuralContributionModelID)
-    dataWrapper.SetValue(s_OverallPotential, m_OverallPotential)
-    dataWrapper.SetValue(s_ImprovementChainColumnID, m_ImprovementChainColumnID)
-    dataWrapper.SetValue(s_ImprovementChainScore, m_ImprovementChainScore)
-    dataWrapper.SetValue(s_ImprovementChainState, m_ImprovementChainState)
-    dataWrapper.SetValue(s_LastScoreUpdateTime, m_LastScoreUpdateTime)
+    dataWrapper.SetStringValue(s_ColumnName, m_ColumnName, 255)
+    dataWrapper.SetStringValue(s_DisplayName, m_DisplayName, 255)
+    dataWrapper.Value(s_UsageType) = m_UsageType
+    dataWrapper.Value(s_ValueType) = m_ValueType
+    dataWrapper.Value(s_ExperimentID) = m_ExperimentID
+    dataWrapper.Value(s_ProjectDataTableID) = m_ProjectDataTableID
+    dataWrapper.Value(s_ProcessingListID) = m_ProcessingListID
+    dataWrapper.Value(s_State) = m_State
+    dataWrapper.Value(s_BaseTasksGenerated) = m_BaseTasksGenerated
+    dataWrapper.Value(s_SourceTaskID) = m_SourceTaskID
+    dataWrapper.Value(s_SourceSubtaskNumber) = m_SourceSubtaskNumber
+    dataWrapper.Value(s_RawInputPriority) = m_RawInputPriority
+    dataWrapper.Value(s_Score) = m_Score
+    dataWrapper.SetStringValue(s_ScoreBasisString, m_ScoreBasisString, 255)
+    dataWrapper.Value(s_ScorePropagated) = m_ScorePropagated
+    dataWrapper.Value(s_ProcessingDepth) = m_ProcessingDepth
+    dataWrapper.Value(s_NeuralContributionCount) = m_NeuralContributionCount
+    dataWrapper.Value(s_BestNeuralContributionModelID) = m_BestNeuralContributionModelID
+    dataWrapper.Value(s_OverallPotential) = m_OverallPotential
+    dataWrapper.Value(s_ImprovementChainColumnID) = m_ImprovementChainColumnID
+    dataWrapper.Value(s_ImprovementChainScore) = m_ImprovementChainScore
+    dataWrapper.Value(s_ImprovementChainState) = m_ImprovementChainState
+    dataWrapper.Value(s_LastScoreUpdateTime) = m_LastScoreUpdateTime
 
     Return Success
 
@@ -3172,7 +3172,7 @@ Friend Class clsDPExperimentColumn
           " = " & experimentID & ") AND (" & ConstructColumnNameForQuery("", Storage_TableNameConst, s_State) & _
           " >= " & ColumnStateEnum.ValuesAvailable & ") AND (" & ConstructColumnNameForQuery("", Storage_TableNameConst, s_State) & _
           " < " & ColumnStateEnum.GarbageCollected & ") AND (" & ConstructColumnNameForQuery("", Storage_TableNameConst, s_RawInputPriority) & _
-          " <> " & clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.AbsolutelyNeverInclude & ")"
+          " <> " & clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Unused & ")"
 
     If usageType <> Nothing Then
       ' LookupOnly_InputOrPreprocessingOutput acts as a request for either Input or
@@ -3276,7 +3276,7 @@ Friend Class clsDPExperimentColumn
     QueryString &= " WHERE (" & ConstructColumnNameForQuery("", Storage_TableNameConst, s_ExperimentID) & _
           " = " & experimentID & ") AND (" & ConstructColumnNameForQuery("", Storage_TableNameConst, s_State) & _
           " >= " & ColumnStateEnum.ValuesAvailable & ") AND (" & ConstructColumnNameForQuery("", Storage_TableNameConst, s_RawInputPriority) & _
-          " <> " & clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.AbsolutelyNeverInclude & ") AND "
+          " <> " & clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Unused & ") AND "
     If rawInputsOnly = True Then
       QueryString &= "(" & ConstructColumnNameForQuery("", Storage_TableNameConst, s_UsageType) & _
          " = " & ColumnUsageTypeEnum.Input & ")"
@@ -3365,7 +3365,7 @@ Friend Class clsDPExperimentColumn
           " FROM ExperimentColumns WHERE (" & ConstructColumnNameForQuery("", Storage_TableNameConst, s_ExperimentID) & _
           " = " & experimentID & ") AND (" & ConstructColumnNameForQuery("", Storage_TableNameConst, s_State) & _
           " >= " & ColumnStateEnum.ValuesAvailable & ") AND (" & ConstructColumnNameForQuery("", Storage_TableNameConst, s_RawInputPriority) & _
-          " <> " & clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.AbsolutelyNeverInclude & ") AND ((" & _
+          " <> " & clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Unused & ") AND ((" & _
           ConstructColumnNameForQuery("", Storage_TableNameConst, s_UsageType) & _
           " = " & ColumnUsageTypeEnum.Input & ") OR (" & ConstructColumnNameForQuery("", Storage_TableNameConst, s_UsageType) & _
           " = " & ColumnUsageTypeEnum.PreprocessingOutput & ")) ORDER BY " & _
@@ -3413,7 +3413,7 @@ Friend Class clsDPExperimentColumn
                       ") AND (" & ConstructColumnNameForQuery("", Storage_TableNameConst, s_State) & _
                       " >= " & ColumnStateEnum.ValuesAvailable & _
                       ") AND (" & ConstructColumnNameForQuery("", Storage_TableNameConst, s_RawInputPriority) & _
-                      " <> " & clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.AbsolutelyNeverInclude & _
+                      " <> " & clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Unused & _
                       ") AND ((" & ConstructColumnNameForQuery("", Storage_TableNameConst, s_UsageType) & _
                       " = " & ColumnUsageTypeEnum.Input & ") OR (" & ConstructColumnNameForQuery("", Storage_TableNameConst, s_UsageType) & _
                       " = " & ColumnUsageTypeEnum.PreprocessingOutput & _
@@ -3457,7 +3457,7 @@ Friend Class clsDPExperimentColumn
     QueryString &= "* FROM ExperimentColumns WHERE (" & ConstructColumnNameForQuery("", Storage_TableNameConst, s_ExperimentID) & _
                    " = " & experimentID & ") AND (" & ConstructColumnNameForQuery("", Storage_TableNameConst, s_State) & _
                    " >= " & ColumnStateEnum.ValuesAvailable & ") AND (" & ConstructColumnNameForQuery("", Storage_TableNameConst, s_RawInputPriority) & _
-                   " <> " & clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.AbsolutelyNeverInclude & ") AND ((" & _
+                   " <> " & clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Unused & ") AND ((" & _
                    ConstructColumnNameForQuery("", Storage_TableNameConst, s_UsageType) & _
                    " = " & ColumnUsageTypeEnum.Input & ") OR (" & ConstructColumnNameForQuery("", Storage_TableNameConst, s_UsageType) & _
                    " = " & ColumnUsageTypeEnum.PreprocessingOutput & ")) ORDER BY " & ConstructColumnNameForQuery("", Storage_TableNameConst, s_Score) & " DESC"

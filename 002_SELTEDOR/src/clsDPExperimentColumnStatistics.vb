@@ -306,7 +306,7 @@ Friend Class clsDPExperimentColumnStatistics
               Try
                 If Not covarianceWrapper.EOF() Then
 
-                  Covariance = covarianceWrapper.Item("Covariance", False)
+                  Covariance = covarianceWrapper.Value("Covariance", False)
 
                 End If
 
@@ -1541,27 +1541,27 @@ Friend Class clsDPExperimentColumnStatistics
 
     Dim success As Boolean = True
 
-    m_ExperimentColumnID = dataWrapper.Item(s_ExperimentColumnID, False)
-    m_DataAllocationSet = dataWrapper.Item(s_DataAllocationSet, False)
+    m_ExperimentColumnID = dataWrapper.Value(s_ExperimentColumnID, False)
+    m_DataAllocationSet = dataWrapper.Value(s_DataAllocationSet, False)
 
-    m_CountOfValues = dataWrapper.Item(s_CountOfValues, False)
-    m_CountOfUnsetValues = dataWrapper.Item(s_CountOfUnsetValues, False)
-    m_SumOfValues = dataWrapper.Item(s_SumOfValues, False)
-    m_MinValue = dataWrapper.Item(s_MinValue, False)
-    m_MaxValue = dataWrapper.Item(s_MaxValue, False)
-    m_Median = dataWrapper.Item(s_Median, False)
-    m_SumOfSquaredErrors = dataWrapper.Item(s_SumOfSquaredErrors, False)
-    m_HaveNegatives = dataWrapper.Item(s_HaveNegatives, False)
-    m_HaveZeros = dataWrapper.Item(s_HaveZeros, False)
+    m_CountOfValues = dataWrapper.Value(s_CountOfValues, False)
+    m_CountOfUnsetValues = dataWrapper.Value(s_CountOfUnsetValues, False)
+    m_SumOfValues = dataWrapper.Value(s_SumOfValues, False)
+    m_MinValue = dataWrapper.Value(s_MinValue, False)
+    m_MaxValue = dataWrapper.Value(s_MaxValue, False)
+    m_Median = dataWrapper.Value(s_Median, False)
+    m_SumOfSquaredErrors = dataWrapper.Value(s_SumOfSquaredErrors, False)
+    m_HaveNegatives = dataWrapper.Value(s_HaveNegatives, False)
+    m_HaveZeros = dataWrapper.Value(s_HaveZeros, False)
 
-    m_Neural_Correlation = dataWrapper.Item(s_Neural_Correlation, False)
-    m_Neural_MeanSquaredError = dataWrapper.Item(s_Neural_MeanSquaredError, False)
-    m_Neural_MeanAbsoluteError = dataWrapper.Item(s_Neural_MeanAbsoluteError, False)
-    m_Neural_MaxAbsoluteError = dataWrapper.Item(s_Neural_MaxAbsoluteError, False)
-    m_Neural_AreaUnderROCCurve = dataWrapper.Item(s_Neural_AreaUnderROCCurve, False)
-    m_Neural_Desired_StandardDeviation = dataWrapper.Item(s_Neural_Desired_StandardDeviation, False)
-    m_Neural_Desired_MinimumValue = dataWrapper.Item(s_Neural_Desired_MinimumValue, False)
-    m_Neural_Desired_MaximumValue = dataWrapper.Item(s_Neural_Desired_MaximumValue, False)
+    m_Neural_Correlation = dataWrapper.Value(s_Neural_Correlation, False)
+    m_Neural_MeanSquaredError = dataWrapper.Value(s_Neural_MeanSquaredError, False)
+    m_Neural_MeanAbsoluteError = dataWrapper.Value(s_Neural_MeanAbsoluteError, False)
+    m_Neural_MaxAbsoluteError = dataWrapper.Value(s_Neural_MaxAbsoluteError, False)
+    m_Neural_AreaUnderROCCurve = dataWrapper.Value(s_Neural_AreaUnderROCCurve, False)
+    m_Neural_Desired_StandardDeviation = dataWrapper.Value(s_Neural_Desired_StandardDeviation, False)
+    m_Neural_Desired_MinimumValue = dataWrapper.Value(s_Neural_Desired_MinimumValue, False)
+    m_Neural_Desired_MaximumValue = dataWrapper.Value(s_Neural_Desired_MaximumValue, False)
 
     Storage_Reload_ClassSpecific = success
 
@@ -1629,27 +1629,27 @@ Friend Class clsDPExperimentColumnStatistics
 
     Dim success As Boolean = True
 
-    dataWrapper.Item(s_ExperimentColumnID, False) = m_ExperimentColumnID
-    dataWrapper.Item(s_DataAllocationSet, False) = m_DataAllocationSet
+    dataWrapper.Value(s_ExperimentColumnID, False) = m_ExperimentColumnID
+    dataWrapper.Value(s_DataAllocationSet, False) = m_DataAllocationSet
 
-    dataWrapper.Item(s_CountOfValues, False) = m_CountOfValues
-    dataWrapper.Item(s_CountOfUnsetValues, False) = m_CountOfUnsetValues
-    dataWrapper.Item(s_SumOfValues, False) = m_SumOfValues
-    dataWrapper.Item(s_MinValue, False) = m_MinValue
-    dataWrapper.Item(s_MaxValue, False) = m_MaxValue
-    dataWrapper.Item(s_Median, False) = m_Median
-    dataWrapper.Item(s_SumOfSquaredErrors, False) = m_SumOfSquaredErrors
-    dataWrapper.Item(s_HaveNegatives, False) = m_HaveNegatives
-    dataWrapper.Item(s_HaveZeros, False) = m_HaveZeros
+    dataWrapper.Value(s_CountOfValues, False) = m_CountOfValues
+    dataWrapper.Value(s_CountOfUnsetValues, False) = m_CountOfUnsetValues
+    dataWrapper.Value(s_SumOfValues, False) = m_SumOfValues
+    dataWrapper.Value(s_MinValue, False) = m_MinValue
+    dataWrapper.Value(s_MaxValue, False) = m_MaxValue
+    dataWrapper.Value(s_Median, False) = m_Median
+    dataWrapper.Value(s_SumOfSquaredErrors, False) = m_SumOfSquaredErrors
+    dataWrapper.Value(s_HaveNegatives, False) = m_HaveNegatives
+    dataWrapper.Value(s_HaveZeros, False) = m_HaveZeros
 
-    dataWrapper.Item(s_Neural_Correlation, False) = m_Neural_Correlation
-    dataWrapper.Item(s_Neural_MeanSquaredError, False) = m_Neural_MeanSquaredError
-    dataWrapper.Item(s_Neural_MeanAbsoluteError, False) = m_Neural_MeanAbsoluteError
-    dataWrapper.Item(s_Neural_MaxAbsoluteError, False) = m_Neural_MaxAbsoluteError
-    dataWrapper.Item(s_Neural_AreaUnderROCCurve, False) = m_Neural_AreaUnderROCCurve
-    dataWrapper.Item(s_Neural_Desired_StandardDeviation, False) = m_Neural_Desired_StandardDeviation
-    dataWrapper.Item(s_Neural_Desired_MinimumValue, False) = m_Neural_Desired_MinimumValue
-    dataWrapper.Item(s_Neural_Desired_MaximumValue, False) = m_Neural_Desired_MaximumValue
+    dataWrapper.Value(s_Neural_Correlation, False) = m_Neural_Correlation
+    dataWrapper.Value(s_Neural_MeanSquaredError, False) = m_Neural_MeanSquaredError
+    dataWrapper.Value(s_Neural_MeanAbsoluteError, False) = m_Neural_MeanAbsoluteError
+    dataWrapper.Value(s_Neural_MaxAbsoluteError, False) = m_Neural_MaxAbsoluteError
+    dataWrapper.Value(s_Neural_AreaUnderROCCurve, False) = m_Neural_AreaUnderROCCurve
+    dataWrapper.Value(s_Neural_Desired_StandardDeviation, False) = m_Neural_Desired_StandardDeviation
+    dataWrapper.Value(s_Neural_Desired_MinimumValue, False) = m_Neural_Desired_MinimumValue
+    dataWrapper.Value(s_Neural_Desired_MaximumValue, False) = m_Neural_Desired_MaximumValue
 
     ' Writing the row clears the change flag. m_CovarianceChanged is separate and is left as it
     ' is.

@@ -167,9 +167,9 @@ Friend Class clsDPExperimentColumnStatisticsCovariance
 
         ' The columns are read by name. CInt and CDbl convert whatever the data set holds for each
         ' column.
-        m_LowExperimentColumnStatisticsID = CInt(dataWrapper.Item(s_LowExperimentColumnStatisticsID))
-        m_HighExperimentColumnStatisticsID = CInt(dataWrapper.Item(s_HighExperimentColumnStatisticsID))
-        m_Covariance = CDbl(dataWrapper.Item(s_Covariance))
+        m_LowExperimentColumnStatisticsID = CInt(dataWrapper.Value(s_LowExperimentColumnStatisticsID))
+        m_HighExperimentColumnStatisticsID = CInt(dataWrapper.Value(s_HighExperimentColumnStatisticsID))
+        m_Covariance = CDbl(dataWrapper.Value(s_Covariance))
 
         Return success
 
@@ -250,9 +250,9 @@ Friend Class clsDPExperimentColumnStatisticsCovariance
 
         Dim success As Boolean = True
 
-        dataWrapper.Item(s_LowExperimentColumnStatisticsID) = m_LowExperimentColumnStatisticsID
-        dataWrapper.Item(s_HighExperimentColumnStatisticsID) = m_HighExperimentColumnStatisticsID
-        dataWrapper.Item(s_Covariance) = m_Covariance
+        dataWrapper.Value(s_LowExperimentColumnStatisticsID) = m_LowExperimentColumnStatisticsID
+        dataWrapper.Value(s_HighExperimentColumnStatisticsID) = m_HighExperimentColumnStatisticsID
+        dataWrapper.Value(s_Covariance) = m_Covariance
 
         Return success
 

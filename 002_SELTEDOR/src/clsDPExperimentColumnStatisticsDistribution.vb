@@ -150,9 +150,9 @@ Friend Class clsDPExperimentColumnStatisticsDistribution
         Dim success As Boolean = True
 
         ' The columns are read by name, and CInt converts each stored value.
-        m_ExperimentColumnStatisticsID = CInt(dataWrapper.Item(s_ExperimentColumnStatisticsID))
-        m_DistributionIndex = CInt(dataWrapper.Item(s_DistributionIndex))
-        m_CountOfValues = CInt(dataWrapper.Item(s_CountOfValues))
+        m_ExperimentColumnStatisticsID = CInt(dataWrapper.Value(s_ExperimentColumnStatisticsID))
+        m_DistributionIndex = CInt(dataWrapper.Value(s_DistributionIndex))
+        m_CountOfValues = CInt(dataWrapper.Value(s_CountOfValues))
 
         Return success
 
@@ -228,9 +228,9 @@ Friend Class clsDPExperimentColumnStatisticsDistribution
 
         Dim success As Boolean = True
 
-        dataWrapper.Item(s_ExperimentColumnStatisticsID) = m_ExperimentColumnStatisticsID
-        dataWrapper.Item(s_DistributionIndex) = m_DistributionIndex
-        dataWrapper.Item(s_CountOfValues) = m_CountOfValues
+        dataWrapper.Value(s_ExperimentColumnStatisticsID) = m_ExperimentColumnStatisticsID
+        dataWrapper.Value(s_DistributionIndex) = m_DistributionIndex
+        dataWrapper.Value(s_CountOfValues) = m_CountOfValues
 
         Return success
 

@@ -166,9 +166,9 @@ Friend Class clsDPExperimentColumnStatisticsPercentile
 
         ' The columns are read by name. Percentile is converted with CDbl to match its Double
         ' column.
-        m_ExperimentColumnStatisticsID = CInt(dataWrapper.Item(s_ExperimentColumnStatisticsID))
-        m_Percentile = CDbl(dataWrapper.Item(s_Percentile))
-        m_Value = CDbl(dataWrapper.Item(s_Value))
+        m_ExperimentColumnStatisticsID = CInt(dataWrapper.Value(s_ExperimentColumnStatisticsID))
+        m_Percentile = CDbl(dataWrapper.Value(s_Percentile))
+        m_Value = CDbl(dataWrapper.Value(s_Value))
 
         Return success
 
@@ -245,9 +245,9 @@ Friend Class clsDPExperimentColumnStatisticsPercentile
 
         Dim success As Boolean = True
 
-        dataWrapper.Item(s_ExperimentColumnStatisticsID) = m_ExperimentColumnStatisticsID
-        dataWrapper.Item(s_Percentile) = m_Percentile
-        dataWrapper.Item(s_Value) = m_Value
+        dataWrapper.Value(s_ExperimentColumnStatisticsID) = m_ExperimentColumnStatisticsID
+        dataWrapper.Value(s_Percentile) = m_Percentile
+        dataWrapper.Value(s_Value) = m_Value
 
         Return success
 

@@ -185,10 +185,10 @@ Friend Class clsDPExperimentColumnStatisticsSample
 
         Dim success As Boolean = True
 
-        m_ExperimentColumnStatisticsID = CInt(dataWrapper.Item(s_ExperimentColumnStatisticsID))
-        m_RowID = CInt(dataWrapper.Item(s_RowID))
-        m_Value = CDbl(dataWrapper.Item(s_Value))
-        m_DesiredValue = CDbl(dataWrapper.Item(s_DesiredValue))
+        m_ExperimentColumnStatisticsID = CInt(dataWrapper.Value(s_ExperimentColumnStatisticsID))
+        m_RowID = CInt(dataWrapper.Value(s_RowID))
+        m_Value = CDbl(dataWrapper.Value(s_Value))
+        m_DesiredValue = CDbl(dataWrapper.Value(s_DesiredValue))
         ' AbsoluteError has no column, so it is recomputed on every reload and must use the same
         ' formula as the constructors.
         m_AbsoluteError = Math.Abs(m_Value - m_DesiredValue)
@@ -238,10 +238,10 @@ Friend Class clsDPExperimentColumnStatisticsSample
 
         ' AbsoluteError is left out on purpose because reload derives it from Value and
         ' DesiredValue.
-        dataWrapper.Item(s_ExperimentColumnStatisticsID) = m_ExperimentColumnStatisticsID
-        dataWrapper.Item(s_RowID) = m_RowID
-        dataWrapper.Item(s_Value) = m_Value
-        dataWrapper.Item(s_DesiredValue) = m_DesiredValue
+        dataWrapper.Value(s_ExperimentColumnStatisticsID) = m_ExperimentColumnStatisticsID
+        dataWrapper.Value(s_RowID) = m_RowID
+        dataWrapper.Value(s_Value) = m_Value
+        dataWrapper.Value(s_DesiredValue) = m_DesiredValue
 
         Return success
     End Function

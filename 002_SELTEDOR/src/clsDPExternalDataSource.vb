@@ -1097,7 +1097,7 @@ Friend Class clsDPExternalDataSource
                 For Each productionOutput In productionOutputList
                     ' Before each output, the thread controller is checked so that a stop request
                     ' can end the deletion of outputs.
-                    If (Not (threadController Is Nothing) AndAlso (threadController.ShouldStop(False))) Then
+                    If (Not (threadController Is Nothing) AndAlso (threadController.StopRequested(False))) Then
                         success = False
                         errorMessage = "Stop requested."
                     ElseIf Not productionOutput.Storage_Delete(errorMessage, connection, threadController) Then
@@ -1138,17 +1138,17 @@ Friend Class clsDPExternalDataSource
 
         m_DisplayName = dataWrapper(s_DisplayName)
         ' State is read as Int32. Type goes through CType on the raw value.
-        m_State = CType(dataWrapper.Int32Value(s_State), ExternalDataSourceStateEnum)
+        m_State = CType(dataWrapper.Value(s_State), ExternalDataSourceStateEnum)
         m_Type = CType(dataWrapper(s_Type), ExternalDataSourceTypeEnum)
         m_LocalDataTableName = dataWrapper(s_LocalDataTableName)
         m_ImportingComputerName = dataWrapper(s_ImportingComputerName)
         m_DateImported = dataWrapper(s_DateImported)
-        m_DataIsSequential = dataWrapper.BooleanValue(s_DataIsSequential)
+        m_DataIsSequential = dataWrapper.Value(s_DataIsSequential)
         m_SourceDescription = dataWrapper(s_SourceDescription)
 
         m_Database_Server = dataWrapper(s_Database_Server)
         ' The authentication type is read as an integer and written back the same way.
-        m_Database_Server_AuthenticationType = dataWrapper.IntegerValue(s_Database_Server_AuthenticationType)
+        m_Database_Server_AuthenticationType = dataWrapper.Value(s_Database_Server_AuthenticationType)
         m_Database_Server_Login = dataWrapper(s_Database_Server_Login)
         m_Database_Server_Password = Decrypt(dataWrapper(s_Database_Server_Password), "PASSWORD")
         m_Database_Name = dataWrapper(s_Database_Name)
@@ -1159,12 +1159,12 @@ Friend Class clsDPExternalDataSource
         m_TextFile_RowTerminator = dataWrapper(s_TextFile_RowTerminator)
         m_TextFile_DateFormat = dataWrapper(s_TextFile_DateFormat)
         m_TextFile_TimeFormat = dataWrapper(s_TextFile_TimeFormat)
-        m_TextFile_DateTimeCombined = dataWrapper.BooleanValue(s_TextFile_DateTimeCombined)
+        m_TextFile_DateTimeCombined = dataWrapper.Value(s_TextFile_DateTimeCombined)
 
         m_NonDatabase_SourceFilePath = dataWrapper(s_NonDatabase_SourceFilePath)
-        m_NonDatabase_FirstRowHeaders = dataWrapper.BooleanValue(s_NonDatabase_FirstRowHeaders)
-        m_NonDatabase_FirstRowIncludingHeader = dataWrapper.Int32Value(s_NonDatabase_FirstRowIncludingHeader)
-        m_NonDatabase_LastRow = dataWrapper.Int32Value(s_NonDatabase_LastRow)
+        m_NonDatabase_FirstRowHeaders = dataWrapper.Value(s_NonDatabase_FirstRowHeaders)
+        m_NonDatabase_FirstRowIncludingHeader = dataWrapper.Value(s_NonDatabase_FirstRowIncludingHeader)
+        m_NonDatabase_LastRow = dataWrapper.Value(s_NonDatabase_LastRow)
 
         ' Reloading also runs VerifyEntry, so a stored row that lacks a table name or has state
         ' Unused gets them filled in and saved straight away.
@@ -1229,16 +1229,16 @@ Friend Class clsDPExternalDataSource
         Dim success As Boolean = True
 
         dataWrapper.SetStringValue(s_DisplayName, m_DisplayName, 255)
-        dataWrapper.Int32Value(s_State) = m_State
+        dataWrapper.Value(s_State) = m_State
         dataWrapper(s_Type) = m_Type
         dataWrapper.SetStringValue(s_LocalDataTableName, m_LocalDataTableName, 255)
         dataWrapper.SetStringValue(s_ImportingComputerName, m_ImportingComputerName, 255)
         dataWrapper(s_DateImported) = m_DateImported
-        dataWrapper.BooleanValue(s_DataIsSequential) = m_DataIsSequential
+        dataWrapper.Value(s_DataIsSequential) = m_DataIsSequential
         dataWrapper.SetStringValue(s_SourceDescription, m_SourceDescription, 255)
 
         dataWrapper.SetStringValue(s_Database_Server, m_Database_Server, 255)
-        dataWrapper.IntegerValue(s_Database_Server_AuthenticationType) = m_Database_Server_AuthenticationType
+        dataWrapper.Value(s_Database_Server_AuthenticationType) = m_Database_Server_AuthenticationType
         dataWrapper.SetStringValue(s_Database_Server_Login, m_Database_Server_Login, 255)
         ' The password is encrypted on write and decrypted on reload with the same key text, so
         ' both sides must change together. The stored text is limited to 255 characters, which
@@ -1255,9 +1255,9 @@ Friend Class clsDPExternalDataSource
         dataWrapper(s_TextFile_DateTimeCombined) = m_TextFile_DateTimeCombined
 
         dataWrapper.SetStringValue(s_NonDatabase_SourceFilePath, m_NonDatabase_SourceFilePath, 255)
-        dataWrapper.BooleanValue(s_NonDatabase_FirstRowHeaders) = m_NonDatabase_FirstRowHeaders
-        dataWrapper.Int32Value(s_NonDatabase_FirstRowIncludingHeader) = m_NonDatabase_FirstRowIncludingHeader
-        dataWrapper.Int32Value(s_NonDatabase_LastRow) = m_NonDatabase_LastRow
+        dataWrapper.Value(s_NonDatabase_FirstRowHeaders) = m_NonDatabase_FirstRowHeaders
+        dataWrapper.Value(s_NonDatabase_FirstRowIncludingHeader) = m_NonDatabase_FirstRowIncludingHeader
+        dataWrapper.Value(s_NonDatabase_LastRow) = m_NonDatabase_LastRow
 
         ' Any write clears the flag, since every field has been stored by this point.
         m_HasPendingChanges = False

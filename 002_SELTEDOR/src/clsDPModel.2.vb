@@ -87,14 +87,14 @@ Partial Friend Class clsDPModel
 
     Public ReadOnly Property ProjectDataTableID(Optional connection As clsDPDatabaseConnectionWrapper = Nothing) As Integer
         Get
-            Return modDPDatabase.Database_ProjectDataTableIDForProjectID(m_ProjectID, clsDPProjectDataTable.UsageTypeEnum.Processing, Nothing)
+            Return modDPDatabase.Database_ProjectDataTableIDForProjectID(m_ProjectID, clsDPProjectDataTable.UsageTypeEnum.ExternalData_Clean, Nothing)
         End Get
     End Property
 
     Public ReadOnly Property ProjectExternalDataSourceID(Optional connection As clsDPDatabaseConnectionWrapper = Nothing) As Integer
         Get
             Dim projectDataTable As clsDPProjectDataTable
-            projectDataTable = modDPDatabase.Database_ProjectDataTableForProjectID(m_ProjectID, clsDPProjectDataTable.UsageTypeEnum.Source, Nothing)
+            projectDataTable = modDPDatabase.Database_ProjectDataTableForProjectID(m_ProjectID, clsDPProjectDataTable.UsageTypeEnum.ExternalData_Raw, Nothing)
             If projectDataTable IsNot Nothing Then
                 Return CInt(projectDataTable.ExternalDataSourceID)
             Else

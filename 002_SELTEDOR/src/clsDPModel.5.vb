@@ -52,35 +52,35 @@ Partial Class clsDPModel
 
         ' Text fields go through SetStringValue, while numbers, dates, enums and the flag go
         ' through SetValue.
-        dataWrapper.SetStringValue(s_DisplayName, m_DisplayName)
-        dataWrapper.SetValue(s_ExperimentID, m_ExperimentID)
-        dataWrapper.SetValue(s_ProjectID, m_ProjectID)
-        dataWrapper.SetValue(s_SubtaskNumber, m_SubtaskNumber)
-        dataWrapper.SetValue(s_TaskID, m_TaskID)
+        dataWrapper.SetStringValue(s_DisplayName, m_DisplayName, 255)
+        dataWrapper.Value(s_ExperimentID) = m_ExperimentID
+        dataWrapper.Value(s_ProjectID) = m_ProjectID
+        dataWrapper.Value(s_SubtaskNumber) = m_SubtaskNumber
+        dataWrapper.Value(s_TaskID) = m_TaskID
         ' Enum fields go into Integer columns, so existing rows hold the enums' integer values.
         ' Renumbering enum members changes the meaning of rows already stored.
-        dataWrapper.SetValue(s_ModelScope, m_ModelScope)
-        dataWrapper.SetValue(s_ModelType, m_ModelType)
-        dataWrapper.SetValue(s_State, m_State)
-        dataWrapper.SetValue(s_PartialIndex, m_PartialIndex)
-        dataWrapper.SetValue(s_PromotionState, m_PromotionState)
-        dataWrapper.SetValue(s_PromotionTime, m_PromotionTime)
-        dataWrapper.SetValue(s_NumberOfClasses, m_NumberOfClasses)
-        dataWrapper.SetValue(s_NumberOfOutputs, m_NumberOfOutputs)
-        dataWrapper.SetValue(s_NumberOfWeights, m_NumberOfWeights)
-        dataWrapper.SetValue(s_TrainingEpochs, m_TrainingEpochs)
-        dataWrapper.SetValue(s_TrainingEpochOfBest, m_TrainingEpochOfBest)
-        dataWrapper.SetValue(s_TrainingSeconds, m_TrainingSeconds)
-        dataWrapper.SetValue(s_LastGarbageCollectionCheck, m_LastGarbageCollectionCheck)
+        dataWrapper.Value(s_ModelScope) = m_ModelScope
+        dataWrapper.Value(s_ModelType) = m_ModelType
+        dataWrapper.Value(s_State) = m_State
+        dataWrapper.Value(s_PartialIndex) = m_PartialIndex
+        dataWrapper.Value(s_PromotionState) = m_PromotionState
+        dataWrapper.Value(s_PromotionTime) = m_PromotionTime
+        dataWrapper.Value(s_NumberOfClasses) = m_NumberOfClasses
+        dataWrapper.Value(s_NumberOfOutputs) = m_NumberOfOutputs
+        dataWrapper.Value(s_NumberOfWeights) = m_NumberOfWeights
+        dataWrapper.Value(s_TrainingEpochs) = m_TrainingEpochs
+        dataWrapper.Value(s_TrainingEpochOfBest) = m_TrainingEpochOfBest
+        dataWrapper.Value(s_TrainingSeconds) = m_TrainingSeconds
+        dataWrapper.Value(s_LastGarbageCollectionCheck) = m_LastGarbageCollectionCheck
 
-        dataWrapper.SetValue(s_ExperimentScore, m_ExperimentScore)
-        dataWrapper.SetStringValue(s_ExperimentScoreBasisString, m_ExperimentScoreBasisString)
-        dataWrapper.SetValue(s_ExperimentScoreProcessingSeconds, m_ExperimentScoreProcessingSeconds)
-        dataWrapper.SetValue(s_ProjectScore, m_ProjectScore)
-        dataWrapper.SetStringValue(s_ProjectScoreBasisString, m_ProjectScoreBasisString)
-        dataWrapper.SetValue(s_LocalModelNumber, m_LocalModelNumber)
+        dataWrapper.Value(s_ExperimentScore) = m_ExperimentScore
+        dataWrapper.SetStringValue(s_ExperimentScoreBasisString, m_ExperimentScoreBasisString, 255)
+        dataWrapper.Value(s_ExperimentScoreProcessingSeconds) = m_ExperimentScoreProcessingSeconds
+        dataWrapper.Value(s_ProjectScore) = m_ProjectScore
+        dataWrapper.SetStringValue(s_ProjectScoreBasisString, m_ProjectScoreBasisString, 255)
+        dataWrapper.Value(s_LocalModelNumber) = m_LocalModelNumber
 
-        dataWrapper.SetValue(s_IsBestExperimentScoreForPartialIndex, m_IsBestExperimentScoreForPartialIndex)
+        dataWrapper.Value(s_IsBestExperimentScoreForPartialIndex) = m_IsBestExperimentScoreForPartialIndex
 
         Return result
 
@@ -138,7 +138,7 @@ Partial Class clsDPModel
     Public Shared Function QueryStringForBestNRMSEForExperiment(experimentID As Integer, Optional ByVal dataAllocationSet As clsDPDataAllocation.DataAllocationSetEnum = clsDPDataAllocation.DataAllocationSetEnum.Testing) As String
 
         ' The order is ascending, so TOP 1 returns the smallest normalized mean squared error.
-        Return "SELECT TOP 1 " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPModelStatistics.Storage_TableNameConst, clsDPModelStatistics.s_AverageNormalizedMeanSquaredError) & " FROM (" & Storage_TableNameConst & " INNER JOIN " & clsDPModelStatistics.Storage_TableNameConst & " ON " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, clsDPObject.s_ID) & " = " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPModelStatistics.Storage_TableNameConst, clsDPModelStatistics.s_ModelID) & ") WHERE (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ExperimentID) & " = " & experimentID & ") AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_SubtaskNumber) & " = 0) AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPModelStatistics.Storage_TableNameConst, clsDPModelStatistics.s_DataAllocationSet) & " = " & CInt(dataAllocationSet) & ") ORDER BY " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPModelStatistics.Storage_TableNameConst, clsDPModelStatistics.s_AverageNormalizedMeanSquaredError)
+        Return "SELECT TOP 1 " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPModelStatistics.Storage_TableNameConst, clsDPModelStatistics.s_AverageNormalizedRootMeanSquaredError) & " FROM (" & Storage_TableNameConst & " INNER JOIN " & clsDPModelStatistics.Storage_TableNameConst & " ON " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, clsDPObject.s_ID) & " = " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPModelStatistics.Storage_TableNameConst, clsDPModelStatistics.s_ModelID) & ") WHERE (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ExperimentID) & " = " & experimentID & ") AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_SubtaskNumber) & " = 0) AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPModelStatistics.Storage_TableNameConst, clsDPModelStatistics.s_DataAllocationSet) & " = " & CInt(dataAllocationSet) & ") ORDER BY " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPModelStatistics.Storage_TableNameConst, clsDPModelStatistics.s_AverageNormalizedRootMeanSquaredError)
 
     End Function
 
@@ -183,7 +183,7 @@ Partial Class clsDPModel
         ' table alone. Both branches keep the same subtask, scope and score-order rules.
         If (procClass = clsDPTask.ProcessingClassEnum.Neural_BackElimination) OrElse (procClass = clsDPTask.ProcessingClassEnum.Neural_GreedySearch) Then
             'get best ranked model for an experiment type that uses multiple tasks
-            Return "SELECT TOP 1 * FROM (" & Storage_TableNameConst & " INNER JOIN " & clsDPTask.Storage_TableNameConst & " ON " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_TaskID) & " = " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPTask.Storage_TableNameConst, clsDPTask.s_ID) & ") WHERE (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ExperimentID) & " = " & experimentID & ") AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_SubtaskNumber) & " = 0) AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ModelScope) & " = " & CInt(clsDPModel.ModelScopeEnum.FullExperiment) & ") AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPTask.Storage_TableNameConst, clsDPTask.s_EvolutionClass) & " = " & CInt(procClass) & ") ORDER BY " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ExperimentScore) & " DESC"
+            Return "SELECT TOP 1 * FROM (" & Storage_TableNameConst & " INNER JOIN " & clsDPTask.Storage_TableNameConst & " ON " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_TaskID) & " = " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPTask.Storage_TableNameConst, clsDPTask.s_ID) & ") WHERE (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ExperimentID) & " = " & experimentID & ") AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_SubtaskNumber) & " = 0) AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ModelScope) & " = " & CInt(clsDPModel.ModelScopeEnum.FullExperiment) & ") AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPTask.Storage_TableNameConst, clsDPTask.s_ProcessingClass) & " = " & CInt(procClass) & ") ORDER BY " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ExperimentScore) & " DESC"
         Else
             'get best ranked model for an experiment that doesn't use multiple tasks
             Return "SELECT TOP 1 * FROM " & Storage_TableNameConst & " WHERE (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ExperimentID) & " = " & experimentID & ") AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_SubtaskNumber) & " = 0) AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ModelScope) & " = " & CInt(clsDPModel.ModelScopeEnum.FullExperiment) & ") ORDER BY " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ExperimentScore) & " DESC"

@@ -26,6 +26,19 @@ Partial Friend Class clsDPModel
         ''' Count of the states above it. Keep it last and equal to the number of real states.
         ''' </summary>
         NumberOfStates = 6
+        ''' <summary>
+        ''' Names the queries compare with. Pending is a model whose experiment processing has not
+        ''' run. No state marks a model deleted: the queries keeping "State &gt; Deleted" mean the
+        ''' processed models, as the other model queries write "&gt; ExperimentProcessingPending".
+        ''' Completed is the end of experiment processing, so "&lt;&gt; Completed" keeps the models
+        ''' still pending or in project processing. Garbage collection looks at the Queued and
+        ''' Cancelling models: those whose experiment processing has ended.
+        ''' </summary>
+        Pending = ExperimentProcessingPending
+        Deleted = ExperimentProcessingPending
+        Completed = ExperimentProcessingCompleted
+        Queued = ExperimentProcessingCompleted
+        Cancelling = ExperimentProcessingCompleted
     End Enum
 
     ''' <summary>
@@ -46,6 +59,14 @@ Partial Friend Class clsDPModel
         Unset = 0
         PartialOutputs = 1
         AllOutputs = 2
+        ''' <summary>
+        ''' Names the queries use: a model of all outputs is the entire model of the full
+        ''' experiment; a partial model holds a selection of the outputs.
+        ''' </summary>
+        EntireModel = AllOutputs
+        FullExperiment = AllOutputs
+        [Partial] = PartialOutputs
+        PartialModel_SelectModels = PartialOutputs
     End Enum
 
     Public Enum ParentModelStateEnum

@@ -367,11 +367,11 @@ Class clsDPModelInput
 
         success = True
 
-        dataWrapper.Item(clsDPModelInput.s_ModelID) = m_ModelID
-        dataWrapper.Item(clsDPModelInput.s_ExperimentColumnID) = m_ExperimentColumnID
-        dataWrapper.Item(clsDPModelInput.s_OrdinalPosition) = m_OrdinalPosition
-        dataWrapper.Item(clsDPModelInput.s_AveragePercentSensitivity) = m_AveragePercentSensitivity
-        dataWrapper.Item(clsDPModelInput.s_AverageRelativeSensitivity) = m_AverageRelativeSensitivity
+        dataWrapper.Value(clsDPModelInput.s_ModelID) = m_ModelID
+        dataWrapper.Value(clsDPModelInput.s_ExperimentColumnID) = m_ExperimentColumnID
+        dataWrapper.Value(clsDPModelInput.s_OrdinalPosition) = m_OrdinalPosition
+        dataWrapper.Value(clsDPModelInput.s_AveragePercentSensitivity) = m_AveragePercentSensitivity
+        dataWrapper.Value(clsDPModelInput.s_AverageRelativeSensitivity) = m_AverageRelativeSensitivity
 
         Storage_Write_ClassSpecific = success
     End Function

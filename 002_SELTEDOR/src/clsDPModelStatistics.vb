@@ -12,6 +12,11 @@ Friend Class clsDPModelStatistics
   Public Const Object_ClassFriendlyNameConst As String = "Model Statistics"
 
   Public Const Storage_TableNameConst As String = "ModelStatistics"
+  ''' <summary>
+  ''' The error distribution bins of a regressor: the 20 error-deviation buckets each experiment
+  ''' column stores (clsDPExperimentColumnStatistics), summed into one confusion matrix column.
+  ''' </summary>
+  Public Const cPLUS_OutputErrorDistributionBinCount As Integer = 20
 
 #Region "Data Storage"
 
@@ -888,7 +893,7 @@ Friend Class clsDPModelStatistics
       For Each dataObject In dataList
 
         ' if the thread controller exists and indicates a stop, then don't delete
-        If threadController IsNot Nothing AndAlso threadController.IsGoStopTimeout(False) Then
+        If threadController IsNot Nothing AndAlso threadController.StopRequested(False) Then
           success = False
 
         ' attempt to delete the entry
@@ -1080,24 +1085,24 @@ Friend Class clsDPModelStatistics
 
     success = True
 
-    m_ModelID = CType(dataWrapper.Field(s_ModelID, False), Integer)
-    m_DataAllocationSet = CType(dataWrapper.Field(s_DataAllocationSet, False), clsDPDataAllocation.DataAllocationSetEnum)
-    m_DesiredExperimentColumnID = CType(dataWrapper.Field(s_DesiredExperimentColumnID, False), Integer)
+    m_ModelID = CType(dataWrapper.Value(s_ModelID, False), Integer)
+    m_DataAllocationSet = CType(dataWrapper.Value(s_DataAllocationSet, False), clsDPDataAllocation.DataAllocationSetEnum)
+    m_DesiredExperimentColumnID = CType(dataWrapper.Value(s_DesiredExperimentColumnID, False), Integer)
 
-    m_AverageCorrelation = CDbl(dataWrapper.Field(s_AverageCorrelation, False))
-    m_AverageNormalizedMeanAbsoluteError = CDbl(dataWrapper.Field(s_AverageNormalizedMeanAbsoluteError, False))
-    m_AverageNormalizedRootMeanSquaredError = CDbl(dataWrapper.Field(s_AverageNormalizedRootMeanSquaredError, False))
-    m_AverageMeanAbsoluteError = CDbl(dataWrapper.Field(s_AverageMeanAbsoluteError, False))
-    m_AverageRootMeanSquaredError = CDbl(dataWrapper.Field(s_AverageRootMeanSquaredError, False))
-    m_AverageAreaUnderROCCurve = CDbl(dataWrapper.Field(s_AverageAreaUnderROCCurve, False))
+    m_AverageCorrelation = CDbl(dataWrapper.Value(s_AverageCorrelation, False))
+    m_AverageNormalizedMeanAbsoluteError = CDbl(dataWrapper.Value(s_AverageNormalizedMeanAbsoluteError, False))
+    m_AverageNormalizedRootMeanSquaredError = CDbl(dataWrapper.Value(s_AverageNormalizedRootMeanSquaredError, False))
+    m_AverageMeanAbsoluteError = CDbl(dataWrapper.Value(s_AverageMeanAbsoluteError, False))
+    m_AverageRootMeanSquaredError = CDbl(dataWrapper.Value(s_AverageRootMeanSquaredError, False))
+    m_AverageAreaUnderROCCurve = CDbl(dataWrapper.Value(s_AverageAreaUnderROCCurve, False))
 
-    m_PercentCorrect = CDbl(dataWrapper.Field(s_PercentCorrect, False))
-    m_AverageClassPercentCorrect = CDbl(dataWrapper.Field(s_AverageClassPercentCorrect, False))
+    m_PercentCorrect = CDbl(dataWrapper.Value(s_PercentCorrect, False))
+    m_AverageClassPercentCorrect = CDbl(dataWrapper.Value(s_AverageClassPercentCorrect, False))
 
     ' The stored class count decides the shape Storage_Load_ConfusionMatrix expects, so it must
     ' match the entry records.
-    m_NumberOfClasses = CInt(dataWrapper.Field(s_NumberOfClasses, False))
-    m_MaximumAbsoluteError = CDbl(dataWrapper.Field(s_MaximumAbsoluteError, False))
+    m_NumberOfClasses = CInt(dataWrapper.Value(s_NumberOfClasses, False))
+    m_MaximumAbsoluteError = CDbl(dataWrapper.Value(s_MaximumAbsoluteError, False))
 
     Storage_Reload_ClassSpecific = success
 
@@ -1170,22 +1175,22 @@ Friend Class clsDPModelStatistics
 
     success = True
 
-    dataWrapper.Field(s_ModelID, False) = m_ModelID
-    dataWrapper.Field(s_DataAllocationSet, False) = m_DataAllocationSet
-    dataWrapper.Field(s_DesiredExperimentColumnID, False) = m_DesiredExperimentColumnID
+    dataWrapper.Value(s_ModelID, False) = m_ModelID
+    dataWrapper.Value(s_DataAllocationSet, False) = m_DataAllocationSet
+    dataWrapper.Value(s_DesiredExperimentColumnID, False) = m_DesiredExperimentColumnID
 
-    dataWrapper.Field(s_AverageCorrelation, False) = m_AverageCorrelation
-    dataWrapper.Field(s_AverageNormalizedMeanAbsoluteError, False) = m_AverageNormalizedMeanAbsoluteError
-    dataWrapper.Field(s_AverageNormalizedRootMeanSquaredError, False) = m_AverageNormalizedRootMeanSquaredError
-    dataWrapper.Field(s_AverageMeanAbsoluteError, False) = m_AverageMeanAbsoluteError
-    dataWrapper.Field(s_AverageRootMeanSquaredError, False) = m_AverageRootMeanSquaredError
-    dataWrapper.Field(s_AverageAreaUnderROCCurve, False) = m_AverageAreaUnderROCCurve
+    dataWrapper.Value(s_AverageCorrelation, False) = m_AverageCorrelation
+    dataWrapper.Value(s_AverageNormalizedMeanAbsoluteError, False) = m_AverageNormalizedMeanAbsoluteError
+    dataWrapper.Value(s_AverageNormalizedRootMeanSquaredError, False) = m_AverageNormalizedRootMeanSquaredError
+    dataWrapper.Value(s_AverageMeanAbsoluteError, False) = m_AverageMeanAbsoluteError
+    dataWrapper.Value(s_AverageRootMeanSquaredError, False) = m_AverageRootMeanSquaredError
+    dataWrapper.Value(s_AverageAreaUnderROCCurve, False) = m_AverageAreaUnderROCCurve
 
-    dataWrapper.Field(s_PercentCorrect, False) = m_PercentCorrect
-    dataWrapper.Field(s_AverageClassPercentCorrect, False) = m_AverageClassPercentCorrect
+    dataWrapper.Value(s_PercentCorrect, False) = m_PercentCorrect
+    dataWrapper.Value(s_AverageClassPercentCorrect, False) = m_AverageClassPercentCorrect
 
-    dataWrapper.Field(s_NumberOfClasses, False) = m_NumberOfClasses
-    dataWrapper.Field(s_MaximumAbsoluteError, False) = m_MaximumAbsoluteError
+    dataWrapper.Value(s_NumberOfClasses, False) = m_NumberOfClasses
+    dataWrapper.Value(s_MaximumAbsoluteError, False) = m_MaximumAbsoluteError
 
     Storage_Write_ClassSpecific = success
 

@@ -256,14 +256,14 @@ Friend Class clsDPNeuralOutputContribution
     Protected Overrides Function Storage_Reload_ClassSpecific(ByRef dataWrapper As clsDPDataSetWrapper, ByRef errorMessage As String) As Boolean
         Dim success = True
 
-        Me.m_InputColumnID = CType(dataWrapper.Item(s_InputColumnID), Integer)
-        Me.m_OutputColumnID = CType(dataWrapper.Item(s_OutputColumnID), Integer)
+        Me.m_InputColumnID = CType(dataWrapper.Value(s_InputColumnID), Integer)
+        Me.m_OutputColumnID = CType(dataWrapper.Value(s_OutputColumnID), Integer)
 
-        Me.m_OutputScore = CType(dataWrapper.Item(s_OutputScore), Double)
-        Me.m_PercentSensitivity = CType(dataWrapper.Item(s_PercentSensitivity), Double)
-        Me.m_RelativeSensitivity = CType(dataWrapper.Item(s_RelativeSensitivity), Double)
+        Me.m_OutputScore = CType(dataWrapper.Value(s_OutputScore), Double)
+        Me.m_PercentSensitivity = CType(dataWrapper.Value(s_PercentSensitivity), Double)
+        Me.m_RelativeSensitivity = CType(dataWrapper.Value(s_RelativeSensitivity), Double)
 
-        Me.m_InputScoreMultiplier = CType(dataWrapper.Item(s_InputScoreMultiplier), Double)
+        Me.m_InputScoreMultiplier = CType(dataWrapper.Value(s_InputScoreMultiplier), Double)
 
         Storage_Reload_ClassSpecific = success
     End Function
@@ -317,14 +317,14 @@ Friend Class clsDPNeuralOutputContribution
     Protected Overrides Function Storage_Write_ClassSpecific(ByRef dataWrapper As clsDPDataSetWrapper) As Boolean
         Dim success As Boolean = True
 
-        dataWrapper.Item(s_InputColumnID) = Me.m_InputColumnID
-        dataWrapper.Item(s_OutputColumnID) = Me.m_OutputColumnID
+        dataWrapper.Value(s_InputColumnID) = Me.m_InputColumnID
+        dataWrapper.Value(s_OutputColumnID) = Me.m_OutputColumnID
 
-        dataWrapper.Item(s_OutputScore) = Me.m_OutputScore
-        dataWrapper.Item(s_PercentSensitivity) = Me.m_PercentSensitivity
-        dataWrapper.Item(s_RelativeSensitivity) = Me.m_RelativeSensitivity
+        dataWrapper.Value(s_OutputScore) = Me.m_OutputScore
+        dataWrapper.Value(s_PercentSensitivity) = Me.m_PercentSensitivity
+        dataWrapper.Value(s_RelativeSensitivity) = Me.m_RelativeSensitivity
 
-        dataWrapper.Item(s_InputScoreMultiplier) = Me.m_InputScoreMultiplier
+        dataWrapper.Value(s_InputScoreMultiplier) = Me.m_InputScoreMultiplier
 
         Storage_Write_ClassSpecific = success
     End Function

@@ -256,13 +256,13 @@ Friend Class clsDPNeuralPotential
     Protected Overrides Function Storage_Reload_ClassSpecific(ByRef dataWrapper As clsDPDataSetWrapper, ByRef errorMessage As String) As Boolean
         Dim success = True
 
-        Me.m_InputColumnID = CType(dataWrapper.Item(s_InputColumnID), Integer)
-        Me.m_DesiredColumnID = CType(dataWrapper.Item(s_DesiredColumnID), Integer)
+        Me.m_InputColumnID = CType(dataWrapper.Value(s_InputColumnID), Integer)
+        Me.m_DesiredColumnID = CType(dataWrapper.Value(s_DesiredColumnID), Integer)
 
-        Me.m_Correlation = CType(dataWrapper.Item(s_Correlation), Double)
-        Me.m_HighLowDetection = CType(dataWrapper.Item(s_HighLowDetection), Double)
+        Me.m_Correlation = CType(dataWrapper.Value(s_Correlation), Double)
+        Me.m_HighLowDetection = CType(dataWrapper.Value(s_HighLowDetection), Double)
 
-        Me.m_InputScoreMultiplier = CType(dataWrapper.Item(s_InputScoreMultiplier), Double)
+        Me.m_InputScoreMultiplier = CType(dataWrapper.Value(s_InputScoreMultiplier), Double)
 
         Storage_Reload_ClassSpecific = success
     End Function
@@ -319,13 +319,13 @@ Friend Class clsDPNeuralPotential
     Protected Overrides Function Storage_Write_ClassSpecific(ByRef dataWrapper As clsDPDataSetWrapper) As Boolean
         Dim success As Boolean = True
 
-        dataWrapper.Item(s_InputColumnID) = Me.m_InputColumnID
-        dataWrapper.Item(s_DesiredColumnID) = Me.m_DesiredColumnID
+        dataWrapper.Value(s_InputColumnID) = Me.m_InputColumnID
+        dataWrapper.Value(s_DesiredColumnID) = Me.m_DesiredColumnID
 
-        dataWrapper.Item(s_Correlation) = Me.m_Correlation
-        dataWrapper.Item(s_HighLowDetection) = Me.m_HighLowDetection
+        dataWrapper.Value(s_Correlation) = Me.m_Correlation
+        dataWrapper.Value(s_HighLowDetection) = Me.m_HighLowDetection
 
-        dataWrapper.Item(s_InputScoreMultiplier) = Me.m_InputScoreMultiplier
+        dataWrapper.Value(s_InputScoreMultiplier) = Me.m_InputScoreMultiplier
 
         Storage_Write_ClassSpecific = success
     End Function

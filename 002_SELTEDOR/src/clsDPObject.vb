@@ -416,7 +416,7 @@ Friend MustInherit Class clsDPObject
     '----------------------------------------------------------------------------
     Protected Sub HandleEmptyDelegate(delegateName As String, Optional local As Boolean = False)
 
-        General_GenerateMessage("Nothing listening to " & Me.Object_ClassName & ".Delegate_" & delegateName, clsDPMessage.MessageSeverity.Severity_Missing, Nothing)
+        General_GenerateMessage("Nothing listening to " & Me.Object_ClassName & ".Delegate_" & delegateName, clsDPMessage.MessageSeverity.Severity_Debug_Error, Nothing)
 
     End Sub
 
@@ -549,7 +549,7 @@ Friend MustInherit Class clsDPObject
 
         If (Me.m_Object_Semaphore.IsWaiting) Then
 
-            Return Me.m_Object_Semaphore.Item(Me.ReportString)
+            Return Me.m_Object_Semaphore.ReportUsage(Me.ReportString)
         End If
 
         Return ""
@@ -801,7 +801,7 @@ Friend MustInherit Class clsDPObject
         Try
 
             ' The wrapper must already be positioned on the row; m_ID is taken from its ID column.
-            Me.m_ID = dataWrapper.Item(s_ID)
+            Me.m_ID = dataWrapper.Value(s_ID)
 
             If (Not Storage_Reload_ClassSpecific(dataWrapper, errorMessage)) Then
                 rVal = False

@@ -1933,7 +1933,7 @@ Friend Class clsDPProcessingData
     If (numOutputs > 0) AndAlso (m_OutputColumns.Count < numOutputs) Then
       'Ensure that the ID index exists.
       columnCreated = False
-      If (Not g_DBAccess.ColumnExists(m_OutputTableName, "ID", connection, True, clsDPDatabaseAccess.ColumnDataTypeEnum.LongInteger, 0, "", message, columnCreated, False, False)) Then
+      If (Not g_DBAccess.ColumnExists(m_OutputTableName, "ID", connection, True, clsDPDatabaseAccess.ColumnDataTypeEnum.type_int, 0, "", message, columnCreated, False, False)) Then
         success = False
       End If
 
@@ -1949,7 +1949,7 @@ Friend Class clsDPProcessingData
         'Ensure that the column exists
         outputColumnName = PREFIX_INTERNAL_DATA_COLUMN + outputIndex.ToString
         columnCreated = False
-        If Not g_DBAccess.ColumnExists(m_OutputTableName, outputColumnName, connection, True, clsDPDatabaseAccess.ColumnDataTypeEnum.DoublePrecision, 0, "", message, columnCreated, False, False) Then
+        If Not g_DBAccess.ColumnExists(m_OutputTableName, outputColumnName, connection, True, clsDPDatabaseAccess.ColumnDataTypeEnum.type_float, 0, "", message, columnCreated, False, False) Then
           success = False
         End If
       Next outputIndex
@@ -1965,7 +1965,7 @@ Friend Class clsDPProcessingData
         possibleUnaryInput = 0
         ' A unary input is preset only for one input, one output and a non-neural output.
         If (m_InputColumns.Count = 1) AndAlso (numOutputs = 1) AndAlso (Not isNeuralOutput) Then
-          possibleUnaryInput = m_InputColumns.First().CurrentInputValue(True)
+          possibleUnaryInput = m_InputColumns.First().ImprovementChainColumnID(True)
         End If
 
         For outputIndex = 1 To numOutputs
@@ -2250,9 +2250,9 @@ Friend Class clsDPProcessingData
           If Not HaveInputDataPastEndOfData(message) Then
             'Step through all of the data...
             rowOffset = 0
-            ' A True from threadController(False) stops the loop, and the check after the loop
+            ' A True from threadController.StopRequested(False) stops the loop, and the check after the loop
             ' reports it as failure.
-            While Not HaveInputDataPastEndOfData() AndAlso success AndAlso Not threadController(False)
+            While Not HaveInputDataPastEndOfData() AndAlso success AndAlso Not threadController.StopRequested(False)
               ' 1-based row count, used only in failure messages.
               rowOffset += 1
 
@@ -2268,7 +2268,7 @@ Friend Class clsDPProcessingData
                 message = "Could not read row #" + CStr(rowOffset)
               End If
             End While
-            If threadController(False) Then
+            If threadController.StopRequested(False) Then
               success = False
               message = "Thread stopped."
             End If
@@ -2281,7 +2281,7 @@ Friend Class clsDPProcessingData
           message = clsDPMessage.GenerateExceptionMessageText(exception, MethodBase.GetCurrentMethod, "processing")
         Finally
           ' Statistics are finalized only after a complete, unstopped pass.
-          If Not CloseData((success AndAlso Not threadController(False)), True, connection) Then
+          If Not CloseData((success AndAlso Not threadController.StopRequested(False)), True, connection) Then
             success = False
             message = "Could not close data."
           End If
@@ -2297,7 +2297,7 @@ Friend Class clsDPProcessingData
 
     ' When the thread was stopped, True is passed as the first argument, so a stop is not reported
     ' as a failure message.
-    General_GenerateFailMessage(success OrElse Not threadController Is Nothing AndAlso threadController(False), "ProcessingData.PrescanData", message)
+    General_GenerateFailMessage(success OrElse Not threadController Is Nothing AndAlso threadController.StopRequested(False), "ProcessingData.PrescanData", message)
 
     PrescanData = success
   End Function
@@ -2915,7 +2915,7 @@ Friend Class clsDPProcessingData
               'out (recall).
               If Not HaveInputDataPastEndOfData(errorMessage) Then
                 'Step through all of the data...
-                While Not HaveInputDataPastEndOfData() AndAlso success AndAlso Not threadController(False)
+                While Not HaveInputDataPastEndOfData() AndAlso success AndAlso Not threadController.StopRequested(False)
 
                   'Read through all of the training data.
                   If ReadInputData_OneRow(connection) Then
@@ -2994,7 +2994,7 @@ Friend Class clsDPProcessingData
             Finally
               ' Statistics are finalized only after a complete, unstopped pass. Output statistics
               ' are excluded because no outputs are produced here.
-              If Not CloseData((success AndAlso Not threadController(False)), False, connection) Then
+              If Not CloseData((success AndAlso Not threadController.StopRequested(False)), False, connection) Then
                 success = False
                 errorMessage = "Could not close data."
               End If
@@ -3003,7 +3003,7 @@ Friend Class clsDPProcessingData
             ' Every allocated array must reach Loaded, meaning exactly rows * columns writes.
             ' Fewer rows than NumberOfRows reported leaves it Allocated, and StateDescription
             ' shows how far it got.
-            If success AndAlso Not threadController(False) Then
+            If success AndAlso Not threadController.StopRequested(False) Then
               For dataAllocation = clsDPDataAllocation.DataAllocationSetEnum.Training To clsDPDataAllocation.DataAllocationSetEnum.CrossVal
                 If (HasTrainingRange(dataAllocation)) Then
                   For usageType = DataUsageTypeEnum.Input To DataUsageTypeEnum.Desired
@@ -3028,7 +3028,7 @@ Friend Class clsDPProcessingData
       End If
     End If
 
-    General_GenerateFailMessage(success OrElse Not threadController Is Nothing AndAlso threadController(False), "ProcessingData.ReadInputAndDesiredDataToArrays", errorMessage)
+    General_GenerateFailMessage(success OrElse Not threadController Is Nothing AndAlso threadController.StopRequested(False), "ProcessingData.ReadInputAndDesiredDataToArrays", errorMessage)
 
     ReadInputAndDesiredDataToArrays = success
   End Function
@@ -3322,7 +3322,7 @@ Friend Class clsDPProcessingData
               ElseIf Not outputDataTable.AddNew() Then
                 success = False
                 message = "DataTable.AddNew failed for " & outputDataTable.ReportString
-              ElseIf Not outputDataTable.WriteColumnValue("ID", rowId) Then
+              ElseIf Not outputDataTable.WriteColumnValue("ID", rowId, False) Then
                 success = False
                 message = "Could not set row ID."
               End If

@@ -422,8 +422,8 @@ Friend Class clsDPProcessingDataColumn
                 otherColumn.State >= clsDPExperimentColumn.ColumnStateEnum.SinglePassStatisticsAvailable) Then
 
                 blnSuccess = m_ExperimentColumn.UpdateCovarianceWithCurrentValues(
-                    thisValue:=CurrentValue,
-                    thisValueIsNull:=CurrentValueIsNull,
+                    value:=CurrentValue,
+                    valueIsNull:=CurrentValueIsNull,
                     otherColumnID:=otherColumn.m_ExperimentColumn.ID,
                     otherValue:=otherColumn.m_CurrentValue,
                     otherValueIsNull:=otherColumn.m_CurrentValueIsNull,

@@ -315,11 +315,11 @@ Friend Class clsDPProcessingDataTable
 					valueIsNull = False
 					' Dates become OLE Automation day numbers: whole days plus the time of day as
 					' a fraction, so 06:00 adds 0.25.
-					If (TypeOf m_DataWrapper.Item(columnName) Is Date) Then
-						Dim tempDate As Date = CDate(m_DataWrapper.Item(columnName))
+					If (TypeOf m_DataWrapper.Value(columnName) Is Date) Then
+						Dim tempDate As Date = CDate(m_DataWrapper.Value(columnName))
 						value = tempDate.ToOADate
 					Else
-						value = CDbl(m_DataWrapper.Item(columnName))
+						value = CDbl(m_DataWrapper.Value(columnName))
 					End If
 
 				End If
@@ -417,7 +417,7 @@ Friend Class clsDPProcessingDataTable
 					returnValue = False
 
 				Else
-					m_DataWrapper.Item(columnName) = value
+					m_DataWrapper.Value(columnName) = value
 
 				End If
 

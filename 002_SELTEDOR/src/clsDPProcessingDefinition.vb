@@ -23,6 +23,15 @@ Friend Class clsDPProcessingDefinition
         Neural_Internal_CSWDLL = 4
         Neural_External_CSWDLL = 5
         NumberOfProcessingTypes = 6
+        ''' <summary>
+        ''' Names the processing-list queries count by. Preprocessing items are the internal
+        ''' functions, input projections among them, and the external DLL functions (support
+        ''' functions are not list items); neural items are the two network library types.
+        ''' </summary>
+        InputProjection = Function_Internal
+        TimeDomainFiltering = Function_External_DLL
+        NeuralProjection = Neural_Internal_CSWDLL
+        NeuralClassification = Neural_External_CSWDLL
 
     End Enum
 
@@ -30,6 +39,17 @@ Friend Class clsDPProcessingDefinition
     ''' Stored as an integer and checked in CanUseInputs. NeedMean and NeedStandardDeviation depend
     ''' on how far the input columns have been processed, not on the sign of their values.
     ''' </summary>
+    ''' <summary>
+    ''' The states of an input column (clsDPExperimentColumn.ColumnStateEnum) that CanUseInputs
+    ''' waits for: its mean, its deviation and its minimum and maximum (the sign tests) all come
+    ''' with the single pass statistics.
+    ''' </summary>
+    Private Enum ProjectColumnStateEnum
+        HaveBasicStats = clsDPExperimentColumn.ColumnStateEnum.SinglePassStatisticsAvailable
+        Evaluated = clsDPExperimentColumn.ColumnStateEnum.SinglePassStatisticsAvailable
+        EvaluatedForSign = clsDPExperimentColumn.ColumnStateEnum.SinglePassStatisticsAvailable
+    End Enum
+
     Public Enum ValueSignRequirementEnum
 
         NoSignRequirements = 0
@@ -95,6 +115,14 @@ Friend Class clsDPProcessingDefinition
         TDPRNN_1
         TDPRNN_2
         NumberOfDefinitions
+        ''' <summary>
+        ''' Names the accelerator checks load a network library under. They create the network as
+        ''' "nsmlpswd", a multilayer perceptron, so they take MLP_1, the network Engine_GetTestCSWDLL
+        ''' tests by default.
+        ''' </summary>
+        MultiLayerPerceptron_Single = MLP_1
+        SigmaPi_GeneticAlgorithm = MLP_1
+        csw_Unlimited_LevenbergMarquardt = MLP_1
 
     End Enum
 
@@ -1472,23 +1500,23 @@ Friend Class clsDPProcessingDefinition
 
         success = True
 
-        m_BriefName = CStr(dataWrapper.Item(s_BriefName))
-        m_FullName = CStr(dataWrapper.Item(s_FullName))
-        m_ProcessingTreeNodeID = CInt(dataWrapper.Item(s_ProcessingTreeNodeID))
+        m_BriefName = CStr(dataWrapper.Value(s_BriefName))
+        m_FullName = CStr(dataWrapper.Value(s_FullName))
+        m_ProcessingTreeNodeID = CInt(dataWrapper.Value(s_ProcessingTreeNodeID))
         ' Integers go straight into enum fields without a range check.
-        m_ProcessingType = CInt(dataWrapper.Item(s_ProcessingType))
-        m_ProcessingFileName = CStr(dataWrapper.Item(s_ProcessingFileName))
-        m_ProcessingFilePassword = Decrypt(CStr(dataWrapper.Item(s_ProcessingFilePassword)), "PASSWORD")
-        m_InternalID = CInt(dataWrapper.Item(s_InternalID))
-        m_InputType = CInt(dataWrapper.Item(s_InputType))
-        m_OutputType = CInt(dataWrapper.Item(s_OutputType))
-        m_MaximumNumberOfInputs = CInt(dataWrapper.Item(s_MaximumNumberOfInputs))
-        m_MinimumNumberOfInputs = CInt(dataWrapper.Item(s_MinimumNumberOfInputs))
-        m_OutputFileExtensions = CStr(dataWrapper.Item(s_OutputFileExtensions))
-        m_InputMustBeSequential = CType(dataWrapper.Item(s_InputMustBeSequential), Boolean)
-        m_InputOrderRelevant = CType(dataWrapper.Item(s_InputOrderRelevant), Boolean)
-        m_ValueSignRequirement = CType(dataWrapper.Item(s_ValueSignRequirement), ValueSignRequirementEnum)
-        m_DesiredInputCharacteristic = CType(dataWrapper.Item(s_DesiredInputCharacteristic), DesiredInputCharacteristicEnum)
+        m_ProcessingType = CInt(dataWrapper.Value(s_ProcessingType))
+        m_ProcessingFileName = CStr(dataWrapper.Value(s_ProcessingFileName))
+        m_ProcessingFilePassword = Decrypt(CStr(dataWrapper.Value(s_ProcessingFilePassword)), "PASSWORD")
+        m_InternalID = CInt(dataWrapper.Value(s_InternalID))
+        m_InputType = CInt(dataWrapper.Value(s_InputType))
+        m_OutputType = CInt(dataWrapper.Value(s_OutputType))
+        m_MaximumNumberOfInputs = CInt(dataWrapper.Value(s_MaximumNumberOfInputs))
+        m_MinimumNumberOfInputs = CInt(dataWrapper.Value(s_MinimumNumberOfInputs))
+        m_OutputFileExtensions = CStr(dataWrapper.Value(s_OutputFileExtensions))
+        m_InputMustBeSequential = CType(dataWrapper.Value(s_InputMustBeSequential), Boolean)
+        m_InputOrderRelevant = CType(dataWrapper.Value(s_InputOrderRelevant), Boolean)
+        m_ValueSignRequirement = CType(dataWrapper.Value(s_ValueSignRequirement), ValueSignRequirementEnum)
+        m_DesiredInputCharacteristic = CType(dataWrapper.Value(s_DesiredInputCharacteristic), DesiredInputCharacteristicEnum)
 
         Return success
     End Function
@@ -1549,20 +1577,20 @@ Friend Class clsDPProcessingDefinition
 
         dataWrapper.SetStringValue(s_BriefName, m_BriefName, 255)
         dataWrapper.SetStringValue(s_FullName, m_FullName, 255)
-        dataWrapper.Item(s_ProcessingTreeNodeID) = m_ProcessingTreeNodeID
-        dataWrapper.Item(s_ProcessingType) = m_ProcessingType
+        dataWrapper.Value(s_ProcessingTreeNodeID) = m_ProcessingTreeNodeID
+        dataWrapper.Value(s_ProcessingType) = m_ProcessingType
         dataWrapper.SetStringValue(s_ProcessingFileName, m_ProcessingFileName, 255)
         dataWrapper.SetStringValue(s_ProcessingFilePassword, Encrypt(m_ProcessingFilePassword, "PASSWORD"), 255)
-        dataWrapper.Item(s_InternalID) = m_InternalID
-        dataWrapper.Item(s_InputType) = m_InputType
-        dataWrapper.Item(s_OutputType) = m_OutputType
-        dataWrapper.Item(s_MaximumNumberOfInputs) = m_MaximumNumberOfInputs
-        dataWrapper.Item(s_MinimumNumberOfInputs) = m_MinimumNumberOfInputs
+        dataWrapper.Value(s_InternalID) = m_InternalID
+        dataWrapper.Value(s_InputType) = m_InputType
+        dataWrapper.Value(s_OutputType) = m_OutputType
+        dataWrapper.Value(s_MaximumNumberOfInputs) = m_MaximumNumberOfInputs
+        dataWrapper.Value(s_MinimumNumberOfInputs) = m_MinimumNumberOfInputs
         dataWrapper.SetStringValue(s_OutputFileExtensions, m_OutputFileExtensions, 255)
-        dataWrapper.Item(s_InputMustBeSequential) = m_InputMustBeSequential
-        dataWrapper.Item(s_InputOrderRelevant) = m_InputOrderRelevant
-        dataWrapper.Item(s_ValueSignRequirement) = m_ValueSignRequirement
-        dataWrapper.Item(s_DesiredInputCharacteristic) = m_DesiredInputCharacteristic
+        dataWrapper.Value(s_InputMustBeSequential) = m_InputMustBeSequential
+        dataWrapper.Value(s_InputOrderRelevant) = m_InputOrderRelevant
+        dataWrapper.Value(s_ValueSignRequirement) = m_ValueSignRequirement
+        dataWrapper.Value(s_DesiredInputCharacteristic) = m_DesiredInputCharacteristic
 
         Return success
     End Function

@@ -756,18 +756,18 @@ Friend Class clsDPProcessingDefinitionParameter
    Protected Overrides Function Storage_Reload_ClassSpecific(ByRef dataWrapper As clsDPDataSetWrapper, ByRef errorMessage As String) As Boolean
       Dim success As Boolean = True
 
-      m_BriefName = CStr(dataWrapper.Field(s_BriefName))
-      m_FullName = CStr(dataWrapper.Field(s_FullName))
-      m_ProcessingDefinitionID = CInt(dataWrapper.Field(s_ProcessingDefinitionID))
-      m_ParameterType = CType(CInt(dataWrapper.Field(s_ParameterType)), ParameterTypeEnum)
-      m_OptimizationType = CType(CInt(dataWrapper.Field(s_OptimizationType)), OptimizationTypeEnum)
-      m_Value = CDbl(dataWrapper.Field(s_Value))
-      m_MinimumValue = CDbl(dataWrapper.Field(s_MinimumValue))
-      m_MaximumValue = CDbl(dataWrapper.Field(s_MaximumValue))
-      m_MinimumValueType = CType(CInt(dataWrapper.Field(s_MinimumValueType)), ValueTypeEnum)
-      m_MaximumValueType = CType(CInt(dataWrapper.Field(s_MaximumValueType)), ValueTypeEnum)
-      m_ValueStep = CDbl(dataWrapper.Field(s_ValueStep))
-      m_EnumeratorID = CType(CInt(dataWrapper.Field(s_EnumeratorID)), clsDPProcessingDefinitionParameterEnumValue.EnumeratorEnum)
+      m_BriefName = CStr(dataWrapper.Value(s_BriefName))
+      m_FullName = CStr(dataWrapper.Value(s_FullName))
+      m_ProcessingDefinitionID = CInt(dataWrapper.Value(s_ProcessingDefinitionID))
+      m_ParameterType = CType(CInt(dataWrapper.Value(s_ParameterType)), ParameterTypeEnum)
+      m_OptimizationType = CType(CInt(dataWrapper.Value(s_OptimizationType)), OptimizationTypeEnum)
+      m_Value = CDbl(dataWrapper.Value(s_Value))
+      m_MinimumValue = CDbl(dataWrapper.Value(s_MinimumValue))
+      m_MaximumValue = CDbl(dataWrapper.Value(s_MaximumValue))
+      m_MinimumValueType = CType(CInt(dataWrapper.Value(s_MinimumValueType)), ValueTypeEnum)
+      m_MaximumValueType = CType(CInt(dataWrapper.Value(s_MaximumValueType)), ValueTypeEnum)
+      m_ValueStep = CDbl(dataWrapper.Value(s_ValueStep))
+      m_EnumeratorID = CType(CInt(dataWrapper.Value(s_EnumeratorID)), clsDPProcessingDefinitionParameterEnumValue.EnumeratorEnum)
 
       Return success
    End Function
@@ -818,21 +818,21 @@ Friend Class clsDPProcessingDefinitionParameter
    Protected Overrides Function Storage_Write_ClassSpecific(ByRef dataWrapper As clsDPDataSetWrapper) As Boolean
       Dim success As Boolean = True
 
-      dataWrapper.SetStringValue(s_BriefName, m_BriefName, 255, False)
-      dataWrapper.SetStringValue(s_FullName, m_FullName, 255, False)
-      dataWrapper.SetField(s_ProcessingDefinitionID, m_ProcessingDefinitionID, False)
+      dataWrapper.SetStringValue(s_BriefName, m_BriefName, 255)
+      dataWrapper.SetStringValue(s_FullName, m_FullName, 255)
+      dataWrapper.Value(s_ProcessingDefinitionID, False) = m_ProcessingDefinitionID
       ' Enums are stored as their integer values and read back through CInt and CType. Renumbering
       ' ParameterTypeEnum, OptimizationTypeEnum, ValueTypeEnum or the EnumeratorEnum changes the
       ' meaning of rows already stored.
-      dataWrapper.SetField(s_ParameterType, m_ParameterType, False)
-      dataWrapper.SetField(s_OptimizationType, m_OptimizationType, False)
-      dataWrapper.SetField(s_Value, m_Value, False)
-      dataWrapper.SetField(s_MinimumValue, m_MinimumValue, False)
-      dataWrapper.SetField(s_MaximumValue, m_MaximumValue, False)
-      dataWrapper.SetField(s_MinimumValueType, m_MinimumValueType, False)
-      dataWrapper.SetField(s_MaximumValueType, m_MaximumValueType, False)
-      dataWrapper.SetField(s_ValueStep, m_ValueStep, False)
-      dataWrapper.SetField(s_EnumeratorID, m_EnumeratorID, False)
+      dataWrapper.Value(s_ParameterType, False) = m_ParameterType
+      dataWrapper.Value(s_OptimizationType, False) = m_OptimizationType
+      dataWrapper.Value(s_Value, False) = m_Value
+      dataWrapper.Value(s_MinimumValue, False) = m_MinimumValue
+      dataWrapper.Value(s_MaximumValue, False) = m_MaximumValue
+      dataWrapper.Value(s_MinimumValueType, False) = m_MinimumValueType
+      dataWrapper.Value(s_MaximumValueType, False) = m_MaximumValueType
+      dataWrapper.Value(s_ValueStep, False) = m_ValueStep
+      dataWrapper.Value(s_EnumeratorID, False) = m_EnumeratorID
 
       Return success
    End Function

@@ -142,9 +142,9 @@ Friend Class clsDPProcessingDefinitionParameterEnumValue
 
         Storage_Reload_ClassSpecific = True
 
-        m_EnumeratorID = dataWrapper.Item(s_EnumeratorID, False)
-        m_Description = dataWrapper.Item(s_Description, False)
-        m_Value = dataWrapper.Item(s_Value, False)
+        m_EnumeratorID = dataWrapper.Value(s_EnumeratorID, False)
+        m_Description = dataWrapper.Value(s_Description, False)
+        m_Value = dataWrapper.Value(s_Value, False)
 
     End Function
 
@@ -173,11 +173,11 @@ Friend Class clsDPProcessingDefinitionParameterEnumValue
     Protected Overrides Function Storage_Write_ClassSpecific(ByRef dataWrapper As clsDPDataSetWrapper) As Boolean
         Storage_Write_ClassSpecific = True
 
-        dataWrapper.Item(s_EnumeratorID, False) = m_EnumeratorID
+        dataWrapper.Value(s_EnumeratorID, False) = m_EnumeratorID
         ' The 255 limit here must stay equal to the Description column width set in
         ' Storage_VerifyTable_ClassSpecific.
         dataWrapper.SetStringValue(s_Description, m_Description, 255)
-        dataWrapper.Item(s_Value, False) = m_Value
+        dataWrapper.Value(s_Value, False) = m_Value
 
     End Function
 

@@ -723,7 +723,7 @@ Friend Class clsDPProcessingList
             For Each objListItem As clsDPProcessingListItem In m_Items
                 ' Once the controller reports abort or quit, later items are skipped while that
                 ' holds. Items already deleted stay deleted, and the result is False.
-                If threadController IsNot Nothing AndAlso threadController.IsAbortOrQuit(False) Then
+                If threadController IsNot Nothing AndAlso threadController.StopRequested(False) Then
                     blnResult = False
                 ElseIf Not objListItem.Storage_Delete(errorMessage, connection, threadController) Then
                     blnResult = False

@@ -309,7 +309,7 @@ Friend Class clsDPProcessingListItem
 	''' <summary>Class ID (used for UI messages). </summary>
 	Public Overrides ReadOnly Property Object_ClassID As ObjectClassIDEnum
 		Get
-			Return Object_ClassIDEnum.ProcessingListItem
+			Return ObjectClassIDEnum.ProcessingListItem
 		End Get
 	End Property
 
@@ -408,8 +408,8 @@ Friend Class clsDPProcessingListItem
 					' Case Else also catches any level value not listed above, and treats it like
 					' the most inclusive setting.
 					Case Else ' extensive settings
-						' only Regular, High, Mandatory, and Optional parameter should run
-						Result = (ParmGenerationPriority >= clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Optional)
+						' only Low, Regular, High, Mandatory parameter should run
+						Result = (ParmGenerationPriority >= clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Low)
 
 				End Select
 
@@ -443,8 +443,8 @@ Friend Class clsDPProcessingListItem
 						Result = (ParmGenerationPriority >= clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Regular)
 
 					Case Else 'clsDPExperiment.PreprocessingLevelEnum.ExtensivePreprocessing
-						' only Regular, High, Mandatory, and Optional parameter should run
-						Result = (ParmGenerationPriority >= clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Optional)
+						' only Low, Regular, High, Mandatory parameter should run
+						Result = (ParmGenerationPriority >= clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Low)
 
 				End Select
 
@@ -609,7 +609,7 @@ Friend Class clsDPProcessingListItem
 
 			If Storage_LoadParameters(connection) Then
 				For Each ParameterListItem As clsDPProcessingListItemParameter In Parameters(connection)
-					If ParameterListItem.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Generation_Priority) Then
+					If ParameterListItem.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Priority) Then
 
 						If (ParameterListItem.Condition1Type <> clsDPProcessingListItemParameter.ConditionTypeEnum.None) OrElse
 						 (ParameterListItem.Condition2Type <> clsDPProcessingListItemParameter.ConditionTypeEnum.None) OrElse
@@ -818,7 +818,7 @@ Friend Class clsDPProcessingListItem
       ' locate ParameterListItem "Generation priority"
       Dim PriorityNew As clsDPProcessingDefinitionParameter.ProcessingPriorityEnum = clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Unused
       For Each ParameterListItem As clsDPProcessingListItemParameter In Parameters
-        If ParameterListItem.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Generation_Priority) Then
+        If ParameterListItem.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Priority) Then
           ' condition must be set to unconditioned priority
           If (ParameterListItem.Condition1Type = clsDPProcessingListItemParameter.ConditionTypeEnum.None) AndAlso (ParameterListItem.Condition2Type = clsDPProcessingListItemParameter.ConditionTypeEnum.None) Then
             PriorityNew = CType(CInt(ParameterListItem.InitialValue), clsDPProcessingDefinitionParameter.ProcessingPriorityEnum)
@@ -882,7 +882,7 @@ Friend Class clsDPProcessingListItem
       For Each ListItemParameter As clsDPProcessingListItemParameter In m_Parameters
         ' After an abort request the loop keeps going but deletes nothing more. The remaining
         ' parameters are left in the database and the call returns False.
-        If threadController IsNot Nothing AndAlso threadController.AbortRequested(False) Then
+        If threadController IsNot Nothing AndAlso threadController.StopRequested(False) Then
           Success = False
         ElseIf Not ListItemParameter.Storage_Delete(errorMessage, connection, threadController) Then
           Success = False
@@ -1109,9 +1109,9 @@ Friend Class clsDPProcessingListItem
   End Function
 
   Public Shared Function QueryStringForListID_InputProjectionsOnly(listID As Int32) As String
-    ' Besides matching InputProjection, the rows are limited to the listed InternalID values.
+    ' Besides matching Function_Internal, the rows are limited to the listed InternalID values.
     ' Changing that set changes which items this query returns.
-    Return "SELECT * FROM (" & Storage_TableNameConst & " INNER JOIN ProcessingDefinitions ON " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ProcessingDefinitionID, False) & " = " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", s_ID, False) & ") WHERE (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ProcessingListID, False) & " = " & CStr(listID) & ") AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "ProcessingType", False) & " = " & CStr(clsDPProcessingDefinition.ProcessingTypeEnum.InputProjection) & ") AND ((" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "InternalID", False) & " = " & CStr(22) & ") OR (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "InternalID", False) & " = " & CStr(23) & ") OR (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "InternalID", False) & " = " & CStr(21) & ") OR (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "InternalID", False) & " = " & CStr(20) & ") OR (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "InternalID", False) & " = " & CStr(24) & "))"
+    Return "SELECT * FROM (" & Storage_TableNameConst & " INNER JOIN ProcessingDefinitions ON " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ProcessingDefinitionID, False) & " = " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", s_ID, False) & ") WHERE (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ProcessingListID, False) & " = " & CStr(listID) & ") AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "ProcessingType", False) & " = " & CStr(clsDPProcessingDefinition.ProcessingTypeEnum.Function_Internal) & ") AND ((" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "InternalID", False) & " = " & CStr(22) & ") OR (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "InternalID", False) & " = " & CStr(23) & ") OR (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "InternalID", False) & " = " & CStr(21) & ") OR (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "InternalID", False) & " = " & CStr(20) & ") OR (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "InternalID", False) & " = " & CStr(24) & "))"
   End Function  ' QueryStringForListID_InputProjectionsOnly()
 
   Public Shared Function QueryStringForListID_NeuralOnly(listID As Int32) As String
@@ -1119,7 +1119,7 @@ Friend Class clsDPProcessingListItem
     Return "SELECT * FROM (" & Storage_TableNameConst & " INNER JOIN ProcessingDefinitions ON " &
      clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ProcessingDefinitionID, False) & " = " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", s_ID, False) & ") WHERE (" &
      clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ProcessingListID, False) & " = " & CStr(listID) & ") AND ((" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "ProcessingType", False) & " = " &
-     CStr(clsDPProcessingDefinition.ProcessingTypeEnum.NeuralProjection) & ") OR (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "ProcessingType", False) & " = " & CStr(clsDPProcessingDefinition.ProcessingTypeEnum.NeuralClassification) & "))"
+     CStr(clsDPProcessingDefinition.ProcessingTypeEnum.Neural_Internal_CSWDLL) & ") OR (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "ProcessingType", False) & " = " & CStr(clsDPProcessingDefinition.ProcessingTypeEnum.Neural_External_CSWDLL) & "))"
   End Function  ' QueryStringForListID_NeuralOnly()
 
   ''' <summary> Count for Neural or Preprocessing </summary>
@@ -1129,13 +1129,13 @@ Friend Class clsDPProcessingListItem
     Dim Result As String
 
     Result = "SELECT Count(*) AS CountOfProcessing FROM (" & Storage_TableNameConst & " INNER JOIN ProcessingDefinitions ON " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ProcessingDefinitionID, False) & " = " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", s_ID, False) & ") WHERE (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ProcessingListID, False) & " = " & CStr(listID) & ")"
-    ' Preprocessing counts InputProjection and TimeDomainFiltering definitions. Neural counts
-    ' NeuralProjection and NeuralClassification, the same pair used by
+    ' Preprocessing counts Function_Internal and Function_External_DLL definitions. Neural counts
+    ' Neural_Internal_CSWDLL and Neural_External_CSWDLL, the same pair used by
     ' QueryStringForListID_NeuralOnly.
     If forPreprocessing Then
-      Result = Result & " AND ((" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "ProcessingType", False) & " = " & CStr(clsDPProcessingDefinition.ProcessingTypeEnum.InputProjection) & ") OR (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "ProcessingType", False) & " = " & CStr(clsDPProcessingDefinition.ProcessingTypeEnum.TimeDomainFiltering) & "))"
+      Result = Result & " AND ((" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "ProcessingType", False) & " = " & CStr(clsDPProcessingDefinition.ProcessingTypeEnum.Function_Internal) & ") OR (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "ProcessingType", False) & " = " & CStr(clsDPProcessingDefinition.ProcessingTypeEnum.Function_External_DLL) & "))"
     Else
-      Result = Result & " AND ((" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "ProcessingType", False) & " = " & CStr(clsDPProcessingDefinition.ProcessingTypeEnum.NeuralProjection) & ") OR (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "ProcessingType", False) & " = " & CStr(clsDPProcessingDefinition.ProcessingTypeEnum.NeuralClassification) & "))"
+      Result = Result & " AND ((" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "ProcessingType", False) & " = " & CStr(clsDPProcessingDefinition.ProcessingTypeEnum.Neural_Internal_CSWDLL) & ") OR (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingDefinitions", "ProcessingType", False) & " = " & CStr(clsDPProcessingDefinition.ProcessingTypeEnum.Neural_External_CSWDLL) & "))"
     End If
 
     Return Result

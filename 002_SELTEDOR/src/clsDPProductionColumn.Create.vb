@@ -81,11 +81,11 @@ Partial Friend Class clsDPProductionColumn
         Me.m_NumberOfOutputs = 1
         Me.m_ProjectColumnID = projectColumn.ID
         Me.m_ExperimentColumnID = experimentColumnID
-        ' A unary-encoded column becomes a BooleanData support column. It yields 1 when its raw
+        ' A unary-encoded column becomes a UnaryEncoding support column. It yields 1 when its raw
         ' input equals the encoded source value, and 0 otherwise.
         If projectColumn.UnaryEncoded Then
             Me.m_ProcessingType = clsDPProcessingDefinition.ProcessingTypeEnum.Function_Internal_Support
-            Me.m_InternalID = clsDPProcessingDefinition.InternalProductionProcessingEnum.BooleanData
+            Me.m_InternalID = clsDPProcessingDefinition.InternalProductionProcessingEnum.UnaryEncoding
             Me.m_EncodedValue = projectColumn.UnaryEncodingSourceValue(False)
         Else
             Me.m_ProcessingType = clsDPProcessingDefinition.ProcessingTypeEnum.Unset

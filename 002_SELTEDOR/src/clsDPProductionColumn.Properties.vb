@@ -191,11 +191,11 @@ Partial Friend Class clsDPProductionColumn
         Get
 
             Return (Me.m_ProcessingType = clsDPProcessingDefinition.ProcessingTypeEnum.Function_Internal) _
-                    AndAlso ((Me.m_InternalID = clsDPProcessingDefinition.InternalProcessingEnum.BodorDimensionReduction) _
-                            OrElse (Me.m_InternalID = clsDPProcessingDefinition.InternalProcessingEnum.Self_Organizing_Map) _
-                            OrElse (Me.m_InternalID = clsDPProcessingDefinition.InternalProcessingEnum.Kohonen_Training) _
-                            OrElse (Me.m_InternalID = clsDPProcessingDefinition.InternalProcessingEnum.Dimension_Reduction_by_Redundancy) _
-                            OrElse (Me.m_InternalID = clsDPProcessingDefinition.InternalProcessingEnum.Dimension_Reduction_by_PCA))
+                    AndAlso ((Me.m_InternalID = clsDPProcessingDefinition.InternalProcessingEnum.InputProjection_MDS) _
+                            OrElse (Me.m_InternalID = clsDPProcessingDefinition.InternalProcessingEnum.InputProjection_SOM) _
+                            OrElse (Me.m_InternalID = clsDPProcessingDefinition.InternalProcessingEnum.InputProjection_KMean) _
+                            OrElse (Me.m_InternalID = clsDPProcessingDefinition.InternalProcessingEnum.InputProjection_LLE) _
+                            OrElse (Me.m_InternalID = clsDPProcessingDefinition.InternalProcessingEnum.InputProjection_PCA))
 
         End Get
     End Property
@@ -230,9 +230,9 @@ Partial Friend Class clsDPProductionColumn
                 Case clsDPProductionColumn.ColumnUsageEnum.IntermediateModelOutput
                     Return (outputGroup > clsDPProductionDefinition.OutputColumnGroupEnum.FinalOutputsOnly)
                 Case clsDPProductionColumn.ColumnUsageEnum.CalculatedValue
-                    Return (outputGroup >= clsDPProductionDefinition.OutputColumnGroupEnum.UnusedCalculatedValues)
+                    Return (outputGroup >= clsDPProductionDefinition.OutputColumnGroupEnum.AllCalculatedValues)
                 Case clsDPProductionColumn.ColumnUsageEnum.CleanedInput
-                    Return (outputGroup >= clsDPProductionDefinition.OutputColumnGroupEnum.TrainerInputColumns)
+                    Return (outputGroup >= clsDPProductionDefinition.OutputColumnGroupEnum.AdjustedInputsAndCalculatedValues)
                 Case Else
                     ' Source-column usages count only for AllInputAndOutputValues, and then only
                     ' if IsInputColumn agrees.

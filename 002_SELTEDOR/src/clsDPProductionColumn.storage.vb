@@ -24,7 +24,7 @@ Partial Friend Class clsDPProductionColumn
                 If Not input.Storage_Delete(errorMessage, connection) Then success = False
             Next
         End If
-        Me.GenerateFailMessage((success OrElse ((Not threadController Is Nothing) AndAlso threadController.Abort)), MethodBase.GetCurrentMethod, errorMessage)
+        Me.GenerateFailMessage((success OrElse ((Not threadController Is Nothing) AndAlso threadController.StopRequested)), MethodBase.GetCurrentMethod, errorMessage)
 
         Return success
 

@@ -297,7 +297,7 @@ Partial Friend Class clsDPProductionColumn
 
         Try
             Select Case Me.m_InternalID
-                Case clsDPProcessingDefinition.InternalProductionProcessingEnum.BooleanData
+                Case clsDPProcessingDefinition.InternalProductionProcessingEnum.UnaryEncoding
                     ' Needs exactly one input. The output is 1 when the input's text equals
                     ' EncodedValue(True), and 0 otherwise, including when the input is null. With
                     ' no inputs or several inputs, nothing is written and the call succeeds.

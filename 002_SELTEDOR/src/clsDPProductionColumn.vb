@@ -9,7 +9,7 @@ Imports VB = Microsoft.VisualBasic
 ''' from its inputs, parameters and stored weights. It is stored as a row of the ProductionColumns
 ''' table and as a "Column" node in XML.
 ''' </summary>
-Friend Class clsDPProductionColumn
+Partial Friend Class clsDPProductionColumn
     Inherits clsDPCalculationObject
 
 #Region " Properties and Variables"

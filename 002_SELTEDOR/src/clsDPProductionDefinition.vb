@@ -117,7 +117,7 @@ Friend Class clsDPProductionDefinition
         Dim newDefinitionName As String
         Dim message As String
 
-        baseName = model.get_ProjectName(connection) & " Model"
+        baseName = model.ProjectName(connection) & " Model"
         If Not useProjectWeights Then
             baseName = baseName & " #" & CStr(model.LocalModelNumber) & " (Experiment Weights)"
         End If
@@ -128,7 +128,7 @@ Friend Class clsDPProductionDefinition
         m_Name = newDefinitionName
         m_SourceProjectID = model.ProjectID
         m_SourceModelID = CInt(model.ID)
-        m_LastExternalDataSourceID = model.get_ProjectExternalDataSourceID(connection)
+        m_LastExternalDataSourceID = model.ProjectExternalDataSourceID(connection)
         m_TemporalBufferSize = 0
 
         m_CreationDate = g_DBAccess.GetDatabaseTime(connection, False)
@@ -1950,7 +1950,7 @@ Friend Class clsDPProductionDefinition
             ' Delete all outputs
             If returnCode Then
                 For Each output As clsDPProductionOutput In outputList
-                    If (Not (threadController Is Nothing)) AndAlso threadController.CancelThread(False) Then
+                    If (Not (threadController Is Nothing)) AndAlso threadController.StopRequested(False) Then
                         returnCode = False
                     Else
                         If Not output.Storage_Delete(errorMessage, connection, threadController) Then returnCode = False
@@ -1960,7 +1960,7 @@ Friend Class clsDPProductionDefinition
 
         End If
 
-        GenerateFailMessage(returnCode OrElse ((Not threadController Is Nothing) AndAlso threadController.CancelThread(False)), System.Reflection.MethodInfo.GetCurrentMethod(), errorMessage)
+        GenerateFailMessage(returnCode OrElse ((Not threadController Is Nothing) AndAlso threadController.StopRequested(False)), System.Reflection.MethodInfo.GetCurrentMethod(), errorMessage)
         Return returnCode
 
     End Function

@@ -283,7 +283,7 @@ Friend Class clsDPProductionOutput
 		' The first argument is False only when deletion failed and either there is no thread
 		' controller or it cannot continue. A failure while the controller can still continue
 		' passes True.
-		GenerateFailMessage(Not ((success = False) AndAlso ((threadController Is Nothing) OrElse (threadController.ThreadCanContinue = False))), MethodBase.GetCurrentMethod(), errorMessage, "")
+		GenerateFailMessage(Not ((success = False) AndAlso ((threadController Is Nothing) OrElse (threadController.StopRequested))), MethodBase.GetCurrentMethod(), errorMessage, "")
 
 		Return success
 	End Function

@@ -869,7 +869,7 @@ Friend Class clsDPProject
                 For Each localExperiment In experimentList
                     ' Once an end is requested, every remaining experiment is skipped, because the
                     ' check returns True on each pass. The result is False.
-                    If (threadController IsNot Nothing) AndAlso (threadController.CheckEndNowStatus(False) = True) Then
+                    If (threadController IsNot Nothing) AndAlso (threadController.StopRequested(False) = True) Then
                         success = False
                     ElseIf Not localExperiment.Storage_Delete(errorMessage, connection, threadController) Then
                         success = False
@@ -885,7 +885,7 @@ Friend Class clsDPProject
 
         ' A stop requested through the thread controller counts as expected, so it raises no fail
         ' message.
-        GenerateFailMessage((success = True) OrElse (threadController IsNot Nothing AndAlso threadController.CheckEndNowStatus(False) = True), System.Reflection.MethodBase.GetCurrentMethod(), errorMessage, "")
+        GenerateFailMessage((success = True) OrElse (threadController IsNot Nothing AndAlso threadController.StopRequested(False) = True), System.Reflection.MethodBase.GetCurrentMethod(), errorMessage, "")
         Storage_Delete_Children = success
     End Function
 
@@ -936,7 +936,7 @@ Friend Class clsDPProject
             ' Delete all objects
             If success Then
                 For Each projectTable In projectTableList
-                    If (threadController IsNot Nothing) AndAlso (threadController.CheckEndNowStatus(False) = True) Then
+                    If (threadController IsNot Nothing) AndAlso (threadController.StopRequested(False) = True) Then
                         success = False
                     ElseIf Not projectTable.Storage_Delete(errorMessage, connection, threadController) Then
                         success = False
@@ -945,7 +945,7 @@ Friend Class clsDPProject
             End If
         End If
 
-        GenerateFailMessage((success = True) OrElse (threadController IsNot Nothing AndAlso threadController.CheckEndNowStatus(False) = True), System.Reflection.MethodBase.GetCurrentMethod(), errorMessage, "")
+        GenerateFailMessage((success = True) OrElse (threadController IsNot Nothing AndAlso threadController.StopRequested(False) = True), System.Reflection.MethodBase.GetCurrentMethod(), errorMessage, "")
         Storage_Delete_ProjectData = success
     End Function
 

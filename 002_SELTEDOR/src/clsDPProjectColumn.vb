@@ -854,11 +854,11 @@ Function_Cleanup:
             Dim values As List(Of Double) = Nothing
 
             If g_DBAccess.GetListOfValuesAsDoubles(tableName, listOfConditions, values, connection,
-                    timeoutSeconds:=60,
+                    commandTimeout:=60,
                     errorMessage:=msgText,
                     firstRow:=firstDistributionRow,
                     lastRow:=lastDistributionRow,
-                    orderByColumnName:=m_Name) Then
+                    rowRangeColumnName:=m_Name) Then
 
                 m_Statistics_NullCount = CLng(values(0))
                 m_Statistics_UniqueValueCount = CLng(values(1))
@@ -913,11 +913,11 @@ Function_Cleanup:
                 ' Index 0 is the count below the minimum threshold and index 1 the count above the
                 ' maximum, in the order of the two clauses added above.
                 If g_DBAccess.GetListOfValuesAsLongs(tableName, listOfConditions, values, connection,
-                        timeoutSeconds:=60,
+                        commandTimeout:=60,
                         errorMessage:=msgText,
                         firstRow:=firstDistributionRow,
                         lastRow:=lastDistributionRow,
-                        orderByColumnName:=m_Name) Then
+                        rowRangeColumnName:=m_Name) Then
 
                     m_Statistics_OutliersLow = values(0)
                     m_Statistics_OutliersHigh = values(1)
@@ -969,7 +969,7 @@ Function_Cleanup:
             ' A stop request from the thread controller turns the result into a failure. Only
             ' distribution building and HandleChange are skipped; statistics already read stay in
             ' memory.
-            If threadController Is Nothing OrElse Not threadController(False) Then
+            If threadController Is Nothing OrElse Not threadController.StopRequested(False) Then
 
                 If columnWasNotInitialized Then
                     ' Force an output to the distributions table if the column was not initialized
@@ -994,7 +994,7 @@ Function_Cleanup:
 
 Function_Cleanup:
         ' No failure message is raised when the failure came from the thread stopping.
-        GenerateFailMessage(success OrElse (threadController IsNot Nothing AndAlso threadController(False)), System.Reflection.MethodBase.GetCurrentMethod(), msgText)
+        GenerateFailMessage(success OrElse (threadController IsNot Nothing AndAlso threadController.StopRequested(False)), System.Reflection.MethodBase.GetCurrentMethod(), msgText)
         UpdateStatistics = success
     End Function
 
@@ -1253,11 +1253,11 @@ Function_Cleanup:
             distributedValueCounts = Nothing
 
             If g_DBAccess.GetListOfValuesAsLongs(tableName, conditionClauses, distributedValueCounts, connection,
-                    timeoutSeconds:=60,
+                    commandTimeout:=60,
                     errorMessage:=msgText,
                     firstRow:=firstRow,
                     lastRow:=lastRow,
-                    orderByColumnName:=m_Name) Then
+                    rowRangeColumnName:=m_Name) Then
 
                 ' conditionClauses, classIDs and the returned counts are parallel lists in the
                 ' same order. The 1-based counter is used as the display order, and the counter
@@ -1278,7 +1278,7 @@ Function_Cleanup:
         End If
 
 Function_Cleanup:
-        GenerateFailMessage(success OrElse (threadController IsNot Nothing AndAlso threadController(False)), System.Reflection.MethodBase.GetCurrentMethod(), msgText)
+        GenerateFailMessage(success OrElse (threadController IsNot Nothing AndAlso threadController.StopRequested(False)), System.Reflection.MethodBase.GetCurrentMethod(), msgText)
         UpdateStatistics_AddDistributionCounts = success
     End Function
 
@@ -1398,7 +1398,7 @@ Function_Cleanup:
                     ' After a stop request the remaining distributions are not deleted but are
                     ' still counted as failures. Other deletes keep running after a single
                     ' failure.
-                    If Not threadController Is Nothing AndAlso threadController(False) Then
+                    If Not threadController Is Nothing AndAlso threadController.StopRequested(False) Then
                         ' Thread is stopping
                         success = False
                     ElseIf Not distribution.Storage_Delete(errorMessage, connection, threadController) Then
@@ -1409,7 +1409,7 @@ Function_Cleanup:
         End If
 
 Function_Cleanup:
-        GenerateFailMessage(success OrElse (threadController IsNot Nothing AndAlso threadController(False)), System.Reflection.MethodBase.GetCurrentMethod(), errorMessage)
+        GenerateFailMessage(success OrElse (threadController IsNot Nothing AndAlso threadController.StopRequested(False)), System.Reflection.MethodBase.GetCurrentMethod(), errorMessage)
         Storage_DeleteDistributions = success
     End Function
 

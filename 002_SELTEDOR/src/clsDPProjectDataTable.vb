@@ -179,15 +179,15 @@ Friend Class clsDPProjectDataTable
 
 		success = Storage_Add(connection)
 		If (success) Then
-			success = g_DBAccess.ColumnExists(m_TableName, s_Routing_SourceRow, connection, True, clsDPDatabaseAccess.ColumnDataTypeEnum.DPInteger, 0, "", errorMessage)
+			success = g_DBAccess.ColumnExists(m_TableName, s_Routing_SourceRow, connection, True, clsDPDatabaseAccess.ColumnDataTypeEnum.type_int, 0, "", errorMessage)
 			If (Not success) Then
 				success = False
 			Else
-				success = g_DBAccess.ColumnExists(m_TableName, s_Routing_TargetRow, connection, True, clsDPDatabaseAccess.ColumnDataTypeEnum.DPInteger, 0, "", errorMessage)
+				success = g_DBAccess.ColumnExists(m_TableName, s_Routing_TargetRow, connection, True, clsDPDatabaseAccess.ColumnDataTypeEnum.type_int, 0, "", errorMessage)
 				If (Not success) Then
 					success = False
 				Else
-					success = g_DBAccess.ColumnExists(m_TableName, s_Routing_Segment, connection, True, clsDPDatabaseAccess.ColumnDataTypeEnum.DPInteger, 0, "", errorMessage)
+					success = g_DBAccess.ColumnExists(m_TableName, s_Routing_Segment, connection, True, clsDPDatabaseAccess.ColumnDataTypeEnum.type_int, 0, "", errorMessage)
 					If (Not success) Then
 						success = False
 					Else
@@ -208,7 +208,7 @@ Friend Class clsDPProjectDataTable
 		If (success) Then success = Storage_Write_RoutingTable(rowSequenceArray, rowSegmentArray, threadController, connection)
 
 		' A failure caused by a stop request is not reported as an error.
-		GenerateFailMessage(success OrElse ((threadController IsNot Nothing) AndAlso threadController.Stop_Requested), _
+		GenerateFailMessage(success OrElse ((threadController IsNot Nothing) AndAlso threadController.StopRequested), _
 		 System.Reflection.MethodBase.GetCurrentMethod, errorMessage)
 		m_IsValid = success
 	End Sub
@@ -616,7 +616,7 @@ Friend Class clsDPProjectDataTable
 
 					Dim i As Integer = 1
 					For Each col As clsDPProjectColumn In m_Columns
-						If ((threadController IsNot Nothing) AndAlso (threadController.Stop_Requested)) Then
+						If ((threadController IsNot Nothing) AndAlso (threadController.StopRequested)) Then
 							success = False
 							errorMessage = "Thread stopped."
 							Exit For
@@ -640,7 +640,7 @@ Friend Class clsDPProjectDataTable
 			errorMessage = "State not set to Processing."
 		End If
 		threadController.SetStatusText(previousStatusText)
-		GenerateFailMessage(success OrElse threadController.Stop_Requested, _
+		GenerateFailMessage(success OrElse threadController.StopRequested, _
 		  System.Reflection.MethodBase.GetCurrentMethod, errorMessage)
 		Return success
 	End Function
@@ -819,7 +819,7 @@ Friend Class clsDPProjectDataTable
 			' The cleaned table carries its own ID column. RecallQuery sorts by it, and
 			' GenerateRow fills it.
 			If (Not g_DBAccess.ColumnExists(TableName, s_ID, connection, True, _
-			  clsDPDatabaseAccess.ColumnDataTypeEnum.DPInteger, 0, "", errorMessage)) Then
+			  clsDPDatabaseAccess.ColumnDataTypeEnum.type_int, 0, "", errorMessage)) Then
 				success = False
 				errorMessage = "Could not create target table columns."
 			End If
@@ -951,7 +951,7 @@ Friend Class clsDPProjectDataTable
 
 
 											Dim i As Integer = 0
-											Do While ((Not sourceWrapper.EOF) AndAlso (success) AndAlso (Not threadController.Stop_Requested))
+											Do While ((Not sourceWrapper.EOF) AndAlso (success) AndAlso (Not threadController.StopRequested))
 												If (Not PerformCleaning_GenerateRow(sourceTable, sourceWrapper, offsetSourceWrapper, targetWrapper, checkForRowRemoval, currentOutputRow)) Then
 													success = False
 													errorMessage = "PerformCleaning_GenerateRow failed."
@@ -972,7 +972,7 @@ Friend Class clsDPProjectDataTable
 
 											targetWrapper.Update(clsDPDataSetWrapper.UpdateTypeEnum.AfterBulkChange)
 
-											If (threadController.Stop_Requested) Then
+											If (threadController.StopRequested) Then
 												success = False
 												errorMessage = "Cleaning aborted on stop request."
 											Else
@@ -1042,7 +1042,7 @@ Friend Class clsDPProjectDataTable
 										' looks up which source row feeds it, and the source
 										' cursor is moved there.
 										For i As Integer = 0 To totalRowCount - 1
-											If (success) AndAlso (Not threadController.Stop_Requested) Then
+											If (success) AndAlso (Not threadController.StopRequested) Then
 												Dim sourceRow As Integer = m_Project.DataAllocation(Nothing).RoutingTableSourceRowForTargetRow(i, connection)
 												If (sourceRow > -1) Then
 													sourceWrapper.Move(sourceRow, 1)
@@ -1066,7 +1066,7 @@ Friend Class clsDPProjectDataTable
 											If (Not success) Then Exit For
 										Next
 
-										If (threadController.Stop_Requested) Then
+										If (threadController.StopRequested) Then
 											success = False
 											errorMessage = "Cleaning aborted on stop request."
 										Else
@@ -1110,7 +1110,7 @@ Friend Class clsDPProjectDataTable
 			End If
 		End If
 
-		GenerateFailMessage(success OrElse threadController.Stop_Requested, _
+		GenerateFailMessage(success OrElse threadController.StopRequested, _
 		 System.Reflection.MethodBase.GetCurrentMethod, errorMessage)
 		Return success
 	End Function
@@ -1373,7 +1373,7 @@ Friend Class clsDPProjectDataTable
 					Dim classList As New List(Of String)
 					Dim currentRow As Integer = 0
 					Do While ((Not sourceWrapper.EOF) AndAlso success)
-						If ((threadController IsNot Nothing) AndAlso (threadController.Stop_Requested)) Then
+						If ((threadController IsNot Nothing) AndAlso (threadController.StopRequested)) Then
 							success = False
 							errorMessage = "Aborted on stop request."
 						Else
@@ -1419,7 +1419,7 @@ Friend Class clsDPProjectDataTable
 		' On failure or stop, an empty array is returned rather than a partial one.
 		If (Not success) Then Array.Resize(result, 0)
 
-		GenerateFailMessage(success OrElse ((threadController IsNot Nothing) AndAlso threadController.Stop_Requested), _
+		GenerateFailMessage(success OrElse ((threadController IsNot Nothing) AndAlso threadController.StopRequested), _
 		 System.Reflection.MethodBase.GetCurrentMethod, errorMessage)
 		Return result
 	End Function
@@ -1559,7 +1559,7 @@ Friend Class clsDPProjectDataTable
 
 		If (Storage_LoadColumns(False)) Then
 			For Each col As clsDPProjectColumn In m_Columns
-				If ((threadController IsNot Nothing) AndAlso (threadController.Stop_Requested)) Then
+				If ((threadController IsNot Nothing) AndAlso (threadController.StopRequested)) Then
 					success = False
 				ElseIf (Not col.Storage_Delete(errorMessage, connection, threadController)) Then
 					success = False
@@ -1662,17 +1662,17 @@ Friend Class clsDPProjectDataTable
 	Protected Overrides Function Storage_Reload_ClassSpecific(ByRef dataWrapper As clsDPDataSetWrapper, ByRef errorMessage As String) As Boolean
 		Dim success As Boolean = True
 
-		m_TableName = dataWrapper.Item(s_TableName)
-		m_State = dataWrapper.Item(s_State)
-		m_ProjectID = dataWrapper.Item(s_ProjectID)
-		m_Usage = dataWrapper.Item(s_Usage)
-		m_ExternalDataSourceID = dataWrapper.Item(s_ExternalDataSourceID)
-		m_GeneratingExperimentID = dataWrapper.Item(s_GeneratingExperimentID)
-		m_GeneratingTaskID = dataWrapper.Item(s_GeneratingTaskID)
-		m_SiblingProjectDataTableID = dataWrapper.Item(s_SiblingProjectDataTableID)
-		m_LastCleaningStatusTime = dataWrapper.Item(s_LastCleaningStatusTime)
-		m_CleaningPercentComplete = dataWrapper.Item(s_CleaningPercentComplete)
-		m_CleaningComputerID = dataWrapper.Item(s_CleaningComputerID)
+		m_TableName = dataWrapper.Value(s_TableName)
+		m_State = dataWrapper.Value(s_State)
+		m_ProjectID = dataWrapper.Value(s_ProjectID)
+		m_Usage = dataWrapper.Value(s_Usage)
+		m_ExternalDataSourceID = dataWrapper.Value(s_ExternalDataSourceID)
+		m_GeneratingExperimentID = dataWrapper.Value(s_GeneratingExperimentID)
+		m_GeneratingTaskID = dataWrapper.Value(s_GeneratingTaskID)
+		m_SiblingProjectDataTableID = dataWrapper.Value(s_SiblingProjectDataTableID)
+		m_LastCleaningStatusTime = dataWrapper.Value(s_LastCleaningStatusTime)
+		m_CleaningPercentComplete = dataWrapper.Value(s_CleaningPercentComplete)
+		m_CleaningComputerID = dataWrapper.Value(s_CleaningComputerID)
 
 		Return success
 	End Function
@@ -1730,17 +1730,17 @@ Friend Class clsDPProjectDataTable
 	Protected Overrides Function Storage_Write_ClassSpecific(ByRef dataWrapper As clsDPDataSetWrapper) As Boolean
 		Dim success As Boolean = True
 
-		dataWrapper.SetStringValue(s_TableName, m_TableName)
-		dataWrapper.Item(s_State) = m_State
-		dataWrapper.Item(s_ProjectID) = m_ProjectID
-		dataWrapper.Item(s_Usage) = m_Usage
-		dataWrapper.Item(s_ExternalDataSourceID, True) = m_ExternalDataSourceID
-		dataWrapper.Item(s_GeneratingExperimentID, True) = m_GeneratingExperimentID
-		dataWrapper.Item(s_GeneratingTaskID, True) = m_GeneratingTaskID
-		dataWrapper.Item(s_SiblingProjectDataTableID, True) = m_SiblingProjectDataTableID
-		dataWrapper.Item(s_LastCleaningStatusTime) = m_LastCleaningStatusTime
-		dataWrapper.Item(s_CleaningPercentComplete) = m_CleaningPercentComplete
-		dataWrapper.Item(s_CleaningComputerID) = m_CleaningComputerID
+		dataWrapper.SetStringValue(s_TableName, m_TableName, 255)
+		dataWrapper.Value(s_State) = m_State
+		dataWrapper.Value(s_ProjectID) = m_ProjectID
+		dataWrapper.Value(s_Usage) = m_Usage
+		dataWrapper.Value(s_ExternalDataSourceID, True) = m_ExternalDataSourceID
+		dataWrapper.Value(s_GeneratingExperimentID, True) = m_GeneratingExperimentID
+		dataWrapper.Value(s_GeneratingTaskID, True) = m_GeneratingTaskID
+		dataWrapper.Value(s_SiblingProjectDataTableID, True) = m_SiblingProjectDataTableID
+		dataWrapper.Value(s_LastCleaningStatusTime) = m_LastCleaningStatusTime
+		dataWrapper.Value(s_CleaningPercentComplete) = m_CleaningPercentComplete
+		dataWrapper.Value(s_CleaningComputerID) = m_CleaningComputerID
 
 		Return success
 	End Function
@@ -1760,7 +1760,7 @@ Friend Class clsDPProjectDataTable
 				Try
 
 					For i As Integer = 0 To rowSequenceArray.Count - 1
-						If ((threadController IsNot Nothing) AndAlso (threadController.Stop_Requested)) Then
+						If ((threadController IsNot Nothing) AndAlso (threadController.StopRequested)) Then
 							success = False
 							errorMessage = "Cleaning aborted on stop request."
 							Exit For
@@ -1790,7 +1790,7 @@ Friend Class clsDPProjectDataTable
 			End If
 		End If
 
-		GenerateFailMessage(success OrElse ((threadController IsNot Nothing) AndAlso threadController.Stop_Requested), _
+		GenerateFailMessage(success OrElse ((threadController IsNot Nothing) AndAlso threadController.StopRequested), _
 		  System.Reflection.MethodBase.GetCurrentMethod, errorMessage)
 		Return success
 	End Function
@@ -1812,7 +1812,7 @@ Friend Class clsDPProjectDataTable
 				Array.Resize(targetSequenceArray, rowCount)
 				Array.Resize(rowSegmentArray, rowCount)
 				Dim i As Integer = 0
-				Do While ((Not targetWrapper.EOF) AndAlso (success) AndAlso (Not threadController.Stop_Requested))
+				Do While ((Not targetWrapper.EOF) AndAlso (success) AndAlso (Not threadController.StopRequested))
 
 					sourceSequenceArray(i) = targetWrapper(s_Routing_SourceRow)
 					targetSequenceArray(i) = targetWrapper(s_Routing_TargetRow)
@@ -1834,7 +1834,7 @@ Friend Class clsDPProjectDataTable
 			errorMessage = "Could not open target table."
 		End If
 
-		GenerateFailMessage(success OrElse threadController.Stop_Requested, _
+		GenerateFailMessage(success OrElse threadController.StopRequested, _
 		  System.Reflection.MethodBase.GetCurrentMethod, errorMessage)
 		Return success
 	End Function

@@ -437,7 +437,7 @@ Public Class clsDPSemaphore
 		If anotherThread Then
 			'Log that another thread attempted to release rather than this thread
 			If m_PendingSpinMessage <> "" Then
-				General_GenerateMessage("Deferred message from UTC " & m_PendingSpinMessageUTCTime & ": " & m_PendingSpinMessage, clsDPMessage.MessageSeverity.Warning, Nothing)
+				General_GenerateMessage("Deferred message from UTC " & m_PendingSpinMessageUTCTime & ": " & m_PendingSpinMessage, clsDPMessage.MessageSeverity.Severity_Warning, Nothing)
 				m_PendingSpinMessage = ""
 			End If
 			Dim currentThreadName As String = ThreadName(0)
@@ -448,7 +448,7 @@ Public Class clsDPSemaphore
 				failureMessage &= "not owned."
 			End If
 			If failureMessage <> "" Then
-				General_GenerateMessage(failureMessage, clsDPMessage.MessageSeverity.Warning, Nothing)
+				General_GenerateMessage(failureMessage, clsDPMessage.MessageSeverity.Severity_Warning, Nothing)
 			End If
 			result = False
 		End If

@@ -417,10 +417,10 @@ Partial Class clsDPTask
 			strQueryString = "SELECT * FROM Tasks WHERE (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ExperimentID, False) & " = " & experimentID & ")" &
 			 " AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_DisplayName, False) & " = '" & displayName.Replace("'", "''") & "')"
 
-			' Tasks of the NeuralNetworkPotential special case type are left out only when this is
+			' Tasks of the Potential special case type are left out only when this is
 			' asked for.
 			If excludeNeuralPotentialTasks Then
-				strQueryString = strQueryString & " AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_SpecialCaseType, False) & " <> " & TaskSpecialCaseTypeEnum.NeuralNetworkPotential & ")"
+				strQueryString = strQueryString & " AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_SpecialCaseType, False) & " <> " & SpecialCaseTypeEnum.Potential & ")"
 			End If
 
 		Else
@@ -438,7 +438,7 @@ Partial Class clsDPTask
         strQueryString = "SELECT * FROM Tasks WHERE (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ExperimentID, False) & " = " & experimentID & ")"
 
         If excludeNeuralPotentialTasks Then
-            strQueryString = strQueryString & " AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_SpecialCaseType, False) & " <> " & TaskSpecialCaseTypeEnum.NeuralNetworkPotential & ")"
+            strQueryString = strQueryString & " AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_SpecialCaseType, False) & " <> " & SpecialCaseTypeEnum.Potential & ")"
         End If
 
         Return strQueryString

@@ -27,6 +27,24 @@ Partial Friend Class clsDPTask
         Invalidated
         GarbageCollected
         NumberOfStates
+        ''' <summary>
+        ''' Names the queries use for the states above; each takes the value of the state its
+        ''' query means. Running and Scheduled_Run are the two passes whose work units may run
+        ''' (not paused); Complete_FirstPass is where the second pass (the subtask combiner)
+        ''' begins; RanSuccessfully is Completed; the states from NeverProcessTask (Failed) on are
+        ''' never processed again; below Processing_Feedforward, the first retired position, lie
+        ''' the pending states. Pausing swaps Processing with Paused_FirstPass and
+        ''' TaskMaker_Processing with TaskMaker_Paused, the second pass and its paused state.
+        ''' </summary>
+        Processing = Generated_FirstPass
+        TaskMaker_Processing = Generated_SecondPass
+        TaskMaker_Paused = Paused_SecondPass
+        Running = Generated_FirstPass
+        Scheduled_Run = Generated_SecondPass
+        Complete_FirstPass = Generated_SecondPass
+        RanSuccessfully = Completed
+        NeverProcessTask = Failed
+        Processing_Feedforward = _Unused1_
     End Enum
     Public Enum ProcessingClassEnum
         Preprocessing
@@ -34,11 +52,22 @@ Partial Friend Class clsDPTask
         Neural_GreedySearch
         ProjectProcessing
         NumberOfClasses
+        ''' <summary>
+        ''' Postprocessing is the last class a task can have (Database_GetProcessingClassCounts
+        ''' counts from Preprocessing to it). NeuralTrained is the class that the highest-neural
+        ''' work unit query excludes to keep the trained neural classes: Preprocessing.
+        ''' </summary>
+        Postprocessing = ProjectProcessing
+        NeuralTrained = Preprocessing
     End Enum
     Public Enum SpecialCaseTypeEnum
         None
         ForceTryInputs
         Potential
+        ''' <summary>
+        ''' The plain pipeline run of the base model, which has no special case.
+        ''' </summary>
+        PipelineRun = None
     End Enum
 
     ' Types of evolution a task can be undergoing

@@ -36,19 +36,19 @@ Partial Friend Class clsDPTask
                     Else
                         ' Other network types are counted from the layer parameters. A missing
                         ' layer count reads as 1, and zero or negative gives 0 weights.
-                        Dim nNetworkLayers As Integer = Me.ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NETWORK_LAYERS), 1, connection)
+                        Dim nNetworkLayers As Integer = Me.ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfPES_Count), 1, connection)
                         If nNetworkLayers > 0 Then
                             Dim nNetworkLayers2 As Integer
                             Dim nNodesPerLayer As Integer
-                            ' nNodesPerLayer2 holds the NETWORK_LAYER_COUNT_ENABLED value. Only
+                            ' nNodesPerLayer2 holds the NumberOfTaps_Count value. Only
                             ' when it is positive is the layer-1 count read; otherwise the
                             ' multiplier stays 1.
-                            Dim nNodesPerLayer2 As Integer = Me.ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NETWORK_LAYER_COUNT_ENABLED), 0, connection)
+                            Dim nNodesPerLayer2 As Integer = Me.ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfTaps_Count), 0, connection)
                             nNetworkLayers2 = 1
                             ' Parameters for numbered layers are named by the brief name with the
                             ' layer number appended, here 1.
-                            If nNodesPerLayer2 > 0 Then nNetworkLayers2 = Me.ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NETWORK_LAYER_1_COUNT) & 1, 1, Nothing)
-                            nNodesPerLayer = Me.ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NODES_PER_LAYER_1) & 1, 0, Nothing)
+                            If nNodesPerLayer2 > 0 Then nNetworkLayers2 = Me.ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfTaps_Prefix) & 1, 1, Nothing)
+                            nNodesPerLayer = Me.ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfPES_Prefix) & 1, 0, Nothing)
 
                             ' First hidden layer: inputs × multiplier × nodes, plus one bias per
                             ' node. E.g. 4 inputs, multiplier 1 and 10 nodes give 40 + 10 = 50.
@@ -60,7 +60,7 @@ Partial Friend Class clsDPTask
                                 nWeights += nNodesPerLayer * Me.NumberOfDesired(Nothing)
                             ElseIf nNetworkLayers = 2 Then
                                 ' Assume just 2 layers
-                                Dim nNodesPerLayer3 As Integer = Me.ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NODES_PER_LAYER_1) & 2, 0, Nothing)
+                                Dim nNodesPerLayer3 As Integer = Me.ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfPES_Prefix) & 2, 0, Nothing)
                                 ' Two hidden layers add the layer-1 to layer-2 weights, the
                                 ' layer-2 biases and the layer-2 to output weights. E.g. 10 × 5 +
                                 ' 5 + 5 × 2 = 65, for 115 in all with the 50 above.
@@ -193,10 +193,10 @@ Partial Friend Class clsDPTask
             Dim bCanBeEvolved As Boolean = taskParameter.CanBeEvolved(NumberOfInputs(Nothing), connection, includeEqualMinMax)
 
             ' Contains is a substring match, so every parameter whose name includes the
-            ' Momentum_ConstantMin brief name is covered.
-            If bCanBeEvolved AndAlso Me.IsNeuralProcessing(Nothing) AndAlso taskParameter.Name(Nothing).Contains(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Momentum_ConstantMin)) Then
+            ' MomentumStepSize_Prefix brief name is covered.
+            If bCanBeEvolved AndAlso Me.IsNeuralProcessing(Nothing) AndAlso taskParameter.Name(Nothing).Contains(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.MomentumStepSize_Prefix)) Then
                 ' Make sure the momentum parameters are only included when a momentum learning rule is used
-                Dim learningRule As clsDPProcessingDefinitionParameter.NeuralLearningRuleEnum = Me.ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Learning_Rule), -1, connection)
+                Dim learningRule As clsDPProcessingDefinitionParameter.NeuralLearningRuleEnum = Me.ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.LearningRule), -1, connection)
 
                 ' A missing learning rule reads as -1, which is neither momentum rule, so momentum
                 ' parameters are then not evolved.

@@ -9,7 +9,6 @@ Partial Class clsDPTask
 
 
 #Region "TaskKey constants"
-    Public Const TASKKEY_COMBINE_TOTALCHARS As Integer = 75
 #End Region
 
 #Region "Parameters"
@@ -82,7 +81,7 @@ Partial Class clsDPTask
                       clsDPProcessingDefinition.InternalProcessingEnum.Temporal_Difference, _
                       clsDPProcessingDefinition.InternalProcessingEnum.Temporal_PercentDifference
                         ' A missing parameter reads as 0, giving a buffer of 0.
-                        TemporalBufferSize = CLng(Me.ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Count), 0, connection))
+                        TemporalBufferSize = CLng(Me.ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TemporalDelay), 0, connection))
                     Case clsDPProcessingDefinition.InternalProcessingEnum.Temporal_SimpleMovingAverage, _
                       clsDPProcessingDefinition.InternalProcessingEnum.Temporal_Highest, _
                       clsDPProcessingDefinition.InternalProcessingEnum.Temporal_Lowest, _
@@ -92,8 +91,8 @@ Partial Class clsDPTask
                       clsDPProcessingDefinition.InternalProcessingEnum.Temporal_StandardDeviation, _
                       clsDPProcessingDefinition.InternalProcessingEnum.Temporal_StandardDeviationsFromMean, _
                       clsDPProcessingDefinition.InternalProcessingEnum.Temporal_LinearRegression
-                        '   Use Length
-                        TemporalBufferSize = CLng(Me.ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Length), 0, connection))
+                        '   Use TemporalWindow
+                        TemporalBufferSize = CLng(Me.ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TemporalWindow), 0, connection))
                     Case Else
                         '   Should not get here
                         TemporalBufferSize = -1
@@ -162,7 +161,7 @@ Partial Class clsDPTask
         Get
             TypicalSmoothingEquivalence = 0
             Try
-                Dim bestSmoothing As Double = Me.ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TrainingSmoothingBestApproximation), 0, connection)
+                Dim bestSmoothing As Double = Me.ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.PNNSmoothing), 0, connection)
 
                 If bestSmoothing > 0 Then
                     Dim bestSmoothingEquivalenceAt0p5 As Double
@@ -243,7 +242,7 @@ Partial Class clsDPTask
         Dim ds As clsDPDataSetWrapper
 
         If Me.IsNeuralProcessing = True Then
-            tempSql = Me.QueryStringForBestTaskVariationKeyNoParameters(m_ExperimentID, m_ProcessingClass, m_ProcessingDefinitionID, m_ModelPartialIndex)
+            tempSql = Me.QueryStringForBestTaskVariationKeyNoParameters(m_ExperimentID, m_ProcessingClass, m_ProcessingDefinitionID, m_ModelPartialIndex, MAX_VARIATIONS_EVOLVE_PARAMETERS)
             If tempSql <> "" Then
                 ds = g_DBAccess.GetDataSetWrapper(tempSql, connection)
                 If Not ds Is Nothing Then
@@ -360,7 +359,7 @@ Partial Class clsDPTask
     End Function
     Public Function EvolveCanContinue(ByVal threadController As clsDPThreadController, Optional ByRef connection As clsDPDatabaseConnectionWrapper = Nothing) As Boolean
         ' A True result from the thread controller means cancellation was requested.
-        If threadController(False) = True Then
+        If threadController.StopRequested(False) = True Then
             '   Cancel called for Evolvers; halt evolution
             EvolveCanContinue = False
         Else

@@ -295,7 +295,7 @@ Partial Friend Class clsDPTask
       ' Layer defaults for the new learning rule are loaded before the uniqueness check, so the
       ' stored variation includes them.
       If success AndAlso IsNeuralProcessing(connection) AndAlso
-         ParameterName(processingDefinitionParameterID, connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NeuralProcessing_LearningRule) Then
+         ParameterName(processingDefinitionParameterID, connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.LearningRule) Then
         ' # load the learning-rule parameter layer routine default parameters into the task
         If Not newTask.HandleLearningRuleChange(connection) Then success = False
 

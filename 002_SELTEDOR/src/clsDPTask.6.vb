@@ -311,15 +311,15 @@ Partial Class clsDPTask
 
         Dim blnSuccess As Boolean = True
 
-        If m_ProcessingPriority > clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Lowest Then
+        If m_ProcessingPriority > clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Low Then
 
             ' The priority is checked once before taking the lock, to avoid locking when it is
-            ' already at Lowest. It is checked again after the refresh, because the stored value
-            ' may differ from the in-memory one. Already at Lowest returns True with no change.
+            ' already at Low. It is checked again after the refresh, because the stored value
+            ' may differ from the in-memory one. Already at Low returns True with no change.
             If Storage_RequestRecordLockAndRefresh(connection, True, True) Then
 
                 Try
-                    If m_ProcessingPriority > clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Lowest Then
+                    If m_ProcessingPriority > clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Low Then
 
                         ' Decrease the importance
                         m_ProcessingPriority = CType(CInt(m_ProcessingPriority) - 1, clsDPProcessingDefinitionParameter.ProcessingPriorityEnum)
@@ -520,15 +520,15 @@ Partial Class clsDPTask
 
         Dim blnSuccess As Boolean = True
 
-        If m_ProcessingPriority < clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Highest Then
+        If m_ProcessingPriority < clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Mandatory Then
 
-            ' The same double check as in DecreasePriority applies, against Highest. Already at
-            ' Highest returns True with no change.
+            ' The same double check as in DecreasePriority applies, against Mandatory. Already at
+            ' Mandatory returns True with no change.
             If Storage_RequestRecordLockAndRefresh(connection, True, True) Then
 
 
                 Try
-                    If m_ProcessingPriority < clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Highest Then
+                    If m_ProcessingPriority < clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Mandatory Then
 
                         ' Increase the importance
                         m_ProcessingPriority = CType(CInt(m_ProcessingPriority) + 1, clsDPProcessingDefinitionParameter.ProcessingPriorityEnum)
@@ -747,8 +747,8 @@ Partial Class clsDPTask
             For Each objListParameter In listItem.Parameters(connection)
                 ' Parameters whose use-for-task flag is off are skipped entirely.
                 If objListParameter.m_UseForTask Then
-                    If objListParameter.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.ImportanceForTask) Then
-                        ' ImportanceForTask becomes the task's priority and is not stored as a
+                    If objListParameter.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Priority) Then
+                        ' Priority becomes the task's priority and is not stored as a
                         ' task parameter.
                         m_ProcessingPriority = CType(CInt(objListParameter.InitialValue), clsDPProcessingDefinitionParameter.ProcessingPriorityEnum)
                     Else
@@ -787,13 +787,13 @@ Partial Class clsDPTask
                             Else
                                 ' Ridge Regression weights get set later in SetParametersToDefault_InitialWeights
                                 If objListParameter.Name(connection).Contains(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.RidgeRegressionWeight)) Then
-                                ElseIf objListParameter.Name(connection).Contains(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Momentum)) Then
+                                ElseIf objListParameter.Name(connection).Contains(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.MomentumStepSize_Prefix)) Then
                                     ' Momentum gets set later (just below)
                                 ElseIf objListParameter.Name(connection).Contains(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.BiasWeight)) Then
-                                ElseIf objListParameter.Name(connection).Contains(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumNodes)) Then
+                                ElseIf objListParameter.Name(connection).Contains(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfPES_Prefix)) Then
                                     ' Number of nodes set to approximately half the number of inputs
                                     If NumberOfInputs(connection) > 1 Then
-                                        If Not SetParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumNodes), CDbl(Math.Ceiling(NumberOfInputs(connection) / 2)), connection) Then
+                                        If Not SetParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfPES_Prefix), CDbl(Math.Ceiling(NumberOfInputs(connection) / 2)), connection) Then
                                             blnSuccess = False
                                         End If
                                     Else
@@ -810,16 +810,16 @@ Partial Class clsDPTask
 
                         ' Load the values for the neural parameters
                         ' These values are used to initialize-from-training-set
-                        If objListParameter.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TrainIter) Then
+                        If objListParameter.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.MaximumEpochs) Then
                             ' Iterations
                             intTrainingIterations = CInt(objListParameter.InitialValue)
                         ElseIf objListParameter.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.RadBasFuncWgtFactor) Then
                             ' Initial Weights
                             dblInitialWeights = objListParameter.InitialValue
-                        ElseIf objListParameter.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.SmoothingFactor) Then
+                        ElseIf objListParameter.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.PNNSmoothing) Then
                             ' Initial smoothing
                             dblInitialSmoothing = objListParameter.InitialValue
-                        ElseIf objListParameter.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NeuralLearningRule) Then
+                        ElseIf objListParameter.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.LearningRule) Then
                             ' Neural Learning Rule
                             eNeuralLearning = CType(CInt(objListParameter.InitialValue), clsDPProcessingDefinitionParameter.NeuralLearningRuleEnum)
                         End If
@@ -865,7 +865,7 @@ Partial Class clsDPTask
                             ' Lower by 100X if online momentum
                             dblValue = dblValue * 0.01
                         End If
-                        If Not SetParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Momentum) & CType(intIteration, String), dblValue, connection) Then
+                        If Not SetParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.MomentumStepSize_Prefix) & CType(intIteration, String), dblValue, connection) Then
                             blnSuccess = False
                         End If
                     Next

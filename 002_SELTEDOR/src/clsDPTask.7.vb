@@ -183,7 +183,7 @@ Partial Class clsDPTask
                                             ' Values from enabled parameters are kept for this
                                             ' pass so they can seed derived condition values when
                                             ' the pass is incomplete.
-                                            If listItemParameter.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.SamplesToWeights) Then
+                                            If listItemParameter.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.SamplesToWeightsRatio) Then
                                                 initialValueGot = listItemParameter.InitialValue
                                             ElseIf listItemParameter.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.LearningRule) Then
                                                 learningRuleGot = CType(listItemParameter.InitialValue, clsDPProcessingDefinitionParameter.NeuralLearningRuleEnum)
@@ -323,7 +323,7 @@ Partial Class clsDPTask
                 Dim units As Double = t * trainingRows ^ (0.5 / inputs)
                 Dim initialSmoothing As Double = Math.Sqrt(0.5 / units)
 
-                If Not SetParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.InitialSmoothing), initialSmoothing, Nothing) Then
+                If Not SetParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.PNNSmoothing), initialSmoothing, Nothing) Then
                     fSuccess = False
                 End If
             Else
@@ -339,20 +339,20 @@ Partial Class clsDPTask
     ''' <summary>
     ''' Chooses the first hidden layer's node count so that training rows per weight come closest to
     ''' targetRatio. Each later layer gets half the previous one's nodes, rounded up. Then writes
-    ''' Nodes1..NodesN. Nothing is set when there are no layers or no training rows.
+    ''' PEs#1..PEs#N. Nothing is set when there are no layers or no training rows.
     ''' </summary>
     Protected Function SetParametersToDefault_InitialWeights(ByVal targetRatio As Double, Optional ByRef connection As clsDPDatabaseConnectionWrapper = Nothing) As Boolean
         Dim fSuccess As Boolean = True
         Dim i As Integer
 
 
-        Dim LayersTotal As Integer = CInt(ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.LayersTotal), 1, connection))
-        Dim LayerAutoAssociative As Integer = CInt(ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.AutoAssociateLayers), 0, connection))
+        Dim LayersTotal As Integer = CInt(ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfPES_Count), 1, connection))
+        Dim LayerAutoAssociative As Integer = CInt(ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfTaps_Count), 0, connection))
         Dim UnitDivision As Integer = 1
         ' Unit division only scales the first layer's input count when auto-associative layers
         ' exist. Otherwise each input counts as one unit.
         If LayerAutoAssociative > 0 Then
-            UnitDivision = CInt(ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.UnitDivision) & 1, 1, Nothing))
+            UnitDivision = CInt(ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfTaps_Prefix) & 1, 1, Nothing))
         End If
 
         If LayersTotal > 0 Then         'Only do this if we have at least 1 neural layer, otherwise don't both with this information.
@@ -408,10 +408,10 @@ Partial Class clsDPTask
                     incrementer += 1
                 End While
 
-                weightsMin = CInt(clsDPProcessingDefinitionParameter.ParameterEnum_MinimumValue(clsDPProcessingDefinitionParameter.ParameterEnum.Nodes))
+                weightsMin = CInt(clsDPProcessingDefinitionParameter.ParameterEnum_MinimumValue(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfPES_Prefix))
 
                 ' No hidden layer may have fewer nodes than there are outputs, nor fewer than the
-                ' Nodes parameter's minimum.
+                ' NumberOfPES_Prefix parameter's minimum.
                 If NumberOfDesired(connection) > weightsMin Then
                     weightsMin = NumberOfDesired(connection)           'assume that the minimum value can be not smaller than the number of outputs.
                 End If
@@ -429,8 +429,8 @@ Partial Class clsDPTask
                         hiddenNumber = weightsMin
                     End If
                     ' The layer index is appended to the parameter name, so layer 1 writes the
-                    ' parameter named Nodes brief name followed by 1.
-                    If Not SetParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Nodes) & i, hiddenNumber, Nothing) Then
+                    ' parameter named by the NumberOfPES_Prefix brief name followed by 1.
+                    If Not SetParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfPES_Prefix) & i, hiddenNumber, Nothing) Then
                         fSuccess = False
                     End If
                     UnitCount = hiddenNumber                           'adjust for next time

@@ -39,7 +39,7 @@ Partial Class clsDPTask
                 For Each param As clsDPTaskParameter In m_Parameters
                     ' The controller is checked before every item, so after a stop the rest of the
                     ' list is walked without deleting anything.
-                    If threadController IsNot Nothing AndAlso threadController(False) Then
+                    If threadController IsNot Nothing AndAlso threadController.StopRequested(False) Then
                         retVal = False
                         errorMessage = "Stop requested."
                     ElseIf Not param.Storage_Delete(errorMessage, connection, threadController) Then
@@ -56,7 +56,7 @@ Partial Class clsDPTask
                 ' The False passed to Storage_LoadColumns keeps an already loaded but empty output
                 ' list instead of querying it again.
                 For Each column As clsDPTaskColumn In m_InputColumns
-                    If threadController IsNot Nothing AndAlso threadController(False) Then
+                    If threadController IsNot Nothing AndAlso threadController.StopRequested(False) Then
                         retVal = False
                         errorMessage = "Stop requested."
                     ElseIf Not column.Storage_Delete(errorMessage, connection, threadController) Then
@@ -65,7 +65,7 @@ Partial Class clsDPTask
                     End If
                 Next
                 For Each column As clsDPTaskColumn In m_DesiredColumns
-                    If threadController IsNot Nothing AndAlso threadController(False) Then
+                    If threadController IsNot Nothing AndAlso threadController.StopRequested(False) Then
                         retVal = False
                         errorMessage = "Stop requested."
                     ElseIf Not column.Storage_Delete(errorMessage, connection, threadController) Then
@@ -74,7 +74,7 @@ Partial Class clsDPTask
                     End If
                 Next
                 For Each column As clsDPTaskColumn In m_OutputColumnsFromAllSubtasks
-                    If threadController IsNot Nothing AndAlso threadController(False) Then
+                    If threadController IsNot Nothing AndAlso threadController.StopRequested(False) Then
                         retVal = False
                         errorMessage = "Stop requested."
                     ElseIf Not column.Storage_Delete(errorMessage, connection, threadController) Then
@@ -123,7 +123,7 @@ Partial Class clsDPTask
 
                 If retVal Then
                     For Each workUnit As clsDPWorkUnit In workUnits
-                        If threadController IsNot Nothing AndAlso threadController(False) Then
+                        If threadController IsNot Nothing AndAlso threadController.StopRequested(False) Then
                             retVal = False
                             errorMessage = "Stop requested."
                         ElseIf Not workUnit.Storage_Delete(errorMessage, connection, threadController) Then
@@ -168,7 +168,7 @@ Partial Class clsDPTask
 
                 If retVal Then
                     For Each model As clsDPModel In models
-                        If threadController IsNot Nothing AndAlso threadController(False) Then
+                        If threadController IsNot Nothing AndAlso threadController.StopRequested(False) Then
                             retVal = False
                             errorMessage = "Stop requested."
                         ElseIf Not model.Storage_Delete(errorMessage, connection, threadController) Then
@@ -207,7 +207,7 @@ Partial Class clsDPTask
 
                     If retVal Then
                         For Each dataTable As clsDPProjectDataTable In dataTables
-                            If threadController IsNot Nothing AndAlso threadController(False) Then
+                            If threadController IsNot Nothing AndAlso threadController.StopRequested(False) Then
                                 retVal = False
                             ElseIf Not dataTable.Storage_Delete(errorMessage, connection, threadController) Then
                                 retVal = False
@@ -251,7 +251,7 @@ Partial Class clsDPTask
 
                     If retVal Then
                         For Each task As clsDPTask In tasks
-                            If threadController IsNot Nothing AndAlso threadController(False) Then
+                            If threadController IsNot Nothing AndAlso threadController.StopRequested(False) Then
                                 retVal = False
                             ElseIf Not task.Storage_Delete(errorMessage, connection, threadController) Then
                                 retVal = False
@@ -287,7 +287,7 @@ Partial Class clsDPTask
         ' The first argument is the success flag, as with retVal elsewhere. A requested stop
         ' counts as success here, so stopping writes no failure message while the return value
         ' stays False. The controller is asked once more at this point.
-        GenerateFailMessage(retVal OrElse (threadController IsNot Nothing AndAlso threadController(False)), Reflection.MethodBase.GetCurrentMethod(), errorMessage)
+        GenerateFailMessage(retVal OrElse (threadController IsNot Nothing AndAlso threadController.StopRequested(False)), Reflection.MethodBase.GetCurrentMethod(), errorMessage)
         Return retVal
     End Function
 

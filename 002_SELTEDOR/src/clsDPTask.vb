@@ -8,19 +8,9 @@ Partial Friend Class clsDPTask
   Inherits clsDPObject
   Implements IComparable(Of clsDPTask)
 
-  Public Enum ProcessingClassEnum
-    <EnumStringValue("Preprocessing")>
-    Preprocessing
-    <EnumStringValue("Backelimimation")>
-    Neural_BackElimination
-    <EnumStringValue("Greedy Search")>
-    Neural_GreedySearch
-    <EnumStringValue("Project Values")>
-    ProjectProcessing
-  End Enum
   ''' <summary>
-  ''' The entries follow ProcessingClassEnum order and repeat its EnumStringValue texts. Reordering
-  ''' or inserting a member means changing this array too.
+  ''' The entries follow ProcessingClassEnum order (clsDPTask.11.vb). Reordering or inserting a
+  ''' member means changing this array too.
   ''' </summary>
   Public Shared ProcessingClassEnumString As String() = {
     "Preprocessing",
@@ -29,40 +19,10 @@ Partial Friend Class clsDPTask
     "Project Values"
     }
 
-  Public Enum TaskStateEnum
-    <EnumStringValue("Unset")>
-    Unset
-    <EnumStringValue("Started")>
-    Started
-    <EnumStringValue("Paused")>
-    Paused
-    <EnumStringValue("Second Pass")>
-    Generated_SecondPass
-    <EnumStringValue("Paused Pass 2")>
-    Paused_SecondPass
-    ''' <summary>
-    ''' This placeholder and the next one hold values 5 and 6. They keep Completed at 7 and the
-    ''' later states at their numbers. Removing either one shifts every later value and misaligns
-    ''' TaskStateEnumString.
-    ''' </summary>
-    <EnumStringValue("")>
-    Not_Used_6
-    <EnumStringValue("")>
-    Not_Used_7
-    <EnumStringValue("Completed")>
-    Completed
-    <EnumStringValue("Failed")>
-    Failed
-    <EnumStringValue("Invalidated")>
-    Invalidated
-    <EnumStringValue("Removed")>
-    Removed       'This state removes the task from the Data Engine task list.  It resides in a list of tasks to be removed.  Next time the tasks are refreshed, the task will be removed.
-    Generated_FirstPass
-  End Enum
   ''' <summary>
-  ''' This array has eleven entries and follows enum order, so only Unset through Removed have a
-  ''' string here. Generated_FirstPass has value 11 and has neither an entry nor an EnumStringValue.
-  ''' Any state added must keep the array and the enum in step.
+  ''' This array has eleven entries and follows TaskStateEnum order (clsDPTask.11.vb), Unset
+  ''' through GarbageCollected: "Started" is Generated_FirstPass, "Paused" Paused_FirstPass,
+  ''' "Removed" GarbageCollected. Any state added must keep the array and the enum in step.
   ''' </summary>
   Public Shared TaskStateEnumString As String() = {
       "Unset",
@@ -78,12 +38,6 @@ Partial Friend Class clsDPTask
       "Removed"
   }
 
-  Public Enum SpecialCaseTypeEnum
-    None
-    ExcludeAllColumns
-    ExcludeDesiredColumns
-    ExcludeNoColumns
-  End Enum
 
   Public Const Object_ClassNameConst As String = "clsDPTask"
   Public Const Object_ClassFriendlyNameConst As String = "Task"

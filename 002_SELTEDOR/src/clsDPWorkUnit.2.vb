@@ -277,7 +277,7 @@ Partial Friend Class clsDPWorkUnit
             If Database_OpenConnectionIfNeeded(connection, needsCloseConnection, True, True, "", 0) Then
                 Try
                     'Do not change state if stoppped (or halted w/o being computed (deferExecution)
-                    If threadController(False) OrElse deferExecution Then
+                    If threadController.StopRequested(False) OrElse deferExecution Then
                         If Not SetState(WorkUnitStateEnum.Pending, connection, "", True) Then
                             success = False : message = "Could not reset state to pending."
                         End If
@@ -318,7 +318,7 @@ Partial Friend Class clsDPWorkUnit
 
         ' A stop request counts as success for reporting, so a user stop does not raise a failure
         ' message.
-        GenerateFailMessage(((success) OrElse (threadController(False))), System.Reflection.MethodBase.GetCurrentMethod(), message, "")
+        GenerateFailMessage(((success) OrElse (threadController.StopRequested(False))), System.Reflection.MethodBase.GetCurrentMethod(), message, "")
 
         Return (success)
 
@@ -382,7 +382,7 @@ Partial Friend Class clsDPWorkUnit
                             Else
                                 ' The loop ends at the end of the data, on the first failure, or
                                 ' on a stop request.
-                                Do While Not m_Data.HaveInputDataPastEndOfData() AndAlso success AndAlso Not threadController(False)
+                                Do While Not m_Data.HaveInputDataPastEndOfData() AndAlso success AndAlso Not threadController.StopRequested(False)
                                     'Do the read, process,write sequence
                                     lastOperation = "ReadInputData_OneRow"
                                     If m_Data.ReadInputData_OneRow(connection) Then
@@ -453,7 +453,7 @@ Partial Friend Class clsDPWorkUnit
                         Finally
                             ' The first argument is True only when every row was processed without
                             ' failure or a stop request.
-                            If Not m_Data.CloseData((success AndAlso Not threadController(False)), True, connection) Then
+                            If Not m_Data.CloseData((success AndAlso Not threadController.StopRequested(False)), True, connection) Then
                                 ' A close failure replaces the message only when nothing failed
                                 ' earlier, so the first cause is the one reported.
                                 If success Then
@@ -563,7 +563,7 @@ Partial Friend Class clsDPWorkUnit
                         If success Then
                             If m_Data.OpenData(clsDPProcessingData.ProcessingTypeEnum.PrescanInputsAndDesired, connection) Then
                                 Try
-                                    Do While Not m_Data.HaveInputDataPastEndOfData(lastOperation) AndAlso success AndAlso Not threadController(False)
+                                    Do While Not m_Data.HaveInputDataPastEndOfData(lastOperation) AndAlso success AndAlso Not threadController.StopRequested(False)
                                         If m_Data.ReadInputData_OneRow(connection) Then
                                             Dim allocationSet As clsDPDataAllocation.DataAllocationSetEnum = m_Data.DataAllocationSetForCurrentRow(0, 0, connection)
                                             ' Rows from the Training and CrossVal sets are fed for
@@ -600,7 +600,7 @@ Partial Friend Class clsDPWorkUnit
                                     Loop
                                     ' A stop request ends the loop quietly, so it is turned into a
                                     ' failure here to keep training from running on partial data.
-                                    If threadController(False) Then
+                                    If threadController.StopRequested(False) Then
                                         success = False
                                         message = "Stop requested during data load."
                                     End If
@@ -609,7 +609,7 @@ Partial Friend Class clsDPWorkUnit
                                 Finally
                                     ' The first argument is True only when loading finished
                                     ' without failure or a stop.
-                                    If Not m_Data.CloseData(((success) AndAlso (Not threadController(False))), False, connection) Then
+                                    If Not m_Data.CloseData(((success) AndAlso (Not threadController.StopRequested(False))), False, connection) Then
                                         If success Then message = "Could not close data files after training." : success = False
                                     End If
                                 End Try
@@ -627,12 +627,12 @@ Partial Friend Class clsDPWorkUnit
                         End If
 
                         If success Then
-                            ' Training reports through UpdateSubProgress into the middle third of
+                            ' Training reports through UpdatePercentCompleteFromSubfunction into the middle third of
                             ' the range, starting at 0.33 and spanning 0.33.
                             m_SubfunctionProgressOffset = 0.33
                             m_SubfunctionProgressSize = 0.33
 
-                            Dim rc As Integer = m_Projection.Train(threadController, AddressOf UpdateSubProgress)
+                            Dim rc As Integer = m_Projection.Train(threadController, AddressOf UpdatePercentCompleteFromSubfunction)
                             If rc > 0 Then
                                 success = False
                                 message = "Training failed rc=" & rc
@@ -641,7 +641,7 @@ Partial Friend Class clsDPWorkUnit
 
                         ' Weights are stored before recall starts. An empty weight string counts
                         ' as failure, and a stop after training fails without storing anything.
-                        If success AndAlso Not threadController(False) Then
+                        If success AndAlso Not threadController.StopRequested(False) Then
                             Dim weights As String = m_Projection.GetWeightString()
                             If weights <> "" Then
                                 If Not (m_Task.SetWeightString(weights, connection)) Then
@@ -662,7 +662,7 @@ Partial Friend Class clsDPWorkUnit
                             If m_Data.OpenData(clsDPProcessingData.ProcessingTypeEnum.GenerateFunctionOutputs, connection) Then
                                 Try
 
-                                    Do While Not m_Data.HaveInputDataPastEndOfData() AndAlso success AndAlso Not threadController(False)
+                                    Do While Not m_Data.HaveInputDataPastEndOfData() AndAlso success AndAlso Not threadController.StopRequested(False)
                                         'Do the read, process,write sequence
                                         If m_Data.ReadInputData_OneRow(connection) Then
                                             ' Slot 0 with False runs recall. outValues is reused
@@ -703,7 +703,7 @@ Partial Friend Class clsDPWorkUnit
                                         End If
 
                                     Loop
-                                    If threadController(False) Then
+                                    If threadController.StopRequested(False) Then
                                         success = False : message = "Stop requested during recall."
                                     End If
                                     ' A run can finish without errors and still recall no rows, so
@@ -717,7 +717,7 @@ Partial Friend Class clsDPWorkUnit
                                 Finally
                                     ' A close failure replaces the message only when nothing
                                     ' failed earlier.
-                                    If Not m_Data.CloseData(((success) AndAlso (Not threadController(False))), True, connection) Then
+                                    If Not m_Data.CloseData(((success) AndAlso (Not threadController.StopRequested(False))), True, connection) Then
                                         If success Then message = "Could not close data files after recall." : success = False
                                     End If
                                 End Try
@@ -746,7 +746,7 @@ Partial Friend Class clsDPWorkUnit
         End If
 
         ' A stop request counts as success here, so a user stop does not raise a failure message.
-        GenerateFailMessage(((success) OrElse (threadController(False))), System.Reflection.MethodBase.GetCurrentMethod(), message, "")
+        GenerateFailMessage(((success) OrElse (threadController.StopRequested(False))), System.Reflection.MethodBase.GetCurrentMethod(), message, "")
 
         Return (success)
 

@@ -22,7 +22,7 @@ Partial Friend Class clsDPWorkUnit
 		' A prescan is only run when some desired column lacks valid content.
 		For Each objColumn As clsDPProcessingDataColumn In m_Data.DesiredColumns
 
-			If objColumn.State < clsDPProcessingDataColumn.DataColumnStateEnum.ValidContent Then
+			If objColumn.State < clsDPExperimentColumn.ColumnStateEnum.SinglePassStatisticsAvailable Then
 				bNeedPrescan = True
 				Exit For
 			End If
@@ -43,7 +43,7 @@ Partial Friend Class clsDPWorkUnit
 
 				' Checked again after the prescan. A failing column records the error, but the
 				' remaining columns are still processed.
-				If objColumn.State < clsDPProcessingDataColumn.DataColumnStateEnum.ValidContent Then
+				If objColumn.State < clsDPExperimentColumn.ColumnStateEnum.SinglePassStatisticsAvailable Then
 					bRetVal = False
 					strErrorMessage = "Could not get standard deviation of desired."
 				Else
@@ -64,7 +64,7 @@ Partial Friend Class clsDPWorkUnit
 
 		' The first argument is False only for a failure while the thread is not stopping, so
 		' failures caused by a stop are passed through as success.
-		GenerateFailMessage(Not (bRetVal = False AndAlso threadController.IsStopping = False), System.Reflection.MethodBase.GetCurrentMethod(), strErrorMessage, "")
+		GenerateFailMessage(Not (bRetVal = False AndAlso threadController.StopRequested = False), System.Reflection.MethodBase.GetCurrentMethod(), strErrorMessage, "")
 
 		Return bRetVal
 
@@ -105,7 +105,7 @@ Partial Friend Class clsDPWorkUnit
 			m_HaveLocalGeneralError = True
 		End If
 
-		GenerateFailMessage(Not (bRetVal = False AndAlso threadController.IsStopping = False), System.Reflection.MethodBase.GetCurrentMethod(), strErrorMessage, "")
+		GenerateFailMessage(Not (bRetVal = False AndAlso threadController.StopRequested = False), System.Reflection.MethodBase.GetCurrentMethod(), strErrorMessage, "")
 
 		Return bRetVal
 
@@ -151,7 +151,7 @@ Partial Friend Class clsDPWorkUnit
 
 		End If
 
-		GenerateFailMessage(Not (bRetVal = False AndAlso threadController.IsStopping = False), System.Reflection.MethodBase.GetCurrentMethod(), strErrorMessage, "")
+		GenerateFailMessage(Not (bRetVal = False AndAlso threadController.StopRequested = False), System.Reflection.MethodBase.GetCurrentMethod(), strErrorMessage, "")
 
 		Return bRetVal
 
@@ -309,7 +309,7 @@ Partial Friend Class clsDPWorkUnit
 					ReDim objOutputs(iNumberOfOutputs - 1)
 
 
-					While (m_Data.HaveInputDataPastEndOfData("") = False) AndAlso (bRetVal = True) AndAlso (threadController.IsStopping = False)
+					While (m_Data.HaveInputDataPastEndOfData("") = False) AndAlso (bRetVal = True) AndAlso (threadController.StopRequested = False)
 
 						If m_Data.ReadInputData_OneRow(connection) = False Then
 							bRetVal = False
@@ -394,7 +394,7 @@ Partial Friend Class clsDPWorkUnit
 			Finally
 				' Passes whether the run finished without failure or stop. A close failure only
 				' replaces the message when nothing else failed, so the first error is kept.
-				If m_Data.CloseData(bRetVal = True AndAlso threadController.IsStopping = False, True, connection) = False Then
+				If m_Data.CloseData(bRetVal = True AndAlso threadController.StopRequested = False, True, connection) = False Then
 					If bRetVal = True Then
 						strErrorMessage = "Could not close data files."
 						bRetVal = False
@@ -407,7 +407,7 @@ Partial Friend Class clsDPWorkUnit
 			strErrorMessage = "Could not open data files."
 		End If
 
-		If bRetVal = True AndAlso threadController.IsStopping = False Then
+		If bRetVal = True AndAlso threadController.StopRequested = False Then
 			If m_Data.FinalizeModelStatistics(connection) = False Then
 				bRetVal = False
 				strErrorMessage = "FinalizeModelStatistics failed."
@@ -418,7 +418,7 @@ Partial Friend Class clsDPWorkUnit
 			bRetVal = False
 		End If
 
-		GenerateFailMessage(Not (bRetVal = False AndAlso threadController.IsStopping = False), System.Reflection.MethodBase.GetCurrentMethod(), strErrorMessage, "")
+		GenerateFailMessage(Not (bRetVal = False AndAlso threadController.StopRequested = False), System.Reflection.MethodBase.GetCurrentMethod(), strErrorMessage, "")
 
 		Return bRetVal
 
@@ -590,7 +590,7 @@ Partial Friend Class clsDPWorkUnit
 					Dim iCSWRetVal As Integer
 					ReDim dOutputs(m_Data.NumberOfDesired - 1)
 
-					While (m_Data.HaveInputDataPastEndOfData("") = False) AndAlso (bRetVal = True) AndAlso (threadController.IsStopping = False)
+					While (m_Data.HaveInputDataPastEndOfData("") = False) AndAlso (bRetVal = True) AndAlso (threadController.StopRequested = False)
 
 						If m_Data.ReadInputData_OneRow(connection) = False Then
 							bRetVal = False
@@ -645,7 +645,7 @@ Partial Friend Class clsDPWorkUnit
 				strErrorMessage = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod(), "", "")
 
 			Finally
-				If m_Data.CloseData(bRetVal = True AndAlso threadController.IsStopping = False, True, connection) = False Then
+				If m_Data.CloseData(bRetVal = True AndAlso threadController.StopRequested = False, True, connection) = False Then
 					If bRetVal = True Then
 						strErrorMessage = "Could not close data files."
 						bRetVal = False
@@ -657,7 +657,7 @@ Partial Friend Class clsDPWorkUnit
 			strErrorMessage = "Could not open data files."
 		End If
 
-		GenerateFailMessage(Not (bRetVal = False AndAlso threadController.IsStopping = False), System.Reflection.MethodBase.GetCurrentMethod(), strErrorMessage, "")
+		GenerateFailMessage(Not (bRetVal = False AndAlso threadController.StopRequested = False), System.Reflection.MethodBase.GetCurrentMethod(), strErrorMessage, "")
 
 		Return bRetVal
 
@@ -778,7 +778,7 @@ Partial Friend Class clsDPWorkUnit
 			strErrorMessage = "Could not lock heavy CPU section."
 		End If
 
-		GenerateFailMessage(Not (bRetVal = False AndAlso threadController.IsStopping = False), System.Reflection.MethodBase.GetCurrentMethod(), strErrorMessage, "")
+		GenerateFailMessage(Not (bRetVal = False AndAlso threadController.StopRequested = False), System.Reflection.MethodBase.GetCurrentMethod(), strErrorMessage, "")
 
 		Return bRetVal
 
@@ -871,7 +871,7 @@ Partial Friend Class clsDPWorkUnit
 				strErrorMessage = "Network released."
 			End If
 
-			If m_Callback_ThreadController Is Nothing = False AndAlso m_Callback_ThreadController(False) = True Then
+			If m_Callback_ThreadController Is Nothing = False AndAlso m_Callback_ThreadController.StopRequested(False) = True Then
 				bCalculateTermination = True
 			End If
 

@@ -60,7 +60,7 @@ Partial Friend Class clsDPWorkUnit
 
                 For nInput As Integer = 0 To m_Data.NumberOfInputs - 1
                     ' A stop is checked once per input, before its 33 network runs.
-                    If threadController(False) Then
+                    If threadController.StopRequested(False) Then
                         bSuccess = False
                         strMessage = "Thread stopped."
                         Exit For
@@ -226,7 +226,7 @@ Partial Friend Class clsDPWorkUnit
         End If
 
         ' The first argument counts a requested stop the same as success.
-        GenerateFailMessage((bSuccess OrElse threadController(False)),
+        GenerateFailMessage((bSuccess OrElse threadController.StopRequested(False)),
             System.Reflection.MethodInfo.GetCurrentMethod, strMessage, "")
 
         Return bSuccess
@@ -254,7 +254,7 @@ Partial Friend Class clsDPWorkUnit
                     bSuccess = False
                     strMessage = "Could not verify columns."
 
-                ElseIf m_Data.InputMinimumState < clsDPProcessingData.PrescanStateEnum.Completed_Inputs Then
+                ElseIf m_Data.InputMinimumState < clsDPExperimentColumn.ColumnStateEnum.SinglePassStatisticsAvailable Then
                     If Not m_Data.PrescanData(threadController, objConnection) Then
                         bSuccess = False
                         strMessage = "Could not prescan data."
@@ -320,7 +320,7 @@ Partial Friend Class clsDPWorkUnit
                             Else
 
                                 '------> First loop through and get correlation coefficient
-                                Do While Not m_Data.HaveInputDataPastEndOfData("") AndAlso bSuccess AndAlso Not threadController(False)
+                                Do While Not m_Data.HaveInputDataPastEndOfData("") AndAlso bSuccess AndAlso Not threadController.StopRequested(False)
 
                                     If m_Data.ReadInputData_OneRow(objConnection) Then
                                         nInput = 0
@@ -404,7 +404,7 @@ Partial Friend Class clsDPWorkUnit
                             ' The first argument is True only on success without a stop. A close
                             ' failure replaces the message only when nothing failed earlier, so
                             ' the first error is the one reported.
-                            If Not m_Data.CloseData(bSuccess AndAlso Not threadController(False), True, objConnection) Then
+                            If Not m_Data.CloseData(bSuccess AndAlso Not threadController.StopRequested(False), True, objConnection) Then
                                 If bSuccess Then
                                     strMessage = "CloseData failed."
                                     bSuccess = False
@@ -418,7 +418,7 @@ Partial Friend Class clsDPWorkUnit
 
                     ' The data is opened a second time because the side ranges from the first pass
                     ' must be complete before any row can be counted against them.
-                    If bSuccess AndAlso Not threadController(False) Then
+                    If bSuccess AndAlso Not threadController.StopRequested(False) Then
                         If m_Data.OpenData(clsDPProcessingData.ProcessingTypeEnum.PrescanInputsAndDesired, objConnection) Then
                             Try
                                 If m_Data.HaveInputDataPastEndOfData(strMessage) Then
@@ -427,7 +427,7 @@ Partial Friend Class clsDPWorkUnit
 
                                 Else
                                     '------> Now, loop through getting z-score values
-                                    Do While Not m_Data.HaveInputDataPastEndOfData("") AndAlso bSuccess AndAlso Not threadController(False)
+                                    Do While Not m_Data.HaveInputDataPastEndOfData("") AndAlso bSuccess AndAlso Not threadController.StopRequested(False)
                                         If m_Data.ReadInputData_OneRow(objConnection) Then
                                             nInput = 0
                                             For Each objInputColumn As clsDPProcessingDataColumn In m_Data.InputColumns
@@ -504,7 +504,7 @@ Partial Friend Class clsDPWorkUnit
                                 bSuccess = False
                                 strMessage = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodInfo.GetCurrentMethod, "", "")
                             Finally
-                                If Not m_Data.CloseData(bSuccess AndAlso Not threadController(False), True, objConnection) Then
+                                If Not m_Data.CloseData(bSuccess AndAlso Not threadController.StopRequested(False), True, objConnection) Then
                                     If bSuccess Then
                                         strMessage = "CloseData(2) failed."
                                         bSuccess = False
@@ -518,7 +518,7 @@ Partial Friend Class clsDPWorkUnit
 
                     End If
 
-                    If bSuccess AndAlso Not threadController(False) Then
+                    If bSuccess AndAlso Not threadController.StopRequested(False) Then
 
                         '------> We now have all of our variables calculated, time to calc our neural potential
                         nInput = 0
@@ -606,7 +606,7 @@ Partial Friend Class clsDPWorkUnit
             m_HaveLocalGeneralError = True
         End If
 
-        GenerateFailMessage((bSuccess OrElse threadController(False)),
+        GenerateFailMessage((bSuccess OrElse threadController.StopRequested(False)),
             System.Reflection.MethodInfo.GetCurrentMethod, strMessage, "")
 
         Return bSuccess
@@ -666,7 +666,7 @@ Partial Friend Class clsDPWorkUnit
                                 ' The same array is refilled on every row.
                                 Dim dblInputValueArray(nNumDesired - 1) As Double
 
-                                Do While Not m_Data.HaveInputDataPastEndOfData("") AndAlso bSuccess AndAlso Not threadController(False)
+                                Do While Not m_Data.HaveInputDataPastEndOfData("") AndAlso bSuccess AndAlso Not threadController.StopRequested(False)
                                     If m_Data.ReadInputData_OneRow(objConnection) Then
                                         '------> We just get the input data - already fit into a range and everything
                                         '        from the model we've just created
@@ -713,7 +713,7 @@ Partial Friend Class clsDPWorkUnit
                             bSuccess = False
                             strMessage = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodInfo.GetCurrentMethod, "", "")
                         Finally
-                            If Not m_Data.CloseData(bSuccess AndAlso Not threadController(False), True, objConnection) Then
+                            If Not m_Data.CloseData(bSuccess AndAlso Not threadController.StopRequested(False), True, objConnection) Then
                                 If bSuccess Then
                                     bSuccess = False
                                     strMessage = "Could not close data files."
@@ -729,7 +729,7 @@ Partial Friend Class clsDPWorkUnit
 
                 ' A stop replaces any earlier message. FinalizeModelStatistics runs only when
                 ' everything before it succeeded and no stop was requested.
-                If threadController(False) Then
+                If threadController.StopRequested(False) Then
                     bSuccess = False
                     strMessage = "Stop requested."
                 Else
@@ -752,7 +752,7 @@ Partial Friend Class clsDPWorkUnit
             m_HaveLocalGeneralError = True
         End If
 
-        GenerateFailMessage((bSuccess OrElse threadController(False)),
+        GenerateFailMessage((bSuccess OrElse threadController.StopRequested(False)),
             System.Reflection.MethodInfo.GetCurrentMethod, strMessage, "")
 
         Return bSuccess

@@ -496,7 +496,7 @@ Partial Friend Class clsDPWorkUnit
             ' baseModelOnly has effect only when highestNeuralFullOnly is set.
             If baseModelOnly Then
                 QueryStringForExperimentID &= " AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "Tasks", "SourceTaskID", False) & _
-                " <= 0) AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "Tasks", "SpecialCaseType", False) & " = " & clsDPTask.SpecialTaskTypeEnum.Base & ")"
+                " <= 0) AND (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "Tasks", "SpecialCaseType", False) & " = " & clsDPTask.SpecialCaseTypeEnum.PipelineRun & ")"
             End If
 
             ' Results are ordered only in the highestNeuralFullOnly case, by the stored percent

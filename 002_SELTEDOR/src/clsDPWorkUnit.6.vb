@@ -20,6 +20,10 @@ Partial Friend Class clsDPWorkUnit
 		Neural_AcceleratorActive = 4
 		Neural_AcceleratorCompleted = 5
 		NumberOfValues = 6
+		''' <summary>
+		''' The units that prefer an accelerator (QueryStringForAvailableWork can leave them out).
+		''' </summary>
+		Prefer_Accel = Neural_AcceleratorPreferred
 	End Enum
 
 	''' <summary>
@@ -34,6 +38,10 @@ Partial Friend Class clsDPWorkUnit
 		Failed = 4
 		Invalidated = 5
 		NumberOfStates = 6
+		''' <summary>
+		''' A unit waiting to be taken: Pending.
+		''' </summary>
+		ReadyToRun = Pending
 	End Enum
 
 	'*****************************************************

@@ -5,15 +5,6 @@ Imports PLUSManaged
 Partial Friend Class clsDPWorkUnit
   Inherits clsDPCalculationObject
 
-  Public Enum WorkUnitStateEnum
-    Unset
-    Pending
-    Running
-    Completed
-    Failed
-    Invalidated
-  End Enum
-
   ''' <summary>
   ''' Indexed by the WorkUnitStateEnum value, so the order must match the enum exactly.
   ''' </summary>
@@ -24,15 +15,6 @@ Partial Friend Class clsDPWorkUnit
   "Completed", _
   "Failed", _
   "Invalidated"}
-
-  Public Enum SpecialProcessingTypeEnum
-    None
-    Neural
-    Neural_AcceleratorPreferred
-    Neural_AcceleratorLoading
-    Neural_AcceleratorActive
-    Neural_AcceleratorCompleted
-  End Enum
 
   ''' <summary>
   ''' Indexed by the SpecialProcessingTypeEnum value, so the order must match the enum. None and

@@ -46,7 +46,7 @@ Partial Class clsDPWorkUnit
 
             Catch ex As Exception
                 success = False
-                resultFailureMessage = GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod, "connection1")
+                resultFailureMessage = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod, "connection1")
             Finally
                 Database_CloseConnectionIfNeeded(connection1, didWeOpenConnection, True)
                 connection1 = Nothing
@@ -139,7 +139,7 @@ Partial Class clsDPWorkUnit
                             success = False
                             ' A stopped thread is reported separately, so a cancellation is not
                             ' logged as a data error.
-                            If (threadController.Stop) Then
+                            If (threadController.StopRequested) Then
                                 resultFailureMessage = "Read data stopped by thread."
                             Else
                                 resultFailureMessage = "Could not load data: " & resultFailureMessage
@@ -158,7 +158,7 @@ Partial Class clsDPWorkUnit
 
                     Catch ex As Exception
                         success = False
-                        resultFailureMessage = GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod, "connection2")
+                        resultFailureMessage = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod, "connection2")
                     Finally
                         Database_CloseConnectionIfNeeded(connection1, didWeOpenConnection, True)
                         connection1 = Nothing
@@ -203,8 +203,8 @@ Partial Class clsDPWorkUnit
                                 threadController.SetStatusText("Train " & ReportString, "", clsDPThreadController.StateEnum.Running)
 
                                 'Callback to track time and for status
-                                Dim numberOfEpochs_Cap As Integer = CInt(CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnumEnum.P3_EpochsCap), clsDPProcessingDefinitionParameter.ParameterEnum_InitialValue(clsDPProcessingDefinitionParameter.ParameterEnumEnum.P3_EpochsCap)))
-                                Dim numberOfEpochsWithoutImprovement_Cap As Integer = CInt(CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnumEnum.P4_EpochsSinceBestCap), clsDPProcessingDefinitionParameter.ParameterEnum_InitialValue(clsDPProcessingDefinitionParameter.ParameterEnumEnum.P4_EpochsSinceBestCap)))
+                                Dim numberOfEpochs_Cap As Integer = CInt(CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.MaximumEpochs), clsDPProcessingDefinitionParameter.ParameterEnum_InitialValue(clsDPProcessingDefinitionParameter.ParameterEnum.MaximumEpochs)))
+                                Dim numberOfEpochsWithoutImprovement_Cap As Integer = CInt(CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.MaximumEpochsWithoutImprovement), clsDPProcessingDefinitionParameter.ParameterEnum_InitialValue(clsDPProcessingDefinitionParameter.ParameterEnum.MaximumEpochsWithoutImprovement)))
 
                                 'Enforce PNN Stop Limits
                                 If (m_ProcessingDefinition.InternalNeuralNetworkType = clsDPProcessingDefinition.InternalNeuralNetworkEnum.PNN) Then
@@ -358,7 +358,7 @@ Partial Class clsDPWorkUnit
                             End If
 
                             'Check for canceled request before saving
-                            If (threadController.Stop) Then
+                            If (threadController.StopRequested) Then
                                 ' Stopping skips every database write below. Release still sits
                                 ' inside the Try, so the Finally releases the heavy-CPU lock.
                                 success = False
@@ -487,7 +487,7 @@ Partial Class clsDPWorkUnit
 
                                     '--------------------------------
                                     'Check for canceled request before saving
-                                    If (threadController.Stop) Then
+                                    If (threadController.StopRequested) Then
                                         success = False
                                         resultFailureMessage = "Stop requested."
 
@@ -511,7 +511,7 @@ Partial Class clsDPWorkUnit
                                     success = False
                                     ' The section name is appended so the message shows which step
                                     ' threw.
-                                    resultFailureMessage = GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod, "connection3:" & currentSection)
+                                    resultFailureMessage = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod, "connection3:" & currentSection)
                                 Finally
                                     Database_CloseConnectionIfNeeded(connection1, didWeOpenConnection, True)
                                     connection1 = Nothing
@@ -530,7 +530,7 @@ Release:
 
                         Catch ex As Exception
                             success = False
-                            resultFailureMessage = GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod, "HeavyCPU")
+                            resultFailureMessage = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod, "HeavyCPU")
                         Finally
                             'Release next thread
                             threadController.ReleaseHeavyCPU()
@@ -551,7 +551,7 @@ Release:
 
             Catch ex As Exception
                 success = False
-                resultFailureMessage = GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod, "haveDLL")
+                resultFailureMessage = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod, "haveDLL")
             Finally
                 ' The network's resources are always released, even after a failure. An error
                 ' during release turns the run into a failure.
@@ -562,7 +562,7 @@ Release:
                         m_CSWNetwork = Nothing
                     Catch ex As Exception
                         success = False
-                        resultFailureMessage = GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod, "releaseDLL")
+                        resultFailureMessage = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod, "releaseDLL")
                     End Try
                 End If
             End Try
@@ -570,7 +570,7 @@ Release:
 
         ' A run that succeeded, was deferred or was stopped passes True here. Only other failures
         ' pass False.
-        Me.GenerateFailMessage((success OrElse deferExecution OrElse threadController.Stop), System.Reflection.MethodBase.GetCurrentMethod, resultFailureMessage)
+        Me.GenerateFailMessage((success OrElse deferExecution OrElse threadController.StopRequested), System.Reflection.MethodBase.GetCurrentMethod, resultFailureMessage)
 
         Return success
     End Function

@@ -126,7 +126,7 @@ Partial Class ctlDPPanel_CreateExperiment
            m_State <> ExperimentStateEnum.GeneratingExperiment AndAlso
            m_State <> ExperimentStateEnum.ExperimentSubmitted Then
 
-            Dim promptDlg As New frmDPPromptYesNo(frmDPPromptYesNo.DefaultCancelTitle("Create Experiment"), frmDPPromptYesNo.DefaultCancelDescription("Create Experiment"))
+            Dim promptDlg As New frmDPPromptYesNo(frmDPPromptOk.DefaultCancelTitle("Create Experiment"), frmDPPromptOk.DefaultCancelDescription("Create Experiment"))
             If promptDlg.ShowDialog() = Windows.Forms.DialogResult.No Then
                 success = False
             End If
@@ -478,7 +478,7 @@ Partial Class ctlDPPanel_CreateExperiment
 
             ' Queuing is this state change. If the engine is paused the experiment will sit in the
             ' queue, so the user is offered a resume.
-            If m_Experiment.SetState(clsDPExperiment.ExperimentStateEnum.PendingRouting_HotSwap_Needed) Then
+            If m_Experiment.SetState(clsDPExperiment.ExperimentStateEnum.PendingRouting) Then
 
                 If Not Engine_HaveActiveProcessing() Then
                     Cursor = Cursors.Default

@@ -684,7 +684,7 @@ Partial Class ctlDPPanel_CreateExperiment
 
     Private Sub dgvProjectColumns_DataError(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewDataErrorEventArgs) Handles dgvExperimentColumns.DataError
         Dim message As String = "CreateExperiment DataError: " & clsDPMessage.GenerateExceptionMessageText(e.Exception, MethodBase.GetCurrentMethod, "", "")
-        General_GenerateMessage(message, clsDPMessage.MessageSeverity.Warning, Nothing)
+        General_GenerateMessage(message, clsDPMessage.MessageSeverity.Severity_Warning, Nothing)
     End Sub
 
     Private Sub dgvExperimentColumns_CellEndEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvExperimentColumns.CellEndEdit

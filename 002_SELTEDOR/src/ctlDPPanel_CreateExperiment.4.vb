@@ -436,7 +436,7 @@ Partial Class ctlDPPanel_CreateExperiment
             SetState(ExperimentStateEnum.InternalError)
         End If
 
-        General_GenerateFailMessage(succeeded OrElse threadController(False), System.Reflection.MethodBase.GetCurrentMethod(), message)
+        General_GenerateFailMessage(succeeded OrElse threadController.StopRequested(False), System.Reflection.MethodBase.GetCurrentMethod(), message)
     End Sub
 
 #End Region

@@ -89,8 +89,8 @@ Partial Class ctlDPPanel_CreateProject
         ' and its project.
         If m_State <> ProjectStateEnum.NoDataSelected AndAlso m_State <> ProjectStateEnum.ProjectSubmitted Then
             'Prompt user confirm
-            Dim frmConfirm As New frmDPPromptYesNo(frmDPPromptYesNo.DefaultCancelTitle("Create Project"), _
-                                                   frmDPPromptYesNo.DefaultCancelDescription("Create Project"))
+            Dim frmConfirm As New frmDPPromptYesNo(frmDPPromptOk.DefaultCancelTitle("Create Project"), _
+                                                   frmDPPromptOk.DefaultCancelDescription("Create Project"))
 
             If frmConfirm.ShowDialog() = Windows.Forms.DialogResult.No Then blnSuccess = False
 
@@ -427,7 +427,7 @@ Partial Class ctlDPPanel_CreateProject
 
             If Not (m_Project Is Nothing) Then
                 ' The project is marked submitted before the clean table is built.
-                If m_Project.SetState(clsDPProject.ProjectStateEnum.ProjectSubmitted, Nothing) Then
+                If m_Project.SetState(clsDPProject.ProjectStateEnum.Submitted, Nothing) Then
 
                     'Force clean datatable creation. Don't want to rely upon asynchronous update here.
                     ' Could be annoying - causes hanging - but we will wait for a bit here
@@ -573,17 +573,17 @@ Partial Class ctlDPPanel_CreateProject
         If IsMainThread(0) Then
 
             ' These comparisons rely on ProjectStateEnum values being ordered by progress.
-            grpCleaning.Enabled = (m_State > ProjectStateEnum.DataSelected)
+            grpCleaning.Enabled = (m_State > ProjectStateEnum.NoDataSelected)
             'Removal percentages: controls for setting >states depend on knowing the full set of data, not the currently removed set
             ' This should probably be disabled until the statistics are updated
-            grpDesired.Enabled = (m_State > ProjectStateEnum.DataSelected)
+            grpDesired.Enabled = (m_State > ProjectStateEnum.NoDataSelected)
 
             ' Allocation controls stay disabled when cleaning would leave no rows.
-            grpDataAllocation.Enabled = (m_State > ProjectStateEnum.DataSelected AndAlso RemainingRows() > 0)
+            grpDataAllocation.Enabled = (m_State > ProjectStateEnum.NoDataSelected AndAlso RemainingRows() > 0)
             btnCreateProject.Enabled = (m_State >= ProjectStateEnum.StatisticsReady AndAlso HaveValidProject(""))
 
-            grpProjectColumns.Enabled = (m_State > ProjectStateEnum.DataSelected)
-            grpDistribution.Enabled = (m_State > ProjectStateEnum.DataSelected)
+            grpProjectColumns.Enabled = (m_State > ProjectStateEnum.NoDataSelected)
+            grpDistribution.Enabled = (m_State > ProjectStateEnum.NoDataSelected)
 
             m_PendingStateControlUpdate = False
 
@@ -852,7 +852,7 @@ Partial Class ctlDPPanel_CreateProject
             ' project and delete only its associated data.
             If m_Project Is Nothing Then
                 m_Project = New clsDPProject()
-                m_Project.SetState(clsDPProject.ProjectStateEnum.DataSelected, Nothing)
+                m_Project.SetState(clsDPProject.ProjectStateEnum.EntryCreated, Nothing)
                 m_Project.Storage_Add(connection, "")
             Else
                 'Clear out all assocaited project data

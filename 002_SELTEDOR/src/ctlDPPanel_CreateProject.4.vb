@@ -243,7 +243,7 @@ Partial Friend Class ctlDPPanel_CreateProject
     Private Sub dgvProjectColumns_DataError(sender As Object, e As DataGridViewDataErrorEventArgs) Handles dgvProjectColumns.DataError
         Dim MessageText As String = "CreateProject DataError: " & _
         clsDPMessage.GenerateExceptionMessageText(e.Exception, MethodBase.GetCurrentMethod(), "", "")
-        General_GenerateMessage(MessageText, clsDPMessage.MessageSeverity.Warning, Nothing)
+        General_GenerateMessage(MessageText, clsDPMessage.MessageSeverity.Severity_Warning, Nothing)
     End Sub
 
     Private Sub dgvProjectColumns_CellEndEdit(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvProjectColumns.CellEndEdit

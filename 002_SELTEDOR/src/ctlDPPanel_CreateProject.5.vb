@@ -448,9 +448,9 @@ Partial Class ctlDPPanel_CreateProject
             SetState(ProjectStateEnum.InternalError)
         End If
 
-        ' A failure is reported only when threadController(False) is False, the same check the
+        ' A failure is reported only when threadController.StopRequested(False) is False, the same check the
         ' loops use to stop.
-        General_GenerateFailMessage(success OrElse threadController(False), System.Reflection.MethodBase.GetCurrentMethod(), message, "")
+        General_GenerateFailMessage(success OrElse threadController.StopRequested(False), System.Reflection.MethodBase.GetCurrentMethod(), message, "")
     End Sub
 
     ''' <summary>
@@ -478,13 +478,13 @@ Partial Class ctlDPPanel_CreateProject
             Dim columnLoop As New LoopState()
             ' Each pass of the outer loop restarts the column pass, so progress, columnNumber and
             ' the estimate are reset to match it.
-            Do While RawProjectColumnsLoop_RepeatUntilCompleted(columnLoop) AndAlso Not threadController(False)
+            Do While RawProjectColumnsLoop_RepeatUntilCompleted(columnLoop) AndAlso Not threadController.StopRequested(False)
                 m_UpdateStatisticsProgress = 0
                 columnNumber = 1
                 maxColumnSeconds = 0
                 m_UpdateStatistics_TimeRemaining_Seconds = 0
 
-                Do While RawProjectColumnsLoop(columnLoop) AndAlso Not threadController(False)
+                Do While RawProjectColumnsLoop(columnLoop) AndAlso Not threadController.StopRequested(False)
                     ' A True return can still carry no column; that step still counts toward
                     ' progress and columnNumber.
                     If columnLoop.m_Column IsNot Nothing Then
@@ -558,7 +558,7 @@ Partial Class ctlDPPanel_CreateProject
             ' The counts are written only if every column succeeded and no stop was seen.
             ' Otherwise they keep their old values, -1 if they were cleared. Each query counts a
             ' row once however many columns match, so these are row counts, not cell counts.
-            If success AndAlso Not threadController(False) Then
+            If success AndAlso Not threadController.StopRequested(False) Then
                 If nullCondition <> "" Then
                     Dim nullQuery As String = "SELECT Count(*) AS CountOfNulls FROM " & m_RawProjectDataTable.TableName & " WHERE " & nullCondition
                     m_OverallNullCount = CInt(g_DBAccess.GetSingleValueAsLong(nullQuery, connection, -1, 60, True, "OverallNullCount", False, False, False, ""))
@@ -568,21 +568,21 @@ Partial Class ctlDPPanel_CreateProject
                     m_OverallNullCount = 0
                 End If
 
-                If removeNullCondition <> "" AndAlso Not threadController(False) Then
+                If removeNullCondition <> "" AndAlso Not threadController.StopRequested(False) Then
                     Dim removeNullQuery As String = "SELECT Count(*) AS CountOfNulls FROM " & m_RawProjectDataTable.TableName & " WHERE " & removeNullCondition
                     m_RemoveNullCount = CInt(g_DBAccess.GetSingleValueAsLong(removeNullQuery, connection, -1, 60, True, "RemoveNullCount", False, False, False, ""))
                 Else
                     m_RemoveNullCount = 0
                 End If
 
-                If outlierCondition <> "" AndAlso Not threadController(False) Then
+                If outlierCondition <> "" AndAlso Not threadController.StopRequested(False) Then
                     Dim outlierQuery As String = "SELECT Count(*) AS CountOfOutliers FROM " & m_RawProjectDataTable.TableName & " WHERE " & outlierCondition
                     m_OverallOutlierCount = CInt(g_DBAccess.GetSingleValueAsLong(outlierQuery, connection, -1, 60, True, "OverallOutlierCount", False, False, False, ""))
                 Else
                     m_OverallOutlierCount = 0
                 End If
 
-                If removeOutlierCondition <> "" AndAlso Not threadController(False) Then
+                If removeOutlierCondition <> "" AndAlso Not threadController.StopRequested(False) Then
                     Dim removeOutlierQuery As String = "SELECT Count(*) AS CountOfOutliers FROM " & m_RawProjectDataTable.TableName & " WHERE " & removeOutlierCondition
                     m_RemoveOutlierCount = CInt(g_DBAccess.GetSingleValueAsLong(removeOutlierQuery, connection, -1, 60, True, "RemoveOutlierCount", False, False, False, ""))
                 Else
@@ -591,7 +591,7 @@ Partial Class ctlDPPanel_CreateProject
             End If
         End If
 
-        General_GenerateFailMessage(success OrElse threadController(False), System.Reflection.MethodBase.GetCurrentMethod(), message, "")
+        General_GenerateFailMessage(success OrElse threadController.StopRequested(False), System.Reflection.MethodBase.GetCurrentMethod(), message, "")
         Return success
     End Function
 

@@ -157,7 +157,7 @@ Partial Friend Class ctlDPPanel_ErrorLog
             ' survives as the first row. Reversing the order would erase it.
             g_DBAccess.ClearDatabaseTable("Messages", "", False, Nothing)
 
-            General_GenerateMessage("Log Cleared By: " & FileSystem_GetComputerName() & ", Version: " & Application.ProductVersion & ", " & g_DBAccess.ReportString(), clsDPMessage.MessageSeverity.Info, Nothing)
+            General_GenerateMessage("Log Cleared By: " & FileSystem_GetComputerName() & ", Version: " & Application.ProductVersion & ", " & g_DBAccess.ReportString(), clsDPMessage.MessageSeverity.Severity_Info, Nothing)
 
         Catch ex As Exception
             success = False

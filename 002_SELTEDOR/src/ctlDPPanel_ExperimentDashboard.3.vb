@@ -172,7 +172,7 @@ Partial Friend Class ctlDPPanel_ExperimentDashboard
                 rtbHaltMessage.AddText("If the performance of the ", 0, 2, FontStyle.Bold)
                 ' The link does nothing when AutoselectBest is already on. Clicking it would only
                 ' set AutoselectBest to True again.
-                rtbHaltMessage.AddText("best model", If(m_Subpanel_Model.AutoselectBest, RichTextActionEnum.NoAction, RichTextActionEnum.ShowBestModel), Nothing, FontStyle.Bold)
+                rtbHaltMessage.AddText("best model", If(m_Subpanel_Model.AutoselectBest, RichTextActionEnum.None, RichTextActionEnum.ShowBestModel), Nothing, FontStyle.Bold)
                 rtbHaltMessage.AddText(" is acceptable:", 0, 0, FontStyle.Bold)
                 rtbHaltMessage.AddText(bulletPoint, 0, 1)
 
@@ -271,7 +271,7 @@ Partial Friend Class ctlDPPanel_ExperimentDashboard
                                     If promptOk.ShowDialog() = Windows.Forms.DialogResult.Yes Then
                                         ' The ID must be set before ChangeDisplay so that the
                                         ' production panel opens on this definition.
-                                        CurrentProductionDefinitionID = bestModel.ProductionDefinitionID
+                                        CurrentProductionDefinitionID = bestModel.ProductionDefinitionID(True)
                                         ChangeDisplay(PanelTypeEnum.RunProduction)
                                     End If
                                 Else
@@ -383,9 +383,9 @@ Partial Friend Class ctlDPPanel_ExperimentDashboard
         End If
 
         If m_Experiment IsNot Nothing Then
-            ' This relies on the enum order. Every state below Started is treated as initializing,
+            ' This relies on the enum order. Every state below Processing is treated as initializing,
             ' and Play stays disabled for it.
-            If m_Experiment.State < clsDPExperiment.ExperimentStateEnum.Started Then
+            If m_Experiment.State < clsDPExperiment.ExperimentStateEnum.Processing Then
                 lblExperimentStatus.Text = "Experiment Initializing"
                 btnPausePlay.Enabled = False
                 btnPausePlay.Image = My.Resources.grayPause
@@ -468,10 +468,10 @@ Partial Friend Class ctlDPPanel_ExperimentDashboard
 
         m_BestOverTime_Scale = alternateScale
 
-        ' This assumes the enum values from Score to MeanVar are contiguous, and that
-        ' m_BestOverTime_BestValue is sized to hold MeanVar. NMAE and NRMSE are errors where lower
+        ' This assumes the enum values from Score to NMAE are contiguous, and that
+        ' m_BestOverTime_BestValue is sized to hold NMAE. NMAE and NRMSE are errors where lower
         ' is better, so their running best starts at 1. All the others start at 0.
-        For tempChartType As BestOverTimeChartEnum = BestOverTimeChartEnum.Score To BestOverTimeChartEnum.MeanVar
+        For tempChartType As BestOverTimeChartEnum = BestOverTimeChartEnum.Score To BestOverTimeChartEnum.NMAE
             If tempChartType = BestOverTimeChartEnum.NMAE OrElse tempChartType = BestOverTimeChartEnum.NRMSE Then
                 m_BestOverTime_BestValue(tempChartType) = 1.0
             Else

@@ -639,7 +639,7 @@ Partial Friend Class ctlDPPanel_ExperimentDashboard
                 blnSuccess = m_ThreadController_UpdateSearchTree.Reuse
             End If
             If blnSuccess Then
-                Dim thrNewThread As New Threading.Thread(AddressOf UpdateSearchTreeThread_ThreadRun)
+                Dim thrNewThread As New Threading.Thread(AddressOf Thread_UpdateSearchTree)
                 thrNewThread.Name = m_ThreadController_UpdateSearchTree.Name
                 ' The controller is passed as the thread argument, and the thread carries the
                 ' controller's name.

@@ -66,7 +66,7 @@ Partial Class ctlDPPanel_ExperimentDashboard
         End If
 
         ' A canceled run counts as success here, so cancelling produces no failure message.
-        General_GenerateFailMessage(success OrElse threadController.HasBeenCanceled, Reflection.MethodBase.GetCurrentMethod(), resultMessage, "")
+        General_GenerateFailMessage(success OrElse threadController.StopRequested, Reflection.MethodBase.GetCurrentMethod(), resultMessage, "")
     End Sub
 
 
@@ -103,7 +103,7 @@ Partial Class ctlDPPanel_ExperimentDashboard
 
                 ' Stops at the first failed node or as soon as the thread is canceled.
                 Do Until (dataSetWrapper.EOF) OrElse (Not success)
-                    If (threadController.HasBeenCanceled) Then
+                    If (threadController.StopRequested) Then
                         success = False
                         Exit Do
                     End If
@@ -197,7 +197,7 @@ Partial Class ctlDPPanel_ExperimentDashboard
             locatedLocateID = True
         End If
 
-        If (threadController.HasBeenCanceled) Then
+        If (threadController.StopRequested) Then
             success = False
         Else
             ' A task whose SourceTaskID is zero or negative is a base task. It goes under a
@@ -205,7 +205,7 @@ Partial Class ctlDPPanel_ExperimentDashboard
             ' and a negative value names an experiment column, so -7 means column 7. The group is
             ' created once and then reused.
             If (task.SourceTaskID <= 0) Then
-                node = parentNode.Node(task.SourceTaskID)
+                node = parentNode.NodeForID(task.SourceTaskID)
 
                 If (node Is Nothing) Then
                     Dim sourceTaskName As String = "Base Task"
@@ -257,7 +257,7 @@ Partial Class ctlDPPanel_ExperimentDashboard
             If (success) Then
                 Dim testNode As SearchTreeNode
 
-                testNode = parentNode.Node(task.ID)
+                testNode = parentNode.NodeForID(task.ID)
 
                 If (testNode Is Nothing) Then
                     ' This node does not yet exist. Create it.

@@ -661,7 +661,7 @@ Partial Friend Class ctlDPPanel_ExperimentDashboard
                     pnlExperimentStatusText.BackColor = SystemColors.Info
 
                     ' Halt Pending
-                    rtbExperimentStatus.AddText(m_Experiment.HaltPendingConditionString(connection), RichTextActionEnum.IndentText, 0, m_Experiment.ActionDescription(False, connection))
+                    rtbExperimentStatus.AddText(m_Experiment.HaltPendingConditionString(connection), RichTextActionEnum.IndentText, 0, tooltip:=m_Experiment.ActionDescription(False, connection))
 
                     ' Best Model
                     rtbExperimentStatus.AddText(Me.UpdateExperimentStatus_BestModelStatusString(connection), CInt(IIf(m_Subpanel_Model.AutoselectBest, 0, RichTextActionEnum.ShowBestModel)), RichTextFontEnum.ItalicText)

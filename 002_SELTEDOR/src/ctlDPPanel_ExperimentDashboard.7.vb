@@ -246,6 +246,22 @@ Partial Friend Class ctlDPPanel_ExperimentDashboard
         ViewWorkQueue
         ViewSettings
         ContactSupport
+        ''' <summary>
+        ''' The status text passes these two as layout requests. ctlDPLinkedTextBox knows no layout
+        ''' actions and makes every nonzero action a link, so they equal None: the text is added
+        ''' plain, not as a link that does nothing.
+        ''' </summary>
+        IndentText = None
+        RemoveLastCarriageReturn = None
+    End Enum
+
+    ''' <summary>
+    ''' The status text (UpdateExperimentStatus) passes this as the third argument of
+    ''' ctlDPLinkedTextBox.AddText, which is the count of line breaks before the text: each
+    ''' sentence passed with ItalicText starts on a line of its own, and -1 adds none.
+    ''' </summary>
+    Public Enum RichTextFontEnum As Integer
+        ItalicText = 1
     End Enum
 
     ''' <summary>

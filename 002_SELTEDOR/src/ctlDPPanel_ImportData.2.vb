@@ -15,8 +15,213 @@ Partial Friend Class ctlDPPanel_ImportData
     ''' Both arrays are indexed by the ImportStateEnum value, so each needs an entry for every
     ''' member or UpdateStateControls throws IndexOutOfRangeException.
     ''' </summary>
-    Public Shared ImportStateEnumString() As String
-    Public Shared ImportStateEnumCanRetry() As Boolean
+    Public Shared ImportStateEnumString() As String = { _
+        "Select the file to import.", "File not found.", "Detecting format...", "Detecting format...", _
+        "Updating format...", "Updating format...", "Data format not valid.", "Select the database table to import.", _
+        "Locating servers...", "Testing connection...", "Testing connection...", "Connection tested.", _
+        "Connection failed.", "Data access not enabled on server.", "Loading data...", "Loading data...", _
+        "Loading data...", "Converting data...", "Loading data row by row...", "Loading display...", _
+        "Data ready to import.", "Data imported.", "Import failed."}
+    ' Retry is offered where the same selection can succeed on a second try.
+    Public Shared ImportStateEnumCanRetry() As Boolean = { _
+        False, True, False, False, False, False, True, False, False, False, False, False, _
+        True, True, False, False, False, False, False, False, False, False, True}
+
+#End Region
+
+#Region "Panel Launching Methods"
+
+    Public Overrides Function PanelReturnsToStack() As Boolean
+        Return True
+    End Function
+
+    Public Overrides Function InitializeResources(container As frmDPMain, Optional ByRef errorMessage As String = "", Optional ByRef connection As clsDPDatabaseConnectionWrapper = Nothing) As Boolean
+
+        Dim success As Boolean = MyBase.InitializeResources(container, errorMessage, connection)
+
+        m_GridWrapper_DataTable = New clsDPDataGridViewWrapper(dgvDataTable, False, Nothing)
+        If Not InitializeDataControls() Then
+            success = False
+            errorMessage = "InitializeDataControls failed."
+        ElseIf Not UpdateStateControls() Then
+            success = False
+            errorMessage = "UpdateStateControls failed."
+        End If
+
+        Return success
+    End Function
+
+    ''' <summary>
+    ''' Each time the panel is shown without a source in progress, a new import starts from the
+    ''' source the radio buttons show.
+    ''' </summary>
+    Public Overrides Function UpdateContext(Optional ByRef connection As clsDPDatabaseConnectionWrapper = Nothing) As Boolean
+
+        Dim success As Boolean = MyBase.UpdateContext(connection)
+
+        If PanelIsVisible() Then
+            If Not SetInfoBox(frmDPMain.InfoBoxIndexEnum.ImportData, frmDPMain.InfoBoxLocationEnum.TopRight) Then success = False
+            If m_ExternalDataSource Is Nothing Then
+                txtFileLocation.Text = ""
+                If Not HandleNewSourceSelection() Then success = False
+            End If
+        End If
+
+        Return success
+    End Function
+
+    ''' <summary>
+    ''' The analysis thread only records its changes; the controls follow them here, on the main
+    ''' thread. A run stopped for a new request is restarted once the old thread has ended.
+    ''' </summary>
+    Public Overrides Function HandleTimer(Optional ByRef connection As clsDPDatabaseConnectionWrapper = Nothing) As Boolean
+
+        Dim success As Boolean = MyBase.HandleTimer(connection)
+
+        Try
+            If PanelIsVisible() Then
+
+                If m_PendingStateControlUpdate AndAlso Not UpdateStateControls() Then success = False
+                If m_PendingStatusUpdate <> "" AndAlso Not SetStatus(m_PendingStatusUpdate) Then success = False
+                If m_PendingDataControlUpdate AndAlso m_ExternalDataSource IsNot Nothing AndAlso Not UpdateDataControls() Then success = False
+
+                Select Case m_State
+                    Case ImportStateEnum.File_AutodetectingFormatPendingStop, ImportStateEnum.Database_AutotestingConnectionPendingStop, ImportStateEnum.LoadingDataPendingStop
+                        If Not DataAnalysisThread_IsInUse() AndAlso Not RequestDataAnalysis(True) Then success = False
+                    Case ImportStateEnum.File_UpdatingFormatPendingStop
+                        If Not DataAnalysisThread_IsInUse() AndAlso Not RequestDataAnalysis(False) Then success = False
+                    Case ImportStateEnum.Database_ConnectionTested
+                        ' The databases of a newly tested server are listed once.
+                        If cboDatabaseName.Items.Count = 0 AndAlso Not UpdateDatabaseNameCombo(g_DBAccess.GlobalStateAsString(GLOBALSTATE_LASTDBIMPORT_DATABASE)) Then
+                            SetState(ImportStateEnum.Database_ConnectionFailed, "Could not list the databases of the server.")
+                        End If
+                    Case ImportStateEnum.LoadingData, ImportStateEnum.ConvertingData, ImportStateEnum.LoadingData_Slow
+                        ' A negative progress means the amount is not known.
+                        prgLoadData.Visible = (m_ImportProgress >= 0)
+                        prgLoadData.Value = CInt(Math.Min(Math.Max(m_ImportProgress, 0), 1) * prgLoadData.Maximum)
+                    Case ImportStateEnum.LoadingDisplay
+                        If m_GridWrapper_DataTable.SetQuery(clsDPExternalDataSource.QueryStringForDataTableDisplay(m_ExternalDataSource), connection, True, False) Then
+                            SetState(ImportStateEnum.DataReady)
+                        Else
+                            SetState(ImportStateEnum.InternalError, "Could not display the loaded data.")
+                        End If
+                End Select
+
+            End If
+        Catch ex As Exception
+            success = False
+        End Try
+
+        GenerateFailMessage(success, System.Reflection.MethodBase.GetCurrentMethod())
+
+        Return success
+    End Function
+
+    Public Overrides Function ExitingCurrentPanel() As Boolean
+        Return HandleCancel()
+    End Function
+
+    Public Overrides Sub RequestCurrentDisplayClose()
+        btnCancel.PerformClick()
+    End Sub
+
+    Public Overrides Function ReleaseResources() As Boolean
+        Return MyBase.ReleaseResources() And DataAnalysisThread_Stop() And ReleaseExternalDataSource()
+    End Function
+
+    ''' <summary>
+    ''' Stops the analysis and removes the entry and table of data that was not imported.
+    ''' </summary>
+    Protected Function HandleCancel() As Boolean
+
+        DataAnalysisThread_Stop()
+        If m_ExternalDataSource IsNot Nothing Then m_ExternalDataSource.Storage_Delete("", Nothing, Nothing)
+
+        Return ReleaseExternalDataSource()
+    End Function
+
+    Private Sub btnCancel_Click(sender As Object, e As EventArgs) Handles btnCancel.Click
+
+        ' Leaving runs ExitingCurrentPanel, which cancels the import.
+        ChangeDisplayOnReturn(PanelTypeEnum.Unset, 0, 0)
+
+    End Sub
+
+    ''' <summary>
+    ''' The loaded data becomes available to projects under the name shown, and the panel that
+    ''' opened this one is shown again with the new data selected.
+    ''' </summary>
+    Private Sub btnImportData_Click(sender As Object, e As EventArgs) Handles btnImportData.Click
+
+        If m_ExternalDataSource.SetDisplayName(txtDataName.Text) AndAlso m_ExternalDataSource.SetDataIsSequential(chkDataIsSequential.Checked) _
+            AndAlso m_ExternalDataSource.SetState(clsDPExternalDataSource.ExternalDataSourceStateEnum.DataAvailable) AndAlso SetState(ImportStateEnum.DataImported) Then
+
+            If m_ImportSource = ImportSourceEnum.SQLServerDatabase Then
+                g_DBAccess.GlobalStateAsString(GLOBALSTATE_LASTDBIMPORT_SERVER) = m_ExternalDataSource.Database_Server
+                g_DBAccess.GlobalStateAsLong(GLOBALSTATE_LASTDBIMPORT_AUTH) = cboAuthentication.SelectedIndex
+                g_DBAccess.GlobalStateAsString(GLOBALSTATE_LASTDBIMPORT_USERNAME) = txtLogin.Text
+                g_DBAccess.GlobalStateAsString(GLOBALSTATE_LASTDBIMPORT_PASSWORD) = Encrypt(txtPassword.Text, "PASSWORD")
+                g_DBAccess.GlobalStateAsString(GLOBALSTATE_LASTDBIMPORT_DATABASE) = m_ExternalDataSource.Database_Name
+                g_DBAccess.GlobalStateAsString(GLOBALSTATE_LASTDBIMPORT_TABLE) = m_ExternalDataSource.Database_Table
+            End If
+
+            CurrentExternalDataSourceID = m_ExternalDataSource.ID
+            ReleaseExternalDataSource()
+            ChangeDisplayOnReturn(PanelTypeEnum.Unset, 0, 0)
+        Else
+            GenerateFailMessage(False, System.Reflection.MethodBase.GetCurrentMethod())
+        End If
+
+    End Sub
+
+    Private Sub btnRetryImport_Click(sender As Object, e As EventArgs) Handles btnRetryImport.Click
+
+        ' The current selection is handled again from the start.
+        If m_ImportSource = ImportSourceEnum.SQLServerDatabase Then
+            HandleNewTableSelection()
+        Else
+            HandleNewFileSelection()
+        End If
+
+    End Sub
+
+#End Region
+
+#Region "EventHandlers - Source"
+
+    Private Sub rdoSource_CheckedChanged(sender As Object, e As EventArgs) Handles rdoTextFile.CheckedChanged, rdoExcel.CheckedChanged, rdoDatabaseTable.CheckedChanged
+
+        ' The button being cleared raises the event too; only the one checked acts. The designer's
+        ' check arrives before the panel is shown, and UpdateContext handles it then.
+        If DirectCast(sender, RadioButton).Checked AndAlso PanelIsVisible() Then HandleNewSourceSelection()
+
+    End Sub
+
+    Private Function HandleNewSourceSelection() As Boolean
+
+        If rdoDatabaseTable.Checked Then
+            InitializeDatabaseControls()
+            m_ImportSource = ImportSourceEnum.SQLServerDatabase
+        ElseIf rdoExcel.Checked Then
+            m_ImportSource = ImportSourceEnum.ExcelFile
+        Else
+            m_ImportSource = ImportSourceEnum.TextFile
+        End If
+
+        grpDatabaseImport.Visible = rdoDatabaseTable.Checked
+        grpFileImport.Visible = Not rdoDatabaseTable.Checked
+        chkFileLocationCurrent.Visible = rdoExcel.Checked
+        If rdoTextFile.Checked Then chkFileLocationCurrent.Checked = False
+        m_GridWrapper_DataTable.Clear()
+
+        If rdoDatabaseTable.Checked Then
+            DatabaseServer_Changed(Nothing, Nothing)
+            HandleNewSourceSelection = True
+        Else
+            HandleNewSourceSelection = HandleNewFileSelection()
+        End If
+
+    End Function
 
 #End Region
 
@@ -114,9 +319,9 @@ Partial Friend Class ctlDPPanel_ImportData
 
             btnRetryImport.Visible = ImportStateEnumCanRetry(m_State)
 
-            ' This relies on the enum order: only states declared after DataError enable the
+            ' This relies on the enum order: only states declared after File_DataNotFound enable the
             ' format group.
-            grpFormat.Enabled = (m_State > ImportStateEnum.DataError)
+            grpFormat.Enabled = (m_State > ImportStateEnum.File_DataNotFound)
             grpDataView.Enabled = (m_State = ImportStateEnum.DataReady)
 
             btnImportData.Enabled = (m_State = ImportStateEnum.DataReady)
@@ -145,7 +350,7 @@ Partial Friend Class ctlDPPanel_ImportData
 
 #Region "EventHandlers - File"
 
-    Private Sub btnFileSelection_Click(sender As Object, e As EventArgs)
+    Private Sub btnFileSelection_Click(sender As Object, e As EventArgs) Handles btnFileSelection.Click
 
         Dim FileDialog As OpenFileDialog
 
@@ -174,7 +379,7 @@ Partial Friend Class ctlDPPanel_ImportData
 
     End Sub
 
-    Private Sub chkFileLocationCurrent_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub chkFileLocationCurrent_CheckedChanged(sender As Object, e As EventArgs) Handles chkFileLocationCurrent.CheckedChanged
 
         txtFileLocation.Enabled = Not (chkFileLocationCurrent.Checked)
         btnFileSelection.Enabled = Not (chkFileLocationCurrent.Checked)
@@ -183,7 +388,7 @@ Partial Friend Class ctlDPPanel_ImportData
 
     End Sub
 
-    Private Sub txtFileLocation_TextChanged(sender As Object, e As EventArgs)
+    Private Sub txtFileLocation_TextChanged(sender As Object, e As EventArgs) Handles txtFileLocation.TextChanged
 
         Call HandleNewFileSelection()
 
@@ -193,7 +398,7 @@ Partial Friend Class ctlDPPanel_ImportData
 
 #Region "EventHandlers - Changing Data Source Link"
 
-    Private Sub lblUpdateImportDirectory_Click(sender As Object, e As EventArgs)
+    Private Sub lblUpdateImportDirectory_Click(sender As Object, e As EventArgs) Handles lblUpdateImportDirectory.Click
 
         Call ChangeDisplay(PanelTypeEnum.ManageSettings, 0, 0, 0)
 
@@ -210,9 +415,9 @@ Partial Friend Class ctlDPPanel_ImportData
         'Column Delimiter
 
         cboColumnDelimiter.Items.Clear()
-        ' Every enum value from Comma to Period is added in enum order, so SelectedIndex 0 is
+        ' Every enum value from Comma to Space is added in enum order, so SelectedIndex 0 is
         ' Comma.
-        For DelimiterIndex As StandardColumnDelimitersEnum = StandardColumnDelimitersEnum.Comma To StandardColumnDelimitersEnum.Period
+        For DelimiterIndex As StandardColumnDelimitersEnum = StandardColumnDelimitersEnum.Comma To StandardColumnDelimitersEnum.Space
             cboColumnDelimiter.Items.Add(StandardColumnDelimitersEnumDisplayString(DelimiterIndex))
         Next DelimiterIndex
         ' Assigning SelectedIndex raises SelectedIndexChanged. The handler pushes the value to the
@@ -341,7 +546,7 @@ Partial Friend Class ctlDPPanel_ImportData
 
     End Function
 
-    Private Sub cboColumnDelimiter_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub cboColumnDelimiter_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cboColumnDelimiter.SelectedIndexChanged
 
         If (m_ExternalDataSource IsNot Nothing) AndAlso (m_UpdatingDataControls = False) Then
 
@@ -354,7 +559,7 @@ Partial Friend Class ctlDPPanel_ImportData
 
     End Sub
 
-    Private Sub cboDecimalSymbol_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub cboDecimalSymbol_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cboDecimalSymbol.SelectedIndexChanged
 
         If (m_ExternalDataSource IsNot Nothing) AndAlso (m_UpdatingDataControls = False) Then
 
@@ -365,7 +570,7 @@ Partial Friend Class ctlDPPanel_ImportData
 
     End Sub
 
-    Private Sub nudFirstRow_ValueChanged(sender As Object, e As EventArgs)
+    Private Sub nudFirstRow_ValueChanged(sender As Object, e As EventArgs) Handles nudFirstRow.ValueChanged
 
         If (m_ExternalDataSource IsNot Nothing) AndAlso (m_UpdatingDataControls = False) Then
 
@@ -376,7 +581,7 @@ Partial Friend Class ctlDPPanel_ImportData
 
     End Sub
 
-    Private Sub chkFirstRowHeaders_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub chkFirstRowHeaders_CheckedChanged(sender As Object, e As EventArgs) Handles chkFirstRowHeaders.CheckedChanged
 
         If (m_ExternalDataSource IsNot Nothing) AndAlso (m_UpdatingDataControls = False) Then
 
@@ -387,7 +592,7 @@ Partial Friend Class ctlDPPanel_ImportData
 
     End Sub
 
-    Private Sub nudLastRow_ValueChanged(sender As Object, e As EventArgs)
+    Private Sub nudLastRow_ValueChanged(sender As Object, e As EventArgs) Handles nudLastRow.ValueChanged
 
         If (m_ExternalDataSource IsNot Nothing) AndAlso (m_UpdatingDataControls = False) Then
 
@@ -398,7 +603,7 @@ Partial Friend Class ctlDPPanel_ImportData
 
     End Sub
 
-    Private Sub cboDateFormat_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub cboDateFormat_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cboDateFormat.SelectedIndexChanged
 
         If (m_ExternalDataSource IsNot Nothing) AndAlso (m_UpdatingDataControls = False) Then
 
@@ -409,7 +614,7 @@ Partial Friend Class ctlDPPanel_ImportData
 
     End Sub
 
-    Private Sub cboTimeFormat_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub cboTimeFormat_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cboTimeFormat.SelectedIndexChanged
 
         If (m_ExternalDataSource IsNot Nothing) AndAlso (m_UpdatingDataControls = False) Then
 
@@ -420,7 +625,7 @@ Partial Friend Class ctlDPPanel_ImportData
 
     End Sub
 
-    Private Sub chkCombineDateTime_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub chkCombineDateTime_CheckedChanged(sender As Object, e As EventArgs) Handles chkCombineDateTime.CheckedChanged
 
         If (m_ExternalDataSource IsNot Nothing) AndAlso (m_UpdatingDataControls = False) Then
 
@@ -431,7 +636,7 @@ Partial Friend Class ctlDPPanel_ImportData
 
     End Sub
 
-    Private Sub chkDateTimeFormat_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub chkDateTimeFormat_CheckedChanged(sender As Object, e As EventArgs) Handles chkDateTimeFormat.CheckedChanged
 
         Call UpdateDateTimeControls()
 
@@ -467,7 +672,7 @@ Partial Friend Class ctlDPPanel_ImportData
         ' whole call.
         If m_ExternalDataSource Is Nothing Then
             m_ExternalDataSource = New clsDPExternalDataSource()
-            m_ExternalDataSource.SetState(clsDPExternalDataSource.ExternalDataSourceStateEnum.Created, Nothing)
+            m_ExternalDataSource.SetState(clsDPExternalDataSource.ExternalDataSourceStateEnum.EntryCreated, Nothing)
             m_ExternalDataSource.SetImportingComputerName(FileSystem_GetComputerName(), Nothing)
             HandleNewFileSelection = m_ExternalDataSource.Storage_Add(Nothing, "")
         End If
@@ -514,7 +719,7 @@ Partial Friend Class ctlDPPanel_ImportData
             Dim SheetName As String = ""
             Dim Network_Name As String
 
-            m_ExternalDataSource.SetType(clsDPExternalDataSource.ExternalDataSourceTypeEnum.ExcelSheet, Nothing)
+            m_ExternalDataSource.SetType(clsDPExternalDataSource.ExternalDataSourceTypeEnum.ExcelSpreadsheet, Nothing)
 
             If XLGetActiveSheetInformation(FilePath, SheetName, True) Then
                 Network_Name = FileSystem_NetworkNameOfPath(FilePath)
@@ -574,21 +779,21 @@ Partial Friend Class ctlDPPanel_ImportData
 
         If m_ExternalDataSource Is Nothing Then
             m_ExternalDataSource = New clsDPExternalDataSource()
-            m_ExternalDataSource.SetState(clsDPExternalDataSource.ExternalDataSourceStateEnum.Created, Nothing)
+            m_ExternalDataSource.SetState(clsDPExternalDataSource.ExternalDataSourceStateEnum.EntryCreated, Nothing)
             m_ExternalDataSource.SetImportingComputerName(FileSystem_GetComputerName(), Nothing)
             SetExternalDataSourceFromDatabaseControls = m_ExternalDataSource.Storage_Add(Nothing, "")
         End If
 
-        m_ExternalDataSource.SetType(clsDPExternalDataSource.ExternalDataSourceTypeEnum.SQLServerTable, Nothing)
+        m_ExternalDataSource.SetType(clsDPExternalDataSource.ExternalDataSourceTypeEnum.CopiedExternalTable, Nothing)
 
         If chkAlternateServer.Checked = True Then
             m_ExternalDataSource.SetDatabase_Server(cboDatabaseServer.Text, Nothing)
             ' Index 0 means Windows authentication and any other index means SQL Server, so the
             ' combo order must match.
             If cboAuthentication.SelectedIndex = 0 Then
-                m_ExternalDataSource.SetDatabase_Server_AuthenticationType(clsDPDatabaseAccess.AuthenticationTypeEnum.MicrosoftWindows, Nothing)
+                m_ExternalDataSource.SetDatabase_Server_AuthenticationType(clsDPDatabaseAccess.AuthenticationTypeEnum.WindowsAuthentication, Nothing)
             Else
-                m_ExternalDataSource.SetDatabase_Server_AuthenticationType(clsDPDatabaseAccess.AuthenticationTypeEnum.SQLServer, Nothing)
+                m_ExternalDataSource.SetDatabase_Server_AuthenticationType(clsDPDatabaseAccess.AuthenticationTypeEnum.SQLServerAuthentication, Nothing)
             End If
             ' Login and password are stored only for an alternate server. The default server is
             ' given an empty name.
@@ -614,6 +819,74 @@ Partial Friend Class ctlDPPanel_ImportData
         GenerateFailMessage(SetExternalDataSourceFromDatabaseControls, System.Reflection.MethodBase.GetCurrentMethod())
 
     End Function
+
+    ''' <summary>
+    ''' Fills the authentication combo (index 0 Windows, 1 SQL Server, as
+    ''' SetExternalDataSourceFromDatabaseControls reads it) and the settings of the last database
+    ''' import, once.
+    ''' </summary>
+    Private Sub InitializeDatabaseControls()
+
+        If Not m_DatabaseControlsInitialized Then
+            cboAuthentication.Items.Add("Windows Authentication")
+            cboAuthentication.Items.Add("SQL Server Authentication")
+            cboAuthentication.SelectedIndex = CInt(g_DBAccess.GlobalStateAsLong(GLOBALSTATE_LASTDBIMPORT_AUTH))
+            cboDatabaseServer.Text = g_DBAccess.GlobalStateAsString(GLOBALSTATE_LASTDBIMPORT_SERVER)
+            txtLogin.Text = g_DBAccess.GlobalStateAsString(GLOBALSTATE_LASTDBIMPORT_USERNAME)
+            txtPassword.Text = Decrypt(g_DBAccess.GlobalStateAsString(GLOBALSTATE_LASTDBIMPORT_PASSWORD), "PASSWORD")
+            m_DatabaseControlsInitialized = True
+        End If
+
+    End Sub
+
+    Private Sub DatabaseServer_Changed(sender As Object, e As EventArgs) Handles chkAlternateServer.CheckedChanged, cboDatabaseServer.SelectedIndexChanged, cboDatabaseServer.Leave, cboAuthentication.SelectedIndexChanged
+
+        ' Server settings apply only to an alternate server, login and password only to SQL Server
+        ' authentication.
+        grpServer.Enabled = chkAlternateServer.Checked
+        txtLogin.Enabled = (cboAuthentication.SelectedIndex <> 0)
+        txtPassword.Enabled = txtLogin.Enabled
+
+        If m_ImportSource = ImportSourceEnum.SQLServerDatabase Then
+            cboDatabaseName.Items.Clear()
+            cboTableName.Items.Clear()
+            HandleNewServerSelection()
+        End If
+
+    End Sub
+
+    Private Sub btnLocateServers_Click(sender As Object, e As EventArgs) Handles btnLocateServers.Click
+
+        SetState(ImportStateEnum.Database_LocatingServers)
+        Me.Refresh()
+
+        cboDatabaseServer.Items.Clear()
+        cboDatabaseServer.Items.AddRange(clsDPDatabaseAccess_SQLServer.LocalServerNameList(False).ToArray())
+
+        SetState(ImportStateEnum.Database_SettingsNeeded)
+
+    End Sub
+
+    Private Sub cboDatabaseName_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cboDatabaseName.SelectedIndexChanged
+
+        Dim tableList As List(Of String) = Nothing
+
+        cboTableName.Items.Clear()
+        ' An alternate server is read through its linked server entry.
+        If cboDatabaseName.SelectedIndex >= 0 AndAlso g_DBAccess.TableListForDatabase(tableList, cboDatabaseName.Text, If(chkAlternateServer.Checked, m_LinkedServer_ConnectedName, "")) Then
+            cboTableName.Items.AddRange(tableList.ToArray())
+            ' The table of the last database import is selected again when listed.
+            If cboTableName.Items.Contains(g_DBAccess.GlobalStateAsString(GLOBALSTATE_LASTDBIMPORT_TABLE)) Then cboTableName.SelectedItem = g_DBAccess.GlobalStateAsString(GLOBALSTATE_LASTDBIMPORT_TABLE)
+        End If
+        cboTableName.Enabled = (cboTableName.Items.Count > 0)
+
+    End Sub
+
+    Private Sub cboTableName_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cboTableName.SelectedIndexChanged
+
+        If cboTableName.SelectedIndex >= 0 Then HandleNewTableSelection()
+
+    End Sub
 
     Private Function HandleNewServerSelection(Optional ByVal deferDatabaseComboUpdate As Boolean = False) As Boolean
 
@@ -667,6 +940,55 @@ Partial Friend Class ctlDPPanel_ImportData
 
         If SetExternalDataSourceFromDatabaseControls(True) Then
             HandleNewTableSelection = RequestDataAnalysis(True)
+        End If
+
+    End Function
+
+    ''' <summary>
+    ''' Fills the database combo with the databases of the program's own server and selects
+    ''' preferredDatabase when listed, else the first one. Returns False when the list cannot be
+    ''' read; the combo is then empty.
+    ''' </summary>
+    Private Function UpdateDatabaseNameCombo(ByVal preferredDatabase As String) As Boolean
+
+        UpdateDatabaseNameCombo = True
+
+        cboDatabaseName.Items.Clear()
+
+        Dim database_List As List(Of String) = Nothing
+        If g_DBAccess.DatabaseListForServer(database_List, "") Then
+            For Each database As String In database_List
+                cboDatabaseName.Items.Add(database)
+            Next
+            cboDatabaseName.Enabled = (cboDatabaseName.Items.Count > 0)
+            If cboDatabaseName.Items.Contains(preferredDatabase) Then
+                cboDatabaseName.SelectedItem = preferredDatabase
+            ElseIf cboDatabaseName.Items.Count > 0 Then
+                cboDatabaseName.SelectedIndex = 0
+            End If
+        Else
+            cboDatabaseName.Enabled = False
+            UpdateDatabaseNameCombo = False
+        End If
+
+    End Function
+
+    ''' <summary>
+    ''' True when a table is named and it can be read without testing the connection first: on the
+    ''' program's own server always, on an alternate server once the linked-server login for that
+    ''' server name has been Tested. A loginState other than None is checked in place of the
+    ''' panel's own login state.
+    ''' </summary>
+    Private Function DatabaseSettingsValid(ByVal loginState As LinkedServerLoginStateEnum) As Boolean
+
+        If loginState = LinkedServerLoginStateEnum.None Then loginState = m_LinkedServer_LoginState
+
+        If m_ExternalDataSource Is Nothing OrElse m_ExternalDataSource.Database_Table = "" Then
+            DatabaseSettingsValid = False
+        ElseIf m_ExternalDataSource.Database_Server = "" Then
+            DatabaseSettingsValid = True
+        Else
+            DatabaseSettingsValid = (loginState = LinkedServerLoginStateEnum.Tested) AndAlso (m_LinkedServer_ConnectedName = m_ExternalDataSource.Database_Server)
         End If
 
     End Function
@@ -768,7 +1090,7 @@ Partial Friend Class ctlDPPanel_ImportData
                 Dim NewThread As Threading.Thread
                 ' IsBackground is left False, so a running analysis keeps the process alive until
                 ' the thread returns.
-                NewThread = New Threading.Thread(AddressOf Thread_ImportDataAnalysis)
+                NewThread = New Threading.Thread(AddressOf Thread_AnalyzeData)
                 NewThread.Name = m_ThreadController_ImportData.Name
                 ' The thread receives the same controller instance that DataAnalysisThread_Stop
                 ' calls RequestStop on.

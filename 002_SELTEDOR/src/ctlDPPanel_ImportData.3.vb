@@ -129,12 +129,95 @@ Partial Class ctlDPPanel_ImportData
 
         'Don't check whether thread was stopped if the thread succeeded - otherwise
         'this type of thread can never succeed because it always gets stopped at the end.
-        General_GenerateFailMessage(success OrElse threadController.Stopped(False), System.Reflection.MethodBase.GetCurrentMethod(), errorMessage, "")
+        General_GenerateFailMessage(success OrElse threadController.StopRequested(False), System.Reflection.MethodBase.GetCurrentMethod(), errorMessage, "")
 
     End Sub
 #End Region
 
 #Region "Copy data from SQL Server table to local table"
+
+    ''' <summary>
+    ''' Runs in Database_AutotestingConnection. An alternate server is entered as a linked server
+    ''' of the program's own server (a server this panel entered before under another name is
+    ''' dropped first), given the login of the chosen authentication and tested. The state then
+    ''' becomes LoadingData when a table is named, else Database_ConnectionTested; a failed test
+    ''' gives Database_DataAccessNotEnabled when the server refuses data access, else
+    ''' Database_ConnectionFailed. Returns False only when the steps could not be carried out.
+    ''' </summary>
+    Private Function ConnectToSourceDatabase() As Boolean
+
+        Dim success As Boolean = True
+        Dim errorMessage As String = ""
+        Dim connected As Boolean = True
+
+        Try
+            If m_ExternalDataSource Is Nothing Then
+                success = False
+                errorMessage = "No data source."
+            ElseIf m_ExternalDataSource.Database_Server <> "" Then
+                Dim serverName As String = m_ExternalDataSource.Database_Server
+
+                If m_LinkedServer_ServerState = LinkedServerStateEnum.Created AndAlso m_LinkedServer_ConnectedName <> serverName Then
+                    If Database_LinkedServers_DropServer(m_LinkedServer_ConnectedName, "", Nothing) Then
+                        m_LinkedServer_ServerState = LinkedServerStateEnum.None
+                    End If
+                End If
+                m_LinkedServer_LoginState = LinkedServerLoginStateEnum.None
+
+                If m_LinkedServer_ServerState = LinkedServerStateEnum.None OrElse m_LinkedServer_ConnectedName <> serverName Then
+                    If Database_LinkedServers_ServerExists(serverName) Then
+                        m_LinkedServer_ServerState = LinkedServerStateEnum.AlreadyExisted
+                    ElseIf Database_LinkedServers_AddServer(serverName, errorMessage, Nothing) Then
+                        m_LinkedServer_ServerState = LinkedServerStateEnum.Created
+                    Else
+                        connected = False
+                    End If
+                End If
+                m_LinkedServer_ConnectedName = serverName
+
+                If connected Then
+                    If m_ExternalDataSource.Database_Server_AuthenticationType = clsDPDatabaseAccess.AuthenticationTypeEnum.WindowsAuthentication Then
+                        connected = Database_LinkedServers_AddLogin_WindowsAuth(serverName, errorMessage, Nothing)
+                    Else
+                        connected = Database_LinkedServers_AddLogin_Username(serverName, m_ExternalDataSource.Database_Server_Login, m_ExternalDataSource.Database_Server_Password, errorMessage, Nothing)
+                    End If
+                End If
+
+                If connected Then
+                    m_LinkedServer_LoginState = LinkedServerLoginStateEnum.Created
+                    If Database_LinkedServers_TestServer(serverName, errorMessage, Nothing) Then
+                        m_LinkedServer_LoginState = LinkedServerLoginStateEnum.Tested
+                    Else
+                        m_LinkedServer_LoginState = LinkedServerLoginStateEnum.DataAccessDenied
+                        connected = False
+                    End If
+                End If
+            End If
+
+            If success Then
+                If m_ThreadController_ImportData IsNot Nothing AndAlso m_ThreadController_ImportData.StopRequested(False) Then
+                    SetState(ImportStateEnum.InternalError, "Stop Requested")
+                ElseIf Not connected Then
+                    If InStr(errorMessage, "DATA ACCESS", CompareMethod.Text) > 0 Then
+                        SetState(ImportStateEnum.Database_DataAccessNotEnabled, errorMessage)
+                    Else
+                        SetState(ImportStateEnum.Database_ConnectionFailed, errorMessage)
+                    End If
+                ElseIf m_ExternalDataSource.Database_Table <> "" Then
+                    success = SetState(ImportStateEnum.LoadingData, "")
+                Else
+                    success = SetState(ImportStateEnum.Database_ConnectionTested, "")
+                End If
+            End If
+
+        Catch ex As Exception
+            success = False
+            errorMessage = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod(), "", "")
+        End Try
+
+        General_GenerateFailMessage(success, System.Reflection.MethodBase.GetCurrentMethod(), errorMessage, "")
+        Return success
+    End Function
 
     Private Function Import_Database_CopyDataToTable(ByVal threadController As clsDPThreadController, _
                                    Optional ByRef connection As clsDPDatabaseConnectionWrapper = Nothing) As Boolean
@@ -176,7 +259,7 @@ Partial Class ctlDPPanel_ImportData
 
                 ' A stop request wins over both success and failure, so a stopped load always ends
                 ' in InternalError.
-                If threadController.Stopped(False) Then
+                If threadController.StopRequested(False) Then
                     SetState(ImportStateEnum.InternalError, "Stop Requested")
                 ElseIf success Then
                     ' Moving to LoadingDisplay is what ends the load loop in Thread_AnalyzeData,
@@ -294,7 +377,7 @@ Partial Class ctlDPPanel_ImportData
         'Update state.
         If ((m_State = ImportStateEnum.LoadingData) OrElse (m_State = ImportStateEnum.LoadingData_Slow)) Then
 
-            If threadController.Stopped(False) Then
+            If threadController.StopRequested(False) Then
                 SetState(ImportStateEnum.InternalError, "Stop Requested")
             ElseIf success Then
                 success = SetState(ImportStateEnum.LoadingDisplay, "")
@@ -309,7 +392,7 @@ Partial Class ctlDPPanel_ImportData
 
         ' A stop request suppresses the failure message, matching how Thread_AnalyzeData treats
         ' stopped threads.
-        General_GenerateFailMessage(success OrElse threadController.Stopped(False), System.Reflection.MethodBase.GetCurrentMethod(), errorMessage, "")
+        General_GenerateFailMessage(success OrElse threadController.StopRequested(False), System.Reflection.MethodBase.GetCurrentMethod(), errorMessage, "")
         Return success
     End Function
 #End Region

@@ -157,7 +157,7 @@ Partial Friend Class ctlDPPanel_ImportData
 
                       analyzedFormat = False
 
-                      While (row < lastRowD) AndAlso (returnCode = True) AndAlso Not threadController.IsStopRequested()
+                      While (row < lastRowD) AndAlso (returnCode = True) AndAlso Not threadController.StopRequested()
 
                         row += 1
                         ' The fraction is measured against the current bound, for example row 50
@@ -520,7 +520,7 @@ Partial Friend Class ctlDPPanel_ImportData
 
     ' The first argument is False only for a failure without a stop request, so a cancelled scan
     ' is not reported as a failure.
-    General_GenerateFailMessage(Not ((returnCode = False) AndAlso (threadController.IsStopRequested() = False)), System.Reflection.MethodBase.GetCurrentMethod(), errorMessage, "")
+    General_GenerateFailMessage(Not ((returnCode = False) AndAlso (threadController.StopRequested() = False)), System.Reflection.MethodBase.GetCurrentMethod(), errorMessage, "")
     Return returnCode
   End Function
   '************************************************************************************************
@@ -554,7 +554,7 @@ Partial Friend Class ctlDPPanel_ImportData
 
       If (m_State = ImportStateEnum.File_AutodetectingFormat) OrElse (m_State = ImportStateEnum.File_UpdatingFormat) Then
 
-        If threadController.IsStopRequested() Then
+        If threadController.StopRequested() Then
           SetState(ImportStateEnum.InternalError, "Stop Requested")
         Else
 
@@ -591,7 +591,7 @@ Partial Friend Class ctlDPPanel_ImportData
               If chkFileLocationCurrent.Checked Then
                 sheetName = "current"
               End If
-              returnCode = SetState(ImportStateEnum.File_TooFewRows, "Import of " & sheetName & " worksheet identified the first row as " & firstRowIncludingHeader & " and the last row as " & lastRow & ". " & (lastRow - firstRowIncludingHeader) & " is too few rows to analyze the data for import.")
+              returnCode = SetState(ImportStateEnum.File_FormatNotValid, "Import of " & sheetName & " worksheet identified the first row as " & firstRowIncludingHeader & " and the last row as " & lastRow & ". " & (lastRow - firstRowIncludingHeader) & " is too few rows to analyze the data for import.")
             End If
           Else
             SetState(ImportStateEnum.InternalError, errorMessage)
@@ -619,7 +619,7 @@ Partial Friend Class ctlDPPanel_ImportData
     ' Set on every outcome, so the data controls refresh after success, failure or stop.
     m_PendingDataControlUpdate = True
 
-    General_GenerateFailMessage(Not ((returnCode = False) AndAlso (threadController.IsStopRequested() = False)), System.Reflection.MethodBase.GetCurrentMethod(), errorMessage, "")
+    General_GenerateFailMessage(Not ((returnCode = False) AndAlso (threadController.StopRequested() = False)), System.Reflection.MethodBase.GetCurrentMethod(), errorMessage, "")
 
     Return returnCode
 

@@ -67,7 +67,7 @@ Partial Friend Class ctlDPPanel_ImportData
                 Else
                     ' A cancel between the bulk load and the conversion skips the conversion and
                     ' counts as a failure.
-                    If Not threadController.CancelPressed() Then
+                    If Not threadController.StopRequested() Then
 
                         SetState(ImportStateEnum.ConvertingData, "")
 
@@ -96,7 +96,7 @@ Partial Friend Class ctlDPPanel_ImportData
 
                 ' Cancellation decides the state before bSuccess does, and bSuccess is left as it
                 ' was.
-                If threadController.CancelPressed() Then
+                If threadController.StopRequested() Then
                     SetState(ImportStateEnum.InternalError, "Stop Requested")
                 Else
                     If bSuccess Then
@@ -146,7 +146,7 @@ Partial Friend Class ctlDPPanel_ImportData
         End Try
 
         'Reporting on failure here as, if we continue based on error, this is handled lower in process
-        General_GenerateFailMessage(Not ((Not bSuccess) AndAlso (Not threadController.CancelPressed)), System.Reflection.MethodBase.GetCurrentMethod(), errorMessage, "")
+        General_GenerateFailMessage(Not ((Not bSuccess) AndAlso (Not threadController.StopRequested)), System.Reflection.MethodBase.GetCurrentMethod(), errorMessage, "")
 
         Return bSuccess
 
@@ -201,7 +201,7 @@ Partial Friend Class ctlDPPanel_ImportData
                         ' path return failure.
                         If m_State = ImportStateEnum.LoadingData_Slow Then
 
-                            If threadController.CancelPressed() Then
+                            If threadController.StopRequested() Then
                                 SetState(ImportStateEnum.InternalError, "Stop Requested")
                             Else
 
@@ -256,7 +256,7 @@ Partial Friend Class ctlDPPanel_ImportData
         End Try
 
         'Reporting on failure here as, if we continue based on error, this is handled lower in process
-        General_GenerateFailMessage(Not ((Not bSuccess) AndAlso (Not threadController.CancelPressed)), System.Reflection.MethodBase.GetCurrentMethod(), sError, "")
+        General_GenerateFailMessage(Not ((Not bSuccess) AndAlso (Not threadController.StopRequested)), System.Reflection.MethodBase.GetCurrentMethod(), sError, "")
 
         Return bSuccess
 

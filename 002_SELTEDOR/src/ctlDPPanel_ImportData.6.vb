@@ -127,7 +127,7 @@ Partial Class ctlDPPanel_ImportData
 				FileSystem.FileOpen(1, m_ExternalDataSource.NonDatabase_SourceFilePath, OpenMode.Input)
 				Dim strRowData As String = ""
 				Try
-					Do While ((blnWithoutError) = True) AndAlso (FileSystem.EOF(1) = False) AndAlso (threadController.ThreadSignal_StopRequested = False)
+					Do While ((blnWithoutError) = True) AndAlso (FileSystem.EOF(1) = False) AndAlso (threadController.StopRequested = False)
 						strRowData = FileSystem.LineInput(1)
 						intLineNumber += 1
 						' A blank line ends the current data block. In autodetect mode the next
@@ -441,7 +441,7 @@ Partial Class ctlDPPanel_ImportData
 			Next objColumn
 
 			If (m_State = ImportStateEnum.File_AutodetectingFormat) OrElse (m_State = ImportStateEnum.File_UpdatingFormat) Then
-				If (threadController.ThreadSignal_StopRequested = True) Then
+				If (threadController.StopRequested = True) Then
 					SetState(ImportStateEnum.InternalError, "Stop Requested")
 				Else
 					If (blnWithoutError = True) AndAlso (m_ExternalDataSource.SetTextFileParsing(strColumnSeparator, strRowTerminator, strDecimalCharacter, strDateFormat, strTimeFormat, blnDateTimeCombined, blnFirstRowHeaders, intDataStartOK, intDataEndOK) = False) Then
@@ -480,7 +480,7 @@ Partial Class ctlDPPanel_ImportData
 		' Set on every path, including failure and stop, so the panel refreshes its data controls.
 		m_PendingDataControlUpdate = True
 		' A requested stop is not reported as a failure.
-		General_GenerateFailMessage(blnWithoutError OrElse threadController.ThreadSignal_StopRequested, System.Reflection.MethodInfo.GetCurrentMethod, strFailureMessage, "")
+		General_GenerateFailMessage(blnWithoutError OrElse threadController.StopRequested, System.Reflection.MethodInfo.GetCurrentMethod, strFailureMessage, "")
 
 		Import_TextFile_PrescanFile = blnWithoutError
 
@@ -520,6 +520,13 @@ Partial Class ctlDPPanel_ImportData
 		DataReady
 		DataImported
 		InternalError
+		''' <summary>
+		''' DataError bounds the states that enable the format group ("&gt; DataError"): from
+		''' File_FormatNotValid on, once no format detection or update runs. File_TooFewRows is a
+		''' file whose format settings leave too few rows, so it is File_FormatNotValid.
+		''' </summary>
+		DataError = File_UpdatingFormat
+		File_TooFewRows = File_FormatNotValid
 	End Enum
 
 	Private Enum LinkedServerLoginStateEnum

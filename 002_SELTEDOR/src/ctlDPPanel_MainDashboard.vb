@@ -1249,8 +1249,8 @@ Partial Class ctlDPPanel_MainDashboard
 			End If
 
 			' The counts are refreshed on every call, outside the once-per-selection block.
-			lblModelCount.Text = m_SelectedExperiment.ModelsEvaluatedReport(, connection)
-			lblInputCount.Text = m_SelectedExperiment.InputsEvaluatedReport(, connection)
+			lblModelCount.Text = m_SelectedExperiment.ModelsEvaluatedReport(False, connection)
+			lblInputCount.Text = m_SelectedExperiment.InputsEvaluatedReport(False, connection)
 
 		Else
 			returnValue = False

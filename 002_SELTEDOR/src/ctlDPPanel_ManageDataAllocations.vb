@@ -82,8 +82,8 @@ Friend Class ctlDPPanel_ManageDataAllocations
         ' selection is cleared, so the next visit reloads from the database.
         If m_SelectedAllocation IsNot Nothing Then
             If m_SelectedAllocation.HasPendingChanges Then
-                Dim cancelDialog As New frmDPPromptYesNo(frmDPPromptYesNo.DefaultCancelTitle("Changes"), _
-                                                         frmDPPromptYesNo.DefaultCancelDescription("Manage Data Allocations"))
+                Dim cancelDialog As New frmDPPromptYesNo(frmDPPromptOk.DefaultCancelTitle("Changes"), _
+                                                         frmDPPromptOk.DefaultCancelDescription("Manage Data Allocations"))
                 If cancelDialog.ShowDialog = Windows.Forms.DialogResult.No Then
                     moduleValue = False
                 End If

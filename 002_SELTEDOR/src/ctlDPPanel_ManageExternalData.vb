@@ -76,7 +76,7 @@ Friend Class ctlDPPanel_ManageExternalData
 
     If m_SelectedExternalData IsNot Nothing Then
       If m_SelectedExternalData.HasPendingChanges Then
-        Dim dial As New frmDPPromptYesNo(frmDPPromptYesNo.DefaultCancelTitle("Changes"), frmDPPromptYesNo.DefaultCancelDescription("Manage External Data"))
+        Dim dial As New frmDPPromptYesNo(frmDPPromptOk.DefaultCancelTitle("Changes"), frmDPPromptOk.DefaultCancelDescription("Manage External Data"))
         ' Only an explicit No keeps the panel open. Any other result discards the pending changes.
         If dial.ShowDialog = Windows.Forms.DialogResult.No Then
           allowCancel = False

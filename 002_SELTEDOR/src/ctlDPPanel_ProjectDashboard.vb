@@ -571,8 +571,8 @@ Friend Class ctlDPPanel_ProjectDashboard
         If m_SelectedExperiment IsNot Nothing Then
             experimentTitle = "Experiment: " & m_SelectedExperiment.Name
             processingSummary = m_SelectedExperiment.ProcessingDescription(connection)
-            modelCount = m_SelectedExperiment.ModelsEvaluatedReport(, connection)
-            inputCount = m_SelectedExperiment.InputsEvaluatedReport(, connection)
+            modelCount = m_SelectedExperiment.ModelsEvaluatedReport(False, connection)
+            inputCount = m_SelectedExperiment.InputsEvaluatedReport(False, connection)
 
             grpSelectedExperiment.Enabled = True
             grpOverviewModels.Enabled = True

@@ -662,7 +662,7 @@ Friend Class ctlDPPanel_RunProduction
                                                                         rs_Input.Move(rsOutputData.RecordCount, 0)
                                                                     End If
                                                                     'OK - here we go
-                                                                    While booIsStopping AndAlso (Not rs_Input.EOF) AndAlso (Not threadController(False))
+                                                                    While booIsStopping AndAlso (Not rs_Input.EOF) AndAlso (Not threadController.StopRequested(False))
                                                                         'Confirm that we're still good to run -- that nothing changed
                                                                         If (m_SelectedExternalData Is Nothing) OrElse (m_SelectedExternalData.ID <> lngExternalDataID) OrElse _
                                                                                 (m_ProductionDefinition Is Nothing) OrElse (m_ProductionDefinition.ID <> lngProductionDefinitionID) Then
@@ -725,11 +725,11 @@ Friend Class ctlDPPanel_RunProduction
                                                         m_ProductionState = ProductionStateEnum.InternalError
                                                     End If
                                                 Else
-                                                    ' threadController(False) being True here means the
+                                                    ' threadController.StopRequested(False) being True here means the
                                                     ' loop ended on a stop request, not at end of input.
                                                     ' With TemporalBufferSize above zero the run is
                                                     ' marked to restart from scratch rather than resume.
-                                                    If threadController(False) Then
+                                                    If threadController.StopRequested(False) Then
                                                         If m_ProductionDefinition.TemporalBufferSize > 0 Then
                                                             booIsStopping = pOutputTable.SetState(clsDPProductionOutput.ProductionOutputStateEnum.GenerationHalted_RequiresRestart, Nothing)
                                                             If m_ProductionState = ProductionStateEnum.RunUnderway Then
@@ -794,7 +794,7 @@ Friend Class ctlDPPanel_RunProduction
         End If
 
         ' No failure message is raised when every step succeeded or a stop was requested.
-        General_GenerateFailMessage(booIsStopping OrElse threadController(False), System.Reflection.MethodInfo.GetCurrentMethod, strErrorMessage, "")
+        General_GenerateFailMessage(booIsStopping OrElse threadController.StopRequested(False), System.Reflection.MethodInfo.GetCurrentMethod, strErrorMessage, "")
 
     End Sub
 

@@ -153,7 +153,7 @@ Friend Class ctlDPPanel_ViewColumns
 	''' <param name="e"></param>
 	''' <remarks></remarks>
 	Private Sub dgvColumns_DataError(ByVal sender As Object, ByVal e As DataGridViewDataErrorEventArgs) Handles dgvColumns.DataError
-		General_GenerateMessage("ViewColumns DataError: " & clsDPMessage.GenerateExceptionMessageText(e.Exception, Reflection.MethodBase.GetCurrentMethod(), "", ""), clsDPMessage.MessageSeverity.Error, Nothing)
+		General_GenerateMessage("ViewColumns DataError: " & clsDPMessage.GenerateExceptionMessageText(e.Exception, Reflection.MethodBase.GetCurrentMethod(), "", ""), clsDPMessage.MessageSeverity.Severity_Error, Nothing)
 	End Sub
 
 	''' <summary>

@@ -757,6 +757,22 @@ Partial Friend Class ctlDPPanel_ViewOutputs
             Return isCached
         End Function
 
+        ''' <summary>
+        ''' Loads the page that holds the row, puts it in place of the cached page farther from
+        ''' the row, and returns the element from it. A row past the end of the data throws, which
+        ''' RetrieveElement turns into an empty string.
+        ''' </summary>
+        Private Function RetrieveData_CacheIt_ThenReturnElement(ByVal rowIndex As Integer, _
+                                                                ByVal columnIndex As Integer, _
+                                                                Optional ByRef connection As clsDPDatabaseConnectionWrapper = Nothing) As String
+            Dim table As DataTable = dataSupply.SupplyPageOfData(DataPage.MapToLowerBoundary(rowIndex), _
+                                                                 rowsPerPageValue, _
+                                                                 connection)
+            cachePages(GetIndexToUnusedPage(rowIndex)) = New DataPage(table, rowIndex)
+
+            Return table.Rows(rowIndex Mod rowsPerPageValue).Item(columnIndex).ToString()
+        End Function
+
         Private Sub LoadFirstTwoPages(Optional ByRef connection As clsDPDatabaseConnectionWrapper = Nothing)
             Try
                 ' The two pages cover rows 0 to 2 × rowsPerPageValue - 1, for example 0 to 99 for

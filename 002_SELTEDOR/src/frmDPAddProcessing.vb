@@ -167,7 +167,7 @@ Friend Class frmDPAddProcessing
                                 End While
                             Catch ex As Exception
                                 success = False
-                                failReason = GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod)
+                                failReason = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod)
                             Finally
                                 ' The reader is closed in Finally so that it is released even when
                                 ' a row fails to load.
@@ -194,7 +194,7 @@ Friend Class frmDPAddProcessing
 
             Catch ex As Exception
                 success = False
-                failReason = GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod, "connection")
+                failReason = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod, "connection")
             Finally
                 ' The connection is closed using the same flag that the open call set.
                 Database_CloseConnectionIfNeeded(localConnection, myConnLocal, True)
@@ -353,7 +353,7 @@ Friend Class frmDPAddProcessing
 
                 Catch ex As Exception
                     success = False
-                    failReason = GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod)
+                    failReason = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod)
                 Finally
                     dataReader.Close()
                     dataReader = Nothing

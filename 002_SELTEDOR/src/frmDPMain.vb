@@ -186,7 +186,7 @@ Friend Class frmDPMain
     ''' <summary>
     ''' One slot per PanelTypeEnum. Slots that InitializePanels does not fill stay Nothing.
     ''' </summary>
-    Private m_Panel(ctlDPPanel.PanelTypeEnum.TotalElements - 1) As ctlDPPanel
+    Private m_Panel(ctlDPPanel.PanelTypeEnum.NumberOfPanelTypes - 1) As ctlDPPanel
     Private m_CloseConfirmed As Boolean = False
     Private m_LastComputerState As clsDPComputer.ComputerStateEnum = clsDPComputer.ComputerStateEnum.Offline
 
@@ -547,7 +547,7 @@ Friend Class frmDPMain
         Try
             ' All panels are released even if one fails. The database access object is released
             ' last and set to Nothing.
-            For panelType As ctlDPPanel.PanelTypeEnum = ctlDPPanel.PanelTypeEnum.MainDashboard To ctlDPPanel.PanelTypeEnum.TotalElements - 1
+            For panelType As ctlDPPanel.PanelTypeEnum = ctlDPPanel.PanelTypeEnum.MainDashboard To ctlDPPanel.PanelTypeEnum.NumberOfPanelTypes - 1
                 If m_Panel(panelType) IsNot Nothing Then
 
                     If Not m_Panel(panelType).ReleaseResources() Then
@@ -602,7 +602,7 @@ Friend Class frmDPMain
         Dim panelIndex As ctlDPPanel.PanelTypeEnum
 
         Try
-            For panelIndex = ctlDPPanel.PanelTypeEnum.MainDashboard To ctlDPPanel.PanelTypeEnum.TotalElements - 1
+            For panelIndex = ctlDPPanel.PanelTypeEnum.MainDashboard To ctlDPPanel.PanelTypeEnum.NumberOfPanelTypes - 1
                 m_Panel(panelIndex) = Nothing
             Next
 
@@ -623,7 +623,7 @@ Friend Class frmDPMain
             m_Panel(ctlDPPanel.PanelTypeEnum.RunProduction) = New ctlDPPanel_RunProduction
 
 
-            For panelIndex = ctlDPPanel.PanelTypeEnum.MainDashboard To ctlDPPanel.PanelTypeEnum.TotalElements - 1
+            For panelIndex = ctlDPPanel.PanelTypeEnum.MainDashboard To ctlDPPanel.PanelTypeEnum.NumberOfPanelTypes - 1
 
                 If m_Panel(panelIndex) IsNot Nothing Then
 
@@ -1939,7 +1939,7 @@ Friend Class frmDPMain
             SetInfoBox(m_CurrentInfoBoxIndex, m_CurrentRequestedInfoBoxLocation)
         End If
 
-        For reminderIndex = ctlDPPanel_MainDashboard.UpsellMessageEnum.None To ctlDPPanel_MainDashboard.UpsellMessageEnum.NumberOfUpsellMessages - 1
+        For reminderIndex = ctlDPPanel_MainDashboard.UpsellMessageEnum.None To ctlDPPanel_MainDashboard.UpsellMessageEnum.NumberOfMessages - 1
             SetComputerSetting("Reminder Dismissed #" & CInt(reminderIndex).ToString(), False)
         Next
 
@@ -2003,7 +2003,7 @@ Friend Class frmDPMain
     Private Sub ThreadExceptionHandler(ByVal sender As Object, ByVal e As ThreadExceptionEventArgs)
         Dim message As String = ExceptionMessage(e.Exception)
         Try
-            General_GenerateMessage("StatusWindow: Thread " & message, clsDPMessage.MessageSeverity.Error, Nothing)
+            General_GenerateMessage("StatusWindow: Thread " & message, clsDPMessage.MessageSeverity.Severity_Error, Nothing)
         Catch ex As Exception
             MsgBox(message, MsgBoxStyle.Exclamation, "Thread Exception")
         End Try
@@ -2015,7 +2015,7 @@ Friend Class frmDPMain
     Private Sub UnhandledExceptionHandler(ByVal sender As Object, ByVal e As UnhandledExceptionEventArgs)
         Dim message As String = ExceptionMessage(CType(e.ExceptionObject, Exception))
         Try
-            General_GenerateMessage("StatusWindow: Unhandled " & message, clsDPMessage.MessageSeverity.Error, Nothing)
+            General_GenerateMessage("StatusWindow: Unhandled " & message, clsDPMessage.MessageSeverity.Severity_Error, Nothing)
         Catch ex As Exception
             MsgBox(message, MsgBoxStyle.Exclamation, "Unhandled Exception")
         End Try

@@ -35,7 +35,7 @@ Friend Class frmDPModifyParameters
         If (Not m_ListItem Is Nothing) Then
             ' The snapshot is taken before any edit, so Cancel can copy it back over the live
             ' item.
-            m_OriginalListItem = New clsDPProcessingListItem(m_ListItem, clsDPObject.CopyReasonEnum.Storage_Read)
+            m_OriginalListItem = New clsDPProcessingListItem(m_ListItem, clsDPObject.CopyReasonEnum.MakeBackupCopy)
             ' Edit mode is only ever enabled when the item was found. A missing item always leaves
             ' the dialog view-only.
             m_EditMode = m_ProcessingList.UserCanEdit()
@@ -119,7 +119,7 @@ Friend Class frmDPModifyParameters
                 m_ListItem.Storage_Delete("", Nothing, Nothing)
             Else
                 'item was modified
-                m_ListItem.Copy(m_OriginalListItem, clsDPObject.CopyReasonEnum.Storage_Write, Nothing)
+                m_ListItem.Copy(m_OriginalListItem, clsDPObject.CopyReasonEnum.RestoreBackupCopy, Nothing)
             End If
         End If
 
@@ -579,9 +579,9 @@ Friend Class frmDPModifyParameters
             'special code (for SD) - numeric and boolean are handled easily
             Dim enumerator As clsDPProcessingDefinitionParameterEnumValue.EnumeratorEnum = clsDPProcessingDefinitionParameterEnumValue.EnumeratorEnum.None
             Select Case conditionType
-                Case clsDPProcessingListItemParameter.ConditionTypeValueTypeEnum.NetLearningType
+                Case clsDPProcessingListItemParameter.ConditionTypeEnum.LearningRule
                     enumerator = clsDPProcessingDefinitionParameterEnumValue.EnumeratorEnum.CSW_LearningRule
-                Case clsDPProcessingListItemParameter.ConditionTypeValueTypeEnum.NetOutputAxon
+                Case clsDPProcessingListItemParameter.ConditionTypeEnum.OutputFunction
                     enumerator = clsDPProcessingDefinitionParameterEnumValue.EnumeratorEnum.CSW_OutputAxon
                 Case Else
                     'ignore other type

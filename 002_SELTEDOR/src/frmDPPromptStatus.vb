@@ -56,7 +56,7 @@ Friend Class frmDPPromptStatus
     Get
       ' Allow the cancellation to be controlled from the task or from within this status window.
 
-      Return (m_IsCancelled OrElse (m_ThreadController IsNot Nothing AndAlso m_ThreadController.ShouldCancel()))
+      Return (m_IsCancelled OrElse (m_ThreadController IsNot Nothing AndAlso m_ThreadController.StopRequested()))
     End Get
   End Property
 

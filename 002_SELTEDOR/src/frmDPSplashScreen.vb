@@ -33,7 +33,8 @@ Public Class frmDPSplashScreen
         CheckingDatabase_VerifyProcessing = 8
         CheckingDatabase_DataAllocations = 9
         LoadingInterface = 10
-        MainDisplayed = 11
+        ShowingApplication = 11
+        MainDisplayed = 12
 
     End Enum
 

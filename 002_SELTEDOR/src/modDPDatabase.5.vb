@@ -131,7 +131,7 @@ Partial Module modDPDatabase
                 ' place.
                 For Each column As clsDPExternalDataSource.Import_Column In dataSourceEntry.m_ColumnList
                     If g_DBAccess.ColumnExists(dataSourceEntry.LocalDataTableName(forTempTable), column.m_Name, _
-                       connection, True, column.DataType(forTempTable), column.ImportWidth, "", errorMessage, False, False, False) Then
+                       connection, True, column.ImportType(forTempTable), column.ImportWidth, "", errorMessage, False, False, False) Then
                         ' column is now set up
                     Else
                         failFlag = False
@@ -268,7 +268,7 @@ Done:
         End If
 
         ' A stop request suppresses the fail message. The return value still reports failure.
-        General_GenerateFailMessage(failFlag OrElse ((threadController IsNot Nothing) AndAlso (threadController.GetStopFlag)), MethodBase.GetCurrentMethod(), errorMessage)
+        General_GenerateFailMessage(failFlag OrElse ((threadController IsNot Nothing) AndAlso (threadController.StopRequested)), MethodBase.GetCurrentMethod(), errorMessage)
 
         Return failFlag
 
@@ -319,7 +319,7 @@ Done:
 
                         ' The loop ends at the last row, on the first failed row, or on a stop
                         ' request. Rows already sent stay in the table.
-                        Do While offset <= lastRowIndex AndAlso failFlag AndAlso ((threadController Is Nothing) OrElse (threadController.GetStopFlag = False))
+                        Do While offset <= lastRowIndex AndAlso failFlag AndAlso ((threadController Is Nothing) OrElse (threadController.StopRequested = False))
                             dataSet.AddNew()
                             For columnIndex As Integer = LBound(valueArray, 2) To UBound(valueArray, 2)
                                 ' Array columns beyond m_ColumnList are ignored. Column k of the
@@ -332,7 +332,7 @@ Done:
                                     ' A Nothing cell is stored as NULL without any type
                                     ' conversion.
                                     If value Is Nothing Then
-                                        dataSet.Item(columnName) = DBNull.Value
+                                        dataSet.Value(columnName) = DBNull.Value
                                     Else
                                         Try
                                             Dim conversionError As Boolean = False
@@ -348,7 +348,7 @@ Done:
                                                     ' throws, the value is read as a spreadsheet OA date
                                                     ' serial number, e.g. 45000.5 is noon of that day.
                                                     Try
-                                                        dataSet.Item(columnName) = Convert.ToDateTime(value)
+                                                        dataSet.Value(columnName) = Convert.ToDateTime(value)
                                                     Catch ex As Exception
                                                         datetimeError = True
                                                     End Try
@@ -356,7 +356,7 @@ Done:
                                                         Try
                                                             Dim oaValue As Double
                                                             oaValue = Convert.ToDouble(value)
-                                                            dataSet.Item(columnName) = DateTime.FromOADate(oaValue)
+                                                            dataSet.Value(columnName) = DateTime.FromOADate(oaValue)
                                                         Catch ex As Exception
                                                             conversionError = True
                                                         End Try
@@ -364,14 +364,14 @@ Done:
                                                 Case clsDPDatabaseAccess.ColumnDataTypeEnum.type_int
                                                     Try
                                                         Dim newValue As Integer = Convert.ToInt32(value)
-                                                        dataSet.Item(columnName) = newValue
+                                                        dataSet.Value(columnName) = newValue
                                                     Catch ex As Exception
                                                         conversionError = True
                                                     End Try
                                                 Case clsDPDatabaseAccess.ColumnDataTypeEnum.type_float
                                                     Try
                                                         Dim newValue As Double = Convert.ToDouble(value)
-                                                        dataSet.Item(columnName) = newValue
+                                                        dataSet.Value(columnName) = newValue
                                                     Catch ex As Exception
                                                         conversionError = True
                                                     End Try
@@ -391,7 +391,7 @@ Done:
                                                 End If
                                             End If
                                         Catch ex As Exception
-                                            dataSet.Item(columnName) = DBNull.Value
+                                            dataSet.Value(columnName) = DBNull.Value
                                             failFlag = False
                                             errorMessage = clsDPMessage.GenerateExceptionMessageText(ex, MethodBase.GetCurrentMethod, "conversion of " & value.ToString)
                                         End Try
@@ -427,7 +427,7 @@ Done:
 
                 ' A stop request always counts as failure and replaces any earlier message, so the
                 ' state becomes DataImportFailed.
-                If (threadController IsNot Nothing) AndAlso (threadController.GetStopFlag) Then
+                If (threadController IsNot Nothing) AndAlso (threadController.StopRequested) Then
                     failFlag = False
                     errorMessage = "Stop requested."
                 Else
@@ -474,7 +474,7 @@ Done:
             End If
         End If
 
-        General_GenerateFailMessage(failFlag OrElse ((threadController IsNot Nothing) AndAlso (threadController.GetStopFlag)), MethodBase.GetCurrentMethod(), errorMessage)
+        General_GenerateFailMessage(failFlag OrElse ((threadController IsNot Nothing) AndAlso (threadController.StopRequested)), MethodBase.GetCurrentMethod(), errorMessage)
 
         Return failFlag
     End Function

@@ -151,7 +151,7 @@ Partial Friend Module modDPDatabase
 
                 ' A stop request overrides the result even after a completed insert, so the data
                 ' source is marked DataImportFailed.
-                If Not threadController Is Nothing AndAlso threadController(False) Then
+                If Not threadController Is Nothing AndAlso threadController.StopRequested(False) Then
                     returnValue = False
                     errorMessage = "Stop requested."
                 End If
@@ -185,7 +185,7 @@ Partial Friend Module modDPDatabase
         End If
 
         ' No failure message is generated when the failure came from a stop request.
-        General_GenerateFailMessage(returnValue OrElse (Not threadController Is Nothing AndAlso threadController(False)), System.Reflection.MethodInfo.GetCurrentMethod(), errorMessage, "")
+        General_GenerateFailMessage(returnValue OrElse (Not threadController Is Nothing AndAlso threadController.StopRequested(False)), System.Reflection.MethodInfo.GetCurrentMethod(), errorMessage, "")
         Return returnValue
 
     End Function
@@ -242,7 +242,7 @@ Partial Friend Module modDPDatabase
                         Try
                             ' The loop ends at the first failed field, at a stop request, or as
                             ' soon as a column type had to change.
-                            While Not EOF(1) AndAlso returnValue AndAlso (threadController Is Nothing OrElse Not threadController(False)) AndAlso Not encounteredFormatChange
+                            While Not EOF(1) AndAlso returnValue AndAlso (threadController Is Nothing OrElse Not threadController.StopRequested(False)) AndAlso Not encounteredFormatChange
                                 myLine = LineInput(1)
                                 ' A LastRow of 0 means no upper limit.
                                 If myLine <> "" AndAlso lineCounter >= dataSourceEntry.NonDatabase_FirstRow Then
@@ -308,7 +308,7 @@ Partial Friend Module modDPDatabase
                     errorMessage = "Could not open table '" & dataSourceEntry.LocalDataTableName(False) & "'."
                 End If
 
-                If Not threadController Is Nothing AndAlso threadController(False) Then
+                If Not threadController Is Nothing AndAlso threadController.StopRequested(False) Then
                     returnValue = False
                     errorMessage = "Stop requested."
                 End If
@@ -342,7 +342,7 @@ Partial Friend Module modDPDatabase
             End If
         End If
 
-        General_GenerateFailMessage(returnValue OrElse (Not threadController Is Nothing AndAlso threadController(False)), System.Reflection.MethodInfo.GetCurrentMethod(), errorMessage, "")
+        General_GenerateFailMessage(returnValue OrElse (Not threadController Is Nothing AndAlso threadController.StopRequested(False)), System.Reflection.MethodInfo.GetCurrentMethod(), errorMessage, "")
         Return returnValue
     End Function
 

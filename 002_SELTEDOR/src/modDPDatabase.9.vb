@@ -61,9 +61,9 @@ Partial Module modDPDatabase
 		If g_DBAccess IsNot Nothing Then
 			If pauseTasks Then
 				filter = "Tasks.TaskState=" & CType(clsDPTask.TaskStateEnum.Processing, Integer)
-				newState = CType(clsDPTask.TaskStateEnum.Paused, Integer)
+				newState = CType(clsDPTask.TaskStateEnum.Paused_FirstPass, Integer)
 			Else
-				filter = "Tasks.TaskState=" & CType(clsDPTask.TaskStateEnum.Paused, Integer)
+				filter = "Tasks.TaskState=" & CType(clsDPTask.TaskStateEnum.Paused_FirstPass, Integer)
 				newState = CType(clsDPTask.TaskStateEnum.Processing, Integer)
 			End If
 			' criteria is appended unchanged after AND, so the caller supplies a complete SQL
@@ -159,11 +159,11 @@ Partial Module modDPDatabase
 				End If
 				' The size report is built before ShrinkDatabase runs, so this message shows the
 				' size before shrinking.
-				GenerateMessage_Common("Performing Maintenance: Shrinking database from " & g_DBAccess.DatabaseSizeReport(connection), clsDPMessage.MessageSeverity.Report, Nothing)
+				GenerateMessage_Common("Performing Maintenance: Shrinking database from " & g_DBAccess.DatabaseSizeReport(connection), clsDPMessage.MessageSeverity.Severity_Info, Nothing)
 				If Not g_DBAccess.ShrinkDatabase(connection) Then
 					success = False
 				End If
-				GenerateMessage_Common("Performing Maintenance: Shrinking database complete. Now " & g_DBAccess.DatabaseSizeReport(connection), clsDPMessage.MessageSeverity.Report, Nothing)
+				GenerateMessage_Common("Performing Maintenance: Shrinking database complete. Now " & g_DBAccess.DatabaseSizeReport(connection), clsDPMessage.MessageSeverity.Severity_Info, Nothing)
 				If promptStatus IsNot Nothing Then
 					promptStatus.ResetStatus()
 				End If
@@ -180,7 +180,7 @@ Partial Module modDPDatabase
 				' these measurements never changes success.
 				If Database_IndexFragmentation(maxFragmentationPercent, averageFragmentationPercent, False, connection, tableNameLine) Then
 					messageText = "Performing Maintenance: Defragmenting indices: Maximum=" & maxFragmentationPercent.ToString("F0") & "%, Average=" & averageFragmentationPercent.ToString("F0") & "%"
-					GenerateMessage_Common(messageText, clsDPMessage.MessageSeverity.Report, Nothing)
+					GenerateMessage_Common(messageText, clsDPMessage.MessageSeverity.Severity_Info, Nothing)
 				End If
 
 				If Not Database_MaintainIndices(connection, threadController, promptStatus) Then
@@ -189,7 +189,7 @@ Partial Module modDPDatabase
 
 				If Database_IndexFragmentation(maxFragmentationPercent, averageFragmentationPercent, False, connection, tableNameLine) Then
 					messageText = "Performing Maintenance: Defragmenting indices complete: Maximum=" & maxFragmentationPercent.ToString("F0") & "%, Average=" & averageFragmentationPercent.ToString("F0") & "%"
-					GenerateMessage_Common(messageText, clsDPMessage.MessageSeverity.Report, Nothing)
+					GenerateMessage_Common(messageText, clsDPMessage.MessageSeverity.Severity_Info, Nothing)
 				End If
 
 			End If

@@ -172,9 +172,9 @@ Partial Module modDPDatabase
                         If myDataSet.EOF() Then
                             'This data set is EMPTY (have to add a new one)
                             myDataSet.AddNew()
-                            myDataSet.Fields(indexColumnName, False) = index
+                            myDataSet.Value(indexColumnName, False) = index
                         End If
-                        myDataSet.Fields(textColumnName, False) = text
+                        myDataSet.Value(textColumnName, False) = text
                         myDataSet.Update()
                     Catch e
                         result = False
@@ -720,7 +720,7 @@ Partial Module modDPDatabase
                 Try
                     If Not (myDataSet.EOF()) Then
                         ' The result stays 0 when no computer is online or the query fails.
-                        result = CInt(myDataSet.Fields("ID", False))
+                        result = CInt(myDataSet.Value("ID", False))
                     End If
                 Catch ex As Exception
                     errorMessage = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod())

@@ -265,12 +265,12 @@ Partial Module modDPEngine
                     Try
                       While (success AndAlso
                              Not experimentWrapper.EOF AndAlso
-                             Not threadController(False))
+                             Not threadController.StopRequested(False))
                         Dim experiment As New clsDPExperiment(experimentWrapper)
                         ' A HandleGarbageCollection failure counts only while
-                        ' threadController(False) is False. Once it turns True, the loop ends
+                        ' threadController.StopRequested(False) is False. Once it turns True, the loop ends
                         ' without marking an error.
-                        If (Not experiment.HandleGarbageCollection(threadController, connection, doCheckpoint) AndAlso Not threadController(False)) Then
+                        If (Not experiment.HandleGarbageCollection(threadController, connection, doCheckpoint) AndAlso Not threadController.StopRequested(False)) Then
                           success = False
                           errorMsg = "HandleGarbageCollection failed for " & experiment.Name & "."
                         End If
@@ -302,9 +302,9 @@ Partial Module modDPEngine
                       Try
                         While (success AndAlso
                               Not computersWrapper.EOF AndAlso
-                              Not threadController(False))
+                              Not threadController.StopRequested(False))
                           Dim computerRecord As New clsDPComputer(computersWrapper)
-                          General_GenerateMessage("Setting computer delinquent: " & computerRecord.ComputerName, clsDPMessage.MessageSeverity.Relevant)
+                          General_GenerateMessage("Setting computer delinquent: " & computerRecord.ComputerName, clsDPMessage.MessageSeverity.Severity_Info)
                           If (Not computerRecord.HandleDelinquent(connection)) Then
                             success = False
                             errorMsg = "Could not set " & computerRecord.ComputerName & " to delinquent."
@@ -387,7 +387,7 @@ Partial Module modDPEngine
         ' The dialog and the interface calls are Windows Forms work, so they run only on the main
         ' thread. The dialog is shown before the worker starts so the worker can pick it up.
         If (IsMainThread) Then
-          l_MaintenanceStatusDialog = New frmDPPromptStatus("Performing Maintenance")
+          l_MaintenanceStatusDialog = New frmDPPromptStatus("Performing Maintenance", "")
           l_MaintenanceStatusDialog.Show()
           If (g_MainForm Is Nothing OrElse
               g_MainForm.WindowState = FormWindowState.Minimized) Then
@@ -622,7 +622,7 @@ Partial Module modDPEngine
     If (result AndAlso
         l_IdleDetector_HadError AndAlso
         Not l_Status_ReportedIdleError) Then
-      General_GenerateMessage("Idle detector failing: " & l_IdleDetector_LastError, clsDPMessage.MessageSeverity.Relevant)
+      General_GenerateMessage("Idle detector failing: " & l_IdleDetector_LastError, clsDPMessage.MessageSeverity.Severity_Info)
       l_Status_ReportedIdleError = True
       l_IdleDetector_HadError = False
     End If

@@ -255,7 +255,7 @@ Partial Friend Module modDPEngine
 
     Private Sub GenerateExceptionMessage(ex As Exception, Optional methodBase As System.Reflection.MethodBase = Nothing, Optional duringAction As String = "", Optional subclassName As String = "")
 
-        GenerateMessage(clsDPMessage.GenerateExceptionMessageText(ex, methodBase, duringAction, subclassName), clsDPMessage.MessageSeverity.Severity_ExceptionError)
+        GenerateMessage(clsDPMessage.GenerateExceptionMessageText(ex, methodBase, duringAction, subclassName), clsDPMessage.MessageSeverity.Severity_Debug_Error)
 
     End Sub
 

@@ -484,7 +484,7 @@ Partial Module modDPEngine
                 End If
             Catch ex As Exception
                 result = False
-                errorMessage = clsDPMessage.GenerateExceptionMessageText(ex)
+                errorMessage = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod)
             End Try
 
             General_GenerateFailMessage(result, System.Reflection.MethodBase.GetCurrentMethod, errorMessage)

@@ -160,7 +160,7 @@ Partial Friend Module modDPEngine
                                 Else
                                     'For this initial launch - don't start up in Processing state - just sit paused
                                     Dim message As String = "Starting in paused state since last state is " & clsDPComputer.ComputerStateEnumString(lastEngineState) & "."
-                                    GenerateMessage(message, clsDPMessage.MessageSeverity.Severity_Advisory)
+                                    GenerateMessage(message, clsDPMessage.MessageSeverity.Severity_Info)
                                     SetEngineState(clsDPComputer.ComputerStateEnum.Connected_Paused, True)
                                 End If
 
@@ -477,10 +477,10 @@ Partial Friend Module modDPEngine
         End If
 
         If success Then
-            ' Each default type from NonTemporal through NonTemporal_InputSequence gets its list,
+            ' Each default type from NonTemporal through Temporal gets its list,
             ' fetched from the database or newly created. Only lists reporting RequiresUpdate are
             ' rebuilt.
-            For defaultType As clsDPProcessingList.DefaultTypeEnum = clsDPProcessingList.DefaultTypeEnum.NonTemporal To clsDPProcessingList.DefaultTypeEnum.NonTemporal_InputSequence
+            For defaultType As clsDPProcessingList.DefaultTypeEnum = clsDPProcessingList.DefaultTypeEnum.NonTemporal To clsDPProcessingList.DefaultTypeEnum.Temporal
                 Dim processingList As clsDPProcessingList = Database_ProcessingListForDefaultProcessing(defaultType, connection)
                 If processingList Is Nothing Then processingList = New clsDPProcessingList(defaultType, connection)
 

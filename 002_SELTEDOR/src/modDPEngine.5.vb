@@ -146,7 +146,7 @@ Partial Module modDPEngine
 
         ' Every integer from the first bound to the last is written. A new member placed outside
         ' these bounds gets no row, and any gap between members would get one.
-        For learnRule = clsDPProcessingDefinitionParameter.NeuralLearningRuleEnum.LevenbergMarquardt To clsDPProcessingDefinitionParameter.NeuralLearningRuleEnum.SelectiveAttentiveLearning
+        For learnRule = clsDPProcessingDefinitionParameter.NeuralLearningRuleEnum.LevenbergMarquardt To clsDPProcessingDefinitionParameter.NeuralLearningRuleEnum.Momentum_Online
             ' Learning rules take their description from the brief string function. The other two
             ' groups use their plain string functions.
             If InitializeServer_VerifyProcessing_ParameterEnumEntry(clsDPProcessingDefinitionParameterEnumValue.EnumeratorEnum.CSW_LearningRule, learnRule, clsDPProcessingDefinitionParameter.NeuralLearningRuleEnumString_Brief(learnRule), connection) = False Then
@@ -157,7 +157,7 @@ Partial Module modDPEngine
         Next
 
         If success Then
-            For outputFunc = clsDPProcessingDefinitionParameter.NeuralOutputFunctionEnum.Bias To clsDPProcessingDefinitionParameter.NeuralOutputFunctionEnum.BinarySigmoid
+            For outputFunc = clsDPProcessingDefinitionParameter.NeuralOutputFunctionEnum.Bias To clsDPProcessingDefinitionParameter.NeuralOutputFunctionEnum.LogisticRegressionSigmoid
                 If InitializeServer_VerifyProcessing_ParameterEnumEntry(clsDPProcessingDefinitionParameterEnumValue.EnumeratorEnum.CSW_OutputAxon, outputFunc, clsDPProcessingDefinitionParameter.NeuralOutputFunctionEnumString(outputFunc), connection) = False Then
                     success = False
                     errorMessage = "Output function enum failed."
@@ -168,7 +168,7 @@ Partial Module modDPEngine
 
         If success Then
             ' The range starts at Unused, so that value gets a lookup row too.
-            For eachPriority = clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Unused To clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Maximum
+            For eachPriority = clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Unused To clsDPProcessingDefinitionParameter.ProcessingPriorityEnum.Mandatory
                 If InitializeServer_VerifyProcessing_ParameterEnumEntry(clsDPProcessingDefinitionParameterEnumValue.EnumeratorEnum.DefaultPriority, eachPriority, clsDPProcessingDefinitionParameter.ProcessingPriorityEnumString(eachPriority), connection) = False Then
                     success = False
                     errorMessage = "Priority enum failed."

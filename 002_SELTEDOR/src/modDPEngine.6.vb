@@ -250,7 +250,7 @@ Partial Module modDPEngine
             ' The loop stops on a pass that leaves success false, on an abort request, or when the
             ' local state becomes ShutdownRequested or PendingStartup. The state is read again at
             ' every check.
-            While success AndAlso Not threadController.AbortRequested AndAlso l_Status_LocalState <> clsDPComputer.ComputerStateEnum.ShutdownRequested AndAlso l_Status_LocalState <> clsDPComputer.ComputerStateEnum.PendingStartup
+            While success AndAlso Not threadController.StopRequested AndAlso l_Status_LocalState <> clsDPComputer.ComputerStateEnum.ShutdownRequested AndAlso l_Status_LocalState <> clsDPComputer.ComputerStateEnum.PendingStartup
 
                 ' Reset on every pass so nothing from the previous pass is carried into the open
                 ' and close calls.
@@ -422,7 +422,7 @@ Partial Module modDPEngine
 
                 ' Cleared between passes so the status does not keep showing the last step while
                 ' sleeping.
-                threadController.SetStatusText()
+                threadController.SetStatusText("")
 
                 General_Status_Sleep(1)
 
@@ -440,7 +440,7 @@ Partial Module modDPEngine
 
         ' An abort request counts as success here, so a requested stop does not produce a fail
         ' message.
-        General_GenerateFailMessage(success OrElse threadController.AbortRequested, MethodInfo.GetCurrentMethod, failMessage)
+        General_GenerateFailMessage(success OrElse threadController.StopRequested, MethodInfo.GetCurrentMethod, failMessage)
 
     End Sub
 

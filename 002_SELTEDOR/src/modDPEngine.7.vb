@@ -119,7 +119,7 @@ Partial Module modDPEngine
                             ts2 = Double.MinValue
                             For eProcessingClass = clsDPTask.ProcessingClassEnum.Preprocessing To clsDPTask.ProcessingClassEnum.Neural_GreedySearch
 
-                                If Not threadController.AbortProcess(False) Then
+                                If Not threadController.StopRequested(False) Then
 
                                     ' When the greedy-search query returns data, the
                                     ' Neural_GreedySearch class is skipped entirely for this
@@ -247,7 +247,7 @@ Partial Module modDPEngine
                         ' so two servers cannot both move the same Pending unit to Running. On
                         ' abort, failure or a non-Pending unit, the unit is released and Nothing
                         ' is returned.
-                        If blnSuccess AndAlso Not threadController.AbortProcess(False) AndAlso returnValue IsNot Nothing AndAlso returnValue.State = clsDPWorkUnit.WorkUnitStateEnum.Pending Then
+                        If blnSuccess AndAlso Not threadController.StopRequested(False) AndAlso returnValue IsNot Nothing AndAlso returnValue.State = clsDPWorkUnit.WorkUnitStateEnum.Pending Then
                             '# Set the state of this work unit to Running (and check state of work unit)
                             If returnValue.State = clsDPWorkUnit.WorkUnitStateEnum.Pending Then
                                 If Not returnValue.SetState(clsDPWorkUnit.WorkUnitStateEnum.Running, connection, "", True) Then
@@ -269,7 +269,7 @@ Partial Module modDPEngine
                         End If
 
                         '#  Update experiment's time stamp to prevent other threads from repeatedly selecting the same experiment
-                        If blnSuccess AndAlso Not threadController.AbortProcess(False) AndAlso returnValue IsNot Nothing Then
+                        If blnSuccess AndAlso Not threadController.StopRequested(False) AndAlso returnValue IsNot Nothing Then
                             '# Capture the experiment that just released a work unit
                             Dim intExperimentID As Integer = returnValue.ExperimentID(False, connection)
                             ' An ID of 0 skips the time stamp. The stamp is taken from the
@@ -349,7 +349,7 @@ Partial Module modDPEngine
                             ' database time is reset; one updated exactly 5 minutes ago is kept.
                             If g_DBAccess.GetDatabaseTime(connection, False).Subtract(wu.LastStatusUpdate).TotalMinutes > 5 Then
                                 ' Set the work unit status back to pending
-                                GenerateMessage("Setting delinquent work unit to pending, last status of " & wu.LastStatusUpdate & " of " & wu.PercentComplete.ToString("0.#") & "% on " & modDPDatabase.Database_ComputerNameForComputerID(wu.ComputerID, Nothing) & ": " & wu.ReportString, clsDPMessage.MessageSeverity.[Information], Nothing, 0)
+                                GenerateMessage("Setting delinquent work unit to pending, last status of " & wu.LastStatusUpdate & " of " & wu.PercentComplete.ToString("0.#") & "% on " & modDPDatabase.Database_ComputerNameForComputerID(wu.ComputerID, Nothing) & ": " & wu.ReportString, clsDPMessage.MessageSeverity.Severity_Info, Nothing, 0)
                                 blnSuccess = wu.SetState(clsDPWorkUnit.WorkUnitStateEnum.Pending, connection, "", True)
                             End If
                         End If
@@ -458,7 +458,7 @@ Partial Module modDPEngine
                 blnKeepProcessing = True
 
                 'Main loop for processing workunits
-                While blnSuccess AndAlso blnKeepProcessing AndAlso Not threadController.AbortProcess(True)
+                While blnSuccess AndAlso blnKeepProcessing AndAlso Not threadController.StopRequested(True)
 
                     ' Passing Nothing makes each claim open and close its own connection.
                     Dim wu As clsDPWorkUnit = GetWorkUnitForProcessing(threadController, Nothing)
@@ -519,7 +519,7 @@ Partial Module modDPEngine
         End If
 
         ' During an abort, failures are not reported.
-        General_GenerateFailMessage(blnSuccess OrElse threadController.AbortProcess(False), System.Reflection.MethodBase.GetCurrentMethod, strMessage, "")
+        General_GenerateFailMessage(blnSuccess OrElse threadController.StopRequested(False), System.Reflection.MethodBase.GetCurrentMethod, strMessage, "")
 
     End Sub
 
@@ -611,7 +611,7 @@ Partial Module modDPEngine
                         ' cycleCount counts consecutive passes that found no active experiments.
                         ' After 5 such passes, each followed by a 0.5 sleep, the thread ends. Any
                         ' pass that finds experiments resets the count to 0.
-                        While cycleCount < CYCLES_PER_GO_FETCH AndAlso blnSuccess AndAlso Not threadController.AbortProcess(True)
+                        While cycleCount < CYCLES_PER_GO_FETCH AndAlso blnSuccess AndAlso Not threadController.StopRequested(True)
 
                             Dim blnIdling As Boolean = False
                             Dim sSql As String = clsDPExperiment.QueryStringForActiveExperiments()
@@ -625,7 +625,7 @@ Partial Module modDPEngine
                                         If dsWrapper.EOF() Then
                                             blnIdling = True
                                         Else
-                                            While Not dsWrapper.EOF() AndAlso Not threadController.AbortProcess(True)
+                                            While Not dsWrapper.EOF() AndAlso Not threadController.StopRequested(True)
                                                 ' Create an Experiment object for this experiment
                                                 Dim e As New clsDPExperiment(dsWrapper)
 
@@ -703,7 +703,7 @@ Partial Module modDPEngine
             strMessage = "HandleThreadEntry failed."
         End If
 
-        General_GenerateFailMessage(blnSuccess OrElse threadController.AbortProcess(False), System.Reflection.MethodBase.GetCurrentMethod, strMessage, "")
+        General_GenerateFailMessage(blnSuccess OrElse threadController.StopRequested(False), System.Reflection.MethodBase.GetCurrentMethod, strMessage, "")
 
     End Sub
 
@@ -832,7 +832,7 @@ Partial Module modDPEngine
         End If
 
 
-        General_GenerateFailMessage(blnSuccess OrElse threadController.AbortProcess(False), System.Reflection.MethodBase.GetCurrentMethod, strMessage, "")
+        General_GenerateFailMessage(blnSuccess OrElse threadController.StopRequested(False), System.Reflection.MethodBase.GetCurrentMethod, strMessage, "")
 
     End Sub
 

@@ -60,7 +60,7 @@ Partial Module modDPEngine
                         Try
                             'Load first row
                             'primary routing editing done in USED, we will complete the research data to tasks transformation here
-                            If Not l_DataTableWrapper.EOF AndAlso Not threadController.ShouldStop Then
+                            If Not l_DataTableWrapper.EOF AndAlso Not threadController.StopRequested Then
                                 l_Experiment = New clsDPExperiment(l_DataTableWrapper)
                                 ' The claim is made by moving the experiment to CreatingRouting
                                 ' while the semaphore is still held.
@@ -136,7 +136,7 @@ Partial Module modDPEngine
                     statusMessage &= "success)."
                 ElseIf threadController.HasTimedOut Then
                     statusMessage &= "timed out)."
-                ElseIf threadController.ShouldStop Then
+                ElseIf threadController.StopRequested Then
                     statusMessage &= "stop requested)."
                 Else
                     statusMessage &= "fail)."
@@ -153,7 +153,7 @@ Partial Module modDPEngine
 
         ' A failure that happens while a stop is requested is not reported as a failure message.
         ' The function still returns False.
-        General_GenerateFailMessage(l_Success OrElse threadController.ShouldStop,
+        General_GenerateFailMessage(l_Success OrElse threadController.StopRequested,
                             Reflection.MethodBase.GetCurrentMethod, l_Detail, "")
 
         Return l_Success
@@ -217,7 +217,7 @@ Partial Module modDPEngine
                         'We got a datatable successfully
                         Try
                             'Load first row
-                            If Not l_DataTableWrapper.EOF AndAlso Not threadController.ShouldStop Then
+                            If Not l_DataTableWrapper.EOF AndAlso Not threadController.StopRequested Then
                                 l_Table = New clsDPProjectDataTable(l_DataTableWrapper)
                                 ' Moves the table from CleanData_PendingProcessing to
                                 ' CleanData_Processing. This is the claim that the semaphore
@@ -293,7 +293,7 @@ Partial Module modDPEngine
                     l_messagetext &= "success)."
                 ElseIf threadController.HasTimedOut Then
                     l_messagetext &= "timed out)."
-                ElseIf threadController.ShouldStop Then
+                ElseIf threadController.StopRequested Then
                     l_messagetext &= "stop requested)."
                 Else
                     ' This replaces the message text instead of appending to it, so the error
@@ -324,7 +324,7 @@ Partial Module modDPEngine
 
         End If
 
-        General_GenerateFailMessage(l_Success OrElse threadController.ShouldStop,
+        General_GenerateFailMessage(l_Success OrElse threadController.StopRequested,
                             Reflection.MethodBase.GetCurrentMethod, l_Detail, "")
 
         Return l_Success
@@ -365,7 +365,7 @@ Partial Module modDPEngine
                 Try
                     ' Only a stop request ends the loop early. After failures, l_Detail holds only
                     ' the most recent one.
-                    Do While Not l_DataTableWrapper.EOF AndAlso Not threadController.ShouldStop
+                    Do While Not l_DataTableWrapper.EOF AndAlso Not threadController.StopRequested
                         Dim l_Table As New clsDPProjectDataTable(l_DataTableWrapper)
 
                         If Not l_Table.HandleDelinquent(connection) Then
@@ -396,7 +396,7 @@ Partial Module modDPEngine
             l_Detail = "Could not create query."
         End If
 
-        General_GenerateFailMessage(l_Success OrElse threadController.ShouldStop,
+        General_GenerateFailMessage(l_Success OrElse threadController.StopRequested,
                             Reflection.MethodBase.GetCurrentMethod, l_Detail, "")
 
         Return l_Success
@@ -532,7 +532,7 @@ Partial Module modDPEngine
                                             ' The loop stops at the first failed experiment, at a
                                             ' stop request, or once the overall deadline has
                                             ' passed.
-                                            Do While Not l_experimentData.EOF AndAlso l_Success AndAlso Not threadController.ShouldStop(True)
+                                            Do While Not l_experimentData.EOF AndAlso l_Success AndAlso Not threadController.StopRequested(True)
 
                                                 Dim l_experiment = New clsDPExperiment(l_experimentData)
                                                 Dim numTasks As Integer = 0
@@ -553,7 +553,7 @@ Partial Module modDPEngine
 
                                                 l_experimentData.MoveNext()
                                                 ' The overall deadline is restored so that the
-                                                ' ShouldStop check between experiments measures
+                                                ' StopRequested check between experiments measures
                                                 ' against the whole budget, not the slice just used.
                                                 threadController.TimeoutUTCTime = l_finalProcessDateTime
                                             Loop
@@ -617,7 +617,7 @@ Partial Module modDPEngine
         End If
 
         ' A run that fails because a stop was requested is not reported as a failure.
-        General_GenerateFailMessage(l_Success OrElse threadController.ShouldStop,
+        General_GenerateFailMessage(l_Success OrElse threadController.StopRequested,
                             Reflection.MethodBase.GetCurrentMethod, l_Detail, "")
     End Sub
 
@@ -736,7 +736,7 @@ Partial Module modDPEngine
                                         'We got a datatable successfully
                                         Try
                                             'Load first row
-                                            Do While Not l_DataTableWrapper.EOF AndAlso l_Success AndAlso Not threadController.ShouldStop(True)
+                                            Do While Not l_DataTableWrapper.EOF AndAlso l_Success AndAlso Not threadController.StopRequested(True)
 
                                                 Dim l_Experiment As New clsDPExperiment(l_DataTableWrapper)
                                                 Dim numTasks As Integer = 0
@@ -787,7 +787,7 @@ Partial Module modDPEngine
                                         If Not l_DataTableWrapper Is Nothing Then
                                             'We got a datatable successfully
                                             Try
-                                                Do While Not l_DataTableWrapper.EOF AndAlso l_Success AndAlso Not threadController.ShouldStop(True)
+                                                Do While Not l_DataTableWrapper.EOF AndAlso l_Success AndAlso Not threadController.StopRequested(True)
 
                                                     Dim l_WorkUnit As New clsDPWorkUnit(l_DataTableWrapper)
 
@@ -873,7 +873,7 @@ Partial Module modDPEngine
             l_Detail = "HandleThreadEntry failed."
         End If
 
-        General_GenerateFailMessage(l_Success OrElse threadController.ShouldStop,
+        General_GenerateFailMessage(l_Success OrElse threadController.StopRequested,
                             Reflection.MethodBase.GetCurrentMethod, l_Detail, "")
     End Sub
 

@@ -51,7 +51,7 @@ Partial Module modDPEngine
                         ' Each pass opens a connection and then handles models and experiments.
                         ' The loop ends on abort, on any failure, or when the active-experiment
                         ' query returns no rows.
-                        While blnContinue AndAlso blnSuccess AndAlso Not threadController.IsAbortThreadSet(True)
+                        While blnContinue AndAlso blnSuccess AndAlso Not threadController.StopRequested(True)
                             Dim connection As clsDPDatabaseConnectionWrapper = Nothing
                             Dim blnConnectionOpenedLocally As Boolean = False
                             If Database_OpenConnectionIfNeeded(connection, blnConnectionOpenedLocally, True, True, "", 0) Then
@@ -72,7 +72,7 @@ Partial Module modDPEngine
 
                                             Try
 
-                                                While (Not datasetModels.EOF AndAlso blnSuccess AndAlso Not threadController.IsAbortThreadSet(True))
+                                                While (Not datasetModels.EOF AndAlso blnSuccess AndAlso Not threadController.StopRequested(True))
 
                                                     Dim model As clsDPModel = New clsDPModel(datasetModels)
                                                     ' A failed model stops this loop. The experiment
@@ -129,7 +129,7 @@ Partial Module modDPEngine
                                                     blnContinue = False
                                                 Else
 
-                                                    While (Not datasetExperiments.EOF AndAlso blnSuccess AndAlso Not threadController.IsAbortThreadSet(False))
+                                                    While (Not datasetExperiments.EOF AndAlso blnSuccess AndAlso Not threadController.StopRequested(False))
 
                                                         Dim experiment As clsDPExperiment = New clsDPExperiment(datasetExperiments)
                                                         threadController.SetStatusText("Monitoring " & experiment.Name, "", clsDPThreadController.StateEnum.Running)
@@ -184,7 +184,7 @@ Partial Module modDPEngine
                             ' ending in failure, abort or no experiments exits straight away.
                             ' connection is Nothing at this point because the Finally above
                             ' cleared it.
-                            If blnContinue AndAlso blnSuccess AndAlso Not threadController.IsAbortThreadSet(False) Then
+                            If blnContinue AndAlso blnSuccess AndAlso Not threadController.StopRequested(False) Then
                                 Status_Sleep(1, "", False, True, connection)
                             End If
 
@@ -220,7 +220,7 @@ Partial Module modDPEngine
 
         ' An abort is not reported as a failure here, even when a step had set blnSuccess to
         ' False. Thread_UpdateScores reports its failures whether or not it was aborted.
-        General_GenerateFailMessage(blnSuccess OrElse threadController.IsAbortThreadSet(False), System.Reflection.MethodBase.GetCurrentMethod, strFailureMessage)
+        General_GenerateFailMessage(blnSuccess OrElse threadController.StopRequested(False), System.Reflection.MethodBase.GetCurrentMethod, strFailureMessage)
 
     End Sub
 
@@ -419,7 +419,7 @@ Partial Module modDPEngine
             If Not datasetExpCols Is Nothing Then
                 Try
 
-                    While (Not datasetExpCols.EOF AndAlso blnSuccess AndAlso Not threadController.IsAbortThreadSet(True))
+                    While (Not datasetExpCols.EOF AndAlso blnSuccess AndAlso Not threadController.StopRequested(True))
 
                         Dim experimentColumn As clsDPExperimentColumn = New clsDPExperimentColumn(datasetExpCols)
                         threadController.SetStatusText("Propagate " & experimentColumn.DisplayName, "", clsDPThreadController.StateEnum.Running)
@@ -485,7 +485,7 @@ Partial Module modDPEngine
                             If Not datasetTaskCols Is Nothing Then
                                 Try
 
-                                    While (Not datasetTaskCols.EOF AndAlso blnSuccess AndAlso Not threadController.IsAbortThreadSet(True))
+                                    While (Not datasetTaskCols.EOF AndAlso blnSuccess AndAlso Not threadController.StopRequested(True))
 
                                         Dim taskcolumn As clsDPTaskColumn = New clsDPTaskColumn(datasetTaskCols)
                                         Dim task As clsDPTask = Database_TaskForID(CInt(taskcolumn.TaskID), connection)
@@ -529,7 +529,7 @@ Partial Module modDPEngine
                         ' The column is flagged as propagated only when every step for it
                         ' succeeded and no abort is pending. A failed or interrupted column is
                         ' therefore left unflagged.
-                        If blnSuccess AndAlso Not threadController.IsAbortThreadSet(False) Then
+                        If blnSuccess AndAlso Not threadController.StopRequested(False) Then
                             blnSuccess = experimentColumn.SetScorePropagated(True, connection)
                         End If
                         datasetExpCols.MoveNext()
@@ -581,7 +581,7 @@ Partial Module modDPEngine
             If Not datasetTasks Is Nothing Then
                 Try
 
-                    While (Not datasetTasks.EOF AndAlso blnSuccess AndAlso Not threadController.IsAbortThreadSet(True))
+                    While (Not datasetTasks.EOF AndAlso blnSuccess AndAlso Not threadController.StopRequested(True))
 
                         Dim task As clsDPTask = New clsDPTask(datasetTasks)
                         ' Tasks whose experiment is Deleted are skipped. Nothing is marked for
@@ -604,7 +604,7 @@ Partial Module modDPEngine
                                 If Not datasetSubTasks Is Nothing Then
                                     Try
 
-                                        While (Not datasetSubTasks.EOF AndAlso blnSuccess AndAlso Not threadController.IsAbortThreadSet(True))
+                                        While (Not datasetSubTasks.EOF AndAlso blnSuccess AndAlso Not threadController.StopRequested(True))
 
                                             Dim subtask As clsDPTask = New clsDPTask(datasetSubTasks)
 
@@ -699,7 +699,7 @@ Partial Module modDPEngine
                         ' This pass does not test blnSuccess and its Catch records nothing, so its
                         ' failures leave the result unchanged. A missing query or dataset is not a
                         ' failure either. The task pass runs in every case.
-                        While (Not datasetExperiments.EOF AndAlso Not threadController.IsAbortThreadSet(True))
+                        While (Not datasetExperiments.EOF AndAlso Not threadController.StopRequested(True))
 
                             Dim experiment As clsDPExperiment = New clsDPExperiment(datasetExperiments)
                             If experiment.AdjustExperimentState <> clsDPExperiment.AdjustExperimentStateEnum.Off Then
@@ -732,7 +732,7 @@ Partial Module modDPEngine
             If Not datasetTasks Is Nothing Then
                 Try
 
-                    While (Not datasetTasks.EOF AndAlso blnSuccess AndAlso Not threadController.IsAbortThreadSet(True))
+                    While (Not datasetTasks.EOF AndAlso blnSuccess AndAlso Not threadController.StopRequested(True))
 
                         Dim task As clsDPTask = New clsDPTask(datasetTasks)
                         ' One failed task stops the loop, and the remaining pending tasks are not

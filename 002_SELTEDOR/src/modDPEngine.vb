@@ -40,7 +40,6 @@ Partial Module modDPEngine
     Private Const MAXIMUM_WORKTIME_UPDATESCORES_MINUTES As Integer = 1
     Private Const MAXIMUM_WORKTIME_EVOLVE_SECONDS As Integer = 60
     Private Const MAXIMUM_WORKTIME_GENERATE_SECONDS As Integer = 60
-    Private Const MAXIMUM_WORKTIME_MONITORALERTS_SECONDS As Integer = 300
 
     Private Const MINIMUM_RATIO_FORNONSPECIALPROCESSING As Double = 0.5 ' 1 / 2 of the processors must be free
 
@@ -425,7 +424,7 @@ TidyUpAndExit:
                                                 ' minutes it is still deferred.
                                                 If minutesSinceLastMaintenanceRequired < AUTOMAINTENANCE_FORCEIFACTIVE_MINUTES Then
                                                     doMaintenance = False
-                                                    GenerateMessage("Maintenance required, but deferring for active processing.", clsDPMessage.MessageSeverity.Trace, Nothing, 0)
+                                                    GenerateMessage("Maintenance required, but deferring for active processing.", clsDPMessage.MessageSeverity.Severity_Debug_Info, Nothing, 0)
                                                 End If
                                             End If
                                         End If
@@ -439,7 +438,7 @@ TidyUpAndExit:
                                             minutesSinceLastMaintenance = g_DBAccess.GetDatabaseTime(Nothing, False).Subtract(lastMaintenance).TotalMinutes
                                             If minutesSinceLastMaintenance < AUTOMAINTENANCE_REQUIRED_DEFERIFRECENT_MINUTES Then
                                                 doMaintenance = False
-                                                GenerateMessage("Maintenance required, but deferring since performed recently.", clsDPMessage.MessageSeverity.Trace, Nothing, 0)
+                                                GenerateMessage("Maintenance required, but deferring since performed recently.", clsDPMessage.MessageSeverity.Severity_Debug_Info, Nothing, 0)
                                             End If
                                         End If
 
@@ -459,21 +458,21 @@ TidyUpAndExit:
 
                                     If doMaintenance Then
                                         If runningComputerOnly Then
-                                            GenerateMessage("Maintenance requested since idle, auto-initiating now.", clsDPMessage.MessageSeverity.Trace, Nothing, 0)
+                                            GenerateMessage("Maintenance requested since idle, auto-initiating now.", clsDPMessage.MessageSeverity.Severity_Debug_Info, Nothing, 0)
                                         Else
-                                            GenerateMessage("Maintenance required, auto-initiating now.", clsDPMessage.MessageSeverity.Trace, Nothing, 0)
+                                            GenerateMessage("Maintenance required, auto-initiating now.", clsDPMessage.MessageSeverity.Severity_Debug_Info, Nothing, 0)
                                         End If
 
                                         Call Engine_PerformMaintenance()
                                     End If
                                 Else
-                                    GenerateMessage("Maintenance required, but deferring since have active computer displays.", clsDPMessage.MessageSeverity.Trace, Nothing, 0)
+                                    GenerateMessage("Maintenance required, but deferring since have active computer displays.", clsDPMessage.MessageSeverity.Severity_Debug_Info, Nothing, 0)
                                 End If
                             Else
                                 ' Clearing the marker means a later need starts a new 60-minute
                                 ' force window.
                                 If g_DBAccess.GlobalStateAsDate("Last Maintenance Required", Nothing) <> Date.FromOADate(0) Then
-                                    GenerateMessage("Maintenance no longer required.", clsDPMessage.MessageSeverity.Trace, Nothing, 0)
+                                    GenerateMessage("Maintenance no longer required.", clsDPMessage.MessageSeverity.Severity_Debug_Info, Nothing, 0)
                                     g_DBAccess.GlobalStateAsDate("Last Maintenance Required", Nothing) = Date.FromOADate(0)
                                 End If
                             End If
@@ -615,7 +614,7 @@ TidyUpAndExit:
 
                     Call Engine_StopAllThreads(False)
 
-                    GenerateMessage("Hibernating evaluation version since have active license.", clsDPMessage.MessageSeverity.Information, Nothing, 0)
+                    GenerateMessage("Hibernating evaluation version since have active license.", clsDPMessage.MessageSeverity.Severity_Info, Nothing, 0)
                 End If
             Else
                 ' The agent flag stays set until no licensed computers remain in the database.
@@ -632,7 +631,7 @@ TidyUpAndExit:
                         SetEngineState(clsDPComputer.ComputerStateEnum.Hibernating_ComputerLimit, True)
                         Call Engine_StopAllThreads(False)
 
-                        GenerateMessage("Hibernating evaluation version since have " & activeComputers & " active computers.", clsDPMessage.MessageSeverity.Information, Nothing, 0)
+                        GenerateMessage("Hibernating evaluation version since have " & activeComputers & " active computers.", clsDPMessage.MessageSeverity.Severity_Info, Nothing, 0)
 
                     End If
                 Else
@@ -660,7 +659,7 @@ TidyUpAndExit:
 
                 If reason <> "" Then reason = " (" & reason & ")"
 
-                GenerateMessage("Hibernating due to database connection issues" & reason & ".", clsDPMessage.MessageSeverity.Warning, Nothing, 0)
+                GenerateMessage("Hibernating due to database connection issues" & reason & ".", clsDPMessage.MessageSeverity.Severity_Warning, Nothing, 0)
 
                 SetEngineState(clsDPComputer.ComputerStateEnum.Hibernating_ConnectionError, True)
                 ' Records when the connection-error hibernation began.
@@ -677,7 +676,7 @@ TidyUpAndExit:
             If l_Status_LocalState <> clsDPComputer.ComputerStateEnum.Hibernating_DatabaseFail Then
                 If reason <> "" Then reason = " (" & reason & ")"
 
-                GenerateMessage("Hibernating due to database failure" & reason & ".", clsDPMessage.MessageSeverity.Warning, Nothing, 0)
+                GenerateMessage("Hibernating due to database failure" & reason & ".", clsDPMessage.MessageSeverity.Severity_Warning, Nothing, 0)
 
                 SetEngineState(clsDPComputer.ComputerStateEnum.Hibernating_DatabaseFail, True)
                 ' Records when the database-failure hibernation began.
@@ -693,7 +692,7 @@ TidyUpAndExit:
             If l_Status_LocalState <> clsDPComputer.ComputerStateEnum.Hibernating_DatabaseFull Then
                 If reason <> "" Then reason = " (" & reason & ")"
 
-                GenerateMessage("Hibernating due to database being full" & reason & ".", clsDPMessage.MessageSeverity.Warning, Nothing, 0)
+                GenerateMessage("Hibernating due to database being full" & reason & ".", clsDPMessage.MessageSeverity.Severity_Warning, Nothing, 0)
 
                 SetEngineState(clsDPComputer.ComputerStateEnum.Hibernating_DatabaseFull, True)
                 ' Records when the database-full hibernation began.
@@ -710,7 +709,7 @@ TidyUpAndExit:
             If l_Status_LocalState <> clsDPComputer.ComputerStateEnum.Hibernating_Memory Then
                 If reason <> "" Then reason = " (" & reason & ")"
 
-                GenerateMessage("Hibernating due to out of memory errors" & reason & ".", clsDPMessage.MessageSeverity.Warning, Nothing, 0)
+                GenerateMessage("Hibernating due to out of memory errors" & reason & ".", clsDPMessage.MessageSeverity.Severity_Warning, Nothing, 0)
 
                 SetEngineState(clsDPComputer.ComputerStateEnum.Hibernating_Memory, True)
                 ' Records when the out-of-memory hibernation began.

@@ -79,6 +79,11 @@ Module modDPGlobals
     ''' value, so every enum value must stay within that range. Slots are filled on first use.
     ''' </summary>
     Private m_StorageWriteSemaphore(46) As clsDPSemaphore
+    ''' <summary>
+    ''' The first and last object class IDs, the range of the slots above that a class can use.
+    ''' </summary>
+    Private Const lowestObjectClassID As Integer = clsDPObject.ObjectClassIDEnum.Client
+    Private Const highestObjectClassID As Integer = clsDPObject.ObjectClassIDEnum.OnePastEnd - 1
 
     Public Const g_ApplicationRegistryPath As String = "SOFTWARE\GallaVan, Inc.\ND Distributed"
 
@@ -304,7 +309,7 @@ Module modDPGlobals
                                                 Optional ByVal methodBase As MethodBase = Nothing,
                                                 Optional ByVal duringAction As String = "",
                                                 Optional ByVal subclassName As String = "")
-        General_GenerateMessage(clsDPMessage.GenerateExceptionMessageText(ex, methodBase, duringAction, subclassName), clsDPMessage.MessageSeverity.Severity_Exception)
+        General_GenerateMessage(clsDPMessage.GenerateExceptionMessageText(ex, methodBase, duringAction, subclassName), clsDPMessage.MessageSeverity.Severity_Debug_Error)
     End Sub
     Public Sub General_GenerateFailMessage(ByVal success As Boolean,
                                            ByVal methodBase As MethodBase,
@@ -312,13 +317,13 @@ Module modDPGlobals
                                            Optional ByVal subclassName As String = "")
         ' A failure is reported only once database access exists; earlier failures are dropped.
         ' Exception messages have no such check.
-        If Not success AndAlso Not g_DBAccess Is Nothing Then General_GenerateMessage(clsDPMessage.GenerateFailMessageText(methodBase, note, subclassName), clsDPMessage.MessageSeverity.Severity_Exception)
+        If Not success AndAlso Not g_DBAccess Is Nothing Then General_GenerateMessage(clsDPMessage.GenerateFailMessageText(methodBase, note, subclassName), clsDPMessage.MessageSeverity.Severity_Debug_Error)
     End Sub
     Public Sub General_GenerateFailMessage(ByVal success As Boolean,
                                            ByVal methodName As String,
                                            Optional ByVal note As String = "",
                                            Optional ByVal subclassName As String = "")
-        If Not success AndAlso Not g_DBAccess Is Nothing Then General_GenerateMessage(clsDPMessage.GenerateFailMessageText(methodName, note, subclassName), clsDPMessage.MessageSeverity.Severity_Exception)
+        If Not success AndAlso Not g_DBAccess Is Nothing Then General_GenerateMessage(clsDPMessage.GenerateFailMessageText(methodName, note, subclassName), clsDPMessage.MessageSeverity.Severity_Debug_Error)
     End Sub
 
     Public Function GetAppPath() As String
@@ -591,7 +596,7 @@ Module modDPGlobals
         StorageWriteForClass_ReportUsage = ""
 
         For i As Integer = lowestObjectClassID To highestObjectClassID
-            If Not m_StorageWriteSemaphore(i) Is Nothing Then StorageWriteForClass_ReportUsage &= m_StorageWriteSemaphore(i).Item()
+            If Not m_StorageWriteSemaphore(i) Is Nothing Then StorageWriteForClass_ReportUsage &= m_StorageWriteSemaphore(i).ReportUsage()
         Next
     End Function
     ''' <summary>

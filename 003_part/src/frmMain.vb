@@ -520,7 +520,7 @@ Public Class frmMain
             ReDim m_HeaderArray(inputNames.Count - 1)
             ReDim m_InputArray(inputNames.Count - 1)
             'If we requested original input columns...
-            If m_ProductionModel.InputColumnGroup = InputColumnGroupType.allOriginalColumns Then
+            If m_ProductionModel.InputColumnGroup = InputColumnGroupType.OriginalFileColumns Then
                 'If original file has different numbers of inputs than what we are expecting...
                 If header.Count <> inputNames.Count Then
                     success = False
@@ -806,7 +806,7 @@ Public Class frmMain
                         If m_ProductionModel.GetResponse(m_InputArray, outputArray) Then
                             'Write result
                             For outputIdx = 0 To outputNames.Count - 1
-                                If lineToWrite <> "" Then
+                                If outputIdx > 0 Then
                                     lineToWrite &= ","
                                 End If
                                 ' Numbers are written in the invariant culture, so 0.5 is written
@@ -816,7 +816,7 @@ Public Class frmMain
                                     Dim numberToWrite As IFormattable = outputArray(outputIdx)
                                     lineToWrite &= numberToWrite.ToString(Nothing, CultureInfo.InvariantCulture)
                                 Else
-                                    lineToWrite &= outputArray(outputIdx).ToString()
+                                    lineToWrite &= Convert.ToString(outputArray(outputIdx))
                                 End If
                             Next
                             output.WriteLine(lineToWrite)
@@ -828,7 +828,7 @@ Public Class frmMain
                     End If
                     ' Reads the next data row without drawing it. When the file is exhausted, this
                     ' sets m_EndOfFileReached and ends the loop.
-                    success = LoadNextInputLine(False)
+                    success = success AndAlso LoadNextInputLine(False)
                 End While
 
                 'Close

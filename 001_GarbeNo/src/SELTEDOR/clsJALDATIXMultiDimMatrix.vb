@@ -46,6 +46,13 @@ Public Class clsJALDATIXMultiDimMatrix
         Next
     End Sub
 
+    ''' <summary>
+    ''' An array of n values, each 0.
+    ''' </summary>
+    Private Shared Function InitializeWithDefaultInstances(ByVal n As Integer) As Double()
+        Return New Double(n - 1) {}
+    End Function
+
     Public Sub Dispose()
         If Not m_Values Is Nothing Then
             m_Values = Nothing

@@ -488,7 +488,7 @@ Public Class clsJALDATIXUtility
 
     ' shuffle the elements of a given vector
     Public Shared Sub Shuffle(ByRef vIndex As List(Of Integer))
-        Dim rnd As Random = New Random()
+        Dim rnd As System.Random = New System.Random()
         Dim i, j As Integer
 
         For i = 0 To vIndex.Count - 1

@@ -1,4 +1,3 @@
-Namespace SelraDor
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmDPServerSelect
     Inherits System.Windows.Forms.Form
@@ -30,13 +29,13 @@ Partial Class frmDPServerSelect
         Me.lblTitle = New System.Windows.Forms.Label()
         Me.picTitle = New System.Windows.Forms.PictureBox()
         Me.btnClearEvaluation = New System.Windows.Forms.Button()
-        Me.grpServerSelect = New SelraDor.ctlDPGroupBox()
+        Me.grpServerSelect = New ctlDPGroupBox()
         Me.lblInstallLink = New System.Windows.Forms.Label()
         Me.lblInformation = New System.Windows.Forms.Label()
-        Me.grpServerSelection = New SelraDor.ctlDPGroupBox()
+        Me.grpServerSelection = New ctlDPGroupBox()
         Me.rdoLocalDB = New System.Windows.Forms.RadioButton()
         Me.lblTrialLimitations = New System.Windows.Forms.Label()
-        Me.grpAuthentication = New SelraDor.ctlDPGroupBox()
+        Me.grpAuthentication = New ctlDPGroupBox()
         Me.txtPassword = New System.Windows.Forms.TextBox()
         Me.txtLogin = New System.Windows.Forms.TextBox()
         Me.cmbAuthentication = New System.Windows.Forms.ComboBox()
@@ -377,8 +376,8 @@ Partial Class frmDPServerSelect
     Friend WithEvents picTitle As System.Windows.Forms.PictureBox
     Friend WithEvents lblDatabase As System.Windows.Forms.Label
     Friend WithEvents btnClearEvaluation As System.Windows.Forms.Button
-    Friend WithEvents grpServerSelection As SelraDor.ctlDPGroupBox
-    Friend WithEvents grpAuthentication As SelraDor.ctlDPGroupBox
+    Friend WithEvents grpServerSelection As ctlDPGroupBox
+    Friend WithEvents grpAuthentication As ctlDPGroupBox
     Friend WithEvents txtPassword As System.Windows.Forms.TextBox
     Friend WithEvents txtLogin As System.Windows.Forms.TextBox
     Friend WithEvents cmbAuthentication As System.Windows.Forms.ComboBox
@@ -389,8 +388,7 @@ Partial Class frmDPServerSelect
     Friend WithEvents rdoLocalServer As System.Windows.Forms.RadioButton
     Friend WithEvents lblTrialLimitations As System.Windows.Forms.Label
     Friend WithEvents rdoLocalDB As System.Windows.Forms.RadioButton
-    Friend WithEvents grpServerSelect As SelraDor.ctlDPGroupBox
+    Friend WithEvents grpServerSelect As ctlDPGroupBox
     Friend WithEvents lblInformation As System.Windows.Forms.Label
     Friend WithEvents lblInstallLink As System.Windows.Forms.Label
 End Class
-End Namespace

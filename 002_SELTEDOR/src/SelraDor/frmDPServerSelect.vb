@@ -1,11 +1,10 @@
 Imports System.Data.SqlClient
 Imports System.Management
 Imports Microsoft.SqlServer.Management.Smo
-Imports SelraDor.clsDPDatabaseAccess
+Imports clsDPDatabaseAccess
 Imports SelraDor.clsDPDatabaseConnection
 Imports System.Reflection
 
-Namespace SelraDor
 ''' <summary>
 ''' Presents users with a list of server names
 ''' and allows the user to select one, or locate
@@ -618,4 +617,3 @@ Friend Class frmDPServerSelect
 #End Region
 
 End Class
-End Namespace

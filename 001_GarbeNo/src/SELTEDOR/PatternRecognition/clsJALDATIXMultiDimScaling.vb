@@ -104,7 +104,7 @@ Friend Class clsJALDATIXMultiDimScaling
     Public Sub New(ByRef samples() As Double, ByVal nRows As Integer, ByVal nCols As Integer, ByVal nProjectDim As Integer)
         MyBase.New()
         ReDim m_Samples(nRows * nCols - 1)
-        CopyVector(m_Samples, samples, nRows * nCols, 0, 0)
+        clsJALDATIXUtility.CopyVector(m_Samples, samples, nRows * nCols, 0, 0)
 
         m_NumberOfSamples = nRows
         m_NumberOfInputs = nCols
@@ -154,11 +154,11 @@ Friend Class clsJALDATIXMultiDimScaling
     Public Shared Function SimilarityIJ(ByRef point1() As Double, ByRef point2() As Double, ByVal nDim As Integer, ByVal similarityType As Integer, Optional ByVal point1Offset As Integer = 0, Optional ByVal point2Offset As Integer = 0) As Double
         Select Case (similarityType)
             Case SimilarityMeasures.Correlation
-                SimilarityIJ = Correlation(point1, point2, nDim, point1Offset, point2Offset)
-            Case SimilarityMeasures.Euclid
-                SimilarityIJ = L2Distance(point1, point2, nDim, point1Offset, point2Offset)
-            Case SimilarityMeasures.Manhattan
-                SimilarityIJ = L1Distance(point1, point2, nDim, point1Offset, point2Offset)
+                SimilarityIJ = clsJALDATIXUtility.Correlation(point1, point2, nDim, point1Offset, point2Offset)
+            Case SimilarityMeasures.L2DISTANCE
+                SimilarityIJ = clsJALDATIXUtility.L2Distance(point1, point2, nDim, point1Offset, point2Offset)
+            Case SimilarityMeasures.L1DISTANCE
+                SimilarityIJ = clsJALDATIXUtility.L1Distance(point1, point2, nDim, point1Offset, point2Offset)
             Case Else
                 SimilarityIJ = -1.0#
         End Select

@@ -31,7 +31,7 @@ Public Class clsJALDATIXSavitzkyGolay
             For j = 0 To order
                 For k = -nl To nr
                     ' 0^0 evaluates to 1, so entry (0,0) counts every window point.
-                    atA(i).Item(j) += (k ^ (i + j))
+                    atA(i)(j) += (k ^ (i + j))
                 Next
             Next
         Next
@@ -40,7 +40,7 @@ Public Class clsJALDATIXSavitzkyGolay
 
         For n As Integer = -nl To nr
             For m As Integer = 0 To order
-                c.Item(n + nl) += (invAtA.Item(0).Item(m) * (n ^ m))
+                c.Item(n + nl) += (invAtA.Item(0)(m) * (n ^ m))
             Next
         Next
         GetSavitzkyGolayCoefficients = 0

@@ -325,7 +325,7 @@ Friend Class clsJALDATIXInputProjection
                 For i = 0 To nInputs - 1
                     For j = 0 To nInputs - 1
                         ' A True result from the controller ends the copy with ThreadStopped.
-                        If threadController(False) = False Then
+                        If threadController.StopRequested(False) = False Then
                             m_Transformation((i * nInputs) + j) = Vmatrix(i)(j)
                         Else
                             retCode = ProjectionRC.ThreadStopped
@@ -622,7 +622,7 @@ Friend Class clsJALDATIXInputProjection
 
             'build transformation matrix
             For i = 0 To nTrans - 1
-                If threadController(False) = False Then
+                If threadController.StopRequested(False) = False Then
                     'Copy the input values to the beginning of each row
                     For j = 0 To nInputs - 1
                         ' The original exemplar is stored in each row so that projection can find

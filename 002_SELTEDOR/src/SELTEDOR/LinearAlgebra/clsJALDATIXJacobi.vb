@@ -106,7 +106,7 @@ Namespace SELTEDOR.LinearAlgebra
 
 			For i = 0 To m_MaxIterations - 1
 
-				If threadController.WaitPauseStop(False) = True Then
+				If threadController.StopRequested(False) = True Then
 
 					ReturnCode = ProjectionRC.ThreadStopped
 
@@ -263,13 +263,13 @@ Namespace SELTEDOR.LinearAlgebra
 
 							End If
 
-							If threadController.WaitPauseStop(False) = True Then
+							If threadController.StopRequested(False) = True Then
 								Exit For
 							End If
 
 						Next iq
 
-						If threadController.WaitPauseStop(False) = True Then
+						If threadController.StopRequested(False) = True Then
 							Exit For
 						End If
 

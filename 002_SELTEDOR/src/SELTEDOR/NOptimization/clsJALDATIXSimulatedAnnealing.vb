@@ -227,7 +227,7 @@ Friend Class clsJALDATIXSimulatedAnnealing
 
         maxi = CInt(MaxIterations * PERCENT_MAXITERATIONS_INITIALTEMP * m_MovesPerTemp)
         For i = 0 To maxi - 1
-            If threadController(False) Then Exit For
+            If threadController.StopRequested(False) Then Exit For
 
             ' Each trial starts from initial, not from the previous trial; temp 1.0 sets the
             ' Cauchy scale to 1.
@@ -441,7 +441,7 @@ Friend Class clsJALDATIXSimulatedAnnealing
 
             'M markov chains of length L
             For i = 0 To NumberOfMovesPerTemperature - 1
-                If Not threadController(False) Then
+                If Not threadController.StopRequested(False) Then
                     'Generate a random move
                     Call RandomMove(model, newModel, T)
                     'Store its energy

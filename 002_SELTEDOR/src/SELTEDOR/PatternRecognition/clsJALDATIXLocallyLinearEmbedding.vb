@@ -144,7 +144,7 @@ Namespace SELTEDOR.PatternRecognition
 
 			For i = 0 To (iNumberOfSamples - 1)
 
-				If threadController.WaitPauseStop(False) = False Then
+				If threadController.StopRequested(False) = False Then
 
 					' Columns are the neighbours of sample i minus sample i, giving an inputs x
 					' neighbours matrix.
@@ -197,7 +197,7 @@ Namespace SELTEDOR.PatternRecognition
 
 				For i = 0 To (iNumberOfSamples - 1)
 
-					If threadController.WaitPauseStop(False) = False Then
+					If threadController.StopRequested(False) = False Then
 
 						w_i.CopyFrom(W.Column(i))
 						tempIndex.CopyFrom(neighbors.Column(i), 0)

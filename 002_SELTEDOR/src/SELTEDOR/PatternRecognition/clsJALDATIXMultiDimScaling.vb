@@ -195,9 +195,9 @@ Friend Class clsJALDATIXMultiDimScaling
         Select Case similarityType
             Case SimilarityMeasures.CORRELATION
                 Return clsJALDATIXUtility.Correlation(point1, point2, nDim, point1Offset, point2Offset)
-            Case SimilarityMeasures.L2
+            Case SimilarityMeasures.L2DISTANCE
                 Return clsJALDATIXUtility.L2Distance(point1, point2, nDim, point1Offset, point2Offset)
-            Case SimilarityMeasures.L1
+            Case SimilarityMeasures.L1DISTANCE
                 Return clsJALDATIXUtility.L1Distance(point1, point2, nDim, point1Offset, point2Offset)
             Case Else
                 Return -1
@@ -205,7 +205,7 @@ Friend Class clsJALDATIXMultiDimScaling
 
     End Function
     ''' <summary>
-    ''' Needs the arrays from Initialization. threadController(False) is True once the thread is
+    ''' Needs the arrays from Initialization. threadController.StopRequested(False) is True once the thread is
     ''' stopped. Exit For leaves only the inner loop, so the outer loop keeps polling the controller
     ''' for each remaining row while the result stays ThreadStopped.
     ''' </summary>
@@ -218,7 +218,7 @@ Friend Class clsJALDATIXMultiDimScaling
 
         For i = 1 To nRows - 1
             For j = 0 To i - 1
-                If (Not threadController(False)) Then
+                If (Not threadController.StopRequested(False)) Then
                     m_SimilarityMatrix(Me.IndexOfIJ(i, j)) = Me.SimilarityIJ(m_Samples, m_Samples, nCols, i * nCols, j * nCols)
                 Else  'thread has stopped so return
                     result = ProjectionRC.ThreadStopped
@@ -243,7 +243,7 @@ Friend Class clsJALDATIXMultiDimScaling
         haveNonZero = False
         For i = 1 To nRows - 1
             For j = 0 To i - 1
-                If (Not threadController(False)) Then
+                If (Not threadController.StopRequested(False)) Then
                     m_MDSSimilarityMatrix(Me.IndexOfIJ(i, j)) = Me.SimilarityIJ(m_MDSProjection, m_MDSProjection, nDim, i * nDim, j * nDim)
                     If (Not m_MDSSimilarityMatrix(Me.IndexOfIJ(i, j)) = 0) Then
                         haveNonZero = True

@@ -344,14 +344,14 @@ Friend Class clsJALDATIXSelfOrganizingMap
                 g = 0.0
 
                 For ep = 0 To TotalEpochs() - 1
-                    If Not threadController(False) Then
+                    If Not threadController.StopRequested(False) Then
                         'We update the epoch counter, the neighborhood
                         'function and the learning rate
                         m_CurrentEpoch = ep
                         lr = LearningRate()
 
                         For s = 0 To NumberOfSamples() - 1
-                            If Not threadController(False) Then
+                            If Not threadController.StopRequested(False) Then
 
                                 'For each selected sample, we calculate the most similar unit (winning unit)
                                 unit = WinningUnit(s)

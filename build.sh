@@ -1,0 +1,36 @@
+#!/usr/bin/env bash
+# Builds every part into out/ (programs) and out/tests/ (tests), then runs all the tests.
+#   bash build.sh          build and test
+#   bash build.sh build    build only
+set -euo pipefail
+cd "$(dirname "$0")"
+ROOT="$PWD"
+OUT="$ROOT/out"
+export MONO_IOMAP=all DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1
+
+build() { dotnet build "$1" -c Release -nologo -v q -o "$2"; }
+
+mkdir -p "$OUT" "$OUT/tests"
+make -s -C stubs/native OUT="$OUT"
+make -s -C stubs/native OUT="$OUT/tests"
+build 001_GarbeNo/src/GarbeNo.vbproj "$OUT"
+build 003_part/src/App.vbproj "$OUT"
+for t in tests/*/*.vbproj; do build "$t" "$OUT/tests"; done
+
+[ "${1:-}" = build ] && exit 0
+
+RUNNER="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+cd "$OUT/tests"
+status=0
+for dll in *.Tests.dll; do
+  xvfb-run -a mono "$RUNNER" "$dll" -noshadow -parallel none -xml "${dll%.dll}.xml" || status=1
+done
+python3 - <<'PY'
+import glob, xml.etree.ElementTree as ET
+p = f = s = 0
+for x in glob.glob("*.Tests.xml"):
+    for a in ET.parse(x).getroot().iter("assembly"):
+        p += int(a.get("passed", 0)); f += int(a.get("failed", 0)); s += int(a.get("skipped", 0))
+print(f"{p} passed, {f} failed, {s} skipped")
+PY
+exit $status

@@ -1,0 +1,146 @@
+' Stand-in for SQL Server's case-insensitive object names: PostgreSQL holds every name lower-cased
+' and tds.names keeps the spelling the program gave tables, columns and databases, which result
+' columns and the sys.* views give back. Also caches identity columns and linked servers.
+Option Strict Off
+Option Infer On
+
+Imports System.Collections.Concurrent
+Imports Npgsql
+
+Public Module Catalog
+    Private ReadOnly s_Names As New ConcurrentDictionary(Of String, String)(StringComparer.Ordinal)
+    Private ReadOnly s_AnyColumn As New ConcurrentDictionary(Of String, String)(StringComparer.Ordinal)
+    Private ReadOnly s_Identity As New ConcurrentDictionary(Of String, String)(StringComparer.Ordinal)
+    Private s_Linked As HashSet(Of String)
+    Private ReadOnly s_Lock As New Object()
+
+    Private Function Key(sch As String, tbl As String, col As String) As String
+        Return sch & "|" & tbl & "|" & col
+    End Function
+
+    Public Sub Load(conn As NpgsqlConnection)
+        Using cmd As New NpgsqlCommand("SELECT sch, tbl, col, name FROM tds.names", conn)
+            Using r = cmd.ExecuteReader()
+                While r.Read()
+                    s_Names(Key(r.GetString(0), r.GetString(1), r.GetString(2))) = r.GetString(3)
+                    If r.GetString(2) <> "" Then s_AnyColumn(r.GetString(2)) = r.GetString(3)
+                End While
+            End Using
+        End Using
+    End Sub
+
+    Public Function GetName(sch As String, tbl As String, col As String) As String
+        Dim v As String = Nothing
+        If sch Is Nothing OrElse tbl Is Nothing Then Return Nothing
+        If s_Names.TryGetValue(Key(sch, tbl, If(col, "")), v) Then Return v
+        Return Nothing
+    End Function
+
+    Public Function GetAnyColumnName(col As String) As String
+        Dim v As String = Nothing
+        If col IsNot Nothing AndAlso s_AnyColumn.TryGetValue(col, v) Then Return v
+        Return Nothing
+    End Function
+
+    Public Sub SetName(conn As NpgsqlConnection, sch As String, tbl As String, col As String, name As String)
+        Using cmd As New NpgsqlCommand("INSERT INTO tds.names (sch, tbl, col, name) VALUES (@s, @t, @c, @n) ON CONFLICT (sch, tbl, col) DO UPDATE SET name = EXCLUDED.name", conn)
+            cmd.Parameters.AddWithValue("s", sch) : cmd.Parameters.AddWithValue("t", tbl)
+            cmd.Parameters.AddWithValue("c", col) : cmd.Parameters.AddWithValue("n", name)
+            cmd.ExecuteNonQuery()
+        End Using
+        s_Names(Key(sch, tbl, col)) = name
+        If col <> "" Then s_AnyColumn(col) = name
+    End Sub
+
+    Public Sub DropTableNames(conn As NpgsqlConnection, sch As String, tbl As String)
+        Using cmd As New NpgsqlCommand("DELETE FROM tds.names WHERE sch = @s AND tbl = @t", conn)
+            cmd.Parameters.AddWithValue("s", sch) : cmd.Parameters.AddWithValue("t", tbl)
+            cmd.ExecuteNonQuery()
+        End Using
+        For Each k In s_Names.Keys.Where(Function(x) x.StartsWith(sch & "|" & tbl & "|")).ToList()
+            s_Names.TryRemove(k, Nothing)
+        Next
+    End Sub
+
+    Public Sub DropDatabaseNames(conn As NpgsqlConnection, sch As String)
+        Using cmd As New NpgsqlCommand("DELETE FROM tds.names WHERE sch = @s OR (sch = '' AND tbl = @s)", conn)
+            cmd.Parameters.AddWithValue("s", sch)
+            cmd.ExecuteNonQuery()
+        End Using
+        For Each k In s_Names.Keys.Where(Function(x) x.StartsWith(sch & "|") OrElse x = Key("", sch, "")).ToList()
+            s_Names.TryRemove(k, Nothing)
+        Next
+    End Sub
+
+    Public Sub RenameColumn(conn As NpgsqlConnection, sch As String, tbl As String, oldCol As String, newName As String)
+        Using cmd As New NpgsqlCommand("DELETE FROM tds.names WHERE sch = @s AND tbl = @t AND col = @c", conn)
+            cmd.Parameters.AddWithValue("s", sch) : cmd.Parameters.AddWithValue("t", tbl) : cmd.Parameters.AddWithValue("c", oldCol)
+            cmd.ExecuteNonQuery()
+        End Using
+        s_Names.TryRemove(Key(sch, tbl, oldCol), Nothing)
+        SetName(conn, sch, tbl, newName.ToLowerInvariant(), newName)
+    End Sub
+
+    Public Sub RenameTable(conn As NpgsqlConnection, sch As String, tbl As String, newName As String)
+        Dim lname = newName.ToLowerInvariant()
+        Using cmd As New NpgsqlCommand("UPDATE tds.names SET tbl = @n WHERE sch = @s AND tbl = @t", conn)
+            cmd.Parameters.AddWithValue("s", sch) : cmd.Parameters.AddWithValue("t", tbl) : cmd.Parameters.AddWithValue("n", lname)
+            cmd.ExecuteNonQuery()
+        End Using
+        For Each k In s_Names.Keys.Where(Function(x) x.StartsWith(sch & "|" & tbl & "|")).ToList()
+            Dim v As String = Nothing
+            If s_Names.TryRemove(k, v) Then s_Names(sch & "|" & lname & "|" & k.Substring((sch & "|" & tbl & "|").Length)) = v
+        Next
+        SetName(conn, sch, lname, "", newName)
+    End Sub
+
+    ''' <summary>After DDL: identity columns may have changed.</summary>
+    Public Sub Invalidate()
+        s_Identity.Clear()
+    End Sub
+
+    ''' <summary>The identity column of a table, or Nothing.</summary>
+    Public Function IdentityColumn(conn As NpgsqlConnection, sch As String, tbl As String) As String
+        Dim k = sch & "|" & tbl
+        Dim v As String = Nothing
+        If s_Identity.TryGetValue(k, v) Then Return If(v = "", Nothing, v)
+        Using cmd As New NpgsqlCommand("SELECT a.attname::text FROM pg_attribute a JOIN pg_class c ON c.oid = a.attrelid JOIN pg_namespace n ON n.oid = c.relnamespace WHERE n.nspname = @s AND c.relname = @t AND a.attidentity <> '' AND NOT a.attisdropped", conn)
+            cmd.Parameters.AddWithValue("s", sch) : cmd.Parameters.AddWithValue("t", tbl)
+            Dim o = cmd.ExecuteScalar()
+            v = If(o Is Nothing OrElse IsDBNull(o), "", CStr(o))
+        End Using
+        s_Identity(k) = v
+        Return If(v = "", Nothing, v)
+    End Function
+
+    Public Function LinkedServerNames() As ICollection(Of String)
+        SyncLock s_Lock
+            If s_Linked Is Nothing Then
+                s_Linked = New HashSet(Of String)
+                Using conn As New NpgsqlConnection(Program.AdminConnectionString)
+                    conn.Open()
+                    Using cmd As New NpgsqlCommand("SELECT name FROM tds.linked_servers", conn)
+                        Using r = cmd.ExecuteReader()
+                            While r.Read() : s_Linked.Add(r.GetString(0)) : End While
+                        End Using
+                    End Using
+                End Using
+            End If
+            Return New List(Of String)(s_Linked)
+        End SyncLock
+    End Function
+
+    Public Sub InvalidateLinkedServers()
+        SyncLock s_Lock
+            s_Linked = Nothing
+        End SyncLock
+    End Sub
+
+    Public Function LinkedServerSource(conn As NpgsqlConnection, name As String) As String
+        Using cmd As New NpgsqlCommand("SELECT coalesce(data_source, name) FROM tds.linked_servers WHERE name = @n", conn)
+            cmd.Parameters.AddWithValue("n", name)
+            Dim o = cmd.ExecuteScalar()
+            Return If(o Is Nothing OrElse IsDBNull(o), Nothing, CStr(o))
+        End Using
+    End Function
+End Module

@@ -1,0 +1,153 @@
+Imports System.Globalization
+Imports System.Xml
+Imports GarbeNo
+
+''' <summary>
+''' GarbeNo's jobs (load a definition, score rows, list names) and the rules they rest on, on the
+''' definition data\rowfunctions.nid: sources A, B (required), C (project input), D (original file
+''' column); AbsA = Abs(A) (cleaned input), SumAB = A + B (calculated), PCA1 = PCA(A, B) (model
+''' output), Ratio = SumAB / B and Total = Ratio + C (final outputs).
+''' Neural-network columns are not tested here: they need the native CSW network library.
+''' </summary>
+Public Class ProductionModelTests
+    Implements IDisposable
+
+    Private ReadOnly m_Folder As String = Path.Combine(Path.GetTempPath(), "GarbeNo.Tests." & Guid.NewGuid().ToString("N"))
+
+    Public Sub New()
+        Directory.CreateDirectory(m_Folder)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(m_Folder, True)
+    End Sub
+
+    Private Shared ReadOnly Property Definition As String
+        Get
+            Return Path.Combine(DataFolder, "rowfunctions.nid")
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The test definition with a key for the given deployment level, deployed hoursAgo hours ago.
+    ''' </summary>
+    Private Function StampedDefinition(ByVal deploymentLevel As Integer, ByVal hoursAgo As Double, _
+                                       Optional ByVal prepareModel As Action(Of XmlNode) = Nothing) As String
+        Dim fileName As String = Path.Combine(m_Folder, Guid.NewGuid().ToString("N") & ".nid")
+        Stamp(Definition, fileName, deploymentLevel, Date.Now.AddHours(-hoursAgo), prepareModel)
+        Return fileName
+    End Function
+
+    Private Shared Function Loaded(ByVal fileName As String) As ProductionModel
+        Dim model As New ProductionModel()
+        Assert.True(model.LoadDefinitionFile(fileName), model.GetLastErrorMessage())
+        Return model
+    End Function
+
+    Private Shared Function Score(ByVal model As ProductionModel, ParamArray inputs() As Object) As String
+        Dim outputs() As Object = Nothing
+        Assert.True(model.GetResponse(inputs, outputs), model.GetLastErrorMessage())
+        Return String.Join(";", outputs.Select(Function(value) If(value Is Nothing, "null", Convert.ToString(value, CultureInfo.InvariantCulture))))
+    End Function
+
+    <Fact>
+    Public Sub LoadsDefinitionFile()
+        Dim model As New ProductionModel()
+
+        Assert.True(model.LoadDefinitionFile(Definition), model.GetLastErrorMessage())
+        Assert.Equal({"A", "B"}, model.GetInputNameList())
+    End Sub
+
+    <Theory>
+    <InlineData(InputColumnGroupType.RequiredInputsOnly, OutputColumnGroupType.FinalOutputsOnly, "1.75;1.75")>
+    <InlineData(InputColumnGroupType.RequiredInputsOnly, OutputColumnGroupType.ModelOutputsAndFinalOutputs, "2.8;1.75;1.75")>
+    <InlineData(InputColumnGroupType.RequiredInputsOnly, OutputColumnGroupType.AllCalculatedValues, "7;2.8;1.75;1.75")>
+    <InlineData(InputColumnGroupType.RequiredInputsOnly, OutputColumnGroupType.AdjustedInputsAndCalculatedValues, "3;7;2.8;1.75;1.75")>
+    <InlineData(InputColumnGroupType.RequiredInputsOnly, OutputColumnGroupType.AllInputAndOutputValues, "3;4;3;7;2.8;1.75;1.75")>
+    <InlineData(InputColumnGroupType.ProjectInputsOnly, OutputColumnGroupType.AllInputAndOutputValues, "3;4;10;3;7;2.8;1.75;11.75")>
+    <InlineData(InputColumnGroupType.OriginalFileColumns, OutputColumnGroupType.AllInputAndOutputValues, "3;4;10;x;3;7;2.8;1.75;11.75")>
+    Public Sub ScoresRowWithColumnGroups(ByVal inputGroup As InputColumnGroupType, ByVal outputGroup As OutputColumnGroupType, ByVal expected As String)
+        Dim model As ProductionModel = Loaded(Definition)
+        model.InputColumnGroup = inputGroup
+        model.OutputColumnGroup = outputGroup
+        Dim inputs() As Object = New Object() {"3", "4", "10", "x"}.Take(model.GetInputNameList().Length).ToArray()
+
+        Assert.Equal(expected, Score(model, inputs))
+    End Sub
+
+    <Fact>
+    Public Sub ListsInputAndOutputNames()
+        Dim model As ProductionModel = Loaded(Definition)
+
+        Assert.Equal({"Ratio", "Total"}, model.GetOutputNameList())
+        model.InputColumnGroup = InputColumnGroupType.OriginalFileColumns
+        model.OutputColumnGroup = OutputColumnGroupType.AllInputAndOutputValues
+        Assert.Equal({"A", "B", "C", "D"}, model.GetInputNameList())
+        Assert.Equal({"A", "B", "C", "D", "AbsA", "SumAB", "PCA1", "Ratio", "Total"}, model.GetOutputNameList())
+    End Sub
+
+    ' Deployment levels: 1 export, 2 evaluation (24 hours), 3 licensed Infinity (72 hours),
+    ' 4 licensed deployment (no limit).
+    <Theory>
+    <InlineData(4, 5000.0, False)>
+    <InlineData(3, 48.0, False)>
+    <InlineData(3, 80.0, True)>
+    <InlineData(2, 20.0, False)>
+    <InlineData(2, 30.0, True)>
+    <InlineData(1, 30.0, True)>
+    Public Sub ExpiresByDeploymentLevel(ByVal deploymentLevel As Integer, ByVal hoursAgo As Double, ByVal expired As Boolean)
+        Dim model As ProductionModel = Loaded(StampedDefinition(deploymentLevel, hoursAgo))
+        Dim outputs() As Object = Nothing
+
+        Assert.Equal(Not expired, model.GetResponse(New Object() {"3", "4"}, outputs))
+        If expired Then
+            Assert.Equal("Time-limited definition expired.", model.GetLastErrorMessage())
+            Assert.Equal({"Ratio", "Total"}, model.GetOutputNameList())
+        End If
+    End Sub
+
+    <Fact>
+    Public Sub RejectsAlteredDefinition()
+        Dim fileName As String = StampedDefinition(4, 1)
+        Assert.True(New ProductionModel().LoadDefinitionFile(fileName))
+        File.WriteAllText(fileName, File.ReadAllText(fileName).Replace("<InternalFunction>Div</InternalFunction>", "<InternalFunction>Prod</InternalFunction>"))
+        Dim model As New ProductionModel()
+
+        Assert.False(model.LoadDefinitionFile(fileName))
+        Assert.Equal("Definition file altered.", model.GetLastErrorMessage())
+    End Sub
+
+    <Fact>
+    Public Sub RowFunctionsPassNullsOn()
+        Dim model As ProductionModel = Loaded(Definition)
+        model.OutputColumnGroup = OutputColumnGroupType.AllCalculatedValues
+
+        ' B = 0: the division gives null, and the sum of null and an unset C stays null.
+        Assert.Equal("2;-1;null;null", Score(model, "2", "0"))
+        ' With C given, the sum skips the null ratio.
+        model.InputColumnGroup = InputColumnGroupType.ProjectInputsOnly
+        Assert.Equal("2;-1;null;5", Score(model, "2", "0", "5"))
+        ' A missing input value fails the row.
+        Dim outputs() As Object = Nothing
+        Assert.False(model.GetResponse(New Object() {"2", Nothing, "5"}, outputs))
+    End Sub
+
+    <Fact>
+    Public Sub ProjectsInputsWithStoredWeights()
+        Dim model As ProductionModel = Loaded(Definition)
+        model.OutputColumnGroup = OutputColumnGroupType.ModelOutputsAndFinalOutputs
+
+        ' PCA1 = (A - 1) * 0.6 + (B - 2) * 0.8
+        Assert.Equal("2.8", Score(model, "3", "4").Split(";"c)(0))
+        Assert.Equal("-1", Score(model, "2", "0").Split(";"c)(0))
+
+        ' Without its weights the projection cannot start.
+        Dim fileName As String = StampedDefinition(4, 1, Sub(definitionNode)
+                                                              Dim weights As XmlNode = definitionNode.SelectSingleNode("Column[Name='PCA1']/WeightString")
+                                                              weights.ParentNode.RemoveChild(weights)
+                                                          End Sub)
+        Dim unweighted As New ProductionModel()
+        Assert.False(unweighted.LoadDefinitionFile(fileName))
+        Assert.Contains("Weight string not available.", unweighted.GetLastErrorMessage())
+    End Sub
+End Class
