@@ -15,6 +15,7 @@ make -s -C stubs/native OUT="$OUT"
 make -s -C stubs/native OUT="$OUT/tests"
 build 001_GarbeNo/src/GarbeNo.vbproj "$OUT"
 build 003_part/src/App.vbproj "$OUT"
+dotnet build stubs/SqlServer/SqlServerStandIn.vbproj -c Release -nologo -v q -o "$OUT/sqlserver"
 for t in tests/*/*.vbproj; do build "$t" "$OUT/tests"; done
 
 [ "${1:-}" = build ] && exit 0

@@ -11,7 +11,7 @@ run() { if [ -n "${DISPLAY:-}" ]; then mono "$@"; else xvfb-run -a mono "$@"; fi
 case "$what" in
   inspector) run "$ROOT/out/GarbeNoInspector.exe" "$@" ;;
   main)
-    bash "$ROOT/stubs/SqlServer/start.sh"
+    bash "$ROOT/stubs/SqlServer/start.sh" "$ROOT/out/sqlserver"
     run "$ROOT/out/SELTEDOR.exe" "$@" ;;
   *) echo "usage: bash start.sh inspector|main [arguments]" >&2; exit 2 ;;
 esac

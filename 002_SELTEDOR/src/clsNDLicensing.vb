@@ -4,10 +4,10 @@ Imports com.softwarekey.Client.WebService
 ''' <summary>
 ''' Licence state of this computer. A product's level comes only from the licence server's answer
 ''' about an installation claimed from that server (clsNDLicensing_WebServiceHelper); with no
-''' installation held the product is Unset. Registration details, the customer's licence list,
-''' evaluation requests and failed prospects go through the WelbeRa web service. Registration
-''' details, the confirmed login and the claimed installation IDs are kept in the per-user settings
-''' of the program; nothing kept here grants a level by itself.
+''' installation held the product is Unset. The customer's licence list, evaluation requests (with
+''' the registration details), password e-mails and failed prospects go through the WelbeRa web
+''' service. Registration details, the confirmed login and the claimed installation IDs are kept in
+''' the per-user settings of the program; nothing kept here grants a level by itself.
 ''' </summary>
 Public Class clsNDLicensing
 

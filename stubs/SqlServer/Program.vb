@@ -52,6 +52,8 @@ Public Module Program
                 Using cmd As New NpgsqlCommand(script, conn)
                     cmd.ExecuteNonQuery()
                 End Using
+                ' the script may just have created types (citext): Npgsql must learn them
+                conn.ReloadTypes()
                 Catalog.Load(conn)
             End Using
         Catch ex As Exception

@@ -86,6 +86,7 @@ Public Class Session
                 Dim msg = reader.ReadMessage()
                 If msg Is Nothing Then Exit Do
                 If msg.Type = PKT_ATTENTION Then
+                    If Trace Then Log("[" & m_Spid & "] attention")
                     SyncLock m_CommandLock
                         m_AttentionPending = True
                         Try
@@ -98,6 +99,14 @@ Public Class Session
             Loop
         Catch
         End Try
+        ' The client has gone: a statement still waiting (on a lock, say) is cancelled.
+        SyncLock m_CommandLock
+            m_AttentionPending = True
+            Try
+                m_CurrentCommand?.Cancel()
+            Catch
+            End Try
+        End SyncLock
         m_Queue.CompleteAdding()
     End Sub
 
@@ -190,6 +199,7 @@ Public Class Session
         End If
         UseDatabase(database)
         m_LoginDatabase = database
+        ApplyLockTimeout()
 
         m_Writer.EnvChange(1, database, "master")
         m_Writer.Message(TOK_INFO, 5701, 2, 0, "Changed database context to '" & database & "'.")
@@ -210,6 +220,18 @@ Public Class Session
         m_Writer.Flush(m_Stream)
         Return True
     End Function
+
+    ''' <summary>Mono's SqlClient drops the connection when a command times out instead of sending an
+    ''' attention, so lock waits end on the server first (SQLSTANDIN_LOCK_TIMEOUT_MS, default 900 ms;
+    ''' 0 waits without limit) with SQL Server's error 1222, which the program's retry logic knows.</summary>
+    Private Sub ApplyLockTimeout()
+        Dim ms = 900
+        Dim envValue = Environment.GetEnvironmentVariable("SQLSTANDIN_LOCK_TIMEOUT_MS")
+        If Not String.IsNullOrEmpty(envValue) Then Integer.TryParse(envValue, ms)
+        Using cmd As New NpgsqlCommand("SET lock_timeout = " & Math.Max(0, ms), m_Pg)
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
 
     Private Function SchemaExists(name As String) As Boolean
         Using cmd As New NpgsqlCommand("SELECT tds.db_id(@n)", m_Pg)
@@ -288,6 +310,7 @@ Public Class Session
         m_ScopeIdentity = DBNull.Value
         m_Variables.Clear()
         m_Writer.EnvChangeBytes(18, New Byte() {}, New Byte() {})
+        ApplyLockTimeout()
         If Not String.Equals(m_Database, m_LoginDatabase, StringComparison.OrdinalIgnoreCase) Then
             Dim old = m_Database
             UseDatabase(m_LoginDatabase)
@@ -340,7 +363,11 @@ Public Class Session
                 values(p.Name) = p
                 If p.IsOutput Then m_Variables(p.Name) = p.Value
             Next
+            ' SET options made inside sp_executesql end with it, as in SQL Server (SqlClient puts
+            ' "SET FMTONLY ON; SET NO_BROWSETABLE ON;" in front of a schema query and never resets them).
+            Dim saved = (m_FmtOnly, m_NoBrowseTable, m_NoCount)
             ExecuteBatch(stmt, values, True)
+            m_FmtOnly = saved.Item1 : m_NoBrowseTable = saved.Item2 : m_NoCount = saved.Item3
             m_Writer.WriteByte(TOK_RETURNSTATUS) : m_Writer.WriteInt(If(m_BatchHadError, -6, 0))
             For Each p In params.Skip(2).Where(Function(x) x.IsOutput)
                 Dim v As Object = Nothing
@@ -646,7 +673,7 @@ Public Class Session
                 If m_AttentionPending Then Throw New OperationCanceledException()
                 m_CurrentCommand = cmd
             End SyncLock
-            Dim behavior = If(m_NoBrowseTable, CommandBehavior.KeyInfo, CommandBehavior.Default)
+            Dim behavior = CommandBehavior.KeyInfo   ' nullability of result columns (NOT NULL columns go out as fixed types)
             Using rdr = cmd.ExecuteReader(behavior)
                 If consume IsNot Nothing Then
                     consume(rdr)
@@ -747,6 +774,7 @@ Public Class Session
                 display = Catalog.GetName(baseSchema, baseTable, baseCol)
             End If
             If display Is Nothing AndAlso Not plan.Labels.TryGetValue(label, display) Then display = If(Catalog.GetAnyColumnName(label), label)
+            If label = "?column?" Then display = ""   ' SQL Server leaves an expression without alias unnamed
             ct.Name = display
             ct.IsIdentity = c.IsIdentity.GetValueOrDefault() OrElse c.IsAutoIncrement.GetValueOrDefault()
             ct.IsKey = c.IsKey.GetValueOrDefault()
@@ -824,12 +852,13 @@ Public Class Session
                 cols(i).WriteValue(m_Writer, v)
             Next
             rows += 1
+            If m_Writer.Buffer.Length > (1 << 20) Then m_Writer.FlushPartial(m_Stream)
         End While
         m_LastResultRows = rows
     End Sub
 
     Private Sub AfterDdl(plan As StmtPlan)
-        Dim sch = m_Database.ToLowerInvariant()
+        Dim sch = If(plan.CreatedSchema, m_Database.ToLowerInvariant())
         Catalog.Invalidate()
         Try
             If plan.CreatedTable IsNot Nothing Then
@@ -1094,7 +1123,7 @@ Public Class Session
                     Case "FIELDTERMINATOR" : fieldTerm = Unescape(v.Value)
                     Case "ROWTERMINATOR" : rowTerm = Unescape(v.Value)
                     Case "FIRSTROW" : firstRow = CInt(v.Text)
-                    Case "LASTROW" : lastRow = CInt(v.Text)
+                    Case "LASTROW" : lastRow = CInt(v.Text) : If lastRow <= 0 Then lastRow = Integer.MaxValue
                 End Select
             End If
         Next

@@ -199,17 +199,37 @@ Public Class TdsWriter
         WriteUsVarchar(text) : WriteBVarchar(server) : WriteBVarchar(procName) : WriteInt(line)
     End Sub
 
-    ''' <summary>Sends what has been written as one reply message and empties the buffer.</summary>
+    Private m_PacketId As Integer = 1
+
+    ''' <summary>Sends the whole packets of a long reply early; the rest stays for Flush.</summary>
+    Public Sub FlushPartial(stream As Stream)
+        Dim maxPayload = Math.Max(512, PacketSize) - 8
+        Dim data = Buffer.ToArray()
+        Dim whole = (data.Length \ maxPayload) * maxPayload
+        If whole = data.Length Then whole -= maxPayload
+        If whole <= 0 Then Return
+        Buffer.SetLength(0)
+        Buffer.Write(data, whole, data.Length - whole)
+        SendPackets(stream, data, whole, False)
+    End Sub
+
+    ''' <summary>Sends what has been written as (the end of) one reply message and empties the buffer.</summary>
     Public Sub Flush(stream As Stream)
         Dim data = Buffer.ToArray()
         Buffer.SetLength(0)
+        SendPackets(stream, data, data.Length, True)
+        m_PacketId = 1
+    End Sub
+
+    Private Sub SendPackets(stream As Stream, data As Byte(), length As Integer, endOfMessage As Boolean)
         Dim maxPayload = Math.Max(512, PacketSize) - 8
-        Dim offset = 0, packetId = 1
+        Dim offset = 0
+        Dim packetId = m_PacketId
         Do
-            Dim n = Math.Min(maxPayload, data.Length - offset)
-            Dim last = (offset + n >= data.Length)
+            Dim n = Math.Min(maxPayload, length - offset)
+            Dim last = (offset + n >= length)
             Dim pkt(n + 7) As Byte
-            pkt(0) = PKT_REPLY : pkt(1) = If(last, ST_EOM, CByte(0))
+            pkt(0) = PKT_REPLY : pkt(1) = If(last AndAlso endOfMessage, ST_EOM, CByte(0))
             pkt(2) = CByte(((n + 8) >> 8) And &HFF) : pkt(3) = CByte((n + 8) And &HFF)
             pkt(4) = CByte((Spid >> 8) And &HFF) : pkt(5) = CByte(Spid And &HFF)
             pkt(6) = CByte(packetId And &HFF) : pkt(7) = 0
@@ -218,6 +238,7 @@ Public Class TdsWriter
             offset += n : packetId += 1
             If last Then Exit Do
         Loop
+        m_PacketId = packetId
         stream.Flush()
     End Sub
 End Class

@@ -59,6 +59,7 @@ Public Class StmtPlan
     Public IsDdl As Boolean
     ' Names to record in tds.names (original spelling)
     Public CreatedTable As String
+    Public CreatedSchema As String
     Public CreatedTableOriginal As String
     Public CreatedColumns As New List(Of String)
     Public AlteredTable As String
@@ -94,7 +95,7 @@ Public Module Translator
         {"ISNULL", "coalesce"}, {"NEWID", "gen_random_uuid"}, {"STDEV", "stddev_samp"}, {"STDEVP", "stddev_pop"},
         {"VAR", "var_samp"}, {"VARP", "var_pop"}, {"CHECKSUM_AGG", "bit_xor"}, {"LOG10", "log"}, {"ATN2", "atan2"},
         {"RAND", "random"}, {"DATALENGTH", "octet_length"}, {"CHAR", "chr"}, {"NCHAR", "chr"}, {"SYSDATETIME", "tds.getdate"},
-        {"GETUTCDATE", "tds.getutcdate"}, {"COUNT_BIG", "count"}}
+        {"GETUTCDATE", "tds.getutcdate"}, {"COUNT_BIG", "count"}, {"REPLICATE", "repeat"}}
 
     Private ReadOnly SysTables As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "sysfiles", "sysobjects", "sysindexes", "sysdatabases", "sysservers", "syscolumns"}
@@ -213,6 +214,7 @@ Public Module Translator
                 Dim u = t.Up
                 ' T-SQL needs no semicolons: a new statement starts at these words.
                 If u = "RECONFIGURE" OrElse
+                   (u = "SET" AndAlso Not first.IsWord("UPDATE") AndAlso Not first.IsWord("ALTER") AndAlso Not first.IsWord("MERGE") AndAlso Not first.IsWord("SET")) OrElse
                    (first.IsWord("SET") AndAlso (prev.IsWord("ON") OrElse prev.IsWord("OFF")) AndAlso (u = "SET" OrElse u = "SELECT" OrElse u = "INSERT" OrElse u = "UPDATE" OrElse u = "DELETE" OrElse u = "EXEC" OrElse u = "EXECUTE")) Then
                     result.Add(cur) : cur = New List(Of Tok)
                 End If
@@ -284,13 +286,21 @@ Public Module Translator
         For i = 0 To s.Count - 1
             Dim t = s(i)
             If t.Kind = TokKind.QIdent OrElse (t.Kind = TokKind.Word AndAlso Not t.Text.StartsWith("@")) Then
+                ' A [quoted] spelling wins over a bare word (CASE ... WHEN before [When]).
                 Dim key = NameOf_(t).ToLowerInvariant()
-                If Not plan.Labels.ContainsKey(key) Then plan.Labels(key) = NameOf_(t)
+                If Not plan.Labels.ContainsKey(key) OrElse t.Kind = TokKind.QIdent Then plan.Labels(key) = NameOf_(t)
             ElseIf t.Kind = TokKind.Str AndAlso i > 0 AndAlso s(i - 1).IsWord("AS") Then
                 plan.Labels(t.Value.ToLowerInvariant()) = t.Value
             End If
         Next
 
+        If plan.Verb.StartsWith("SP_") OrElse plan.Verb.StartsWith("XP_") Then
+            ' a procedure named first in a batch runs without EXEC
+            plan.Kind = "exec"
+            plan.Arg1 = first.Text
+            plan.Args = s.Skip(1).Where(Function(t) Not t.IsSym(",") AndAlso Not t.IsWord("RECONFIGURE")).ToList()
+            Return plan
+        End If
         Select Case plan.Verb
             Case "SET"
                 If s.Count >= 2 AndAlso s(1).Text.StartsWith("@") Then
@@ -393,7 +403,11 @@ Public Module Translator
                 ElseIf sq.Count > 2 AndAlso sq(1).IsWord("INDEX") Then
                     plan.Kind = "sql"
                     Dim onIdx = sq.FindIndex(Function(t) t.IsWord("ON"))
-                    Dim tableToks = sq.Skip(onIdx + 1).TakeWhile(Function(t) t.IsName OrElse t.IsSym(".")).ToList()
+                    Dim tableToks As New List(Of Tok) From {sq(onIdx + 1)}
+                    Dim ti = onIdx + 2
+                    While ti + 1 < sq.Count AndAlso sq(ti).IsSym(".") AndAlso sq(ti + 1).IsName
+                        tableToks.Add(sq(ti)) : tableToks.Add(sq(ti + 1)) : ti += 2
+                    End While
                     Dim tableSql = Emit(tableToks)
                     Dim tableName = NameOf_(tableToks.Last())
                     If sq(2).IsWord("ALL") Then
@@ -433,7 +447,7 @@ Public Module Translator
         If plan.ForUpdate AndAlso plan.ReturnsRows AndAlso Not ctx.FmtOnly Then
             Dim ss = Sig(toks)
             Dim noLock = ss.Any(Function(t) t.IsWord("GROUP") OrElse t.IsWord("DISTINCT") OrElse t.IsWord("UNION") OrElse
-                                          t.IsWord("COUNT") OrElse t.IsWord("SUM") OrElse t.IsWord("MAX") OrElse t.IsWord("MIN") OrElse t.IsWord("AVG"))
+                                          t.IsWord("COUNT") OrElse t.IsWord("OVER") OrElse t.IsWord("LEFT") OrElse t.IsWord("RIGHT") OrElse t.IsWord("FULL") OrElse t.IsWord("HAVING") OrElse t.IsWord("SUM") OrElse t.IsWord("MAX") OrElse t.IsWord("MIN") OrElse t.IsWord("AVG"))
             If Not noLock Then toks.Add(New Tok With {.Kind = TokKind.Sym, .Text = "", .Out = " FOR UPDATE"})
         End If
 
@@ -606,6 +620,7 @@ Public Module Translator
                         While nameEnd + 2 <= scopeEnd AndAlso s(nameEnd + 1).IsSym(".") : nameEnd += 2 : End While
                         Dim nameToks = s.Skip(j + 1).Take(nameEnd - j).ToList()
                         Dim nameSql = String.Join("", nameToks.Select(Function(t) If(t.Out, Emit({t}))))
+                        If nameEnd - j >= 5 AndAlso Not s(j + 1).IsWord("dbo") Then plan.CreatedSchema = NameOf_(s(j + 1)).ToLowerInvariant()
                         plan.CreatedTable = NameOf_(s(nameEnd)).ToLowerInvariant()
                         plan.CreatedTableOriginal = NameOf_(s(nameEnd))
                         For m = j To nameEnd : s(m).Out = "" : Next
@@ -918,7 +933,20 @@ Public Module Translator
                 If close = open + 2 AndAlso s(open + 1).IsSym("*") Then
                     ' BINARY_CHECKSUM(*): the whole row of the (first) table
                     Dim fromIdx = s.FindIndex(close, Function(x) x.IsWord("FROM"))
-                    s(open + 1).Out = If(fromIdx > 0 AndAlso fromIdx + 1 < s.Count, If(s(fromIdx + 1).Out, Emit({s(fromIdx + 1)})) & "::text", "''")
+                    Dim rowIdx = fromIdx + 1
+                    While rowIdx > 0 AndAlso rowIdx < s.Count AndAlso s(rowIdx).IsSym("(") : rowIdx += 1 : End While
+                    If fromIdx > 0 AndAlso rowIdx < s.Count Then
+                        ' the row of the first table (its alias when it has one); a chain's text is on its first token
+                        While rowIdx + 2 < s.Count AndAlso s(rowIdx + 1).IsSym(".") AndAlso s(rowIdx + 2).IsName
+                            rowIdx += 2
+                        End While
+                        Dim rowRef = QuoteIdent(NameOf_(s(rowIdx)))
+                        ' FROM table alias: the alias names the row
+                        If rowIdx + 1 < s.Count AndAlso s(rowIdx + 1).IsWord("AS") AndAlso rowIdx + 2 < s.Count Then rowRef = QuoteIdent(NameOf_(s(rowIdx + 2)))
+                        s(open + 1).Out = rowRef & "::text"
+                    Else
+                        s(open + 1).Out = "''"
+                    End If
                 End If
             Case "DATEADD", "DATEDIFF", "DATEPART", "DATENAME"
                 If s(open + 1).Kind = TokKind.Word Then s(open + 1).Out = QuoteLiteral(s(open + 1).Text.ToLowerInvariant())

@@ -285,3 +285,13 @@ CREATE OR REPLACE FUNCTION tds.getdate() RETURNS timestamp LANGUAGE sql STABLE A
 CREATE OR REPLACE FUNCTION tds.getutcdate() RETURNS timestamp LANGUAGE sql STABLE AS $$ SELECT (now() AT TIME ZONE 'utc')::timestamp(3) $$;
 CREATE OR REPLACE FUNCTION tds.logb(x double precision, b double precision) RETURNS double precision LANGUAGE sql IMMUTABLE AS $$ SELECT ln(x) / ln(b) $$;
 CREATE OR REPLACE FUNCTION tds.iif(c boolean, a anycompatible, b anycompatible) RETURNS anycompatible LANGUAGE sql IMMUTABLE AS $$ SELECT CASE WHEN c THEN a ELSE b END $$;
+
+-- datetime + n and datetime - n count days in T-SQL.
+CREATE OR REPLACE FUNCTION tds.ts_plus_days(d timestamp, n double precision) RETURNS timestamp LANGUAGE sql IMMUTABLE AS $$ SELECT d + n * interval '1 day' $$;
+CREATE OR REPLACE FUNCTION tds.ts_minus_days(d timestamp, n double precision) RETURNS timestamp LANGUAGE sql IMMUTABLE AS $$ SELECT d - n * interval '1 day' $$;
+DO $$ BEGIN
+  IF NOT EXISTS (SELECT 1 FROM pg_operator o JOIN pg_namespace n ON n.oid = o.oprnamespace WHERE n.nspname = 'tds' AND o.oprname = '+' AND o.oprleft = 'timestamp'::regtype) THEN
+    CREATE OPERATOR tds.+ (LEFTARG = timestamp, RIGHTARG = double precision, FUNCTION = tds.ts_plus_days);
+    CREATE OPERATOR tds.- (LEFTARG = timestamp, RIGHTARG = double precision, FUNCTION = tds.ts_minus_days);
+  END IF;
+END $$;

@@ -6,8 +6,8 @@ Imports GarbeNo
 ''' GarbeNo's jobs (load a definition, score rows, list names) and the rules they rest on, on the
 ''' definition data\rowfunctions.nid: sources A, B (required), C (project input), D (original file
 ''' column); AbsA = Abs(A) (cleaned input), SumAB = A + B (calculated), PCA1 = PCA(A, B) (model
-''' output), Ratio = SumAB / B and Total = Ratio + C (final outputs).
-''' Neural-network columns are not tested here: they need the native CSW network library.
+''' output), Ratio = SumAB / B and Total = Ratio + C (final outputs). The neural-network column is
+''' tested on data\neural.nid.
 ''' </summary>
 Public Class ProductionModelTests
     Implements IDisposable
@@ -149,5 +149,23 @@ Public Class ProductionModelTests
         Dim unweighted As New ProductionModel()
         Assert.False(unweighted.LoadDefinitionFile(fileName))
         Assert.Contains("Weight string not available.", unweighted.GetLastErrorMessage())
+    End Sub
+
+    ''' <summary>
+    ''' data\neural.nid: Model = MLP_1(A, B), 4 hidden PEs, whose best weights string the stand-in
+    ''' network library gave after training on Y = A * B over A, B in {-1, -0.5, 0, 0.5, 1}. As the
+    ''' deploy dialog does, the network library goes beside the definition, where GarbeNo looks.
+    ''' </summary>
+    <Fact>
+    Public Sub RecallsNeuralNetworkColumn()
+        Dim fileName As String = Path.Combine(m_Folder, "neural.nid")
+        File.Copy(Path.Combine(DataFolder, "neural.nid"), fileName)
+        File.Copy(Path.Combine(TestFolder, "CSW DLLs", "64-Bit", "MLP_1.dll"), Path.Combine(m_Folder, "MLP_1.dll"))
+        Dim model As ProductionModel = Loaded(fileName)
+
+        Assert.Equal({"Model"}, model.GetOutputNameList())
+        ' The trained network's own responses (targets 0.25 and -0.5).
+        Assert.Equal(0.27627914248, Double.Parse(Score(model, "0.5", "0.5"), CultureInfo.InvariantCulture), 10)
+        Assert.Equal(-0.54434484499, Double.Parse(Score(model, "-0.5", "1"), CultureInfo.InvariantCulture), 10)
     End Sub
 End Class
