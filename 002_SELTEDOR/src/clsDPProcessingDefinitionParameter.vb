@@ -18,7 +18,7 @@ Friend Class clsDPProcessingDefinitionParameter
 
    ''' <summary>
    ''' The order of these members indexes the parallel arrays ParameterEnum_BriefName, _FullName,
-   ''' _InitialValue, _MinimumValue and _MaximumValue. Each array holds 19 entries. Adding or moving
+   ''' _InitialValue, _MinimumValue and _MaximumValue. Each array holds 26 entries. Adding or moving
    ''' a member requires a matching entry at the same position in all five arrays.
    ''' </summary>
    Public Enum ParameterEnum
@@ -41,6 +41,13 @@ Friend Class clsDPProcessingDefinitionParameter
       TargetOffset ' target offset
       TemporalDelay ' lag size
       TemporalWindow ' window size
+      RidgeRegressionParamA ' ridge regression parameter A - function
+      RidgeRegressionParamB ' ridge regression parameter B - function
+      RidgeRegressionWeight ' ridge regression weight #
+      BiasWeight ' bias weight #
+      RadBasFuncWgtFactor ' radial basis function initial weight factor
+      ProportionOfNumberOfEstimatedParameters_SmoothingParameters_PCA
+      ProportionOfNumberOfEstimatedParameters_SmoothingParameters_Temporal
    End Enum
 
    ''' <summary>
@@ -129,24 +136,24 @@ Friend Class clsDPProcessingDefinitionParameter
    Public Shared NeuralLearningRuleEnumString_Brief() As String = {"LM", "RPROP", "CG", "MOM_B", "MOM_O"}
    Public Shared NeuralLearningRuleEnumString_Long() As String = {"LM (Levenberg-Marquardt)", "RPROP (Resilent Backpropagation)", "CG (Conjugate Gradient)", "MOM_B (Momentum - Batch)", "MOM_O (Momentum - Online)"}
    Public Shared NeuralOutputFunctionEnumString() As String = {"Bias", "TanH", "LogReg"}
-   Public Shared ParameterEnum_BriefName() As String = {"Priority", "Learn", "MaxEpochs", "MaxNoImp", "MomStep#", "Outputs", "PEGroups", "PEs#", "TapGroups", "Taps#", "OutFunc", "PNNSmoothing", "PNNTypical", "STWRatio", "SVMStep", "Val", "Off", "Lag", "Size"}
+   Public Shared ParameterEnum_BriefName() As String = {"Priority", "Learn", "MaxEpochs", "MaxNoImp", "MomStep#", "Outputs", "PEGroups", "PEs#", "TapGroups", "Taps#", "OutFunc", "PNNSmoothing", "PNNTypical", "STWRatio", "SVMStep", "Val", "Off", "Lag", "Size", "RRParamA", "RRParamB", "RRWeight#", "BiasWeight#", "RBFWeightFactor", "SmoothPropPCA", "SmoothPropTemporal"}
 
    ''' <summary>
    ''' The TargetValue entry uses s_Value, which is also the database column name. Changing that
    ''' constant changes both the label and the column.
    ''' </summary>
-   Public Shared ParameterEnum_FullName() As String = {"Priority", "Learning Rule", "Maximum Number of Epochs", "Maximum Epochs without Improvement", "Momentum Step Size #", "Number of Projection Outputs", "Number of Groups of PEs", "PEs in Group #", "Number of Groups of Taps", "Taps in Group #", "Output Function", "PNN Smoothing", "PNN Typical Smoothing", "Initial Samples-To-Weights Ratio", "SVM Step Size", s_Value, "Offset", "Lag Size", "Window Size"}
+   Public Shared ParameterEnum_FullName() As String = {"Priority", "Learning Rule", "Maximum Number of Epochs", "Maximum Epochs without Improvement", "Momentum Step Size #", "Number of Projection Outputs", "Number of Groups of PEs", "PEs in Group #", "Number of Groups of Taps", "Taps in Group #", "Output Function", "PNN Smoothing", "PNN Typical Smoothing", "Initial Samples-To-Weights Ratio", "SVM Step Size", s_Value, "Offset", "Lag Size", "Window Size", "Ridge Regression Parameter A", "Ridge Regression Parameter B", "Ridge Regression Weight #", "Bias Weight #", "Radial Basis Function Weight Factor", "Smoothing Parameters Proportion (PCA)", "Smoothing Parameters Proportion (Temporal)"}
    ''' <summary>
    ''' Initial values are stored as Double, including enum-valued ones. For example, Priority starts
    ''' at 2 (Regular) and LearningRule at 1 (ResilentBackpropagation).
    ''' </summary>
-   Public Shared ParameterEnum_InitialValue() As Double = {2, 1, 500, 50, 1, 0, 0, 3, 0, 5, 0, 0, 0.1, 0, 0.1, 0, 0, 1, 10}
-   Public Shared ParameterEnum_MinimumValue() As Double = {0, 0, 1, 1, 0.0001, 1, 0, 3, 0, 1, 0, 0.0001, 0.0001, 0, ONLINE_LEARNING_STEPSIZE_RATIO, Double.MinValue, 0, 1, 2}
+   Public Shared ParameterEnum_InitialValue() As Double = {2, 1, 500, 50, 1, 0, 0, 3, 0, 5, 0, 0, 0.1, 0, 0.1, 0, 0, 1, 10, 0, 0, 0, 0, 1, 0.5, 0.5}
+   Public Shared ParameterEnum_MinimumValue() As Double = {0, 0, 1, 1, 0.0001, 1, 0, 3, 0, 1, 0, 0.0001, 0.0001, 0, ONLINE_LEARNING_STEPSIZE_RATIO, Double.MinValue, 0, 1, 2, Double.MinValue, Double.MinValue, Double.MinValue, Double.MinValue, 0, 0, 0}
    ''' <summary>
    ''' These limits are raw values. The MinimumValue and MaximumValue properties add the input count
    ''' only when the value type is OffsetFromNumberOfInputs.
    ''' </summary>
-   Public Shared ParameterEnum_MaximumValue() As Double = {3, 4, Integer.MaxValue, Integer.MaxValue, 1, -1, 0, 1000, 0, 1000, 2, 1, 1, 1000, 1.0#, Double.MaxValue, Double.MaxValue, Integer.MaxValue, Integer.MaxValue}
+   Public Shared ParameterEnum_MaximumValue() As Double = {3, 4, Integer.MaxValue, Integer.MaxValue, 1, -1, 0, 1000, 0, 1000, 2, 1, 1, 1000, 1.0#, Double.MaxValue, Double.MaxValue, Integer.MaxValue, Integer.MaxValue, Double.MaxValue, Double.MaxValue, Double.MaxValue, Double.MaxValue, Double.MaxValue, 1, 1}
 
 
    ''' <summary>
