@@ -15,6 +15,9 @@ make -s -C stubs/native OUT="$OUT"
 make -s -C stubs/native OUT="$OUT/tests"
 build 001_GarbeNo/src/GarbeNo.vbproj "$OUT"
 build 003_part/src/App.vbproj "$OUT"
+build 002_SELTEDOR/src/App.vbproj "$OUT"
+mkdir -p "$OUT/Deployment/64-Bit"
+cp "$OUT/GarbeNo.dll" "$OUT/GarbeNoInspector.exe" "$OUT/Deployment/64-Bit/"
 dotnet build stubs/SqlServer/SqlServerStandIn.vbproj -c Release -nologo -v q -o "$OUT/sqlserver"
 for t in tests/*/*.vbproj; do build "$t" "$OUT/tests"; done
 
