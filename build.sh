@@ -23,6 +23,9 @@ for t in tests/*/*.vbproj; do build "$t" "$OUT/tests"; done
 
 [ "${1:-}" = build ] && exit 0
 
+# The main program's tests run behind the licence gate on the SQL Server stand-in.
+bash stubs/SqlServer/start.sh "$OUT/sqlserver"
+
 RUNNER="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 cd "$OUT/tests"
 status=0

@@ -142,8 +142,9 @@ Partial Friend Class ctlDPPanel_ImportData
 
     Private Sub btnCancel_Click(sender As Object, e As EventArgs) Handles btnCancel.Click
 
-        ' Leaving runs ExitingCurrentPanel, which cancels the import.
-        ChangeDisplayOnReturn(PanelTypeEnum.Unset, 0, 0)
+        If HandleCancel() Then
+            ChangeDisplayOnReturn(PanelTypeEnum.Unset, 0, 0)
+        End If
 
     End Sub
 
