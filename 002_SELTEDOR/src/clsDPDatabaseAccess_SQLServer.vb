@@ -1559,7 +1559,7 @@ Friend Class clsDPDatabaseAccess_SQLServer
 
                     If connection.Open(, intConnectSeconds) Then
                         Try
-                            strSql = "SELECT DB_ID('" & LOCALDB_INSTANCENAME & "') as [DBID]"
+                            strSql = "SELECT DB_ID('" & m_DatabaseName & "') as [DBID]"
                             ' Any id above -1 counts as found.
                             blnFound = (GetSingleValueAsLong(strSql, connection, -1, intTotalSeconds, success, "DatabaseExistsOnServer") > -1)
                         Catch ex As Exception
@@ -1585,7 +1585,7 @@ Friend Class clsDPDatabaseAccess_SQLServer
                 If blnFound = False Then
                     If createIfNotFound Then
                         If success Then
-                            strSql = "CREATE DATABASE SelraDor"
+                            strSql = "CREATE DATABASE " & m_DatabaseName
                             success = ExecuteSQL(strSql, errorMessage, connection)
                             If success Then
                                 blnFound = True
@@ -1662,7 +1662,7 @@ Friend Class clsDPDatabaseAccess_SQLServer
             ' returned and nothing is dropped.
             blnExists = DatabaseExistsOnServer(, blnSuccess, errorMessage)
             If blnExists Then
-                strSql = "DROP DATABASE SelraDor"
+                strSql = "DROP DATABASE " & m_DatabaseName
                 ' DROP DATABASE fails while other connections are using the database.
                 blnSuccess = ExecuteSQL(strSql, errorMessage, connection, False)
             End If

@@ -23,15 +23,6 @@ Friend Class clsDPProcessingDefinition
         Neural_Internal_CSWDLL = 4
         Neural_External_CSWDLL = 5
         NumberOfProcessingTypes = 6
-        ''' <summary>
-        ''' Names the processing-list queries count by. Preprocessing items are the internal
-        ''' functions, input projections among them, and the external DLL functions (support
-        ''' functions are not list items); neural items are the two network library types.
-        ''' </summary>
-        InputProjection = Function_Internal
-        TimeDomainFiltering = Function_External_DLL
-        NeuralProjection = Neural_Internal_CSWDLL
-        NeuralClassification = Neural_External_CSWDLL
 
     End Enum
 

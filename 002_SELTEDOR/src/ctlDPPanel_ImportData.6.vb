@@ -520,13 +520,6 @@ Partial Class ctlDPPanel_ImportData
 		DataReady
 		DataImported
 		InternalError
-		''' <summary>
-		''' DataError bounds the states that enable the format group ("&gt; DataError"): from
-		''' File_FormatNotValid on, once no format detection or update runs. File_TooFewRows is a
-		''' file whose format settings leave too few rows, so it is File_FormatNotValid.
-		''' </summary>
-		DataError = File_UpdatingFormat
-		File_TooFewRows = File_FormatNotValid
 	End Enum
 
 	Private Enum LinkedServerLoginStateEnum

@@ -1,0 +1,125 @@
+' Starts the main program BEHIND the licence gate, for the tests: it does what Engine_Initialize
+' (modDPEngine.2.vb) and frmDPMain_Load do after the licence check, through the program's own
+' functions, and never asks for or makes a licence. Steps: engine state and application path,
+' the licensing object the settings read (the refusing one, as Engine_Initialize makes it),
+' computer settings, the login that the command line's "login" option would give (SQL
+' authentication on the SQL Server stand-in 127.0.0.1, sa), the program's access object for the
+' test database (env SELTEDOR_TEST_DB, default SelraDorTest), created when missing as
+' frmDPServerSelect's create does, InitializeServer_AccessDatabase (tables, indexes, keys,
+' computer registration, version, processing lists, default data allocations), the accelerator
+' check and the test CSW DLL. OpenMainForm adds frmDPMain's panels, menu and main dashboard.
+' Private members of the engine are reached by reflection. Open is idempotent within a process.
+Imports System.Reflection
+
+Public Module BehindTheGate
+
+    Public Const SERVER As String = "127.0.0.1"
+    Public Const LOGIN As String = "sa"
+    Public Const PASSWORD As String = "Stand-in.1433"
+
+    Private s_Opened As Boolean = False
+    Private s_MainForm As frmDPMain = Nothing
+    Private ReadOnly s_Lock As New Object
+
+    Public ReadOnly Property DatabaseName As String
+        Get
+            Dim name As String = Environment.GetEnvironmentVariable("SELTEDOR_TEST_DB")
+            Return If(String.IsNullOrEmpty(name), "SelraDorTest", name)
+        End Get
+    End Property
+
+    ''' <summary>True when Open created the database in this process.</summary>
+    Public Property CreatedDatabase As Boolean
+
+    Friend Function Engine(name As String, ParamArray args() As Object) As Object
+        Dim m As MethodInfo = GetType(modDPEngine).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Static)
+        Dim result As Object = m.Invoke(Nothing, args)
+        Return result
+    End Function
+
+    Friend Sub SetEngineField(name As String, value As Object)
+        GetType(modDPEngine).GetField(name, BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, value)
+    End Sub
+
+    Friend Function GetEngineField(name As String) As Object
+        Return GetType(modDPEngine).GetField(name, BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+    End Function
+
+    Public Sub Open()
+        SyncLock s_Lock
+            If s_Opened Then Return
+
+            Engine("SetEngineState", clsDPComputer.ComputerStateEnum.PendingStartup, False)
+            Engine("InitializeEngine_StoreApplicationPath")
+            SetEngineField("l_Licensing", New clsNDLicensing(False))
+            If Not CBool(Engine("GetComputerSettings")) Then Throw New Exception("GetComputerSettings failed.")
+
+            ' What the command line's login option sets (InitializeEngine_GetCommandLine).
+            SetEngineField("l_Startup_DB_Server", SERVER)
+            SetEngineField("l_Startup_DB_AuthenticationType", clsDPDatabaseAccess.AuthenticationTypeEnum.SQLServerAuthentication)
+            SetEngineField("l_Startup_DB_Username", LOGIN)
+            SetEngineField("l_Startup_DB_Password", PASSWORD)
+            SetEngineField("l_HaveLoginInformation", True)
+
+            ' The access object InitializeServer_CreateDBAccess makes, for the test database.
+            If g_DBAccess Is Nothing Then
+                g_DBAccess = New clsDPDatabaseAccess_SQLServer(SERVER, clsDPDatabaseAccess.AuthenticationTypeEnum.SQLServerAuthentication, LOGIN, PASSWORD, DatabaseName)
+                Dim handler As clsDPDatabaseAccess.Delegate_MessageGenerated = CType([Delegate].CreateDelegate(GetType(clsDPDatabaseAccess.Delegate_MessageGenerated),
+                    GetType(modDPEngine).GetMethod("HandleMessageGenerated", BindingFlags.NonPublic Or BindingFlags.Static)), clsDPDatabaseAccess.Delegate_MessageGenerated)
+                SetEngineField("l_DB_MessageGenerated_Delegate", handler)
+                g_DBAccess.NotifyOnMessageGenerated(handler)
+            End If
+
+            ' frmDPServerSelect: the database exists, or the user agrees to create it.
+            Dim reached As Boolean = True
+            Dim errorMessage As String = ""
+            Dim isNewDB As Boolean = False
+            If Not g_DBAccess.DatabaseExistsOnServer(False, reached, errorMessage) Then
+                If Not reached Then Throw New Exception("Could not access the server: " & errorMessage)
+                If Not Database_CreateDatabaseOnServer(SERVER, clsDPDatabaseAccess.AuthenticationTypeEnum.SQLServerAuthentication, LOGIN, PASSWORD, errorMessage) Then
+                    Throw New Exception("Could not create database: " & errorMessage)
+                End If
+                isNewDB = True
+                CreatedDatabase = True
+            End If
+
+            Dim args() As Object = {isNewDB, ""}
+            If Not CBool(Engine("InitializeServer_AccessDatabase", args)) Then
+                Throw New Exception("InitializeServer_AccessDatabase failed: " & CStr(args(1)))
+            End If
+
+            If Not Engine_EnableAcceleratorIfNew(errorMessage) Then Throw New Exception("Engine_EnableAcceleratorIfNew failed: " & errorMessage)
+            Dim testCSW As clsNDCSWNetwork_Double = Engine_GetTestCSWDLL(clsDPProcessingDefinition.InternalNeuralNetworkEnum.MLP_1, errorMessage)
+            If testCSW Is Nothing Then Throw New Exception("Could not load test CSW DLL: " & errorMessage)
+            testCSW.ReleaseResources()
+
+            s_Opened = True
+        End SyncLock
+    End Sub
+
+    ''' <summary>Open, then what frmDPMain_Load does after Engine_Initialize: panels, main menu,
+    ''' main dashboard. The form is made once and not shown.</summary>
+    Public Function OpenMainForm() As frmDPMain
+        Open()
+        SyncLock s_Lock
+            If s_MainForm Is Nothing Then
+                Dim form As New frmDPMain
+                g_MainForm = form
+                Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+                For Each step As String In {"InitializePanels", "InitializeMainMenu"}
+                    Dim args() As Object = {""}
+                    If Not CBool(GetType(frmDPMain).GetMethod(step, flags).Invoke(form, args)) Then
+                        Throw New Exception(step & " failed: " & CStr(args(0)))
+                    End If
+                Next
+                Dim message As String = ""
+                If Not form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.MainDashboard, , , , message, True) Then
+                    Throw New Exception("Could not display main dashboard: " & message)
+                End If
+                s_MainForm = form
+            End If
+            Return s_MainForm
+        End SyncLock
+    End Function
+
+End Module
