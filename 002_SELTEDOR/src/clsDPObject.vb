@@ -1242,7 +1242,7 @@ Friend MustInherit Class clsDPObject
                 initialValueSQL = g_DBAccess.DatabaseValue_False
             End If
 
-            success = success AndAlso g_DBAccess.ColumnExists(Storage_TableName, columnName, connection, , clsDPDatabaseAccess.ColumnDataTypeEnum.type_bit, , initialValueSQL, errorMessage, columnChanged)
+            success = success AndAlso g_DBAccess.ColumnExists(Storage_TableName, columnName, connection, True, clsDPDatabaseAccess.ColumnDataTypeEnum.type_bit, , initialValueSQL, errorMessage, columnChanged)
 
             If (columnChanged) Then tableChanged = True
 
@@ -1266,7 +1266,7 @@ Friend MustInherit Class clsDPObject
 
             columnChanged = False
 
-            success = success AndAlso g_DBAccess.ColumnExists(Storage_TableName, columnName, connection, , clsDPDatabaseAccess.ColumnDataTypeEnum.type_datetime, , g_DBAccess.DatabaseValue_Date(initialValue), errorMessage, tableChanged)
+            success = success AndAlso g_DBAccess.ColumnExists(Storage_TableName, columnName, connection, True, clsDPDatabaseAccess.ColumnDataTypeEnum.type_datetime, , g_DBAccess.DatabaseValue_Date(initialValue), errorMessage, tableChanged)
 
         End If
 
@@ -1288,7 +1288,7 @@ Friend MustInherit Class clsDPObject
 
             columnChanged = False
 
-            success = success AndAlso g_DBAccess.ColumnExists(Storage_TableName, columnName, connection, , clsDPDatabaseAccess.ColumnDataTypeEnum.type_float, , initialValue, errorMessage, columnChanged)
+            success = success AndAlso g_DBAccess.ColumnExists(Storage_TableName, columnName, connection, True, clsDPDatabaseAccess.ColumnDataTypeEnum.type_float, , initialValue, errorMessage, columnChanged)
 
             If (columnChanged) Then tableChanged = True
 
@@ -1312,7 +1312,7 @@ Friend MustInherit Class clsDPObject
 
             columnChanged = False
 
-            success = success AndAlso g_DBAccess.ColumnExists(Storage_TableName, columnName, connection, , clsDPDatabaseAccess.ColumnDataTypeEnum.type_int, , initialValue, errorMessage, columnChanged, isAutoID, isAutoID)
+            success = success AndAlso g_DBAccess.ColumnExists(Storage_TableName, columnName, connection, True, clsDPDatabaseAccess.ColumnDataTypeEnum.type_int, , initialValue, errorMessage, columnChanged, isAutoID, isAutoID)
 
             If (columnChanged) Then tableChanged = True
 
@@ -1336,7 +1336,7 @@ Friend MustInherit Class clsDPObject
 
             columnChanged = False
 
-            success = success AndAlso g_DBAccess.ColumnExists(Storage_TableName, columnName, connection, , clsDPDatabaseAccess.ColumnDataTypeEnum.type_ntext, , "'" & initialValue & "'", errorMessage, columnChanged)
+            success = success AndAlso g_DBAccess.ColumnExists(Storage_TableName, columnName, connection, True, clsDPDatabaseAccess.ColumnDataTypeEnum.type_ntext, , "'" & initialValue & "'", errorMessage, columnChanged)
 
             If (columnChanged) Then tableChanged = True
 
@@ -1360,7 +1360,7 @@ Friend MustInherit Class clsDPObject
 
             columnChanged = False
 
-            success = success AndAlso g_DBAccess.ColumnExists(Storage_TableName, columnName, connection, , clsDPDatabaseAccess.ColumnDataTypeEnum.type_nvarchar, width, "'" & initialValue & "'", errorMessage, columnChanged)
+            success = success AndAlso g_DBAccess.ColumnExists(Storage_TableName, columnName, connection, True, clsDPDatabaseAccess.ColumnDataTypeEnum.type_nvarchar, width, "'" & initialValue & "'", errorMessage, columnChanged)
 
             If (columnChanged) Then tableChanged = True
 

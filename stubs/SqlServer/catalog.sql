@@ -61,7 +61,7 @@ BEGIN
   IF n IS NULL THEN RETURN NULL; END IF;
   parts := string_to_array(replace(replace(n, '[', ''), ']', ''), '.');
   np := array_length(parts, 1);
-  o := lower(parts[np]);
+  o := left(lower(parts[np]), 63);  -- PostgreSQL keeps the first 63 bytes of a longer name
   IF np >= 3 AND parts[np - 2] <> '' THEN s := lower(parts[np - 2]); ELSE s := current_schema(); END IF;
   IF left(o, 1) = '#' THEN s := 'pg_temp'; END IF;
   SELECT c.oid::int INTO r FROM pg_class c JOIN pg_namespace ns ON ns.oid = c.relnamespace

@@ -11,9 +11,10 @@
 ' Private members of the engine are reached by reflection. Open is idempotent within a process.
 Imports System.Reflection
 
-Public Module BehindTheGate
+Friend Module BehindTheGate
 
-    Public Const SERVER As String = "127.0.0.1"
+    ' SELTEDOR_TEST_SERVER may name another stand-in port on this machine ("127.0.0.1,1434").
+    Public ReadOnly SERVER As String = If(Environment.GetEnvironmentVariable("SELTEDOR_TEST_SERVER"), "127.0.0.1")
     Public Const LOGIN As String = "sa"
     Public Const PASSWORD As String = "Stand-in.1433"
 
@@ -106,10 +107,10 @@ Public Module BehindTheGate
                 Dim form As New frmDPMain
                 g_MainForm = form
                 Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
-                For Each step As String In {"InitializePanels", "InitializeMainMenu"}
+                For Each stepName As String In {"InitializePanels", "InitializeMainMenu"}
                     Dim args() As Object = {""}
-                    If Not CBool(GetType(frmDPMain).GetMethod(step, flags).Invoke(form, args)) Then
-                        Throw New Exception(step & " failed: " & CStr(args(0)))
+                    If Not CBool(GetType(frmDPMain).GetMethod(stepName, flags).Invoke(form, args)) Then
+                        Throw New Exception(stepName & " failed: " & CStr(args(0)))
                     End If
                 Next
                 Dim message As String = ""

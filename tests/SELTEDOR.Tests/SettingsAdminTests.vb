@@ -1,0 +1,321 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Reflection
+Imports System.Threading
+
+' Settings and administration behind the licence gate, driven through the panels' own handlers:
+' J31 data allocation schemes, J32 processing lists, J33 computer settings, J34 maintenance and the
+' error log, J24 opening a model in the external modelling program (its stand-in in
+' stubs/ModellingProgram, found through the registry).
+Public Class SettingsAdminTests
+
+    ' ---- J31: data allocation schemes -------------------------------------------------------------
+
+    <Fact>
+    Public Sub J31_CopyEditSaveAndDeleteAnAllocation()
+        Dim panel As ctlDPPanel_ManageDataAllocations = ShowPanel(Of ctlDPPanel_ManageDataAllocations)(ctlDPPanel.PanelTypeEnum.ManageDataAllocations)
+        Dim grid As DataGridView = CType(Field(panel, "dgvDataAllocations"), DataGridView)
+        Assert.True(grid.Rows.Count > 0)
+        Assert.True(panel.HandleNewAllocationSelection(CInt(grid.Rows(0).Cells("ID").Value)))
+
+        Click(panel, "btnCopySelection_Click")
+        Dim copy As clsDPDataAllocation = CType(Field(panel, "m_SelectedAllocation"), clsDPDataAllocation)
+        Assert.Equal(0L, CLng(copy.ID))
+        Dim name As String = "H15 allocation " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        CType(Field(panel, "txtName"), TextBox).Text = name
+        CType(Field(panel, "nudRandomSeed"), NumericUpDown).Value = 17
+        Click(panel, "btnSave_Click")
+
+        Dim saved As clsDPDataAllocation = CType(Field(panel, "m_SelectedAllocation"), clsDPDataAllocation)
+        Assert.NotEqual(0L, CLng(saved.ID))
+        Dim stored As clsDPDataAllocation = Database_DataAllocationForID(CInt(saved.ID), Nothing)
+        Assert.Equal(name, stored.Name)
+        Assert.Equal(17, CInt(stored.RandomizationSeed))
+
+        Answering(Of frmDPPromptYesNo)(Sub(f) f.DialogResult = DialogResult.Yes, Sub() Click(panel, "btnDeleteSelection_Click"))
+        Assert.Null(Database_DataAllocationForID(CInt(saved.ID), Nothing))
+    End Sub
+
+    ' ---- J32: processing lists --------------------------------------------------------------------
+
+    <Fact>
+    Public Sub J32_CopyAListAddAnItemAndDeleteIt()
+        Dim panel As ctlDPPanel_ManageProcessingLists = ShowPanel(Of ctlDPPanel_ManageProcessingLists)(ctlDPPanel.PanelTypeEnum.ManageProcessingLists)
+        Dim grid As DataGridView = CType(Field(panel, "dgvProcessingLists"), DataGridView)
+        Assert.True(grid.Rows.Count > 0)
+        Assert.True(panel.HandleNewProcessingListSelection(CInt(grid.Rows(0).Cells("ID").Value)))
+
+        Click(panel, "btnAdd_Click")
+        Dim list As clsDPProcessingList = CType(Field(panel, "m_SelectedProcessingList"), clsDPProcessingList)
+        Assert.NotEqual(0L, CLng(list.ID))
+        Dim name As String = "H15 list " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        CType(Field(panel, "txtName"), TextBox).Text = name
+        Assert.Equal(name, Database_ProcessingListForID(CInt(list.ID), Nothing).Name)
+
+        ' Add an item through frmDPAddProcessing: the first definition in its tree.
+        Answering(Of frmDPAddProcessing)(
+            Sub(f)
+                Dim tree As TreeView = CType(Field(f, "tvListTree"), TreeView)
+                tree.SelectedNode = FirstNode(tree.Nodes, Function(n) CInt(n.Name) > 0)
+                CType(Field(f, "btnOK"), Button).PerformClick()
+            End Sub,
+            Sub() Click(panel, "btnTreeAdd_Click"))
+        Dim stored As clsDPProcessingList = Database_ProcessingListForID(CInt(list.ID), Nothing)
+        Assert.Equal(1, stored.ProcessingListItems.Count)
+        Dim itemID As Integer = CInt(stored.ProcessingListItems(0).ID)
+
+        ' Its parameters through frmDPModifyParameters, then delete it.
+        Dim listTree As TreeView = CType(Field(panel, "tvListTree"), TreeView)
+        listTree.SelectedNode = FirstNode(listTree.Nodes, Function(n) n.Name = CStr(itemID))
+        Answering(Of frmDPModifyParameters)(Sub(f) CType(Field(f, "btnOK"), Button).PerformClick(), Sub() Click(panel, "btnTreeModify_Click"))
+        Answering(Of frmDPPromptYesNo)(Sub(f) f.DialogResult = DialogResult.Yes, Sub() Click(panel, "btnTreeDelete_Click"))
+        Assert.Equal(0, Database_ProcessingListForID(CInt(list.ID), Nothing).ProcessingListItems.Count)
+
+        Answering(Of frmDPPromptYesNo)(Sub(f) f.DialogResult = DialogResult.Yes, Sub() Click(panel, "btnDeleteSelection_Click"))
+        Assert.Null(Database_ProcessingListForID(CInt(list.ID), Nothing))
+    End Sub
+
+    ' ---- J33: computer settings -------------------------------------------------------------------
+
+    <Fact>
+    Public Sub J33_SettingsPanelStoresSettingsAndSendsTheTestMail()
+        Dim panel As ctlDPPanel_ManageSettings = ShowPanel(Of ctlDPPanel_ManageSettings)(ctlDPPanel.PanelTypeEnum.ManageSettings)
+
+        ' Processor count.
+        Dim before As Integer = Engine_NumberOfProcessors_ForNormalProcessing(True, False)
+        Click(panel, If(before > 0, "btnLiveProcMinus_Click", "btnLiveProcPlus_Click"))
+        Assert.Equal(If(before > 0, before - 1, before + 1), Engine_NumberOfProcessors_ForNormalProcessing(True, False))
+        Click(panel, If(before > 0, "btnLiveProcPlus_Click", "btnLiveProcMinus_Click"))
+        Assert.Equal(before, Engine_NumberOfProcessors_ForNormalProcessing(True, False))
+
+        ' Start with the system (the Run key of the current user).
+        Dim startWith As CheckBox = CType(Field(panel, "chkStartWithWindows"), CheckBox)
+        startWith.Checked = True
+        Assert.True(AutostartWithWindows)
+        startWith.Checked = False
+        Assert.False(AutostartWithWindows)
+
+        ' Shared import folder.
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "SELTEDOR.Tests.ImportShare")
+        CType(Field(panel, "txtImportFolder"), TextBox).Text = folder
+        Assert.Equal(folder, g_DBAccess.ImportSharedDirectory(Nothing))
+
+        ' SMTP settings and the test e-mail, to a sink on this machine.
+        Using sink As New SmtpSink()
+            CType(Field(panel, "chkServerRequiresAuth"), CheckBox).Checked = False
+            CType(Field(panel, "txtHostName"), TextBox).Text = "127.0.0.1"
+            CType(Field(panel, "nudPort"), NumericUpDown).Value = sink.Port
+            CType(Field(panel, "txtFromEmail"), TextBox).Text = "selraDor@test.example"
+            CType(Field(panel, "txtDefaultEmail"), TextBox).Text = "admin@test.example"
+            Assert.Equal("127.0.0.1", MyComputerRecord.Notification_SMTPHostName)
+            Assert.Equal(sink.Port, MyComputerRecord.Notification_SMTPPort)
+            Answering(Of frmDPPromptOk)(Sub(f) f.DialogResult = DialogResult.OK, Sub() Click(panel, "btnTestEmail_Click"))
+            Dim message As String = sink.WaitForMessage(20)
+            Assert.Contains("RCPT TO:<admin@test.example>", message)
+            Assert.Contains("Test E-mail", message)
+        End Using
+
+        ' Processing pause and resume from the processing subpanel.
+        BehindTheGate.Engine("SetEngineState", clsDPComputer.ComputerStateEnum.Connected_Waiting, False)
+        Dim processing As New ctlDPSubpanel_Processing()
+        Click(processing, "btnPausePlay_Click")
+        Assert.Equal(clsDPComputer.ComputerStateEnum.Connected_Paused, Engine_Status_LocalState())
+        Click(processing, "btnPausePlay_Click")
+        Assert.Equal(clsDPComputer.ComputerStateEnum.Connected_Waiting, Engine_Status_LocalState())
+    End Sub
+
+    ' ---- J34: maintenance, error log --------------------------------------------------------------
+
+    <Fact>
+    Public Sub J34_MaintenanceRunsAndTheErrorLogClears()
+        Dim panel As ctlDPPanel_ErrorLog = ShowPanel(Of ctlDPPanel_ErrorLog)(ctlDPPanel.PanelTypeEnum.ErrorLog)
+        General_GenerateMessage("H15 test message", clsDPMessage.MessageSeverity.Severity_Info, Nothing)
+        Answering(Of frmDPPromptYesNo)(Sub(f) f.DialogResult = DialogResult.Yes, Sub() Click(panel, "btnClearLog_Click"))
+        Assert.True(panel.HandleTimer(Nothing))
+        Dim grid As DataGridView = CType(Field(panel, "dgvErrorLog"), DataGridView)
+        Assert.Equal(1, grid.Rows.Count)
+        Assert.StartsWith("Log Cleared By:", CStr(grid.Rows(0).Cells("Message").Value))
+
+        Assert.True(Engine_PerformMaintenance())
+        Dim controller As clsDPThreadController = CType(BehindTheGate.GetEngineField("l_ThreadController_Maintenance"), clsDPThreadController)
+        Dim deadline As Date = Date.UtcNow.AddSeconds(60)
+        Do While Not clsDPThreadController.AllThreadsStopped AndAlso Date.UtcNow < deadline
+            Application.DoEvents()
+            Thread.Sleep(100)
+        Loop
+        Assert.True(clsDPThreadController.AllThreadsStopped)
+    End Sub
+
+    ' ---- J24: open a model in the external modelling program --------------------------------------
+
+    <Fact>
+    Public Sub J24_ModellingProgramReceivesTheFiles()
+        Dim work As String = Path.Combine(Path.GetTempPath(), "SELTEDOR.Tests.Modelling")
+        Directory.CreateDirectory(work)
+        ' The registry entry an installation makes (Mono's file registry, kept under work).
+        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(work, "registry"))
+        Using key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\GallaVan, Inc.\NeuroSolutions")
+            key.SetValue("CurrentRelease", "7005")
+            key.SetValue("InstallDirectory", AppDomain.CurrentDomain.BaseDirectory)
+        End Using
+        Assert.True(NDProduct_NeuroSolutions_CurrentRelease() >= 7005)
+        Assert.True(NDProduct_NeuroSolutions_IsInstalled())
+
+        Dim breadboard As String = Path.Combine(work, "Model.nsb")
+        Dim training As String = Path.Combine(work, "Model_TrainingInput.csv")
+        Dim definition As String = Path.Combine(work, "Model.nid")
+        File.WriteAllText(breadboard, "breadboard")
+        File.WriteAllText(training, "A,B" & vbLf & "1,2" & vbLf)
+        File.WriteAllText(definition, "<definition/>")
+        File.Delete(breadboard & ".received.txt")
+        Dim errorMessage As String = ""
+        Assert.True(NDProduct_NeuroSolutions_LoadBreadboardAndFiles(breadboard, definition, training, "", "", "", "", "", errorMessage), errorMessage)
+
+        Dim receipt As String = WaitForFile(breadboard & ".received.txt", "Weights:", 20)
+        Assert.Contains("Breadboard: " & breadboard, receipt)
+        Assert.Contains("Data set Training, inputFile " & training & " (2 lines)", receipt)
+        Assert.Contains("Weights: " & definition, receipt)
+    End Sub
+
+#Region " Helpers "
+
+    Private Shared Function ShowPanel(Of T As ctlDPPanel)(panelType As ctlDPPanel.PanelTypeEnum) As T
+        Dim form As frmDPMain = BehindTheGate.OpenMainForm()
+        Dim message As String = ""
+        Assert.True(form.ChangeDisplay(panelType, , , , message, True), message)
+        Dim panels As Array = CType(Field(form, "m_Panel"), Array)
+        Return CType(panels.GetValue(CInt(panelType)), T)
+    End Function
+
+    Private Shared Function Field(target As Object, name As String) As Object
+        Dim t As Type = target.GetType()
+        Do
+            Dim f As FieldInfo = t.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+            If f IsNot Nothing Then Return f.GetValue(target)
+            Dim p As PropertyInfo = t.GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
+            If p IsNot Nothing Then Return p.GetValue(target)
+            t = t.BaseType
+        Loop While t IsNot Nothing
+        Throw New MissingMemberException(name)
+    End Function
+
+    Private Shared Sub Click(target As Object, handler As String)
+        target.GetType().GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(target, {target, EventArgs.Empty})
+    End Sub
+
+    ''' <summary>Runs action; when a modal form of type F opens meanwhile, answer acts on it.</summary>
+    Private Shared Sub Answering(Of F As Form)(answer As Action(Of F), action As Action)
+        Dim answered As Boolean = False
+        Dim timer As New System.Windows.Forms.Timer With {.Interval = 200}
+        AddHandler timer.Tick,
+            Sub()
+                For Each open As Form In Application.OpenForms.Cast(Of Form).ToList()
+                    If TypeOf open Is F AndAlso open.Visible Then
+                        timer.Stop()
+                        answered = True
+                        answer(CType(open, F))
+                        Return
+                    End If
+                Next
+            End Sub
+        timer.Start()
+        Try
+            action()
+        Finally
+            timer.Stop()
+            timer.Dispose()
+        End Try
+        Assert.True(answered, "No " & GetType(F).Name & " was shown.")
+    End Sub
+
+    Private Shared Function FirstNode(nodes As TreeNodeCollection, match As Func(Of TreeNode, Boolean)) As TreeNode
+        For Each node As TreeNode In nodes
+            If match(node) Then Return node
+            Dim found As TreeNode = FirstNode(node.Nodes, match)
+            If found IsNot Nothing Then Return found
+        Next
+        Return Nothing
+    End Function
+
+    Private Shared Function WaitForFile(fileName As String, mark As String, seconds As Integer) As String
+        Dim deadline As Date = Date.UtcNow.AddSeconds(seconds)
+        Do
+            Try
+                If File.Exists(fileName) Then
+                    Dim text As String = File.ReadAllText(fileName)
+                    If text.Contains(mark) OrElse Date.UtcNow > deadline Then Return text
+                End If
+            Catch ex As IOException
+            End Try
+            If Date.UtcNow > deadline Then Return ""
+            Thread.Sleep(100)
+        Loop
+    End Function
+
+    ''' <summary>An SMTP sink on 127.0.0.1 that takes one message and keeps its whole dialogue.</summary>
+    Private NotInheritable Class SmtpSink
+        Implements IDisposable
+
+        Private ReadOnly m_Listener As New TcpListener(IPAddress.Loopback, 0)
+        Private ReadOnly m_Done As New ManualResetEventSlim(False)
+        Private m_Text As String = ""
+
+        Public Sub New()
+            m_Listener.Start()
+            Dim worker As New Thread(AddressOf Serve) With {.IsBackground = True}
+            worker.Start()
+        End Sub
+
+        Public ReadOnly Property Port As Integer
+            Get
+                Return CType(m_Listener.LocalEndpoint, IPEndPoint).Port
+            End Get
+        End Property
+
+        Private Sub Serve()
+            Try
+                Using client As TcpClient = m_Listener.AcceptTcpClient(), stream As NetworkStream = client.GetStream(),
+                      reader As New StreamReader(stream), writer As New StreamWriter(stream) With {.AutoFlush = True, .NewLine = vbCrLf}
+                    Dim log As New Text.StringBuilder()
+                    writer.WriteLine("220 sink")
+                    Dim inData As Boolean = False
+                    Do
+                        Dim line As String = reader.ReadLine()
+                        If line Is Nothing Then Exit Do
+                        log.AppendLine(line)
+                        If inData Then
+                            If line = "." Then inData = False : writer.WriteLine("250 queued")
+                        ElseIf line.StartsWith("EHLO") OrElse line.StartsWith("HELO") Then
+                            writer.WriteLine("250 sink")
+                        ElseIf line.StartsWith("DATA") Then
+                            inData = True : writer.WriteLine("354 go on")
+                        ElseIf line.StartsWith("QUIT") Then
+                            writer.WriteLine("221 bye") : Exit Do
+                        Else
+                            writer.WriteLine("250 ok")
+                        End If
+                    Loop
+                    m_Text = log.ToString()
+                End Using
+            Catch ex As Exception
+            End Try
+            m_Done.Set()
+        End Sub
+
+        Public Function WaitForMessage(seconds As Integer) As String
+            Dim deadline As Date = Date.UtcNow.AddSeconds(seconds)
+            Do While Not m_Done.IsSet AndAlso Date.UtcNow < deadline
+                Application.DoEvents()
+                Thread.Sleep(50)
+            Loop
+            Return m_Text
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            m_Listener.Stop()
+        End Sub
+    End Class
+
+#End Region
+
+End Class
