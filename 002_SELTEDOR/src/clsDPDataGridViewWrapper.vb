@@ -465,8 +465,8 @@ Friend Class clsDPDataGridViewWrapper
                                                     If currentColumnName = "ID" Then
                                                         vColumn.Visible = False
                                                         vColumn.FillWeight = 1 'We want want to show ID in the grid if possible, but to make it as small as possible in case we set grid to Fill
-                                                        vColumn.MinimumWidth = 1 ' Mono throws on a width below the minimum
-                                                        vColumn.Width = 1
+                                                        vColumn.MinimumWidth = 2 ' Mono throws on a width below the minimum, and on a minimum below 2
+                                                        vColumn.Width = 2
                                                         vColumn.AutoSizeMode = DataGridViewAutoSizeColumnMode.None
                                                     Else
                                                         If formatString <> "" Then

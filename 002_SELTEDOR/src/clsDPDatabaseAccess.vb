@@ -2123,12 +2123,12 @@ Friend MustInherit Class clsDPDatabaseAccess
 
 #Region "Name generation"
     ''' <summary>
-    ''' Example: "Orders" gives "[" &amp; DATABASE_NAME_NDINFINITY &amp; "].[dbo].[Orders]", naming
-    ''' that database whatever the connection's current database is. The name is bracketed but not
-    ''' escaped.
+    ''' Example: "Orders" gives "[SelraDor].[dbo].[Orders]" (DatabasePath, the database this access
+    ''' object was made for), naming that database whatever the connection's current database is.
+    ''' The name is bracketed but not escaped.
     ''' </summary>
     Public Function ExplicitTableReference(ByVal tablename As String) As String
-        Return "[" & DATABASE_NAME_NDINFINITY & "].[dbo].[" & tablename & "]"
+        Return "[" & DatabasePath & "].[dbo].[" & tablename & "]"
     End Function
 #End Region
 

@@ -946,9 +946,9 @@ Partial Friend Class ctlDPPanel_ImportData
     End Function
 
     ''' <summary>
-    ''' Fills the database combo with the databases of the program's own server and selects
-    ''' preferredDatabase when listed, else the first one. Returns False when the list cannot be
-    ''' read; the combo is then empty.
+    ''' Fills the database combo with the databases of the chosen server (an alternate server
+    ''' through its linked server entry) and selects preferredDatabase when listed, else the first
+    ''' one. Returns False when the list cannot be read; the combo is then empty.
     ''' </summary>
     Private Function UpdateDatabaseNameCombo(ByVal preferredDatabase As String) As Boolean
 
@@ -957,7 +957,7 @@ Partial Friend Class ctlDPPanel_ImportData
         cboDatabaseName.Items.Clear()
 
         Dim database_List As List(Of String) = Nothing
-        If g_DBAccess.DatabaseListForServer(database_List, "") Then
+        If g_DBAccess.DatabaseListForServer(database_List, If(chkAlternateServer.Checked, m_LinkedServer_ConnectedName, "")) Then
             For Each database As String In database_List
                 cboDatabaseName.Items.Add(database)
             Next

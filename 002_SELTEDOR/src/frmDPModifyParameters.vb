@@ -447,6 +447,8 @@ Friend Class frmDPModifyParameters
                                     cell.DataSource = comboColumn.ComboValueList
                                     If (m_EditMode = False) Then cell.DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing
                                     dgvParameters.Item(ParameterGridColumn.Value, rowIndex) = cell
+                                    ' Mono's cell collection inserts the new cell instead of replacing: drop the one pushed right.
+                                    If dgvParameters.Rows(rowIndex).Cells.Count > dgvParameters.Columns.Count Then dgvParameters.Rows(rowIndex).Cells.RemoveAt(ParameterGridColumn.Value + 1)
                                     If (m_EditMode = False) Then cell.ReadOnly = True
                                 End If
                                 ' The combo's values are integers, so the stored Double is
@@ -604,6 +606,8 @@ Friend Class frmDPModifyParameters
             ' The value cell is replaced for this row only, and its DisplayStyle is set before it
             ' goes into the grid.
             dgvParameters.Item(typeColumnIndex + 1, rowIndex) = cell
+            ' Mono's cell collection inserts the new cell instead of replacing: drop the one pushed right.
+            If dgvParameters.Rows(rowIndex).Cells.Count > dgvParameters.Columns.Count Then dgvParameters.Rows(rowIndex).Cells.RemoveAt(typeColumnIndex + 2)
             If (m_EditMode = False) Then cell.ReadOnly = True
 
             ' Convert to Int32 so the value matches the combo's integer ValueMember.

@@ -93,8 +93,10 @@ Module modDPGlobals
     Public Const INTERNAL_CSWDLL_EXTENSION As String = ".dll"
     Public Const INTERNAL_CSWDLL_PASSWORD As String = "<CSW_DLL_PASSWORD>"
 
-    Private Const DEPLOYMENT_SOURCE_PATH_64BIT As String = "\Deployment\64-Bit\"
-    Private Const DEPLOYMENT_SOURCE_PATH_32BIT As String = "\Deployment\32-Bit\"
+    ' Forward slashes: the deploy dialog starts the inspector from this folder, and a program
+    ' started under Mono from a path with backslashes does not find its GarbeNo.dll beside it.
+    Private Const DEPLOYMENT_SOURCE_PATH_64BIT As String = "/Deployment/64-Bit/"
+    Private Const DEPLOYMENT_SOURCE_PATH_32BIT As String = "/Deployment/32-Bit/"
 
     Public Const URL_ACCELERATOR_SETUP As String = "http://www.vendor.example/products/cuda/how-to-cuda-opencl.html"
     Public Const URL_CONTACT_SUPPORT_GENERAL As String = "http://www.vendor.example/support/"

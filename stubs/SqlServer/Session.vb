@@ -703,7 +703,7 @@ Public Class Session
                     Log("npgsql: " & ex.ToString())
                     WriteError(50000, 16, ex.Message)
                 ElseIf pex IsNot Nothing Then
-                    If Trace Then Log("[" & m_Spid & "] error " & pex.SqlState & " " & pex.MessageText & " in: " & sql)
+                    Log("[" & m_Spid & "] error " & pex.SqlState & " " & pex.MessageText & " in: " & sql)
                     WriteMappedError(pex, plan)
                 End If
             End If

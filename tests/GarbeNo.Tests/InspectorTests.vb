@@ -1,4 +1,5 @@
 Imports System.Reflection
+Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 
 ''' <summary>
@@ -11,6 +12,23 @@ Public Class InspectorTests
     Implements IDisposable
 
     Private ReadOnly m_Folder As String = Path.Combine(Path.GetTempPath(), "GarbeNo.Tests." & Guid.NewGuid().ToString("N"))
+
+    <DllImport("libX11")>
+    Private Shared Function XOpenDisplay(ByVal displayName As IntPtr) As IntPtr
+    End Function
+
+    ''' <summary>
+    ''' Xvfb resets whenever its last client leaves (System.Drawing's short connection at start-up,
+    ''' an inspector run), and a client connecting during the reset is dropped. WinForms opens its
+    ''' display once per process and fails for good then, so the tests hold one connection open
+    ''' (retried until it stands) before any window or inspector run, and the server stays up.
+    ''' </summary>
+    Shared Sub New()
+        For attempt As Integer = 1 To 50
+            If XOpenDisplay(IntPtr.Zero) <> IntPtr.Zero Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+    End Sub
 
     Public Sub New()
         Directory.CreateDirectory(m_Folder)

@@ -98,6 +98,16 @@ Friend Module BehindTheGate
         End SyncLock
     End Sub
 
+    ''' <summary>Back to the test database after a test changed it (Change Database).</summary>
+    Public Sub Reopen()
+        SyncLock s_Lock
+            If g_DBAccess IsNot Nothing Then g_DBAccess.ReleaseResources()
+            g_DBAccess = Nothing
+            s_Opened = False
+        End SyncLock
+        Open()
+    End Sub
+
     ''' <summary>Open, then what frmDPMain_Load does after Engine_Initialize: panels, main menu,
     ''' main dashboard. The form is made once and not shown.</summary>
     Public Function OpenMainForm() As frmDPMain

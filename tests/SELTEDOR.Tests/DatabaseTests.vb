@@ -1,11 +1,255 @@
-' J2/J3 and the statements of the data jobs, through the program's own database functions on the
-' SQL Server stand-in (issues 9 and 10). Each test starts behind the licence gate (BehindTheGate).
+' J2 (connect to or create a database) and the storage layer, through the program's own database
+' functions on the SQL Server stand-in (issue 9). Each test starts behind the licence gate.
+Imports System.Reflection
+Imports System.Threading
+
 Public Class DatabaseTests
 
+    Private Shared Function Count(sql As String) As Long
+        Return g_DBAccess.GetSingleValueAsLong(sql, Nothing, -1)
+    End Function
+
     <Fact>
-    Public Sub StartVerifiesTheDatabase()
+    Public Sub CreateFindAndDeleteADatabaseOnTheServer()
         BehindTheGate.Open()
-        Assert.NotNull(g_DBAccess)
+        Dim scratch As New clsDPDatabaseAccess_SQLServer(BehindTheGate.SERVER, clsDPDatabaseAccess.AuthenticationTypeEnum.SQLServerAuthentication,
+                                                         BehindTheGate.LOGIN, BehindTheGate.PASSWORD, "SelraDorScratch" & Process.GetCurrentProcess().Id)
+        Dim reached As Boolean = False
+        Assert.False(scratch.DatabaseExistsOnServer(False, reached))
+        Assert.True(reached)
+        Assert.True(scratch.DatabaseExistsOnServer(True, reached))
+        Assert.True(scratch.DatabaseExistsOnServer(False, reached))
+        Assert.True(scratch.DeleteDatabaseOnServer())
+        Assert.False(scratch.DatabaseExistsOnServer(False, reached))
+        ' the test database is untouched
+        Assert.True(g_DBAccess.DatabaseExistsOnServer(False, reached))
+    End Sub
+
+    <Fact>
+    Public Sub StartVerifiesTablesKeysComputerListsAndAllocations()
+        BehindTheGate.Open()
+        Dim errorMessage As String = ""
+
+        ' a second start on the same database finds everything in place
+        Assert.True(Database_VerifyTables(errorMessage), errorMessage)
+        Dim args() As Object = {False, ""}
+        Assert.True(CBool(BehindTheGate.Engine("InitializeServer_AccessDatabase", args)), CStr(args(1)))
+
+        Assert.True(g_DBAccess.TableExists(clsDPComputer.Storage_TableNameConst))
+        Assert.True(g_DBAccess.RelationshipExists("ProcessingListItems", "ProcessingListID", "ProcessingLists", "ID"))
+        Assert.False(g_DBAccess.RelationshipExists("ProcessingLists", "ID", "Computers", "ID"))
+
+        ' this computer is registered under its name
+        Dim computerID As Integer = CInt(BehindTheGate.GetEngineField("l_MyComputerID"))
+        Dim computer As clsDPComputer = Database_ComputerForComputerID(computerID)
+        Assert.NotNull(computer)
+        Assert.Equal(1L, Count("SELECT COUNT(*) FROM Computers WHERE ID = " & computerID))
+
+        Assert.True(Count("SELECT COUNT(*) FROM " & clsDPProcessingDefinition.Storage_TableNameConst) > 0)
+        Assert.True(Count("SELECT COUNT(*) FROM " & clsDPProcessingList.Storage_TableNameConst) > 0)
+        ' four default allocations per quality, written once however often the start runs
+        For quality As clsDPDataAllocation.DefaultQualityEnum = clsDPDataAllocation.DefaultQualityEnum.Fastest To clsDPDataAllocation.DefaultQualityEnum.Best
+            Assert.Equal(4L, Count("SELECT COUNT(*) FROM DataAllocations WHERE DefaultQuality = " & CInt(quality) & " AND IsSystemAllocation <> 0"))
+            Assert.NotNull(Database_DataAllocationForDefaults(clsDPDataAllocation.UsageTypeEnum.ProjectAllocation, quality, True))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub AStoredObjectReloadsWithItsIdentity()
+        BehindTheGate.Open()
+        Dim source As clsDPDataAllocation = Database_DataAllocationForDefaults(clsDPDataAllocation.UsageTypeEnum.ExperimentAllocation, clsDPDataAllocation.DefaultQualityEnum.Best, False)
+        Assert.NotNull(source)
+
+        Dim copy As clsDPDataAllocation = Database_DataAllocationForID(CInt(source.ID))
+        Assert.True(copy.ChangeToUnsavedCopy())
+        Dim errorMessage As String = ""
+        Assert.True(copy.Storage_Add(Nothing, errorMessage), errorMessage)
+        Assert.True(copy.ID > source.ID)
+
+        Dim reloaded As clsDPDataAllocation = Database_DataAllocationForID(CInt(copy.ID))
+        Assert.Equal(copy.ID, reloaded.ID)
+        Assert.Equal(copy.Name, reloaded.Name)
+        Assert.False(reloaded.IsSystemAllocation)
+        Assert.True(reloaded.IsEquivalent(copy))
+        ' a second copy gets its own identity and a name of its own
+        Dim second As clsDPDataAllocation = Database_DataAllocationForID(CInt(source.ID))
+        second.ChangeToUnsavedCopy()
+        Assert.True(second.Storage_Add())
+        Assert.True(second.ID > copy.ID)
+        Assert.NotEqual(copy.Name, second.Name)
+
+        Assert.True(reloaded.Storage_Delete(errorMessage), errorMessage)
+        Assert.True(second.Storage_Delete())
+        Assert.Null(Database_DataAllocationForID(CInt(copy.ID)))
+    End Sub
+
+    <Fact>
+    Public Sub ARecordLockIsTakenAndRefusedToAnotherThread()
+        BehindTheGate.Open()
+        Dim computerID As Integer = CInt(BehindTheGate.GetEngineField("l_MyComputerID"))
+        Dim holder As clsDPComputer = Database_ComputerForComputerID(computerID)
+        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+        Dim request As MethodInfo = GetType(clsDPObject).GetMethod("Storage_RequestRecordLockAndRefresh", flags)
+        Dim release As MethodInfo = GetType(clsDPObject).GetMethod("Storage_ReleaseRecordLock", flags)
+        Dim setLock As MethodInfo = GetType(clsDPObject).GetMethod("Storage_SetRecordLockValue", flags)
+        Dim lockValue As String = "SELECT UpdateThreadID FROM Computers WHERE ID = " & computerID
+
+        Assert.True(CBool(request.Invoke(holder, New Object() {Nothing, False, False})))
+        Assert.Equal(CLng(MyComputerThreadID()), Count(lockValue))
+
+        ' another thread's claim on the held row changes nothing
+        Dim otherID As Integer = 0
+        Dim worker As New Thread(Sub()
+                                     Dim other As clsDPComputer = Database_ComputerForComputerID(computerID)
+                                     otherID = MyComputerThreadID()
+                                     setLock.Invoke(other, New Object() {otherID, "", Nothing, False})
+                                 End Sub)
+        worker.Start()
+        worker.Join()
+        Assert.NotEqual(otherID, MyComputerThreadID())
+        Assert.Equal(CLng(MyComputerThreadID()), Count(lockValue))
+
+        Assert.True(CBool(release.Invoke(holder, New Object() {Nothing})))
+        Assert.Equal(0L, Count(lockValue))
+    End Sub
+
+End Class
+
+' Issue 10: the statement forms of the data jobs, through the program's own import and query
+' functions (BULK INSERT, row inserts, SELECT INTO with ISNUMERIC and LIKE classes, ROW_NUMBER
+' paging over three-part names, CHECKSUM_AGG/BINARY_CHECKSUM refresh, COUNT rewrite).
+Public Class DatabaseQueryTests
+
+    Private Shared ReadOnly CsvPath As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "database", "import.csv")
+
+    Private Shared Function NewSource(type As clsDPExternalDataSource.ExternalDataSourceTypeEnum, countType As clsDPDatabaseAccess.ColumnDataTypeEnum) As clsDPExternalDataSource
+        BehindTheGate.Open()
+        Dim source As New clsDPExternalDataSource("import test", type, CsvPath, FileSystem_GetComputerName())
+        Assert.True(source.ID > 0)
+        source.SetNonDatabase_FirstRowHeaders(True)
+        source.SetNonDatabase_FirstRowIncludingHeader(1)
+        source.m_ColumnList = New List(Of clsDPExternalDataSource.Import_Column)
+        For Each c In {New With {.Name = "Name", .Type = clsDPDatabaseAccess.ColumnDataTypeEnum.type_nvarchar, .Width = 10},
+                       New With {.Name = "Count", .Type = countType, .Width = 3},
+                       New With {.Name = "Weight", .Type = clsDPDatabaseAccess.ColumnDataTypeEnum.type_float, .Width = 3}}
+            source.m_ColumnList.Add(New clsDPExternalDataSource.Import_Column With {.m_Name = c.Name, .m_Type = c.Type, .m_MaxWidth = c.Width})
+        Next
+        Return source
+    End Function
+
+    Private Shared Function Value(sql As String) As Object
+        Dim data As clsDPDataSetWrapper = g_DBAccess.GetDataSetWrapper(sql, Nothing)
+        Try
+            Return If(data.EOF, Nothing, data(0))
+        Finally
+            data.Close()
+        End Try
+    End Function
+
+    <Fact>
+    Public Sub BulkInsertThenSelectIntoTypesTheColumns()
+        Dim source = NewSource(clsDPExternalDataSource.ExternalDataSourceTypeEnum.NetworkFile, clsDPDatabaseAccess.ColumnDataTypeEnum.type_int)
+        Dim errorMessage As String = ""
+        Try
+            Assert.True(Database_ImportData_CreateTable(source, True, Nothing, errorMessage), errorMessage)
+            Assert.True(Database_ImportData_ImportFileToTable_BulkToTemp(source, Nothing, Nothing, 0, errorMessage), errorMessage)
+            Assert.Equal(5L, g_DBAccess.GetSingleValueAsLong("SELECT COUNT(*) FROM " & source.LocalDataTableName(True)))
+
+            Assert.True(Database_ImportData_HandleTextNullConversion(source, Nothing, Nothing, 0, "", errorMessage), errorMessage)
+            Dim table As String = source.LocalDataTableName
+            ' "4.5" in the integer column makes it float; "x" in a number column becomes NULL
+            Assert.Equal(clsDPDatabaseAccess.ColumnDataTypeEnum.type_float, source.m_ColumnList(1).m_Type)
+            Assert.Equal(4.5, CDbl(Value("SELECT [Count] FROM [" & table & "] WHERE [Name] = 'delta'")))
+            Assert.Equal(1L, g_DBAccess.GetSingleValueAsLong("SELECT COUNT(*) FROM [" & table & "] WHERE [Weight] IS NULL AND [Name] = 'gamma'"))
+            Assert.Equal(2.5, CDbl(Value("SELECT [Weight] FROM [" & table & "] WHERE [Name] = 'beta'")))
+        Finally
+            g_DBAccess.DeleteTable(source.LocalDataTableName(True))
+            g_DBAccess.DeleteTable(source.LocalDataTableName)
+            source.Storage_Delete()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RowInsertsThenPagedCountsAndChecksums()
+        Dim source = NewSource(clsDPExternalDataSource.ExternalDataSourceTypeEnum.LocalFile, clsDPDatabaseAccess.ColumnDataTypeEnum.type_float)
+        Dim errorMessage As String = ""
+        Dim table As String = source.LocalDataTableName
+        Try
+            Assert.True(Database_ImportData_CreateTable(source, False, Nothing, errorMessage), errorMessage)
+            source.SetNonDatabase_LastRow(3)
+            ' lines 2 and 3 of the file: alpha and beta
+            Assert.True(Database_ImportData_ImportFileToTable_LineByLine(source, Nothing, Nothing, 0, errorMessage), errorMessage)
+            Assert.Equal(2L, g_DBAccess.CountForSelectQuery("SELECT [Name], [Weight] AS [W@1] FROM " & table & " ORDER BY [Name]"))
+            Assert.Equal(1.5, CDbl(Value("SELECT [Weight] FROM " & table & " WHERE [Name] = 'alpha'")))
+
+            ' paged counts: ROW_NUMBER() OVER (ORDER BY (SELECT NULL)) ... BETWEEN on [db].[dbo].[table]
+            Assert.Equal(2L, Database_ColumnStatistics_RangeCount(table, "Weight", 1, 3, True, True, Nothing, 1, 2))
+            Assert.Equal(1L, Database_ColumnStatistics_RangeCount(table, "Weight", 1, 3, True, True, Nothing, 2, 2))
+            Assert.Equal(1L, Database_ColumnStatistics_ValueCount(table, "Name", "beta", True, Nothing, 1, 5))
+            Assert.Equal(1L, Database_ColumnStatistics_OutlierCount(table, "Count", 1.5, True, Nothing, 1, 2))
+
+            ' the checksum of a refresh query changes with the rows and only then
+            Dim query As String = "SELECT [Name], [Count], [Weight] FROM " & table & " ORDER BY [Name]"
+            Dim before As Long = g_DBAccess.ChecksumForSelectQuery(query)
+            Assert.Equal(before, g_DBAccess.ChecksumForSelectQuery(query))
+            Assert.True(g_DBAccess.ExecuteSQL("UPDATE " & table & " SET [Weight] = 7 WHERE [Name] = 'beta'"))
+            Dim after As Long = g_DBAccess.ChecksumForSelectQuery(query)
+            Assert.NotEqual(before, after)
+            Assert.NotEqual(-1L, after)
+            Assert.NotEqual(-1L, g_DBAccess.ChecksumForSelectQuery("SELECT TOP 1 [Name] FROM " & table & " ORDER BY [Name]"))
+            Assert.Equal(0L, g_DBAccess.ChecksumForSelectQuery("SELECT [Name] FROM " & table & " WHERE [Name] = 'none'"))
+        Finally
+            g_DBAccess.DeleteTable(table)
+            source.Storage_Delete()
+        End Try
+    End Sub
+
+End Class
+
+' J3: Change Database (Engine_ChangeDatabase, modDPEngine.vb:167) through the server selection
+' dialog, answered as a user would: another server entry, SQL Server authentication, Connect, and
+' Yes to creating the database when the server has none. The program always uses the database
+' named SelraDor on the chosen server.
+Public Class ChangeDatabaseTests
+
+    <Fact>
+    Public Sub ChangeDatabaseMovesTheEngineToTheChosenServer()
+        BehindTheGate.Open()
+        Dim before As String = g_DBAccess.DatabasePath
+        Dim answered As Boolean = False
+        Dim timer As New System.Windows.Forms.Timer With {.Interval = 200}
+        AddHandler timer.Tick, Sub()
+                                   For Each form As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                       Dim serverSelect = TryCast(form, frmDPServerSelect)
+                                       Dim prompt = TryCast(form, frmDPPromptYesNo)
+                                       If serverSelect IsNot Nothing AndAlso Not answered AndAlso serverSelect.Visible Then
+                                           answered = True
+                                           serverSelect.rdoRemoteServer.Checked = True
+                                           serverSelect.cmbServer.Text = BehindTheGate.SERVER
+                                           serverSelect.cmbAuthentication.SelectedIndex = 1
+                                           serverSelect.txtLogin.Text = BehindTheGate.LOGIN
+                                           serverSelect.txtPassword.Text = BehindTheGate.PASSWORD
+                                           serverSelect.btnConnect.PerformClick()
+                                       ElseIf prompt IsNot Nothing AndAlso prompt.Visible Then
+                                           prompt.btnYes.PerformClick()
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+        Try
+            Dim errorMessage As String = ""
+            Assert.True(Engine_ChangeDatabase(errorMessage), errorMessage)
+            Assert.True(answered)
+            Assert.Equal("SelraDor", g_DBAccess.DatabasePath)
+            Assert.Equal(BehindTheGate.SERVER.ToUpper, g_DBAccess.ServerName)
+            ' the engine runs on the new database: this computer is registered there
+            Assert.NotNull(Database_ComputerForComputerID(CInt(BehindTheGate.GetEngineField("l_MyComputerID"))))
+            Assert.Equal(BehindTheGate.SERVER, GetComputerSetting("Last Database", "", False, True))
+        Finally
+            timer.Stop()
+            BehindTheGate.Reopen()
+        End Try
+        Assert.Equal(before, g_DBAccess.DatabasePath)
     End Sub
 
 End Class

@@ -15,6 +15,28 @@ Public Class ProductionTests
         Directory.CreateDirectory(s_Work)
     End Sub
 
+    ' ---- J25: add a model to / remove it from the production list --------------------------------------
+
+    <Fact>
+    Public Sub J25_RemoveFromProductionListDeletesTheDefinitionWithItsColumnsAndOutputs()
+        BehindTheGate.Open()
+        Dim definition As clsDPProductionDefinition = ImportSumDefinition("J25 remove")
+        Dim data As clsDPExternalDataSource = ImportRows("J25 data")
+        RunThroughPanel(definition, data)
+        Dim outputTable As String = definition.OutputTableForExternalDataSource(data.ID, False, Nothing).OutputTableName
+        Assert.True(g_DBAccess.TableExists(outputTable, Nothing))
+
+        ' The home screen's "Remove" of the selected production model, answered Yes.
+        Dim dashboard As New ctlDPPanel_MainDashboard()
+        SetField(dashboard, "m_SelectedProductionDefinition", definition)
+        Dim prompts As List(Of String) = ClickClosingPrompts(dashboard, "btnRemoveProductionDefinition_Click")
+        Assert.Equal("Remove Production Model?", prompts.Single())
+        Assert.Null(Database_ProductionDefinitionForID(definition.ID, Nothing))
+        Dim columns As DataTable = g_DBAccess.GetDataTable(clsDPProductionColumn.QueryStringForProductionDefinitionID(definition.ID), Nothing)
+        Assert.Equal(0, columns.Rows.Count)
+        Assert.False(g_DBAccess.TableExists(outputTable, Nothing))
+    End Sub
+
     ' ---- J28: export a definition to a .nid file and import it back -------------------------------
 
     <Fact>
@@ -54,7 +76,243 @@ Public Class ProductionTests
         Assert.Equal(ExpectedSums(), outputs)
     End Sub
 
+    ' ---- J27: export production results ------------------------------------------------------------
+
+    <Fact>
+    Public Sub J27_ExportToCsvWritesInputsAndOutputs()
+        Dim run As ProductionRun = RunOnce()
+        Dim fileName As String = Path.Combine(s_Work, "J27-export.csv")
+        File.Delete(fileName)
+        Dim export As New frmDPExportProduction(run.Definition, run.Data.ID)
+        Click(export, "frmDPExportProduction_Load")
+        export.rdoCSVFile.Checked = True
+        export.chkIncludeInputs.Checked = True
+        export.txtExportName.Text = fileName
+        Click(export, "btnExport_Click")
+        Dim table As List(Of String()) = ReadCsv(fileName)
+        Assert.Contains("A", table(0))
+        Assert.Contains("B", table(0))
+        Assert.Equal(ExpectedSums(), Column(table, "Model"))
+    End Sub
+
+    <Fact>
+    Public Sub J27_ExportToDatabaseTableCopiesTheOutputRows()
+        Dim run As ProductionRun = RunOnce()
+        Dim tableName As String = "ProductionExport_" & DateTime.Now.Ticks
+        Dim export As New frmDPExportProduction(run.Definition, run.Data.ID)
+        Click(export, "frmDPExportProduction_Load")
+        export.rdoDatabase.Checked = True
+        export.chkIncludeInputs.Checked = False
+        export.cboDatabaseName.Text = BehindTheGate.DatabaseName
+        export.txtExportName.Text = tableName
+        Click(export, "btnExport_Click")
+        Dim table As DataTable = g_DBAccess.GetDataTable("SELECT * FROM [" & tableName & "]", Nothing)
+        Assert.NotNull(table)
+        Assert.Equal(ExpectedSums(), table.Rows.Cast(Of DataRow)().Select(Function(r) CDbl(r("Model"))).ToList())
+    End Sub
+
+    <Fact>
+    Public Sub J27_ExportToExcelFillsASheetNamedAfterTheDefinition()
+        Dim run As ProductionRun = RunOnce()
+        Dim shown As String = Path.Combine(Path.GetTempPath(), "Excel")
+        Dim before As New HashSet(Of String)(If(Directory.Exists(shown), Directory.GetFiles(shown), New String() {}))
+        Dim export As New frmDPExportProduction(run.Definition, run.Data.ID)
+        Click(export, "frmDPExportProduction_Load")
+        export.rdoExcel.Checked = True
+        export.chkIncludeInputs.Checked = False
+        Click(export, "btnExport_Click")
+        ' The export leaves the workbook open in (visible) Excel: the Excel stand-in shows it as a
+        ' file in the temporary folder "Excel".
+        Dim written As String = Directory.GetFiles(shown, "*.xlsx").Where(Function(f) Not before.Contains(f)).Single()
+        Dim excel As Object = CreateObject("Excel.Application")
+        Dim book As Object = excel.Workbooks.Open(written)
+        Dim sheet As Object = book.Worksheets(run.Definition.Name)
+        Assert.Equal("Model", CStr(sheet.Cells(1, 1).Value))
+        Dim values As New List(Of Double)
+        For row As Integer = 2 To s_Rows.GetUpperBound(0) + 2
+            values.Add(CDbl(sheet.Cells(row, 1).Value))
+        Next
+        book.Close(False)
+        excel.Quit()
+        Assert.Equal(ExpectedSums(), values)
+    End Sub
+
+    ' ---- J28 into 001: the exported .nid loads and scores in GarbeNo through the inspector ----------
+
+    <Fact>
+    Public Sub J28_ExportedDefinitionScoresTheSameInTheInspector()
+        Dim run As ProductionRun = RunOnce()
+        Dim definitionFile As String = Path.Combine(s_Work, "J28-inspector.nid")
+        Dim errorMessage As String = ""
+        Assert.True(run.Definition.ExportDefinitionToFile(definitionFile, True, errorMessage, Nothing), errorMessage)
+        Dim dataFile As String = Path.Combine(s_Work, "J28-inspector-data.csv")
+        Assert.True(FileSystem_WriteDataTableToCSVFile(g_DBAccess.GetDataTable(clsDPExternalDataSource.QueryStringForDataTableExport(run.Data), Nothing), dataFile, errorMessage, False, True), errorMessage)
+        Dim outputFile As String = Path.Combine(s_Work, "J28-inspector-out.csv")
+        File.Delete(outputFile)
+        Assert.Equal(0, RunInspector("DEF=""" & definitionFile & """ DATA=""" & dataFile & """ OUTPUT=""" & outputFile & """"))
+        Assert.Equal(run.Outputs, Column(ReadCsv(outputFile), "Model"))
+    End Sub
+
+    ' ---- J29: deploy ---------------------------------------------------------------------------------
+
+    <Fact>
+    Public Sub J29_DeployCopiesTheDefinitionRuntimeAndDataAndLaunchesTheInspector()
+        Dim run As ProductionRun = RunOnce()
+        Dim target As String = Path.Combine(s_Work, "Deploy " & DateTime.Now.Ticks)
+        Dim deploy As New frmDPDeployProduction(run.Definition)
+        deploy.Show()
+        Assert.True(deploy.btnDeploy.Enabled)
+        deploy.txtTargetFolder.Text = target
+        deploy.chkIncludeData.Checked = True
+        deploy.cboExternalData.SelectedValue = run.Data.ID
+        Assert.True(deploy.chkLaunchTestProgram.Checked)
+        Dim inspectorsBefore As HashSet(Of Integer) = InspectorProcessIDs()
+        ' The COM type library GarbeNo.tlb can't be made here (README); the dialog only copies it,
+        ' so an empty file stands in for it during this test.
+        Dim typeLibrary As String = Path.Combine(DeploymentSourcePath(False), frmDPDeployProduction.DEPLOY_TLBNAME)
+        File.WriteAllBytes(typeLibrary, New Byte() {})
+        Dim prompts As List(Of String)
+        Try
+            prompts = ClickClosingPrompts(deploy, "btnDeploy_Click")
+        Finally
+            File.Delete(typeLibrary)
+        End Try
+        Try
+            Assert.StartsWith("Model Deployed:", prompts.Single())
+            Dim definitionFile As String = Path.Combine(target, run.Definition.Name & ".nid")
+            Assert.True(File.Exists(definitionFile))
+            Assert.True(File.Exists(Path.Combine(target, "GarbeNo.dll")))
+            Assert.True(File.Exists(Path.Combine(target, "gpuapi.dll")))
+            Assert.True(File.Exists(Path.Combine(target, "QuickDeploy Inspector.lnk")))
+            Dim dataFile As String = Path.Combine(target, run.Data.DisplayName & ".csv")
+            Assert.True(File.Exists(dataFile))
+            ' The inspector was started with DEF= and DATA= of the deployment.
+            Dim deadline As Date = Now.AddSeconds(20)
+            Dim launched As List(Of Integer)
+            Do
+                launched = InspectorProcessIDs().Where(Function(id) Not inspectorsBefore.Contains(id)).ToList()
+                If launched.Count > 0 OrElse Now > deadline Then Exit Do
+                Thread.Sleep(200)
+            Loop
+            Assert.Single(launched)
+            Thread.Sleep(3000)
+            Assert.False(Process.GetProcessById(launched(0)).HasExited, "The inspector ended at its start.")
+            Dim commandLine As String = File.ReadAllText("/proc/" & launched(0) & "/cmdline").Replace(ChrW(0), " ")
+            Assert.Contains("DEF=" & definitionFile, commandLine)
+            Assert.Contains("DATA=" & dataFile, commandLine)
+            ' The deployed definition scores the deployed data as the production run did.
+            Dim outputFile As String = Path.Combine(target, "scored.csv")
+            Assert.Equal(0, RunInspector("DEF=""" & definitionFile & """ DATA=""" & dataFile & """ OUTPUT=""" & outputFile & """"))
+            Assert.Equal(run.Outputs, Column(ReadCsv(outputFile), "Model"))
+        Finally
+            For Each id As Integer In InspectorProcessIDs().Where(Function(i) Not inspectorsBefore.Contains(i))
+                Try
+                    Process.GetProcessById(id).Kill()
+                Catch
+                End Try
+            Next
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub J29_DeployWithoutTheTypeLibraryStopsAfterTheDefinitionFile()
+        Dim run As ProductionRun = RunOnce()
+        Assert.True(File.Exists(Path.Combine(DeploymentSourcePath(False), frmDPDeployProduction.DEPLOY_DLLNAME)), "No deployment source folder beside the tests.")
+        Assert.False(File.Exists(Path.Combine(DeploymentSourcePath(False), frmDPDeployProduction.DEPLOY_TLBNAME)))
+        Dim target As String = Path.Combine(s_Work, "Deploy without TLB " & DateTime.Now.Ticks)
+        Dim deploy As New frmDPDeployProduction(run.Definition)
+        deploy.Show()
+        deploy.txtTargetFolder.Text = target
+        Dim prompts As List(Of String) = ClickClosingPrompts(deploy, "btnDeploy_Click")
+        Assert.Contains("The deployment support TLB could not be found.", prompts.Single())
+        Assert.True(File.Exists(Path.Combine(target, run.Definition.Name & ".nid")))
+        Assert.True(File.Exists(Path.Combine(target, "GarbeNo.dll")))
+        Assert.False(File.Exists(Path.Combine(target, "QuickDeploy Inspector.lnk")))
+    End Sub
+
 #Region " Helpers "
+
+    Private Class ProductionRun
+        Public Definition As clsDPProductionDefinition
+        Public Data As clsDPExternalDataSource
+        Public Outputs As List(Of Double)
+    End Class
+
+    Private Shared s_Run As ProductionRun = Nothing
+
+    ' One completed production run (J26) that the export and deployment tests start from.
+    Private Shared Function RunOnce() As ProductionRun
+        If s_Run Is Nothing Then
+            BehindTheGate.Open()
+            Dim run As New ProductionRun()
+            run.Definition = ImportSumDefinition("Export")
+            run.Data = ImportRows("Export data")
+            run.Outputs = RunThroughPanel(run.Definition, run.Data)
+            s_Run = run
+        End If
+        Return s_Run
+    End Function
+
+    Private Shared Function ReadCsv(fileName As String) As List(Of String())
+        Return File.ReadAllLines(fileName).Where(Function(l) l.Trim() <> "").Select(Function(l) l.Split(","c).Select(Function(v) v.Trim().Trim(""""c)).ToArray()).ToList()
+    End Function
+
+    Private Shared Function Column(table As List(Of String()), name As String) As List(Of Double)
+        Dim index As Integer = Array.IndexOf(table(0), name)
+        Assert.True(index >= 0, "No column " & name & " in " & String.Join(",", table(0)))
+        Return table.Skip(1).Select(Function(r) Double.Parse(r(index), Globalization.CultureInfo.InvariantCulture)).ToList()
+    End Function
+
+    ' The inspector that deployment copies (the program's deployment source folder), in its batch
+    ' mode; returns its exit code.
+    Private Shared Function RunInspector(arguments As String) As Integer
+        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(DeploymentSourcePath(False), frmDPDeployProduction.DEPLOY_TESTPROGRAM) & """ " & arguments)
+        info.UseShellExecute = False
+        Using inspector As Process = Process.Start(info)
+            Assert.True(inspector.WaitForExit(120000), "Inspector did not finish.")
+            Return inspector.ExitCode
+        End Using
+    End Function
+
+    Private Shared Function InspectorProcessIDs() As HashSet(Of Integer)
+        Dim result As New HashSet(Of Integer)
+        For Each folder As String In Directory.GetDirectories("/proc")
+            Dim id As Integer
+            If Integer.TryParse(Path.GetFileName(folder), id) Then
+                Try
+                    If File.ReadAllText(Path.Combine(folder, "cmdline")).Contains(frmDPDeployProduction.DEPLOY_TESTPROGRAM) Then result.Add(id)
+                Catch
+                End Try
+            End If
+        Next
+        Return result
+    End Function
+
+    ' Invokes a handler that shows prompts, answering each (OK, Yes); returns their titles.
+    Private Shared Function ClickClosingPrompts(target As Object, handler As String) As List(Of String)
+        Dim titles As New List(Of String)
+        Dim timer As New System.Windows.Forms.Timer()
+        timer.Interval = 200
+        AddHandler timer.Tick, Sub()
+                                   For Each form As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                       If TypeOf form Is frmDPPromptOk Then
+                                           titles.Add(CType(form, frmDPPromptOk).lblTitle.Text & ": " & CType(form, frmDPPromptOk).rtbMessage.Text)
+                                           form.Close()
+                                       ElseIf TypeOf form Is frmDPPromptYesNo Then
+                                           titles.Add(CType(form, frmDPPromptYesNo).lblTitle.Text)
+                                           CType(form, frmDPPromptYesNo).btnYes.PerformClick()
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+        Try
+            Click(target, handler)
+        Finally
+            timer.Stop()
+            timer.Dispose()
+        End Try
+        Return titles
+    End Function
 
     Private Shared Function ExpectedSums() As List(Of Double)
         Dim result As New List(Of Double)
@@ -155,13 +413,16 @@ Public Class ProductionTests
         target.GetType().GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, {target, EventArgs.Empty})
     End Sub
 
-    ' J26 as the run panel does it: select the data, press "Run Data", wait for the production
-    ' thread; returns the output column "Model" of the output table in row order.
+    ' J26 as the user does it: the run panel opened for the definition (Run on the home screen's
+    ' production list), the data selected in its grid, "Run Data" pressed; after the production
+    ' thread the panel's timer shows the output grid. Returns the output column "Model" of the
+    ' output table in row order.
     Private Shared Function RunThroughPanel(definition As clsDPProductionDefinition, data As clsDPExternalDataSource) As List(Of Double)
-        Dim panel As New ctlDPPanel_RunProduction()
-        SetField(panel, "m_GridWrapper_OutputData", New clsDPDataGridViewWrapper(CType(Field(panel, "dgvOutputData"), DataGridView), False, Nothing))
-        SetField(panel, "m_GridWrapper_InputData", New clsDPDataGridViewWrapper(CType(Field(panel, "dgvInputData"), DataGridView), False, Nothing))
-        SetField(panel, "m_ProductionDefinition", definition)
+        Dim main As frmDPMain = BehindTheGate.OpenMainForm()
+        main.CurrentProductionDefinitionID = definition.ID
+        Dim message As String = ""
+        Assert.True(main.ChangeDisplay(ctlDPPanel.PanelTypeEnum.RunProduction, 0, 0, 0, message), message)
+        Dim panel As ctlDPPanel_RunProduction = CType(CType(Field(main, "m_Panel"), ctlDPPanel())(ctlDPPanel.PanelTypeEnum.RunProduction), ctlDPPanel_RunProduction)
         Assert.True(panel.HandleNewDataSelection(data.ID, False, False, Nothing))
         Assert.Equal("ValidDataSelected", Field(panel, "m_ProductionState").ToString())
         Click(panel, "btnProductionAction_Click")
@@ -171,6 +432,10 @@ Public Class ProductionTests
             Thread.Sleep(100)
         Loop
         Assert.Equal("RunCompleted", Field(panel, "m_ProductionState").ToString())
+        panel.HandleTimer(Nothing)
+        panel.HandleTimer(Nothing)
+        Assert.Equal("Export Data", panel.btnProductionAction.Text)
+        Assert.Equal(s_Rows.GetLength(0), panel.dgvOutputData.Rows.Cast(Of DataGridViewRow)().Count(Function(r) Not r.IsNewRow))
         Return OutputValues(definition, data)
     End Function
 

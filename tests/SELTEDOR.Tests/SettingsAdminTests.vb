@@ -12,7 +12,7 @@ Public Class SettingsAdminTests
     ' ---- J31: data allocation schemes -------------------------------------------------------------
 
     <Fact>
-    Public Sub J31_CopyEditSaveAndDeleteAnAllocation()
+    Public Sub J31_CopyEditAddSaveAndDeleteAllocations()
         Dim panel As ctlDPPanel_ManageDataAllocations = ShowPanel(Of ctlDPPanel_ManageDataAllocations)(ctlDPPanel.PanelTypeEnum.ManageDataAllocations)
         Dim grid As DataGridView = CType(Field(panel, "dgvDataAllocations"), DataGridView)
         Assert.True(grid.Rows.Count > 0)
@@ -26,20 +26,33 @@ Public Class SettingsAdminTests
         CType(Field(panel, "nudRandomSeed"), NumericUpDown).Value = 17
         Click(panel, "btnSave_Click")
 
-        Dim saved As clsDPDataAllocation = CType(Field(panel, "m_SelectedAllocation"), clsDPDataAllocation)
-        Assert.NotEqual(0L, CLng(saved.ID))
-        Dim stored As clsDPDataAllocation = Database_DataAllocationForID(CInt(saved.ID), Nothing)
+        Dim savedID As Integer = CInt(CType(Field(panel, "m_SelectedAllocation"), clsDPDataAllocation).ID)
+        Assert.NotEqual(0, savedID)
+        Dim stored As clsDPDataAllocation = Database_DataAllocationForID(savedID, Nothing)
         Assert.Equal(name, stored.Name)
         Assert.Equal(17, CInt(stored.RandomizationSeed))
 
-        Answering(Of frmDPPromptYesNo)(Sub(f) f.DialogResult = DialogResult.Yes, Sub() Click(panel, "btnDeleteSelection_Click"))
-        Assert.Null(Database_DataAllocationForID(CInt(saved.ID), Nothing))
+        ' Add a new one from the selected one.
+        Click(panel, "btnAdd_Click")
+        Assert.Equal(0L, CLng(CType(Field(panel, "m_SelectedAllocation"), clsDPDataAllocation).ID))
+        CType(Field(panel, "txtName"), TextBox).Text = name & " added"
+        Click(panel, "btnSave_Click")
+        Dim addedID As Integer = CInt(CType(Field(panel, "m_SelectedAllocation"), clsDPDataAllocation).ID)
+        Assert.NotEqual(savedID, addedID)
+        Assert.Equal(name & " added", Database_DataAllocationForID(addedID, Nothing).Name)
+        Assert.Equal(name, Database_DataAllocationForID(savedID, Nothing).Name)
+
+        For Each id As Integer In {addedID, savedID}
+            Assert.True(panel.HandleNewAllocationSelection(id))
+            Answering(Of frmDPPromptYesNo)(Sub(f) f.DialogResult = DialogResult.Yes, Sub() Click(panel, "btnDeleteSelection_Click"))
+            Assert.Null(Database_DataAllocationForID(id, Nothing))
+        Next
     End Sub
 
     ' ---- J32: processing lists --------------------------------------------------------------------
 
     <Fact>
-    Public Sub J32_CopyAListAddAnItemAndDeleteIt()
+    Public Sub J32_AddRenameCopyListsModifyAndDeleteItems()
         Dim panel As ctlDPPanel_ManageProcessingLists = ShowPanel(Of ctlDPPanel_ManageProcessingLists)(ctlDPPanel.PanelTypeEnum.ManageProcessingLists)
         Dim grid As DataGridView = CType(Field(panel, "dgvProcessingLists"), DataGridView)
         Assert.True(grid.Rows.Count > 0)
@@ -52,24 +65,50 @@ Public Class SettingsAdminTests
         CType(Field(panel, "txtName"), TextBox).Text = name
         Assert.Equal(name, Database_ProcessingListForID(CInt(list.ID), Nothing).Name)
 
-        ' Add an item through frmDPAddProcessing: the first definition in its tree.
+        ' Add an item through frmDPAddProcessing: the first network definition in its tree.
         Answering(Of frmDPAddProcessing)(
             Sub(f)
                 Dim tree As TreeView = CType(Field(f, "tvListTree"), TreeView)
-                tree.SelectedNode = FirstNode(tree.Nodes, Function(n) CInt(n.Name) > 0)
+                tree.SelectedNode = FirstNode(tree.Nodes, Function(n) CInt(n.Name) > 0 AndAlso n.ImageIndex >= 4)
                 CType(Field(f, "btnOK"), Button).PerformClick()
             End Sub,
             Sub() Click(panel, "btnTreeAdd_Click"))
         Dim stored As clsDPProcessingList = Database_ProcessingListForID(CInt(list.ID), Nothing)
-        Assert.Equal(1, stored.ProcessingListItems.Count)
-        Dim itemID As Integer = CInt(stored.ProcessingListItems(0).ID)
+        Assert.Equal(1, stored.Items.Count)
+        Dim itemID As Integer = CInt(stored.Items()(0).ID)
 
         ' Its parameters through frmDPModifyParameters, then delete it.
         Dim listTree As TreeView = CType(Field(panel, "tvListTree"), TreeView)
         listTree.SelectedNode = FirstNode(listTree.Nodes, Function(n) n.Name = CStr(itemID))
-        Answering(Of frmDPModifyParameters)(Sub(f) CType(Field(f, "btnOK"), Button).PerformClick(), Sub() Click(panel, "btnTreeModify_Click"))
+        ' Change one parameter's vary priority in the grid (a combo: saved on the value change).
+        Dim parameterID As Integer = 0
+        Dim priority As clsDPProcessingListItemParameter.VaryParameterPriorityEnum
+        Answering(Of frmDPModifyParameters)(
+            Sub(f)
+                Dim parameters As DataGridView = CType(Field(f, "dgvParameters"), DataGridView)
+                Dim row As DataGridViewRow = parameters.Rows.Cast(Of DataGridViewRow).First(Function(r) Not r.Cells(3).ReadOnly)
+                parameterID = CInt(row.Cells(0).Value)
+                priority = If(CInt(row.Cells(3).Value) = clsDPProcessingListItemParameter.VaryParameterPriorityEnum.Vary_HighPriority,
+                              clsDPProcessingListItemParameter.VaryParameterPriorityEnum.Vary_LowPriority,
+                              clsDPProcessingListItemParameter.VaryParameterPriorityEnum.Vary_HighPriority)
+                row.Cells(3).Value = CInt(priority)
+                CType(Field(f, "btnOK"), Button).PerformClick()
+            End Sub,
+            Sub() Click(panel, "btnTreeModify_Click"))
+        Dim item As clsDPProcessingListItem = Database_ProcessingListForID(CInt(list.ID), Nothing).ProcessingListItemForID(itemID)
+        Assert.Equal(priority, item.ParameterForID(parameterID).VaryParameter)
+        ' A copy of the list holds a copy of its item.
+        Click(panel, "btnCopySelection_Click")
+        Dim listCopy As clsDPProcessingList = CType(Field(panel, "m_SelectedProcessingList"), clsDPProcessingList)
+        Assert.NotEqual(list.ID, listCopy.ID)
+        Assert.Equal(1, Database_ProcessingListForID(CInt(listCopy.ID), Nothing).Items().Count)
+        Answering(Of frmDPPromptYesNo)(Sub(f) f.DialogResult = DialogResult.Yes, Sub() Click(panel, "btnDeleteSelection_Click"))
+        Assert.Null(Database_ProcessingListForID(CInt(listCopy.ID), Nothing))
+        Assert.True(panel.HandleNewProcessingListSelection(CInt(list.ID)))
+        listTree.SelectedNode = FirstNode(listTree.Nodes, Function(n) n.Name = CStr(itemID))
+
         Answering(Of frmDPPromptYesNo)(Sub(f) f.DialogResult = DialogResult.Yes, Sub() Click(panel, "btnTreeDelete_Click"))
-        Assert.Equal(0, Database_ProcessingListForID(CInt(list.ID), Nothing).ProcessingListItems.Count)
+        Assert.Equal(0, Database_ProcessingListForID(CInt(list.ID), Nothing).Items.Count)
 
         Answering(Of frmDPPromptYesNo)(Sub(f) f.DialogResult = DialogResult.Yes, Sub() Click(panel, "btnDeleteSelection_Click"))
         Assert.Null(Database_ProcessingListForID(CInt(list.ID), Nothing))
@@ -100,6 +139,18 @@ Public Class SettingsAdminTests
         CType(Field(panel, "txtImportFolder"), TextBox).Text = folder
         Assert.Equal(folder, g_DBAccess.ImportSharedDirectory(Nothing))
 
+        ' Database memory: a limit in GB (stored in MB), then none; release memory on shutdown.
+        Dim limit As CheckBox = CType(Field(panel, "chkDatabaseMaxMemory"), CheckBox)
+        limit.Checked = True
+        CType(Field(panel, "nudDatabaseMaxMemory"), NumericUpDown).Value = 2.5D
+        Assert.Equal(2560, g_DBAccess.MaxMemory(Nothing))
+        limit.Checked = False
+        Dim minimum, maximum As Integer
+        Assert.Equal(g_DBAccess.MaxMemory(Nothing, minimum, maximum), maximum)
+        Dim release As CheckBox = CType(Field(panel, "chkDatabaseReleaseMemory"), CheckBox)
+        release.Checked = Not release.Checked
+        Assert.Equal(release.Checked, g_DBAccess.GlobalStateAsBoolean("Release Database Memory", Nothing))
+
         ' SMTP settings and the test e-mail, to a sink on this machine.
         Using sink As New SmtpSink()
             CType(Field(panel, "chkServerRequiresAuth"), CheckBox).Checked = False
@@ -116,18 +167,20 @@ Public Class SettingsAdminTests
         End Using
 
         ' Processing pause and resume from the processing subpanel.
+        Dim state As clsDPComputer.ComputerStateEnum = Engine_Status_LocalState()
         BehindTheGate.Engine("SetEngineState", clsDPComputer.ComputerStateEnum.Connected_Waiting, False)
         Dim processing As New ctlDPSubpanel_Processing()
         Click(processing, "btnPausePlay_Click")
         Assert.Equal(clsDPComputer.ComputerStateEnum.Connected_Paused, Engine_Status_LocalState())
         Click(processing, "btnPausePlay_Click")
         Assert.Equal(clsDPComputer.ComputerStateEnum.Connected_Waiting, Engine_Status_LocalState())
+        BehindTheGate.Engine("SetEngineState", state, False)
     End Sub
 
-    ' ---- J34: maintenance, error log --------------------------------------------------------------
+    ' ---- J34: error log, closing, maintenance ---------------------------------------------------
 
     <Fact>
-    Public Sub J34_MaintenanceRunsAndTheErrorLogClears()
+    Public Sub J34_ErrorLogClearsAndCopiesMaintenanceRunsAndCloseDefers()
         Dim panel As ctlDPPanel_ErrorLog = ShowPanel(Of ctlDPPanel_ErrorLog)(ctlDPPanel.PanelTypeEnum.ErrorLog)
         General_GenerateMessage("H15 test message", clsDPMessage.MessageSeverity.Severity_Info, Nothing)
         Answering(Of frmDPPromptYesNo)(Sub(f) f.DialogResult = DialogResult.Yes, Sub() Click(panel, "btnClearLog_Click"))
@@ -135,15 +188,43 @@ Public Class SettingsAdminTests
         Dim grid As DataGridView = CType(Field(panel, "dgvErrorLog"), DataGridView)
         Assert.Equal(1, grid.Rows.Count)
         Assert.StartsWith("Log Cleared By:", CStr(grid.Rows(0).Cells("Message").Value))
+        Click(panel, "btnCopyLog_Click")
+        Assert.Contains("Log Cleared By:", Clipboard.GetText())
 
-        Assert.True(Engine_PerformMaintenance())
-        Dim controller As clsDPThreadController = CType(BehindTheGate.GetEngineField("l_ThreadController_Maintenance"), clsDPThreadController)
+        ' Maintenance from the settings panel; the main timer's engine step closes its status
+        ' dialog once the maintenance thread is done, and the log tells what it did.
+        Dim settings As ctlDPPanel_ManageSettings = ShowPanel(Of ctlDPPanel_ManageSettings)(ctlDPPanel.PanelTypeEnum.ManageSettings)
+        Answering(Of frmDPPromptYesNo)(Sub(f) f.DialogResult = DialogResult.Yes, Sub() Click(settings, "btnRunMaintenance_Click"))
+        Assert.True(Engine_IsMaintenanceDialogVisible())
         Dim deadline As Date = Date.UtcNow.AddSeconds(60)
-        Do While Not clsDPThreadController.AllThreadsStopped AndAlso Date.UtcNow < deadline
+        Do While Engine_IsMaintenanceDialogVisible() AndAlso Date.UtcNow < deadline
+            Engine_DoProcessingOnTimer()
             Application.DoEvents()
             Thread.Sleep(100)
         Loop
-        Assert.True(clsDPThreadController.AllThreadsStopped)
+        Assert.False(Engine_IsMaintenanceDialogVisible())
+        panel = ShowPanel(Of ctlDPPanel_ErrorLog)(ctlDPPanel.PanelTypeEnum.ErrorLog)
+        Assert.Contains(grid.Rows.Cast(Of DataGridViewRow), Function(r) CStr(r.Cells("Message").Value).StartsWith("Performing Maintenance: Shrinking database complete"))
+
+        ' Closing the main window: the close menu's "defer until idle" keeps the program in the
+        ' tray with processing paused until the computer is idle.
+        Dim state As clsDPComputer.ComputerStateEnum = Engine_Status_LocalState()
+        BehindTheGate.Engine("SetEngineState", clsDPComputer.ComputerStateEnum.Connected_Waiting, False)
+        Dim form As frmDPMain = s_Form
+        Dim initialized As FieldInfo = GetType(frmDPMain).GetField("m_ClientInitialized", BindingFlags.Instance Or BindingFlags.NonPublic)
+        initialized.SetValue(form, True)
+        Dim closing As New FormClosingEventArgs(CloseReason.UserClosing, False)
+        Answering(Of frmDPCloseMenu)(
+            Sub(f)
+                CType(Field(f, "rdoDeferUntilIdle"), RadioButton).Checked = True
+                CType(Field(f, "btnOK"), Button).PerformClick()
+            End Sub,
+            Sub() GetType(frmDPMain).GetMethod("frmDPMain_FormClosing", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, {form, closing}))
+        initialized.SetValue(form, False)
+        Assert.True(closing.Cancel)
+        Assert.Equal(FormWindowState.Minimized, form.WindowState)
+        Assert.Equal(clsDPComputer.ComputerStateEnum.Connected_PausedUntilIdle, Engine_Status_LocalState())
+        BehindTheGate.Engine("SetEngineState", state, False)
     End Sub
 
     ' ---- J24: open a model in the external modelling program --------------------------------------
@@ -179,12 +260,27 @@ Public Class SettingsAdminTests
 
 #Region " Helpers "
 
+    Private Shared s_Form As frmDPMain = Nothing
+
+    ' The main form with its panels as frmDPMain_Load makes them (InitializePanels initializes
+    ' every panel even when another one fails), then the panel shown through ChangeDisplay.
     Private Shared Function ShowPanel(Of T As ctlDPPanel)(panelType As ctlDPPanel.PanelTypeEnum) As T
-        Dim form As frmDPMain = BehindTheGate.OpenMainForm()
+        BehindTheGate.Open()
+        If s_Form Is Nothing Then
+            s_Form = New frmDPMain
+            g_MainForm = s_Form
+            For Each stepName As String In {"InitializePanels", "InitializeMainMenu"}
+                GetType(frmDPMain).GetMethod(stepName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(s_Form, {""})
+            Next
+        End If
+        Dim form As frmDPMain = s_Form
         Dim message As String = ""
         Assert.True(form.ChangeDisplay(panelType, , , , message, True), message)
         Dim panels As Array = CType(Field(form, "m_Panel"), Array)
-        Return CType(panels.GetValue(CInt(panelType)), T)
+        Dim panel As T = CType(panels.GetValue(CInt(panelType)), T)
+        ' What the main form's timer does for the panel shown (grids are loaded there).
+        Assert.True(panel.HandleTimer(Nothing))
+        Return panel
     End Function
 
     Private Shared Function Field(target As Object, name As String) As Object
