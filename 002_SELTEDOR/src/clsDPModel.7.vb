@@ -99,10 +99,10 @@ Partial Friend Class clsDPModel
 
         ' Returns at most OVERVIEW_MODELS rows, the highest project scores first.
         QueryStringForProjectDisplay_Brief = "SELECT TOP " & OVERVIEW_MODELS &
-          " " & ConstructColumnNameForQuery(s_ID, Storage_TableNameConst, s_ID) &
-          ConstructColumnNameForQuery("Score@F1", Storage_TableNameConst, s_ProjectScore) &
+          " " & ConstructColumnNameForQuery(s_ID, Storage_TableNameConst, s_ID, True) &
+          ConstructColumnNameForQuery("Score@F1", Storage_TableNameConst, s_ProjectScore, True) &
           ConstructColumnNameForQuery("Experiment", _
-            "Experiments", "Name") &
+            "Experiments", "Name", True) &
           ConstructColumnNameForQuery("Name", Storage_TableNameConst, s_DisplayName, False)
         QueryStringForProjectDisplay_Brief = _
           QueryStringForProjectDisplay_Brief & " FROM (Models INNER JOIN Experiments ON " & ConstructColumnNameForQuery("", Storage_TableNameConst, s_ExperimentID) & " = " & ConstructColumnNameForQuery("", "Experiments", s_ID) & ")"
@@ -124,25 +124,25 @@ Partial Friend Class clsDPModel
 
     Public Shared Function QueryStringForProjectDisplay(ByVal projectID As Integer, ByVal forProjectType As clsDPProject.ProjectTypeEnum, Optional ByVal partialModelIndex As Integer = 0, Optional ByVal dataAllocationSet As clsDPDataAllocation.DataAllocationSetEnum = clsDPDataAllocation.DataAllocationSetEnum.SetAside) As String
 
-        QueryStringForProjectDisplay = "SELECT " & ConstructColumnNameForQuery(s_ID, Storage_TableNameConst, s_ID) &
+        QueryStringForProjectDisplay = "SELECT " & ConstructColumnNameForQuery(s_ID, Storage_TableNameConst, s_ID, True) &
           ConstructColumnNameForQuery("Experiment", _
-            "Experiments", "Name") &
-          ConstructColumnNameForQuery("Name", Storage_TableNameConst, s_DisplayName) &
-          ConstructColumnNameForQuery("Score@F3", Storage_TableNameConst, s_ProjectScore)
+            "Experiments", "Name", True) &
+          ConstructColumnNameForQuery("Name", Storage_TableNameConst, s_DisplayName, True) &
+          ConstructColumnNameForQuery("Score@F3", Storage_TableNameConst, s_ProjectScore, True)
 
         ' Percent correct and ROC area are only added for classification projects. Other project
         ' types start their statistics at the correlation column.
         If forProjectType = clsDPProject.ProjectTypeEnum.Classification Then
 
             QueryStringForProjectDisplay &=
-              ConstructColumnNameForQuery("Percent Correct@P3", "ModelStatistics", "PercentCorrect") &
-              ConstructColumnNameForQuery("Avg. Area Under ROC@F3", "ModelStatistics", "AverageAreaUnderROCCurve")
+              ConstructColumnNameForQuery("Percent Correct@P3", "ModelStatistics", "PercentCorrect", True) &
+              ConstructColumnNameForQuery("Avg. Area Under ROC@F3", "ModelStatistics", "AverageAreaUnderROCCurve", True)
 
         End If
 
         QueryStringForProjectDisplay &=
-          ConstructColumnNameForQuery("Avg. Correlation@F3", "ModelStatistics", "AverageCorrelation") &
-          ConstructColumnNameForQuery("Avg. Normalized Root Mean Squared Error@F3", "ModelStatistics", "AverageNormalizedMeanSquaredError") &
+          ConstructColumnNameForQuery("Avg. Correlation@F3", "ModelStatistics", "AverageCorrelation", True) &
+          ConstructColumnNameForQuery("Avg. Normalized Root Mean Squared Error@F3", "ModelStatistics", "AverageNormalizedMeanSquaredError", True) &
           ConstructColumnNameForQuery("Avg. Normalized Mean Absolute Error@F3", "ModelStatistics", "AverageNormalizedMeanAbsoluteError", Engine_InNDMode())
         If Engine_InNDMode() Then
             QueryStringForProjectDisplay &=

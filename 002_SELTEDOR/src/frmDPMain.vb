@@ -1474,7 +1474,7 @@ Friend Class frmDPMain
                 Case MainMenuDisplayTypeEnum.EvalOnly
                     displayString = haveEvaluation
                 Case MainMenuDisplayTypeEnum.LicensedOnly
-                    displayString = Not haveEvaluation
+                    displayString = Engine_IsActivated()
             End Select
 
             If displayString Then

@@ -224,12 +224,14 @@ Public Class ChangeDatabaseTests
                                        Dim prompt = TryCast(form, frmDPPromptYesNo)
                                        If serverSelect IsNot Nothing AndAlso Not answered AndAlso serverSelect.Visible Then
                                            answered = True
-                                           serverSelect.rdoRemoteServer.Checked = True
-                                           serverSelect.cmbServer.Text = BehindTheGate.SERVER
-                                           serverSelect.cmbAuthentication.SelectedIndex = 1
+                                           ' in the order that leaves Connect enabled (the server entry updates it)
                                            serverSelect.txtLogin.Text = BehindTheGate.LOGIN
                                            serverSelect.txtPassword.Text = BehindTheGate.PASSWORD
-                                           serverSelect.btnConnect.PerformClick()
+                                           serverSelect.cmbAuthentication.SelectedIndex = 1
+                                           serverSelect.rdoRemoteServer.Checked = True
+                                           serverSelect.cmbServer.Text = BehindTheGate.SERVER
+                                           ' clicked after this tick ends: the click opens further dialogs
+                                           serverSelect.BeginInvoke(New Action(Sub() serverSelect.btnConnect.PerformClick()))
                                        ElseIf prompt IsNot Nothing AndAlso prompt.Visible Then
                                            prompt.btnYes.PerformClick()
                                        End If

@@ -14,6 +14,7 @@ Public Class LicenceGateTests
 
     Public Sub New()
         TestBrowser.Install()
+        m_Registry.Clear()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -43,7 +44,7 @@ Public Class LicenceGateTests
         Assert.False(started)
         Assert.True(loginCancelled)
         Assert.Equal("Licensing cancelled.", errorMessage)
-        Assert.Contains("This computer is not currently registered", display)
+        Assert.Contains("This computer is not currently registered.", display)
         Assert.Equal(clsDPComputer.ComputerStateEnum.StartupFailed, Engine_Status_LocalState())
     End Sub
 
@@ -344,34 +345,38 @@ Friend Class EngineSnapshot
 End Class
 
 ''' <summary>
-''' Saves the licensing sections of the program's per-user settings (Registration, and the
-''' Licensing keys of one product) and puts them back.
+''' Saves the registration section of the program's per-user settings and puts it back; starts
+''' each test unregistered. The product's installations and evaluation request are only ever
+''' stored when the licence server accepts, which the refusing server never does, so any found
+''' were left by a test (this or another test process: the settings are per user) and are cleared.
 ''' </summary>
 Friend Class RegistrySnapshot
     Private ReadOnly m_Registration(,) As String
     Private ReadOnly m_LicensingKeys() As String
-    Private ReadOnly m_LicensingValues() As String
 
     Public Sub New(ByVal product As clsNDLicensing_Enums.RalmeLio)
         m_Registration = CType(GetAllSettings(PROGRAM_NAME, "Registration"), String(,))
         m_LicensingKeys = {"Installations " & CInt(product), "Evaluation Requested " & CInt(product)}
-        m_LicensingValues = m_LicensingKeys.Select(Function(key) GetSetting(PROGRAM_NAME, "Licensing", key, "")).ToArray()
     End Sub
 
-    Public Sub Restore()
+    Public Sub Clear()
         Try
             DeleteSetting(PROGRAM_NAME, "Registration")
         Catch ex As Exception
             ' Nothing was stored.
         End Try
+        For Each key As String In m_LicensingKeys
+            SaveSetting(PROGRAM_NAME, "Licensing", key, "")
+        Next
+    End Sub
+
+    Public Sub Restore()
+        Clear()
         If m_Registration IsNot Nothing Then
             For row As Integer = 0 To m_Registration.GetUpperBound(0)
                 SaveSetting(PROGRAM_NAME, "Registration", m_Registration(row, 0), m_Registration(row, 1))
             Next
         End If
-        For index As Integer = 0 To m_LicensingKeys.Length - 1
-            SaveSetting(PROGRAM_NAME, "Licensing", m_LicensingKeys(index), m_LicensingValues(index))
-        Next
     End Sub
 End Class
 

@@ -18,6 +18,37 @@ Public Class ProductionTests
     ' ---- J25: add a model to / remove it from the production list --------------------------------------
 
     <Fact>
+    Public Sub J25_ModelProductionListCommandAddsTheModelThenRemovesIt()
+        BehindTheGate.Open()
+        Dim model As clsDPModel = MakeSumModel("J25 add")
+        ' The model view's "Production List" command (a model shown for its testing data uses the
+        ' experiment weights); "Run production data now?" answered No.
+        Dim view As New ctlDPSubpanel_Model()
+        SetField(view, "m_Model", model)
+        Dim prompts As List(Of String) = ClickClosingPrompts(view, "mitProductionList_Click", False)
+        Assert.Equal("Run Production Data Now", prompts.Single())
+        Assert.True(CBool(model.HasProductionDefinition(False)))
+        Dim definition As clsDPProductionDefinition = Database_ProductionDefinitionForID(model.ProductionDefinitionID(False), Nothing)
+        Assert.Equal(model.ID, definition.SourceModelID)
+        Assert.False(definition.UsesProjectWeights)
+        ' The raw project columns, then the model's own column reading A and B.
+        Dim columns As List(Of clsDPProductionColumn) = definition.Columns(Nothing)
+        Assert.Equal({"A", "B"}, columns.Take(2).Select(Function(c) c.Name).ToArray())
+        Assert.Equal(3, columns.Count)
+        Assert.Equal(clsDPProcessingDefinition.ProcessingTypeEnum.Function_Internal, columns(2).ProcessingType)
+        ' Adding it again finds the definition already on the list.
+        Dim created As Boolean = True
+        Assert.True(model.CreateProductionDefinition(False, Nothing, created))
+        Assert.False(created)
+        Assert.Equal(definition.ID, model.ProductionDefinitionID(False))
+
+        ' The same command again takes it off the list.
+        Assert.Empty(ClickClosingPrompts(view, "mitProductionList_Click"))
+        Assert.Null(Database_ProductionDefinitionForID(definition.ID, Nothing))
+        Assert.False(CBool(model.HasProductionDefinition(False)))
+    End Sub
+
+    <Fact>
     Public Sub J25_RemoveFromProductionListDeletesTheDefinitionWithItsColumnsAndOutputs()
         BehindTheGate.Open()
         Dim definition As clsDPProductionDefinition = ImportSumDefinition("J25 remove")
@@ -63,6 +94,67 @@ Public Class ProductionTests
         Dim definition As New clsDPProductionDefinition(fileName, Nothing, errorMessage)
         Assert.False(definition.IsValid)
         Assert.Equal("Definition file altered.", errorMessage)
+    End Sub
+
+    <Fact>
+    Public Sub J28_ModelDefinitionFileScoresInTheInspector()
+        BehindTheGate.Open()
+        Dim model As clsDPModel = MakeSumModel("J28 model")
+        Assert.True(model.CreateProductionDefinition(False, Nothing))
+        Dim definition As clsDPProductionDefinition = Database_ProductionDefinitionForID(model.ProductionDefinitionID(False), Nothing)
+        Dim definitionFile As String = Path.Combine(s_Work, "J28-model.nid")
+        Dim errorMessage As String = ""
+        Assert.True(definition.ExportDefinitionToFile(definitionFile, True, errorMessage, Nothing), errorMessage)
+        Dim dataFile As String = Path.Combine(s_Work, "J28-model-data.csv")
+        File.WriteAllLines(dataFile, {"A,B"}.Concat(Enumerable.Range(0, s_Rows.GetLength(0)).Select(Function(r) s_Rows(r, 0).ToString(Globalization.CultureInfo.InvariantCulture) & "," & s_Rows(r, 1).ToString(Globalization.CultureInfo.InvariantCulture))))
+        Dim outputFile As String = Path.Combine(s_Work, "J28-model-out.csv")
+        File.Delete(outputFile)
+        ' OUTPUTSEL=2: all calculated values (the Sum column is a calculated value, not a final output).
+        Assert.Equal(0, RunInspector("DEF=""" & definitionFile & """ DATA=""" & dataFile & """ OUTPUT=""" & outputFile & """ OUTPUTSEL=2"))
+        Assert.Equal(ExpectedSums(), Column(ReadCsv(outputFile), definition.Columns(Nothing)(2).Name))
+    End Sub
+
+    <Fact>
+    Public Sub J28_NeuralDefinitionScoresInTheInspectorAsInTheProductionRun()
+        BehindTheGate.Open()
+        ' An MLP_1 network (the program's registered network library) trained on the rows to give
+        ' A + B, its weights in the definition file.
+        Dim mlp As clsDPProcessingDefinition = Database_ProcessingDefinitionForInternalID(clsDPProcessingDefinition.ProcessingTypeEnum.Neural_Internal_CSWDLL, clsDPProcessingDefinition.InternalNeuralNetworkEnum.MLP_1, Nothing)
+        Dim network As New clsNDCSWNetwork_Double(FileSystem_PathNameOfFileInFolder(CSWDLLPath(False), mlp.ProcessingFileName), mlp.ProcessingFilePassword)
+        Assert.Equal(0, network.SetUseStringForWeights(True))
+        Assert.Equal(0, network.SetNumberOfInputs(2))
+        Assert.Equal(0, network.SetNumberOfOutputs(1))
+        Assert.Equal(0, network.SetNumberOfHiddenLayerPEs(1, 3))
+        Dim inputs As New List(Of Double), desired As New List(Of Double)
+        For r As Integer = 0 To s_Rows.GetUpperBound(0)
+            inputs.Add(s_Rows(r, 0)) : inputs.Add(s_Rows(r, 1)) : desired.Add(s_Rows(r, 0) + s_Rows(r, 1))
+        Next
+        Assert.Equal(0, network.Train_Double(50, s_Rows.GetLength(0), inputs.ToArray(), desired.ToArray()))
+        Dim weights As String = network.GetBestWeightsString()
+        network.ReleaseResources()
+        Assert.NotEqual("", weights)
+
+        ' J28 import, J26 run in the program, J28 export; then the exported file with the network
+        ' library it needs (what deployment copies) in the inspector.
+        Dim definition As clsDPProductionDefinition = ImportSumDefinition("J28 neural", mlp, weights)
+        Dim outputs As List(Of Double) = RunThroughPanel(definition, ImportRows("J28 neural data"))
+        Dim folder As String = Path.Combine(s_Work, "J28 neural " & DateTime.Now.Ticks)
+        Directory.CreateDirectory(folder)
+        Dim definitionFile As String = Path.Combine(folder, "neural.nid")
+        Dim errorMessage As String = ""
+        Assert.True(definition.ExportDefinitionToFile(definitionFile, True, errorMessage, Nothing), errorMessage)
+        For Each supportFile As String In definition.RequiredSupportFileList(False, Nothing)
+            File.Copy(supportFile, Path.Combine(folder, Path.GetFileName(supportFile.Replace("\"c, "/"c))))
+        Next
+        Dim dataFile As String = Path.Combine(folder, "data.csv")
+        File.WriteAllLines(dataFile, {"A,B"}.Concat(Enumerable.Range(0, s_Rows.GetLength(0)).Select(Function(r) s_Rows(r, 0).ToString(Globalization.CultureInfo.InvariantCulture) & "," & s_Rows(r, 1).ToString(Globalization.CultureInfo.InvariantCulture))))
+        Dim outputFile As String = Path.Combine(folder, "scored.csv")
+        Assert.Equal(0, RunInspector("DEF=""" & definitionFile & """ DATA=""" & dataFile & """ OUTPUT=""" & outputFile & """"))
+        Dim scored As List(Of Double) = Column(ReadCsv(outputFile), "Model")
+        Assert.Equal(outputs.Count, scored.Count)
+        For r As Integer = 0 To outputs.Count - 1
+            Assert.Equal(outputs(r), scored(r), 9)
+        Next
     End Sub
 
     ' ---- J26: run production data through a definition ---------------------------------------------
@@ -159,12 +251,22 @@ Public Class ProductionTests
     Public Sub J29_DeployCopiesTheDefinitionRuntimeAndDataAndLaunchesTheInspector()
         Dim run As ProductionRun = RunOnce()
         Dim target As String = Path.Combine(s_Work, "Deploy " & DateTime.Now.Ticks)
+        ' Unlicensed, the dialog allows a few time-limited deployments (counted in the computer's
+        ' settings and the database); each successful one here uses one up.
+        Dim remaining As Integer = Engine_DeploymentEvaluationsRemaining()
         Dim deploy As New frmDPDeployProduction(run.Definition)
         deploy.Show()
+        If remaining = 0 Then
+            Assert.False(deploy.btnDeploy.Enabled)
+            Assert.EndsWith(": 0", deploy.lblEvaluationCount.Text)
+            deploy.Close()
+            Return
+        End If
         Assert.True(deploy.btnDeploy.Enabled)
         deploy.txtTargetFolder.Text = target
         deploy.chkIncludeData.Checked = True
-        deploy.cboExternalData.SelectedValue = run.Data.ID
+        ' The user picks the data in the combo box.
+        deploy.cboExternalData.SelectedIndex = deploy.cboExternalData.Items.Cast(Of clsNDComboValue)().ToList().FindIndex(Function(v) v.Value_Integer = run.Data.ID)
         Assert.True(deploy.chkLaunchTestProgram.Checked)
         Dim inspectorsBefore As HashSet(Of Integer) = InspectorProcessIDs()
         ' The COM type library GarbeNo.tlb can't be made here (README); the dialog only copies it,
@@ -179,6 +281,7 @@ Public Class ProductionTests
         End Try
         Try
             Assert.StartsWith("Model Deployed:", prompts.Single())
+            Assert.Equal(remaining - 1, Engine_DeploymentEvaluationsRemaining())
             Dim definitionFile As String = Path.Combine(target, run.Definition.Name & ".nid")
             Assert.True(File.Exists(definitionFile))
             Assert.True(File.Exists(Path.Combine(target, "GarbeNo.dll")))
@@ -253,8 +356,48 @@ Public Class ProductionTests
         Return s_Run
     End Function
 
+    ' A model made through the program's storage classes as project creation and the experiment
+    ' pipeline make it: a project on the imported data A, B (raw table and columns, cleaned
+    ' table), an experiment (its columns from the cleaned table), a Sum task over A and B with its
+    ' output column, and the task's model.
+    Private Shared Function MakeSumModel(name As String) As clsDPModel
+        Dim data As clsDPExternalDataSource = ImportRows(name & " data")
+        Dim project As New clsDPProject(name & " " & DateTime.Now.Ticks, 0, Nothing)
+        Assert.True(project.SetProjectType(clsDPProject.ProjectTypeEnum.FunctionApproximation, Nothing))
+        Dim raw As New clsDPProjectDataTable(project.ID, 0, 0, data.ID, data.LocalDataTableName, clsDPProjectDataTable.UsageTypeEnum.ExternalData_Raw, Nothing)
+        For Each columnName As String In {"A", "B"}
+            Assert.True(New clsDPProjectColumn(raw.ID, columnName, clsDPProjectColumn.ValueTypeEnum.DoubleValues, clsDPProjectColumn.UsageTypeEnum.Input, Nothing).ID > 0)
+        Next
+        Assert.True(New clsDPProjectDataTable(raw, Nothing).IsValid)
+        Dim experiment As New clsDPExperiment(project.ID, 0, 0, Nothing)
+        Assert.True(experiment.IsValid AndAlso experiment.ID > 0)
+        Dim inputs As List(Of clsDPExperimentColumn) = g_DBAccess.GetDataTable(clsDPExperimentColumn.QueryStringForExperimentID(experiment.ID), Nothing).Rows.Cast(Of DataRow)() _
+            .Select(Function(r) Database_ExperimentColumnForID(CInt(r("ID")), Nothing)).OrderBy(Function(c) c.ColumnName).ToList()
+        Assert.Equal({"A", "B"}, inputs.Select(Function(c) c.ColumnName).ToArray())
+        Dim sum As clsDPProcessingDefinition = Database_ProcessingDefinitionForInternalID(clsDPProcessingDefinition.ProcessingTypeEnum.Function_Internal, clsDPProcessingDefinition.InternalProcessingEnum.Sum, Nothing)
+        Dim task As New clsDPTask(experiment, project.ID, sum, Nothing, inputs, New List(Of clsDPExperimentColumn), Nothing, 0, clsDPTask.SpecialCaseTypeEnum.None, True, Nothing)
+        ' Stored as the experiment's task expansion stores it: task, columns, parameters, work units.
+        Dim added As Integer = 0
+        Assert.True(task.Storage_AddIfUniqueVariation(added, Nothing))
+        Assert.Equal(1, added)
+        Dim outputTable As New clsDPProjectDataTable(project.ID, experiment.ID, task.ID, 0, "Generated_" & task.ID, clsDPProjectDataTable.UsageTypeEnum.GeneratedData, Nothing)
+        Dim output As New clsDPExperimentColumn(experiment.ID, outputTable.ID, "Sum_" & task.ID, "Sum", 1, task.ID, 0, inputs.Select(Function(c) CLng(c.ID)).ToList(), False, 0, Nothing)
+        Assert.True(New clsDPTaskColumn(task.ID, output, clsDPTaskColumn.UsageTypeEnum.Output, 1, 0, False, Nothing).ID > 0)
+        Dim model As New clsDPModel(Database_TaskForID(task.ID, Nothing), clsDPModel.ModelTypeEnum.Unset, 0, Nothing)
+        Assert.True(model.IsValid AndAlso model.ID > 0)
+        Return model
+    End Function
+
     Private Shared Function ReadCsv(fileName As String) As List(Of String())
-        Return File.ReadAllLines(fileName).Where(Function(l) l.Trim() <> "").Select(Function(l) l.Split(","c).Select(Function(v) v.Trim().Trim(""""c)).ToArray()).ToList()
+        Dim rows As New List(Of String())
+        Using parser As New FileIO.TextFieldParser(fileName)
+            parser.SetDelimiters(",")
+            parser.HasFieldsEnclosedInQuotes = True
+            Do Until parser.EndOfData
+                rows.Add(parser.ReadFields().Select(Function(v) v.Trim()).ToArray())
+            Loop
+        End Using
+        Return rows
     End Function
 
     Private Shared Function Column(table As List(Of String()), name As String) As List(Of Double)
@@ -288,8 +431,8 @@ Public Class ProductionTests
         Return result
     End Function
 
-    ' Invokes a handler that shows prompts, answering each (OK, Yes); returns their titles.
-    Private Shared Function ClickClosingPrompts(target As Object, handler As String) As List(Of String)
+    ' Invokes a handler that shows prompts, answering each (OK; Yes or No); returns their titles.
+    Private Shared Function ClickClosingPrompts(target As Object, handler As String, Optional answerYes As Boolean = True) As List(Of String)
         Dim titles As New List(Of String)
         Dim timer As New System.Windows.Forms.Timer()
         timer.Interval = 200
@@ -300,7 +443,7 @@ Public Class ProductionTests
                                            form.Close()
                                        ElseIf TypeOf form Is frmDPPromptYesNo Then
                                            titles.Add(CType(form, frmDPPromptYesNo).lblTitle.Text)
-                                           CType(form, frmDPPromptYesNo).btnYes.PerformClick()
+                                           If answerYes Then CType(form, frmDPPromptYesNo).btnYes.PerformClick() Else CType(form, frmDPPromptYesNo).btnNo.PerformClick()
                                        End If
                                    Next
                                End Sub
@@ -322,9 +465,10 @@ Public Class ProductionTests
         Return result
     End Function
 
-    ' A .nid with two required inputs A and B and an output column "Model" = Sum(A, B), written in
-    ' the definition file format (checksum of the definition node, encrypted version key).
-    Private Shared Function WriteSumNid(fileName As String, name As String) As String
+    ' A .nid with two required inputs A and B and an output column "Model" = Sum(A, B), or, given
+    ' a network (MLP_1) and its weight string, the network on A and B; written in the definition
+    ' file format (checksum of the definition node, encrypted version key).
+    Private Shared Function WriteSumNid(fileName As String, name As String, Optional network As clsDPProcessingDefinition = Nothing, Optional weights As String = "") As String
         Dim doc As New XmlDocument()
         Dim root As XmlNode = doc.CreateElement(clsDPProductionDefinition.XML_ROOTNODENAME)
         Dim model As XmlNode = XML_CreateNewNode(doc, clsDPProductionDefinition.XML_MODELNODENAME)
@@ -338,7 +482,11 @@ Public Class ProductionTests
             XML_SetValue(doc, column, "Name", If(index = 3, "Model", ChrW(AscW("A"c) + index - 1)))
             XML_SetValue(doc, column, "ValueType", "Double")
             XML_SetValue(doc, column, "ColumnIndex", CLng(index))
-            If index = 3 Then
+            If index = 3 AndAlso network IsNot Nothing Then
+                XML_SetValue(doc, column, "ProcessingType", "Internal CSWDLL")
+                XML_SetValue(doc, column, "InternalNetwork", "MLP_1")
+                XML_SetValue(doc, column, "DLLName", network.ProcessingFileName & "|" & Encrypt(network.ProcessingFilePassword, "PASSWORD"))
+            ElseIf index = 3 Then
                 XML_SetValue(doc, column, "ProcessingType", "Internal Function")
                 XML_SetValue(doc, column, "InternalFunction", clsDPProcessingDefinition.InternalProcessingEnumString_BriefName(clsDPProcessingDefinition.InternalProcessingEnum.Sum))
             Else
@@ -355,6 +503,7 @@ Public Class ProductionTests
                     XML_SetValue(doc, input, "ColumnIndex", CLng(inputIndex + 1))
                     XML_AppendNode(column, input)
                 Next
+                If network IsNot Nothing Then XML_SetValue(doc, column, "WeightString", weights)
             End If
             XML_AppendNode(model, column)
         Next
@@ -372,9 +521,9 @@ Public Class ProductionTests
 
     ' J28's import (ctlDPPanel_MainDashboard.ImportProductionDefinition): the definition file
     ' becomes a production definition in the database.
-    Private Shared Function ImportSumDefinition(name As String) As clsDPProductionDefinition
+    Private Shared Function ImportSumDefinition(name As String, Optional network As clsDPProcessingDefinition = Nothing, Optional weights As String = "") As clsDPProductionDefinition
         Dim errorMessage As String = ""
-        Dim definition As New clsDPProductionDefinition(WriteSumNid(Path.Combine(s_Work, name & ".nid"), name), Nothing, errorMessage)
+        Dim definition As New clsDPProductionDefinition(WriteSumNid(Path.Combine(s_Work, name & ".nid"), name, network, weights), Nothing, errorMessage)
         Assert.True(definition.IsValid, errorMessage)
         Return definition
     End Function

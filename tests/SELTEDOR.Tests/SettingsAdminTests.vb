@@ -24,6 +24,10 @@ Public Class SettingsAdminTests
         Dim name As String = "H15 allocation " & Guid.NewGuid().ToString("N").Substring(0, 8)
         CType(Field(panel, "txtName"), TextBox).Text = name
         CType(Field(panel, "nudRandomSeed"), NumericUpDown).Value = 17
+        CType(Field(panel, "cboUsage"), ComboBox).SelectedValue = CInt(clsDPDataAllocation.UsageTypeEnum.ExperimentAllocation)
+        CType(Field(panel, "cboAllocationType"), ComboBox).SelectedValue = CInt(clsDPDataAllocation.AllocationTypeEnum.LeaveNOut)
+        CType(Field(panel, "nudSegments"), NumericUpDown).Value = 5
+        CType(Field(panel, "cboSequence"), ComboBox).SelectedValue = CInt(clsDPDataAllocation.DataSequenceEnum.Stratified)
         Click(panel, "btnSave_Click")
 
         Dim savedID As Integer = CInt(CType(Field(panel, "m_SelectedAllocation"), clsDPDataAllocation).ID)
@@ -31,6 +35,11 @@ Public Class SettingsAdminTests
         Dim stored As clsDPDataAllocation = Database_DataAllocationForID(savedID, Nothing)
         Assert.Equal(name, stored.Name)
         Assert.Equal(17, CInt(stored.RandomizationSeed))
+        Assert.Equal(clsDPDataAllocation.UsageTypeEnum.ExperimentAllocation, stored.UsageType)
+        Assert.Equal(clsDPDataAllocation.AllocationTypeEnum.LeaveNOut, stored.AllocationType)
+        Assert.Equal(5, CInt(stored.LeaveNOutSegments))
+        Assert.Equal(20.0, CDbl(stored.TestingSetPercent))
+        Assert.Equal(clsDPDataAllocation.DataSequenceEnum.Stratified, stored.DataSequence)
 
         ' Add a new one from the selected one.
         Click(panel, "btnAdd_Click")
@@ -59,11 +68,11 @@ Public Class SettingsAdminTests
         Assert.True(panel.HandleNewProcessingListSelection(CInt(grid.Rows(0).Cells("ID").Value)))
 
         Click(panel, "btnAdd_Click")
-        Dim list As clsDPProcessingList = CType(Field(panel, "m_SelectedProcessingList"), clsDPProcessingList)
-        Assert.NotEqual(0L, CLng(list.ID))
+        Dim listID As Integer = CInt(CType(Field(panel, "m_SelectedProcessingList"), clsDPProcessingList).ID)
+        Assert.NotEqual(0, listID)
         Dim name As String = "H15 list " & Guid.NewGuid().ToString("N").Substring(0, 8)
         CType(Field(panel, "txtName"), TextBox).Text = name
-        Assert.Equal(name, Database_ProcessingListForID(CInt(list.ID), Nothing).Name)
+        Assert.Equal(name, Database_ProcessingListForID(listID, Nothing).Name)
 
         ' Add an item through frmDPAddProcessing: the first network definition in its tree.
         Answering(Of frmDPAddProcessing)(
@@ -73,7 +82,7 @@ Public Class SettingsAdminTests
                 CType(Field(f, "btnOK"), Button).PerformClick()
             End Sub,
             Sub() Click(panel, "btnTreeAdd_Click"))
-        Dim stored As clsDPProcessingList = Database_ProcessingListForID(CInt(list.ID), Nothing)
+        Dim stored As clsDPProcessingList = Database_ProcessingListForID(listID, Nothing)
         Assert.Equal(1, stored.Items.Count)
         Dim itemID As Integer = CInt(stored.Items()(0).ID)
 
@@ -95,23 +104,24 @@ Public Class SettingsAdminTests
                 CType(Field(f, "btnOK"), Button).PerformClick()
             End Sub,
             Sub() Click(panel, "btnTreeModify_Click"))
-        Dim item As clsDPProcessingListItem = Database_ProcessingListForID(CInt(list.ID), Nothing).ProcessingListItemForID(itemID)
+        Dim item As clsDPProcessingListItem = Database_ProcessingListForID(listID, Nothing).ProcessingListItemForID(itemID)
         Assert.Equal(priority, item.ParameterForID(parameterID).VaryParameter)
+
         ' A copy of the list holds a copy of its item.
         Click(panel, "btnCopySelection_Click")
-        Dim listCopy As clsDPProcessingList = CType(Field(panel, "m_SelectedProcessingList"), clsDPProcessingList)
-        Assert.NotEqual(list.ID, listCopy.ID)
-        Assert.Equal(1, Database_ProcessingListForID(CInt(listCopy.ID), Nothing).Items().Count)
+        Dim copyID As Integer = CInt(CType(Field(panel, "m_SelectedProcessingList"), clsDPProcessingList).ID)
+        Assert.NotEqual(listID, copyID)
+        Assert.Equal(1, Database_ProcessingListForID(copyID, Nothing).Items().Count)
         Answering(Of frmDPPromptYesNo)(Sub(f) f.DialogResult = DialogResult.Yes, Sub() Click(panel, "btnDeleteSelection_Click"))
-        Assert.Null(Database_ProcessingListForID(CInt(listCopy.ID), Nothing))
-        Assert.True(panel.HandleNewProcessingListSelection(CInt(list.ID)))
+        Assert.Null(Database_ProcessingListForID(copyID, Nothing))
+        Assert.True(panel.HandleNewProcessingListSelection(listID))
         listTree.SelectedNode = FirstNode(listTree.Nodes, Function(n) n.Name = CStr(itemID))
 
         Answering(Of frmDPPromptYesNo)(Sub(f) f.DialogResult = DialogResult.Yes, Sub() Click(panel, "btnTreeDelete_Click"))
-        Assert.Equal(0, Database_ProcessingListForID(CInt(list.ID), Nothing).Items.Count)
+        Assert.Equal(0, Database_ProcessingListForID(listID, Nothing).Items.Count)
 
         Answering(Of frmDPPromptYesNo)(Sub(f) f.DialogResult = DialogResult.Yes, Sub() Click(panel, "btnDeleteSelection_Click"))
-        Assert.Null(Database_ProcessingListForID(CInt(list.ID), Nothing))
+        Assert.Null(Database_ProcessingListForID(listID, Nothing))
     End Sub
 
     ' ---- J33: computer settings -------------------------------------------------------------------
@@ -134,10 +144,14 @@ Public Class SettingsAdminTests
         startWith.Checked = False
         Assert.False(AutostartWithWindows)
 
-        ' Shared import folder.
+        ' Shared import folder (put back afterwards: the imports of the other tests use it).
+        Dim importFolder As TextBox = CType(Field(panel, "txtImportFolder"), TextBox)
+        Dim previousFolder As String = importFolder.Text
         Dim folder As String = Path.Combine(Path.GetTempPath(), "SELTEDOR.Tests.ImportShare")
-        CType(Field(panel, "txtImportFolder"), TextBox).Text = folder
+        importFolder.Text = folder
         Assert.Equal(folder, g_DBAccess.ImportSharedDirectory(Nothing))
+        importFolder.Text = previousFolder
+        Assert.Equal(previousFolder, g_DBAccess.ImportSharedDirectory(Nothing))
 
         ' Database memory: a limit in GB (stored in MB), then none; release memory on shutdown.
         Dim limit As CheckBox = CType(Field(panel, "chkDatabaseMaxMemory"), CheckBox)
@@ -150,6 +164,7 @@ Public Class SettingsAdminTests
         Dim release As CheckBox = CType(Field(panel, "chkDatabaseReleaseMemory"), CheckBox)
         release.Checked = Not release.Checked
         Assert.Equal(release.Checked, g_DBAccess.GlobalStateAsBoolean("Release Database Memory", Nothing))
+        release.Checked = Not release.Checked
 
         ' SMTP settings and the test e-mail, to a sink on this machine.
         Using sink As New SmtpSink()
@@ -225,23 +240,57 @@ Public Class SettingsAdminTests
         Assert.Equal(FormWindowState.Minimized, form.WindowState)
         Assert.Equal(clsDPComputer.ComputerStateEnum.Connected_PausedUntilIdle, Engine_Status_LocalState())
         BehindTheGate.Engine("SetEngineState", state, False)
+
+        ' "Stop processing" offers maintenance on the way out.
+        Dim menu As New frmDPCloseMenu
+        Answering(Of frmDPCloseMenu)(
+            Sub(f)
+                CType(Field(f, "rdoStopProcessing"), RadioButton).Checked = True
+                Dim maintenance As CheckBox = CType(Field(f, "chkPerformMaintenance"), CheckBox)
+                Assert.True(maintenance.Enabled)
+                maintenance.Checked = True
+                CType(Field(f, "btnOK"), Button).PerformClick()
+            End Sub,
+            Sub() menu.ShowDialog())
+        Assert.Equal(frmDPCloseMenu.CloseActionEnum.StopProcessing, menu.CloseAction)
+        Assert.True(menu.MaintenanceRequested)
     End Sub
 
     ' ---- J24: open a model in the external modelling program --------------------------------------
+    ' The program is found through the registry (release and folder), started through
+    ' CreateObject and handed the breadboard, training data and definition files.
 
     <Fact>
     Public Sub J24_ModellingProgramReceivesTheFiles()
         Dim work As String = Path.Combine(Path.GetTempPath(), "SELTEDOR.Tests.Modelling")
         Directory.CreateDirectory(work)
-        ' The registry entry an installation makes (Mono's file registry, kept under work).
-        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(work, "registry"))
-        Using key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\GallaVan, Inc.\NeuroSolutions")
-            key.SetValue("CurrentRelease", "7005")
-            key.SetValue("InstallDirectory", AppDomain.CurrentDomain.BaseDirectory)
+        ' The registry entry an installation makes (Mono's file registry); an entry already there
+        ' is put back afterwards.
+        Const KEY As String = "SOFTWARE\GallaVan, Inc.\NeuroSolutions"
+        Dim before As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(KEY)
+        Dim previous As Dictionary(Of String, Object) = If(before Is Nothing, Nothing, before.GetValueNames().ToDictionary(Function(n) n, Function(n) before.GetValue(n)))
+        If before IsNot Nothing Then before.Close()
+        Using entry = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(KEY)
+            entry.SetValue("CurrentRelease", "7005")
+            entry.SetValue("InstallDirectory", AppDomain.CurrentDomain.BaseDirectory)
         End Using
-        Assert.True(NDProduct_NeuroSolutions_CurrentRelease() >= 7005)
-        Assert.True(NDProduct_NeuroSolutions_IsInstalled())
+        Try
+            Assert.True(NDProduct_NeuroSolutions_CurrentRelease() >= 7005)
+            Assert.True(NDProduct_NeuroSolutions_IsInstalled())
+            OpenInModellingProgram(work)
+        Finally
+            Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(KEY, False)
+            If previous IsNot Nothing Then
+                Using entry = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(KEY)
+                    For Each pair In previous
+                        entry.SetValue(pair.Key, pair.Value)
+                    Next
+                End Using
+            End If
+        End Try
+    End Sub
 
+    Private Shared Sub OpenInModellingProgram(work As String)
         Dim breadboard As String = Path.Combine(work, "Model.nsb")
         Dim training As String = Path.Combine(work, "Model_TrainingInput.csv")
         Dim definition As String = Path.Combine(work, "Model.nid")
@@ -262,16 +311,24 @@ Public Class SettingsAdminTests
 
     Private Shared s_Form As frmDPMain = Nothing
 
-    ' The main form with its panels as frmDPMain_Load makes them (InitializePanels initializes
-    ' every panel even when another one fails), then the panel shown through ChangeDisplay.
+    ' The main form with its panels as frmDPMain_Load makes them, then the panel shown through
+    ' ChangeDisplay. When the main dashboard fails to start (OpenMainForm throws), the form is
+    ' made here the same way: InitializePanels initializes every panel even when one fails.
     Private Shared Function ShowPanel(Of T As ctlDPPanel)(panelType As ctlDPPanel.PanelTypeEnum) As T
         BehindTheGate.Open()
         If s_Form Is Nothing Then
-            s_Form = New frmDPMain
-            g_MainForm = s_Form
-            For Each stepName As String In {"InitializePanels", "InitializeMainMenu"}
-                GetType(frmDPMain).GetMethod(stepName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(s_Form, {""})
-            Next
+            Try
+                s_Form = BehindTheGate.OpenMainForm()
+            Catch ex As Exception
+                s_Form = New frmDPMain
+                g_MainForm = s_Form
+                For Each stepName As String In {"InitializePanels", "InitializeMainMenu"}
+                    GetType(frmDPMain).GetMethod(stepName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(s_Form, {""})
+                Next
+            End Try
+            ' The thread of the main form is the main thread (IsMainThread learns it from the
+            ' application's main form, which the test runner has not).
+            GetType(modDPGlobals).GetField("g_MainThreadID", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, CurrentThreadID())
         End If
         Dim form As frmDPMain = s_Form
         Dim message As String = ""

@@ -1,0 +1,164 @@
+' Home behind the licence gate (BehindTheGate): J5 navigation (home, breadcrumbs, main menu, help
+' links, info boxes, the news list) and J6 the main dashboard's project tree, statistics and notes,
+' through frmDPMain's and ctlDPPanel_MainDashboard's own handlers. Links open in TestBrowser, so no
+' outside address is reached.
+Imports System.Configuration
+Imports System.Reflection
+
+Public Class NavigationTests
+
+    Public Sub New()
+        TestBrowser.Install()
+    End Sub
+
+    <Fact>
+    Public Sub J5_HomeAndBreadcrumbsFollowThePanels()
+        Dim form As frmDPMain = BehindTheGate.OpenMainForm()
+        Assert.True(form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.ErrorLog))
+        Assert.Equal(ctlDPPanel.PanelTypeEnum.ErrorLog, CurrentPanel(form))
+        Assert.Equal("Error Log", form.lblBreadcrumb1.Text)
+
+        Click(form, "btnHome_Click")
+        Assert.Equal(ctlDPPanel.PanelTypeEnum.MainDashboard, CurrentPanel(form))
+        Assert.Equal("Main Dashboard", form.lblBreadcrumb1.Text)
+    End Sub
+
+    <Fact>
+    Public Sub J5_MainMenuRowsOpenTheirOwnItems()
+        Dim form As frmDPMain = BehindTheGate.OpenMainForm()
+        Click(form, "btnHome_Click")
+        Dim rows As List(Of String) = form.lstMainMenu.Items.Cast(Of Object)().Select(Function(item) CStr(item)).ToList()
+        ' Unlicensed and not evaluating: no licence management and no purchase row.
+        Assert.DoesNotContain("Manage Product Licenses", rows)
+        Assert.DoesNotContain("Purchase Software", rows)
+
+        ClickMenuRow(form, rows.IndexOf("View Error Log"))
+        Assert.Equal(ctlDPPanel.PanelTypeEnum.ErrorLog, CurrentPanel(form))
+
+        ClickMenuRow(form, rows.IndexOf("View Computer Settings"))
+        Assert.Equal(ctlDPPanel.PanelTypeEnum.ManageSettings, CurrentPanel(form))
+        Assert.Equal("View Computer Settings", form.lblBreadcrumb1.Text)
+
+        TestBrowser.Clear()
+        Dim script As New ModalScript()
+        script.Run(Sub() ClickMenuRow(form, rows.IndexOf("View Help")), 20)
+        script.AssertDone()
+        Assert.Equal({"http://vendor.example/infinity/help/"}, TestBrowser.Visited().ToArray())
+        Click(form, "btnHome_Click")
+    End Sub
+
+    <Fact>
+    Public Sub J5_InfoBoxIsDismissedAndRestored()
+        Dim form As frmDPMain = BehindTheGate.OpenMainForm()
+        Assert.True(form.RestoreInfoBoxes())
+        Assert.True(form.SetInfoBox(frmDPMain.InfoBoxIndexEnum.Main_NoProjects, frmDPMain.InfoBoxLocationEnum.TopCenter))
+        Assert.Equal("Welcome to NeuroSolutions Infinity!" & vbNewLine & "To get started analyzing data, press Create New Project.", form.lblInfo.Text)
+        Assert.Equal(frmDPMain.InfoBoxLocationEnum.TopCenter, InfoBoxLocation(form))
+
+        Click(form, "btnCloseInfo_Click")
+        Assert.Equal(frmDPMain.InfoBoxLocationEnum.NotDisplayed, InfoBoxLocation(form))
+        Assert.True(form.SetInfoBox(frmDPMain.InfoBoxIndexEnum.Main_NoProjects, frmDPMain.InfoBoxLocationEnum.TopCenter))
+        Assert.Equal(frmDPMain.InfoBoxLocationEnum.NotDisplayed, InfoBoxLocation(form))
+
+        Assert.True(form.RestoreInfoBoxes())
+        Assert.Equal(frmDPMain.InfoBoxLocationEnum.TopCenter, InfoBoxLocation(form))
+    End Sub
+
+    <Fact>
+    Public Sub J5_NewsListSaysOnlineContentIsNotAvailableOffline()
+        Dim form As frmDPMain = BehindTheGate.OpenMainForm()
+        Dim dashboard As ctlDPPanel_MainDashboard = MainDashboardOf(form)
+        Dim items As String() = dashboard.lvNews.Items.Cast(Of ListViewItem)().Select(Function(item) item.Text).ToArray()
+        Assert.Equal({"Online Content Not Available", "No address for online content is configured."}, items)
+    End Sub
+
+    <Fact>
+    Public Sub J5_NewsListReadsTheConfiguredAddressAndOpensAnItem()
+        Dim file As String = Path.Combine(Path.GetTempPath(), "seltedor-tests-news-" & Process.GetCurrentProcess().Id & ".xml")
+        IO.File.WriteAllText(file, "<OnlineContent><Element URL=""http://127.0.0.1/news/1"" LongDescription=""First item""/>" &
+                                   "<Element URL=""http://127.0.0.1/news/2"" LongDescription=""Second item""/><Element URL=""http://127.0.0.1/none""/></OnlineContent>")
+        Dim settings As Specialized.NameValueCollection = ConfigurationManager.AppSettings
+        Dim readOnlyFlag As PropertyInfo = GetType(Specialized.NameObjectCollectionBase).GetProperty("IsReadOnly", BindingFlags.Instance Or BindingFlags.NonPublic)
+        readOnlyFlag.SetValue(settings, False)
+        settings("OnlineContentAddress") = New Uri(file).AbsoluteUri
+        Try
+            Dim news As New clsNDOnlineContent(clsNDLicensing_Enums.RalmeLio.Infinity, 1, 0, 0, #1/1/1900#)
+            Assert.Empty(news.GetOnlineContentList(False))
+            Dim until As Date = Now.AddSeconds(10)
+            Do While news.GetOnlineContentStatus() = clsNDOnlineContent.OnlineContentStatusEnum.Requesting AndAlso Now < until
+                Threading.Thread.Sleep(50)
+            Loop
+            Assert.Equal(clsNDOnlineContent.OnlineContentStatusEnum.ContentReceived, news.GetOnlineContentStatus())
+            Assert.Equal({"First item", "Second item"}, news.GetOnlineContentList(False).Select(Function(item) item.m_LongDescription).ToArray())
+
+            TestBrowser.Clear()
+            Assert.True(news.VisitOnlineContentByName("Second item"))
+            Assert.Equal({"http://127.0.0.1/news/2"}, TestBrowser.Visited().ToArray())
+            Assert.False(news.VisitOnlineContentByName("Not listed"))
+        Finally
+            settings.Remove("OnlineContentAddress")
+            readOnlyFlag.SetValue(settings, True)
+            IO.File.Delete(file)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub J6_ProjectTreeShowsStatisticsKeepsNotesAndOpensTheProject()
+        Dim form As frmDPMain = BehindTheGate.OpenMainForm()
+        Click(form, "btnHome_Click")
+        Dim dashboard As ctlDPPanel_MainDashboard = MainDashboardOf(form)
+        Dim name As String = "H12 tree " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim project As New clsDPProject(name, 0)
+        Assert.True(project.ID > 0)
+        Assert.True(project.SetState(clsDPProject.ProjectStateEnum.Submitted))
+        Try
+            dashboard.HandleTimer(Nothing)
+            Dim node As TreeNode = dashboard.tvProjectTree.Nodes.Find(CStr(project.ID), False).FirstOrDefault()
+            Assert.NotNull(node)
+            Assert.Equal(name, node.Text)
+
+            dashboard.tvProjectTree.SelectedNode = node
+            Assert.Equal("Selected Project: " & name, dashboard.grpSelectedProject.Text)
+            Assert.Equal("Notes on " & name, dashboard.grpNotes.Text)
+            Assert.Equal("None", dashboard.lblModelCount.Text)
+            Assert.Equal("None", dashboard.lblInputCount.Text)
+
+            dashboard.rtbNotes.Text = "Notes from the H12 test"
+            Assert.Contains("Notes from the H12 test", Database_ProjectForID(project.ID).Notes)
+
+            Click(dashboard, "tvProjectTree_DoubleClick")
+            Assert.Equal(ctlDPPanel.PanelTypeEnum.ProjectDashboard, CurrentPanel(form))
+            Assert.Equal(project.ID, form.CurrentProjectID)
+            Assert.Equal(name, form.lblBreadcrumb1.Text)
+        Finally
+            project.SetState(clsDPProject.ProjectStateEnum.Deleted)
+            Click(form, "btnHome_Click")
+        End Try
+    End Sub
+
+    Private Shared Function CurrentPanel(ByVal form As frmDPMain) As ctlDPPanel.PanelTypeEnum
+        Return CType(GetType(frmDPMain).GetField("m_CurrentPanelSelection", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form), ctlDPPanel.PanelTypeEnum)
+    End Function
+
+    Private Shared Function InfoBoxLocation(ByVal form As frmDPMain) As frmDPMain.InfoBoxLocationEnum
+        Return CType(GetType(frmDPMain).GetField("m_CurrentInfoBoxLocation", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form), frmDPMain.InfoBoxLocationEnum)
+    End Function
+
+    Private Shared Function MainDashboardOf(ByVal form As frmDPMain) As ctlDPPanel_MainDashboard
+        Dim panels As Array = CType(GetType(frmDPMain).GetField("m_Panel", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form), Array)
+        Return CType(panels.GetValue(CInt(ctlDPPanel.PanelTypeEnum.MainDashboard)), ctlDPPanel_MainDashboard)
+    End Function
+
+    ''' <summary>A click on the main menu's row, as the list reports it (lstMainMenu_MouseClick).</summary>
+    Private Shared Sub ClickMenuRow(ByVal form As frmDPMain, ByVal row As Integer)
+        Assert.True(row >= 0)
+        Dim bounds As System.Drawing.Rectangle = form.lstMainMenu.GetItemRectangle(row)
+        Dim e As New MouseEventArgs(MouseButtons.Left, 1, bounds.Left + 5, bounds.Top + bounds.Height \ 2, 0)
+        GetType(frmDPMain).GetMethod("lstMainMenu_MouseClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, {form.lstMainMenu, e})
+    End Sub
+
+    Private Shared Sub Click(ByVal target As Object, ByVal handler As String)
+        target.GetType().GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(target, {target, EventArgs.Empty})
+    End Sub
+
+End Class
