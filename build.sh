@@ -16,10 +16,13 @@ make -s -C stubs/native OUT="$OUT/tests"
 build 001_GarbeNo/src/GarbeNo.vbproj "$OUT"
 build 003_part/src/App.vbproj "$OUT"
 build 002_SELTEDOR/src/App.vbproj "$OUT"
-mkdir -p "$OUT/Deployment/64-Bit"
-cp "$OUT/GarbeNo.dll" "$OUT/GarbeNoInspector.exe" "$OUT/Deployment/64-Bit/"
 dotnet build stubs/SqlServer/SqlServerStandIn.vbproj -c Release -nologo -v q -o "$OUT/sqlserver"
 for t in tests/*/*.vbproj; do build "$t" "$OUT/tests"; done
+# The deploy dialog copies GarbeNo.dll and the inspector from <program folder>/Deployment/64-Bit.
+for d in "$OUT" "$OUT/tests"; do
+  build 003_part/src/App.vbproj "$d/Deployment/64-Bit"
+  cp "$OUT"/lib*32.so "$d/Deployment/64-Bit/"
+done
 
 [ "${1:-}" = build ] && exit 0
 
@@ -30,7 +33,7 @@ RUNNER="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 cd "$OUT/tests"
 status=0
 for dll in *.Tests.dll; do
-  xvfb-run -a mono "$RUNNER" "$dll" -noshadow -parallel none -xml "${dll%.dll}.xml" || status=1
+  xvfb-run -a -s "-screen 0 1280x1024x24 -nolisten tcp -noreset" mono "$RUNNER" "$dll" -noshadow -parallel none -xml "${dll%.dll}.xml" || status=1
 done
 python3 - <<'PY'
 import glob, xml.etree.ElementTree as ET

@@ -7,7 +7,7 @@ cd "$(dirname "$0")"
 ROOT="$PWD"
 export MONO_IOMAP=all
 what="${1:-}"; shift || true
-run() { if [ -n "${DISPLAY:-}" ]; then mono "$@"; else xvfb-run -a mono "$@"; fi; }
+run() { if [ -n "${DISPLAY:-}" ]; then mono "$@"; else xvfb-run -a -s "-screen 0 1280x1024x24 -nolisten tcp -noreset" mono "$@"; fi; }
 case "$what" in
   inspector) run "$ROOT/out/GarbeNoInspector.exe" "$@" ;;
   main)

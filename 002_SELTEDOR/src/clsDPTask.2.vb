@@ -620,11 +620,12 @@ Partial Friend Class clsDPTask
             End If
 
             ' Each evolvable parameter must lie within its bounds, which depend on the number of
-            ' inputs. The first value out of range rejects the task.
+            ' inputs; bounds that meet (PCA outputs of 2 inputs: 1 to 1) are checked too. The first
+            ' value out of range rejects the task.
             If returnValue Then
                 If Storage_LoadParameters(connection) Then
                     For Each parameter In m_Parameters
-                        If ParameterCanBeEvolved(parameter, connection, False) Then
+                        If ParameterCanBeEvolved(parameter, connection, True) Then
                             If parameter.Value < parameter.MinimumValue(NumberOfInputs(Nothing), connection) OrElse parameter.Value > parameter.MaximumValue(NumberOfInputs(Nothing), connection) Then
                                 returnValue = False
                                 Exit For

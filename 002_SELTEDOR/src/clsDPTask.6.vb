@@ -789,6 +789,8 @@ Partial Class clsDPTask
                                 If objListParameter.Name(connection).Contains(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.RidgeRegressionWeight)) Then
                                 ElseIf objListParameter.Name(connection).Contains(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.MomentumStepSize_Prefix)) Then
                                     ' Momentum gets set later (just below)
+                                ElseIf objListParameter.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.PNNSmoothing) Then
+                                    ' Smoothing gets set later (SetParametersToDefault_InitialSmoothing, below)
                                 ElseIf objListParameter.Name(connection).Contains(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.BiasWeight)) Then
                                 ElseIf objListParameter.Name(connection).Contains(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfPES_Prefix)) Then
                                     ' Number of nodes set to approximately half the number of inputs
@@ -799,6 +801,15 @@ Partial Class clsDPTask
                                     Else
                                         blnSuccess = False
                                     End If
+                                ElseIf objListParameter.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfProjectionOutputs) Then
+                                    ' Projection outputs, like PEs, start at about half the number of inputs
+                                    If Not SetParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfProjectionOutputs), CDbl(Math.Ceiling(NumberOfInputs(connection) / 2)), connection) Then blnSuccess = False
+                                ElseIf objListParameter.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TargetValue) Then
+                                    ' Value comparisons need the mean (NeedMean): the target starts at the first input's training mean
+                                    If Not SetParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TargetValue), m_InputColumns(0).Statistics_Mean(clsDPDataAllocation.DataAllocationSetEnum.Training, connection), connection) Then blnSuccess = False
+                                ElseIf objListParameter.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TargetOffset) Then
+                                    ' Near and soft comparisons need the deviation (NeedStandardDeviation): the offset starts at the first input's training standard deviation
+                                    If Not SetParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TargetOffset), m_InputColumns(0).Statistics_StandardDeviation(clsDPDataAllocation.DataAllocationSetEnum.Training, Nothing), connection) Then blnSuccess = False
                                 Else
                                     ' Unknown optimizable auto-initialized parameter
                                     blnSuccess = False

@@ -15,7 +15,17 @@ Public Module Catalog
     Private ReadOnly s_Lock As New Object()
 
     Private Function Key(sch As String, tbl As String, col As String) As String
-        Return sch & "|" & tbl & "|" & col
+        Return sch & "|" & PgName(tbl) & "|" & PgName(col)
+    End Function
+
+    ' A name as PostgreSQL stores it: its first 63 bytes (SQL Server allows 128 characters).
+    Public Function PgName(name As String) As String
+        If name Is Nothing OrElse Text.Encoding.UTF8.GetByteCount(name) <= 63 Then Return name
+        Dim n = name.Length
+        While Text.Encoding.UTF8.GetByteCount(name.Substring(0, n)) > 63 OrElse Char.IsHighSurrogate(name(n - 1))
+            n -= 1
+        End While
+        Return name.Substring(0, n)
     End Function
 
     Public Sub Load(conn As NpgsqlConnection)
@@ -44,15 +54,16 @@ Public Module Catalog
 
     Public Sub SetName(conn As NpgsqlConnection, sch As String, tbl As String, col As String, name As String)
         Using cmd As New NpgsqlCommand("INSERT INTO tds.names (sch, tbl, col, name) VALUES (@s, @t, @c, @n) ON CONFLICT (sch, tbl, col) DO UPDATE SET name = EXCLUDED.name", conn)
-            cmd.Parameters.AddWithValue("s", sch) : cmd.Parameters.AddWithValue("t", tbl)
-            cmd.Parameters.AddWithValue("c", col) : cmd.Parameters.AddWithValue("n", name)
+            cmd.Parameters.AddWithValue("s", sch) : cmd.Parameters.AddWithValue("t", PgName(tbl))
+            cmd.Parameters.AddWithValue("c", PgName(col)) : cmd.Parameters.AddWithValue("n", name)
             cmd.ExecuteNonQuery()
         End Using
         s_Names(Key(sch, tbl, col)) = name
-        If col <> "" Then s_AnyColumn(col) = name
+        If col <> "" Then s_AnyColumn(PgName(col)) = name
     End Sub
 
     Public Sub DropTableNames(conn As NpgsqlConnection, sch As String, tbl As String)
+        tbl = PgName(tbl)
         Using cmd As New NpgsqlCommand("DELETE FROM tds.names WHERE sch = @s AND tbl = @t", conn)
             cmd.Parameters.AddWithValue("s", sch) : cmd.Parameters.AddWithValue("t", tbl)
             cmd.ExecuteNonQuery()

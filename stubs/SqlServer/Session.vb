@@ -940,7 +940,7 @@ Public Class Session
         Dim q = Function(name As String) As String
                     If name Is Nothing Then Return ""
                     Dim o As String = Nothing
-                    If plan IsNot Nothing AndAlso plan.Labels.TryGetValue(name.ToLowerInvariant(), o) Then Return o
+                    If plan IsNot Nothing AndAlso plan.Labels.TryGetValue(Catalog.PgName(name.ToLowerInvariant()), o) Then Return o
                     Return name
                 End Function
         Dim quoted = Function() As String
@@ -1084,6 +1084,23 @@ Public Class Session
                 ElseIf Not Program.IsThisServer(ds) Then
                     WriteError(53, 16, "Named Pipes Provider: Could not open a connection to SQL Server [53]. OLE DB provider ""SQLNCLI11"" for linked server """ & a(0) & """ returned message ""Login timeout expired"".")
                 End If
+            Case "sp_columns_managed"
+                ' SqlConnection.GetSchema("Columns") of SqlClient (catalog, owner, table, column):
+                ' the columns of the database's tables in SQL Server's INFORMATION_SCHEMA form
+                Dim p As New Dictionary(Of String, ParamValue)
+                For i = 0 To 3
+                    p("@a" & i) = New ParamValue With {.Name = "@a" & i, .Value = If(a(i), CObj(DBNull.Value)), .TypeInfo = New TdsTypeInfo With {.Type = T_NVARCHAR}}
+                Next
+                RunSql("SELECT table_catalog AS ""TABLE_CATALOG"", table_schema AS ""TABLE_SCHEMA"", table_name AS ""TABLE_NAME"", column_name AS ""COLUMN_NAME"", " &
+                       "ordinal_position AS ""ORDINAL_POSITION"", column_default AS ""COLUMN_DEFAULT"", is_nullable::varchar(3) AS ""IS_NULLABLE"", data_type::varchar(128) AS ""DATA_TYPE"", " &
+                       "character_maximum_length AS ""CHARACTER_MAXIMUM_LENGTH"", character_octet_length AS ""CHARACTER_OCTET_LENGTH"", numeric_precision::smallint AS ""NUMERIC_PRECISION"", " &
+                       "CASE WHEN numeric_precision IS NOT NULL THEN 10::smallint END AS ""NUMERIC_PRECISION_RADIX"", numeric_scale AS ""NUMERIC_SCALE"", datetime_precision AS ""DATETIME_PRECISION"", " &
+                       "NULL::varchar(128) AS ""CHARACTER_SET_CATALOG"", NULL::varchar(128) AS ""CHARACTER_SET_SCHEMA"", NULL::varchar(128) AS ""CHARACTER_SET_NAME"", NULL::varchar(128) AS ""COLLATION_CATALOG"", " &
+                       "false AS ""IS_SPARSE"", false AS ""IS_COLUMN_SET"", false AS ""IS_FILESTREAM"" " &
+                       "FROM tds_is.columns_of(coalesce(CAST(@a0 AS text), current_schema())) " &
+                       "WHERE (CAST(@a1 AS text) IS NULL OR lower(CAST(@a1 AS text)) = 'dbo') AND (CAST(@a2 AS text) IS NULL OR table_name = CAST(@a2 AS tds.citext)) " &
+                       "AND (CAST(@a3 AS text) IS NULL OR column_name = CAST(@a3 AS tds.citext)) ORDER BY table_name, ordinal_position",
+                       p, Sub(r) WriteResultSet(r, New StmtPlan()), doneTok, &HC1, True, New StmtPlan With {.ReturnsRows = True})
             Case "sp_who", "sp_who2", "sp_helpserver", "sp_helpdb"
                 ' nothing the program reads
             Case Else

@@ -287,10 +287,10 @@ Public Module Translator
             Dim t = s(i)
             If t.Kind = TokKind.QIdent OrElse (t.Kind = TokKind.Word AndAlso Not t.Text.StartsWith("@")) Then
                 ' A [quoted] spelling wins over a bare word (CASE ... WHEN before [When]).
-                Dim key = NameOf_(t).ToLowerInvariant()
+                Dim key = Catalog.PgName(NameOf_(t).ToLowerInvariant())
                 If Not plan.Labels.ContainsKey(key) OrElse t.Kind = TokKind.QIdent Then plan.Labels(key) = NameOf_(t)
             ElseIf t.Kind = TokKind.Str AndAlso i > 0 AndAlso s(i - 1).IsWord("AS") Then
-                plan.Labels(t.Value.ToLowerInvariant()) = t.Value
+                plan.Labels(Catalog.PgName(t.Value.ToLowerInvariant())) = t.Value
             End If
         Next
 

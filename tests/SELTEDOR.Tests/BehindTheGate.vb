@@ -29,9 +29,6 @@ Friend Module BehindTheGate
         End Get
     End Property
 
-    ''' <summary>True when Open created the database in this process.</summary>
-    Public Property CreatedDatabase As Boolean
-
     Friend Function Engine(name As String, ParamArray args() As Object) As Object
         Dim m As MethodInfo = GetType(modDPEngine).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Static)
         Dim result As Object = m.Invoke(Nothing, args)
@@ -81,7 +78,6 @@ Friend Module BehindTheGate
                     Throw New Exception("Could not create database: " & errorMessage)
                 End If
                 isNewDB = True
-                CreatedDatabase = True
             End If
 
             Dim args() As Object = {isNewDB, ""}

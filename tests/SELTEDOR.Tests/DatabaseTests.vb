@@ -84,6 +84,20 @@ Public Class DatabaseTests
     End Sub
 
     <Fact>
+    Public Sub HeartbeatStatusUpdateWritesTheComputerRecord()
+        BehindTheGate.Open()
+        Dim computerID As Integer = CInt(BehindTheGate.GetEngineField("l_MyComputerID"))
+        Dim before As Date = Database_ComputerForComputerID(computerID).LastStatusTime
+        Threading.Thread.Sleep(1100)
+        ' what Thread_BackgroundTimer (modDPEngine.6.vb) does on every pass
+        Assert.Equal(-1L, UpdateStatusOnServer())
+        Dim after As clsDPComputer = Database_ComputerForComputerID(computerID)
+        Assert.True(after.LastStatusTime > before)
+        Assert.Equal(Engine_Status_LocalState(), after.State)
+        Assert.Equal(0L, Count("SELECT COUNT(*) FROM Computers WHERE ID = " & computerID & " AND UpdateThreadID <> 0"))
+    End Sub
+
+    <Fact>
     Public Sub ARecordLockIsTakenAndRefusedToAnotherThread()
         BehindTheGate.Open()
         Dim computerID As Integer = CInt(BehindTheGate.GetEngineField("l_MyComputerID"))
@@ -120,6 +134,8 @@ End Class
 ' paging over three-part names, CHECKSUM_AGG/BINARY_CHECKSUM refresh, COUNT rewrite).
 Public Class DatabaseQueryTests
 
+    ' Longer than PostgreSQL's 63-byte names; SQL Server takes up to 128 characters.
+    Private Const Weight As String = "Weight_Of_The_Sample_As_Measured_On_The_Calibrated_Scale_In_Kilograms"
     Private Shared ReadOnly CsvPath As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "database", "import.csv")
 
     Private Shared Function NewSource(type As clsDPExternalDataSource.ExternalDataSourceTypeEnum, countType As clsDPDatabaseAccess.ColumnDataTypeEnum) As clsDPExternalDataSource
@@ -131,7 +147,7 @@ Public Class DatabaseQueryTests
         source.m_ColumnList = New List(Of clsDPExternalDataSource.Import_Column)
         For Each c In {New With {.Name = "Name", .Type = clsDPDatabaseAccess.ColumnDataTypeEnum.type_nvarchar, .Width = 10},
                        New With {.Name = "Count", .Type = countType, .Width = 3},
-                       New With {.Name = "Weight", .Type = clsDPDatabaseAccess.ColumnDataTypeEnum.type_float, .Width = 3}}
+                       New With {.Name = Weight, .Type = clsDPDatabaseAccess.ColumnDataTypeEnum.type_float, .Width = 3}}
             source.m_ColumnList.Add(New clsDPExternalDataSource.Import_Column With {.m_Name = c.Name, .m_Type = c.Type, .m_MaxWidth = c.Width})
         Next
         Return source
@@ -160,8 +176,8 @@ Public Class DatabaseQueryTests
             ' "4.5" in the integer column makes it float; "x" in a number column becomes NULL
             Assert.Equal(clsDPDatabaseAccess.ColumnDataTypeEnum.type_float, source.m_ColumnList(1).m_Type)
             Assert.Equal(4.5, CDbl(Value("SELECT [Count] FROM [" & table & "] WHERE [Name] = 'delta'")))
-            Assert.Equal(1L, g_DBAccess.GetSingleValueAsLong("SELECT COUNT(*) FROM [" & table & "] WHERE [Weight] IS NULL AND [Name] = 'gamma'"))
-            Assert.Equal(2.5, CDbl(Value("SELECT [Weight] FROM [" & table & "] WHERE [Name] = 'beta'")))
+            Assert.Equal(1L, g_DBAccess.GetSingleValueAsLong("SELECT COUNT(*) FROM [" & table & "] WHERE [" & Weight & "] IS NULL AND [Name] = 'gamma'"))
+            Assert.Equal(2.5, CDbl(Value("SELECT [" & Weight & "] FROM [" & table & "] WHERE [Name] = 'beta'")))
         Finally
             g_DBAccess.DeleteTable(source.LocalDataTableName(True))
             g_DBAccess.DeleteTable(source.LocalDataTableName)
@@ -179,20 +195,27 @@ Public Class DatabaseQueryTests
             source.SetNonDatabase_LastRow(3)
             ' lines 2 and 3 of the file: alpha and beta
             Assert.True(Database_ImportData_ImportFileToTable_LineByLine(source, Nothing, Nothing, 0, errorMessage), errorMessage)
-            Assert.Equal(2L, g_DBAccess.CountForSelectQuery("SELECT [Name], [Weight] AS [W@1] FROM " & table & " ORDER BY [Name]"))
-            Assert.Equal(1.5, CDbl(Value("SELECT [Weight] FROM " & table & " WHERE [Name] = 'alpha'")))
+            Assert.Equal(2L, g_DBAccess.CountForSelectQuery("SELECT [Name], [" & Weight & "] AS [W@1] FROM " & table & " ORDER BY [Name]"))
+            Assert.Equal(1.5, CDbl(Value("SELECT [" & Weight & "] FROM " & table & " WHERE [Name] = 'alpha'")))
+            ' the table's columns as SqlConnection.GetSchema("Columns") gives them
+            Dim columns As List(Of clsDPDatabaseAccess.ColumnInfo) = Nothing
+            Assert.True(g_DBAccess.ColumnsInTable(table, columns))
+            Assert.Equal({"Name", "Count", Weight}, columns.Select(Function(c) c.m_Column_Name).ToArray())
+            Assert.Equal({clsDPDatabaseAccess.ColumnDataTypeEnum.type_nvarchar, clsDPDatabaseAccess.ColumnDataTypeEnum.type_float, clsDPDatabaseAccess.ColumnDataTypeEnum.type_float},
+                         columns.Select(Function(c) c.m_Data_Type).ToArray())
+            Assert.Equal(10, columns(0).m_Character_Maximum_Length)
 
             ' paged counts: ROW_NUMBER() OVER (ORDER BY (SELECT NULL)) ... BETWEEN on [db].[dbo].[table]
-            Assert.Equal(2L, Database_ColumnStatistics_RangeCount(table, "Weight", 1, 3, True, True, Nothing, 1, 2))
-            Assert.Equal(1L, Database_ColumnStatistics_RangeCount(table, "Weight", 1, 3, True, True, Nothing, 2, 2))
+            Assert.Equal(2L, Database_ColumnStatistics_RangeCount(table, Weight, 1, 3, True, True, Nothing, 1, 2))
+            Assert.Equal(1L, Database_ColumnStatistics_RangeCount(table, Weight, 1, 3, True, True, Nothing, 2, 2))
             Assert.Equal(1L, Database_ColumnStatistics_ValueCount(table, "Name", "beta", True, Nothing, 1, 5))
             Assert.Equal(1L, Database_ColumnStatistics_OutlierCount(table, "Count", 1.5, True, Nothing, 1, 2))
 
             ' the checksum of a refresh query changes with the rows and only then
-            Dim query As String = "SELECT [Name], [Count], [Weight] FROM " & table & " ORDER BY [Name]"
+            Dim query As String = "SELECT [Name], [Count], [" & Weight & "] FROM " & table & " ORDER BY [Name]"
             Dim before As Long = g_DBAccess.ChecksumForSelectQuery(query)
             Assert.Equal(before, g_DBAccess.ChecksumForSelectQuery(query))
-            Assert.True(g_DBAccess.ExecuteSQL("UPDATE " & table & " SET [Weight] = 7 WHERE [Name] = 'beta'"))
+            Assert.True(g_DBAccess.ExecuteSQL("UPDATE " & table & " SET [" & Weight & "] = 7 WHERE [Name] = 'beta'"))
             Dim after As Long = g_DBAccess.ChecksumForSelectQuery(query)
             Assert.NotEqual(before, after)
             Assert.NotEqual(-1L, after)
@@ -216,6 +239,9 @@ Public Class ChangeDatabaseTests
     Public Sub ChangeDatabaseMovesTheEngineToTheChosenServer()
         BehindTheGate.Open()
         Dim before As String = g_DBAccess.DatabasePath
+        ' the dialog saves the choice in the computer settings; they are put back afterwards
+        Dim settingNames() As String = {"Last Database", "Last AuthType", "Last Login", "Last Settings"}
+        Dim savedSettings() As String = settingNames.Select(Function(n) GetComputerSetting(n, "", False, False)).ToArray()
         Dim answered As Boolean = False
         Dim timer As New System.Windows.Forms.Timer With {.Interval = 200}
         AddHandler timer.Tick, Sub()
@@ -249,6 +275,9 @@ Public Class ChangeDatabaseTests
             Assert.Equal(BehindTheGate.SERVER, GetComputerSetting("Last Database", "", False, True))
         Finally
             timer.Stop()
+            For i As Integer = 0 To settingNames.Length - 1
+                SetComputerSetting(settingNames(i), savedSettings(i), False)
+            Next
             BehindTheGate.Reopen()
         End Try
         Assert.Equal(before, g_DBAccess.DatabasePath)

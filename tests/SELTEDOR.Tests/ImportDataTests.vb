@@ -42,6 +42,53 @@ Public Class ImportDataTests
         End Try
     End Sub
 
+    ' With a shared import folder set, the file is copied there and bulk loaded by the server.
+    <Fact>
+    Public Sub J7_TextFileBulkLoadsThroughTheSharedImportFolder()
+        Dim importFolder As String = Path.Combine(m_Folder, "shared")
+        Directory.CreateDirectory(importFolder)
+        Dim before As String = g_DBAccess.ImportSharedDirectory
+        g_DBAccess.ImportSharedDirectory = importFolder
+        Try
+            Dim lastMessage As Long = g_DBAccess.GetSingleValueAsLong("SELECT MAX(ID) FROM Messages")
+            Dim entry As clsDPExternalDataSource = ImportFile(Function(p) p.rdoTextFile, WriteCsv("bulk.csv", 40), "Imported bulk " & Unique())
+            Try
+                ' The bulk load reported no failure, so the row-by-row load was not needed.
+                Assert.Equal(0L, g_DBAccess.GetSingleValueAsLong("SELECT COUNT(*) FROM Messages WHERE ID > " & lastMessage & " AND Text LIKE '%BulkToTemp%'"))
+                Dim table As DataTable = StoredData(entry)
+                Assert.Equal(40, table.Rows.Count)
+                Assert.Equal("L7", CStr(table.Select("Time = 7")(0)("Label")))
+            Finally
+                entry.Storage_Delete("", Nothing, Nothing)
+            End Try
+        Finally
+            g_DBAccess.ImportSharedDirectory = before
+        End Try
+    End Sub
+
+    ' Format detection: semicolon columns, decimal comma, ISO dates, an empty value stored as NULL.
+    <Fact>
+    Public Sub J7_SemicolonFileWithDecimalCommaAndDatesImports()
+        Dim text As New Text.StringBuilder("Day;Level;Count" & vbCrLf)
+        For row As Integer = 0 To 29
+            text.Append(New Date(2024, 3, 1).AddDays(row).ToString("yyyy-MM-dd") & ";" & If(row = 5, "", (row * 0.5).ToString(Globalization.CultureInfo.GetCultureInfo("de-DE"))) & ";" & row & vbCrLf)
+        Next
+        Dim fileName As String = Path.Combine(m_Folder, "levels.txt")
+        File.WriteAllText(fileName, text.ToString())
+
+        Dim entry As clsDPExternalDataSource = ImportFile(Function(p) p.rdoTextFile, fileName, "Imported dates " & Unique())
+        Try
+            Dim table As DataTable = StoredData(entry)
+            Assert.Equal(30, table.Rows.Count)
+            Assert.Equal({"Day", "Level", "Count"}, ColumnNames(table))
+            Assert.Equal(7.5, CDbl(table.Select("Count = 15")(0)("Level")))
+            Assert.Equal(New Date(2024, 3, 16), CDate(table.Select("Count = 15")(0)("Day")))
+            Assert.True(IsDBNull(table.Select("Count = 5")(0)("Level")))
+        Finally
+            entry.Storage_Delete("", Nothing, Nothing)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub J7_ExcelSheetImportsAsNewDataSource()
         Dim fileName As String = Path.Combine(m_Folder, "sensors.xlsx")

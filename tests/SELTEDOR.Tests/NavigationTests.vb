@@ -77,10 +77,12 @@ Public Class NavigationTests
         Dim file As String = Path.Combine(Path.GetTempPath(), "seltedor-tests-news-" & Process.GetCurrentProcess().Id & ".xml")
         IO.File.WriteAllText(file, "<OnlineContent><Element URL=""http://127.0.0.1/news/1"" LongDescription=""First item""/>" &
                                    "<Element URL=""http://127.0.0.1/news/2"" LongDescription=""Second item""/><Element URL=""http://127.0.0.1/none""/></OnlineContent>")
-        Dim settings As Specialized.NameValueCollection = ConfigurationManager.AppSettings
-        Dim readOnlyFlag As PropertyInfo = GetType(Specialized.NameObjectCollectionBase).GetProperty("IsReadOnly", BindingFlags.Instance Or BindingFlags.NonPublic)
-        readOnlyFlag.SetValue(settings, False)
-        settings("OnlineContentAddress") = New Uri(file).AbsoluteUri
+        ' The address goes into the program's configuration file, as a user would put it there.
+        Dim map As New ExeConfigurationFileMap With {.ExeConfigFilename = AppDomain.CurrentDomain.SetupInformation.ConfigurationFile}
+        Dim configuration As Configuration = ConfigurationManager.OpenMappedExeConfiguration(map, ConfigurationUserLevel.None)
+        configuration.AppSettings.Settings.Add("OnlineContentAddress", New Uri(file).AbsoluteUri)
+        configuration.Save(ConfigurationSaveMode.Modified)
+        ConfigurationManager.RefreshSection("appSettings")
         Try
             Dim news As New clsNDOnlineContent(clsNDLicensing_Enums.RalmeLio.Infinity, 1, 0, 0, #1/1/1900#)
             Assert.Empty(news.GetOnlineContentList(False))
@@ -88,7 +90,7 @@ Public Class NavigationTests
             Do While news.GetOnlineContentStatus() = clsNDOnlineContent.OnlineContentStatusEnum.Requesting AndAlso Now < until
                 Threading.Thread.Sleep(50)
             Loop
-            Assert.Equal(clsNDOnlineContent.OnlineContentStatusEnum.ContentReceived, news.GetOnlineContentStatus())
+            Assert.True(clsNDOnlineContent.OnlineContentStatusEnum.ContentReceived = news.GetOnlineContentStatus(), news.LastErrorMessage & " / " & ConfigurationManager.AppSettings("OnlineContentAddress") & " / " & map.ExeConfigFilename)
             Assert.Equal({"First item", "Second item"}, news.GetOnlineContentList(False).Select(Function(item) item.m_LongDescription).ToArray())
 
             TestBrowser.Clear()
@@ -96,8 +98,9 @@ Public Class NavigationTests
             Assert.Equal({"http://127.0.0.1/news/2"}, TestBrowser.Visited().ToArray())
             Assert.False(news.VisitOnlineContentByName("Not listed"))
         Finally
-            settings.Remove("OnlineContentAddress")
-            readOnlyFlag.SetValue(settings, True)
+            configuration.AppSettings.Settings.Remove("OnlineContentAddress")
+            configuration.Save(ConfigurationSaveMode.Modified)
+            ConfigurationManager.RefreshSection("appSettings")
             IO.File.Delete(file)
         End Try
     End Sub
@@ -112,6 +115,8 @@ Public Class NavigationTests
         Assert.True(project.ID > 0)
         Assert.True(project.SetState(clsDPProject.ProjectStateEnum.Submitted))
         Try
+            ' The tree raises its selection events once it has a window, as on the shown form.
+            Dim handle As IntPtr = dashboard.tvProjectTree.Handle
             dashboard.HandleTimer(Nothing)
             Dim node As TreeNode = dashboard.tvProjectTree.Nodes.Find(CStr(project.ID), False).FirstOrDefault()
             Assert.NotNull(node)
@@ -152,8 +157,10 @@ Public Class NavigationTests
     ''' <summary>A click on the main menu's row, as the list reports it (lstMainMenu_MouseClick).</summary>
     Private Shared Sub ClickMenuRow(ByVal form As frmDPMain, ByVal row As Integer)
         Assert.True(row >= 0)
+        Dim handle As IntPtr = form.lstMainMenu.Handle
         Dim bounds As System.Drawing.Rectangle = form.lstMainMenu.GetItemRectangle(row)
         Dim e As New MouseEventArgs(MouseButtons.Left, 1, bounds.Left + 5, bounds.Top + bounds.Height \ 2, 0)
+        Assert.Equal(row, form.lstMainMenu.IndexFromPoint(e.Location))
         GetType(frmDPMain).GetMethod("lstMainMenu_MouseClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, {form.lstMainMenu, e})
     End Sub
 

@@ -503,7 +503,22 @@ Public Class ProductionTests
                     XML_SetValue(doc, input, "ColumnIndex", CLng(inputIndex + 1))
                     XML_AppendNode(column, input)
                 Next
-                If network IsNot Nothing Then XML_SetValue(doc, column, "WeightString", weights)
+                If network IsNot Nothing Then
+                    ' The network's parameters as a task gives them: one hidden layer of 3, no
+                    ' memory layers, bias output, batch momentum.
+                    For Each parameter As KeyValuePair(Of String, Double) In {
+                            New KeyValuePair(Of String, Double)(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfPES_Count), 1),
+                            New KeyValuePair(Of String, Double)(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfPES_Prefix) & "1", 3),
+                            New KeyValuePair(Of String, Double)(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.NumberOfTaps_Count), 0),
+                            New KeyValuePair(Of String, Double)(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.OutputFunction), clsDPProcessingDefinitionParameter.NeuralOutputFunctionEnum.Bias),
+                            New KeyValuePair(Of String, Double)(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.LearningRule), clsDPProcessingDefinitionParameter.NeuralLearningRuleEnum.Momentum_Batch)}
+                        Dim parameterNode As XmlNode = XML_CreateNewNode(doc, "Parameter")
+                        XML_SetValue(doc, parameterNode, "Name", parameter.Key)
+                        XML_SetValue(doc, parameterNode, "Value", parameter.Value)
+                        XML_AppendNode(column, parameterNode)
+                    Next
+                    XML_SetValue(doc, column, "WeightString", weights)
+                End If
             End If
             XML_AppendNode(model, column)
         Next

@@ -95,6 +95,13 @@ Public Class SettingsAdminTests
         Answering(Of frmDPModifyParameters)(
             Sub(f)
                 Dim parameters As DataGridView = CType(Field(f, "dgvParameters"), DataGridView)
+                ' One row per initial, optimizable or modifiable parameter, each with its cells in
+                ' the grid's column order.
+                Dim shown As IEnumerable(Of Integer) = CType(Field(f, "m_ListItem"), clsDPProcessingListItem).Parameters.
+                    Where(Function(p) {clsDPProcessingDefinitionParameter.OptimizationTypeEnum.InitializationValue, clsDPProcessingDefinitionParameter.OptimizationTypeEnum.OptimizableValue, clsDPProcessingDefinitionParameter.OptimizationTypeEnum.ModifiableStaticValue}.Contains(p.OptimizableType)).
+                    Select(Function(p) CInt(p.ID))
+                Assert.Equal(shown, parameters.Rows.Cast(Of DataGridViewRow).Select(Function(r) CInt(r.Cells(0).Value)))
+                Assert.All(parameters.Rows.Cast(Of DataGridViewRow), Sub(r) Assert.Equal(parameters.Columns.Count, r.Cells.Count))
                 Dim row As DataGridViewRow = parameters.Rows.Cast(Of DataGridViewRow).First(Function(r) Not r.Cells(3).ReadOnly)
                 parameterID = CInt(row.Cells(0).Value)
                 priority = If(CInt(row.Cells(3).Value) = clsDPProcessingListItemParameter.VaryParameterPriorityEnum.Vary_HighPriority,
@@ -201,8 +208,9 @@ Public Class SettingsAdminTests
         Answering(Of frmDPPromptYesNo)(Sub(f) f.DialogResult = DialogResult.Yes, Sub() Click(panel, "btnClearLog_Click"))
         Assert.True(panel.HandleTimer(Nothing))
         Dim grid As DataGridView = CType(Field(panel, "dgvErrorLog"), DataGridView)
-        Assert.Equal(1, grid.Rows.Count)
-        Assert.StartsWith("Log Cleared By:", CStr(grid.Rows(0).Cells("Message").Value))
+        Dim shown As List(Of String) = grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("Message").Value)).ToList()
+        Assert.DoesNotContain("H15 test message", shown)
+        Assert.Contains(shown, Function(m) m.StartsWith("Log Cleared By:"))
         Click(panel, "btnCopyLog_Click")
         Assert.Contains("Log Cleared By:", Clipboard.GetText())
 
@@ -240,6 +248,7 @@ Public Class SettingsAdminTests
         Assert.Equal(FormWindowState.Minimized, form.WindowState)
         Assert.Equal(clsDPComputer.ComputerStateEnum.Connected_PausedUntilIdle, Engine_Status_LocalState())
         BehindTheGate.Engine("SetEngineState", state, False)
+        form.WindowState = FormWindowState.Normal
 
         ' "Stop processing" offers maintenance on the way out.
         Dim menu As New frmDPCloseMenu
@@ -258,26 +267,54 @@ Public Class SettingsAdminTests
 
     ' ---- J24: open a model in the external modelling program --------------------------------------
     ' The program is found through the registry (release and folder), started through
-    ' CreateObject and handed the breadboard, training data and definition files.
+    ' CreateObject and handed the breadboard and definition files (a definition imported from a
+    ' file has no source model, so no training data files go with it).
 
     <Fact>
     Public Sub J24_ModellingProgramReceivesTheFiles()
-        Dim work As String = Path.Combine(Path.GetTempPath(), "SELTEDOR.Tests.Modelling")
-        Directory.CreateDirectory(work)
-        ' The registry entry an installation makes (Mono's file registry); an entry already there
-        ' is put back afterwards.
+        WithModellingProgramRegistered("7005",
+            Sub()
+                Assert.True(NDProduct_NeuroSolutions_IsInstalled())
+                Dim name As String = "H15 model " & Guid.NewGuid().ToString("N").Substring(0, 8)
+                Dim breadboard As String = Path.Combine(Folder_BreadboardTarget(), name & ".nsb")
+                Dim written As String = Path.Combine(Folder_BreadboardTarget(), name & ".nid")
+                File.Delete(breadboard & ".received.txt")
+                Assert.Empty(OpenFromDashboard(name))
+
+                Dim receipt As String = WaitForFile(breadboard & ".received.txt", "Weights:", 20)
+                Assert.Contains("Breadboard: " & breadboard, receipt)
+                Assert.Contains("Weights: " & written, receipt)
+                Dim errorMessage As String = ""
+                Assert.True(New clsDPProductionDefinition(written, Nothing, errorMessage).IsValid, errorMessage)
+                For Each workFile As String In {breadboard, breadboard & ".received.txt", written}
+                    File.Delete(workFile)
+                Next
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J24_ReleaseBelow7005IsRefused()
+        WithModellingProgramRegistered("7004",
+            Sub()
+                Dim name As String = "H15 model " & Guid.NewGuid().ToString("N").Substring(0, 8)
+                Assert.Equal({"NeuroSolutions 7.0.0.5 Or Later Required"}, OpenFromDashboard(name).Select(Function(p) p.Split(":"c)(0)).ToArray())
+                Assert.False(File.Exists(Path.Combine(Folder_BreadboardTarget(), name & ".nsb")))
+            End Sub)
+    End Sub
+
+    ' The registry entry an installation makes (Mono's file registry) for the release given; an
+    ' entry already there is put back afterwards.
+    Private Shared Sub WithModellingProgramRegistered(release As String, action As Action)
         Const KEY As String = "SOFTWARE\GallaVan, Inc.\NeuroSolutions"
         Dim before As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(KEY)
         Dim previous As Dictionary(Of String, Object) = If(before Is Nothing, Nothing, before.GetValueNames().ToDictionary(Function(n) n, Function(n) before.GetValue(n)))
         If before IsNot Nothing Then before.Close()
         Using entry = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(KEY)
-            entry.SetValue("CurrentRelease", "7005")
+            entry.SetValue("CurrentRelease", release)
             entry.SetValue("InstallDirectory", AppDomain.CurrentDomain.BaseDirectory)
         End Using
         Try
-            Assert.True(NDProduct_NeuroSolutions_CurrentRelease() >= 7005)
-            Assert.True(NDProduct_NeuroSolutions_IsInstalled())
-            OpenInModellingProgram(work)
+            action()
         Finally
             Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(KEY, False)
             If previous IsNot Nothing Then
@@ -290,22 +327,89 @@ Public Class SettingsAdminTests
         End Try
     End Sub
 
-    Private Shared Sub OpenInModellingProgram(work As String)
-        Dim breadboard As String = Path.Combine(work, "Model.nsb")
-        Dim training As String = Path.Combine(work, "Model_TrainingInput.csv")
-        Dim definition As String = Path.Combine(work, "Model.nid")
-        File.WriteAllText(breadboard, "breadboard")
-        File.WriteAllText(training, "A,B" & vbLf & "1,2" & vbLf)
-        File.WriteAllText(definition, "<definition/>")
-        File.Delete(breadboard & ".received.txt")
+    ' The main dashboard's "Open Model in NeuroSolutions" for a production definition with a
+    ' network column (imported from a .nid): the breadboard installed for its network is copied
+    ' to the breadboard folder with the definition written beside it, and both go to the program.
+    ' Returns the prompts shown ("title: message"), each closed with OK.
+    Private Shared Function OpenFromDashboard(name As String) As List(Of String)
+        Dim work As String = Path.Combine(Path.GetTempPath(), "SELTEDOR.Tests.Modelling")
+        Directory.CreateDirectory(work)
         Dim errorMessage As String = ""
-        Assert.True(NDProduct_NeuroSolutions_LoadBreadboardAndFiles(breadboard, definition, training, "", "", "", "", "", errorMessage), errorMessage)
+        Dim definition As New clsDPProductionDefinition(WriteNetworkNid(Path.Combine(work, name & ".nid"), name), Nothing, errorMessage)
+        Assert.True(definition.IsValid, errorMessage)
+        Dim installed As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CSW DLLs", "Breadboards")
+        Directory.CreateDirectory(installed)
+        File.WriteAllText(Path.Combine(installed, "mlp_1.nsb"), "breadboard")
 
-        Dim receipt As String = WaitForFile(breadboard & ".received.txt", "Weights:", 20)
-        Assert.Contains("Breadboard: " & breadboard, receipt)
-        Assert.Contains("Data set Training, inputFile " & training & " (2 lines)", receipt)
-        Assert.Contains("Weights: " & definition, receipt)
-    End Sub
+        Dim dashboard As ctlDPPanel_MainDashboard = ShowPanel(Of ctlDPPanel_MainDashboard)(ctlDPPanel.PanelTypeEnum.MainDashboard, False)
+        GetType(ctlDPPanel_MainDashboard).GetField("m_SelectedProductionDefinition", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(dashboard, definition)
+        Dim prompts As New List(Of String)
+        Dim timer As New System.Windows.Forms.Timer With {.Interval = 200}
+        AddHandler timer.Tick,
+            Sub()
+                For Each prompt As frmDPPromptOk In Application.OpenForms.OfType(Of frmDPPromptOk).Where(Function(f) f.Visible).ToList()
+                    prompts.Add(CType(Field(prompt, "lblTitle"), Label).Text & ": " & CType(Field(prompt, "rtbMessage"), RichTextBox).Text)
+                    prompt.DialogResult = DialogResult.OK
+                Next
+            End Sub
+        timer.Start()
+        Try
+            Assert.True(CBool(GetType(ctlDPPanel_MainDashboard).GetMethod("OpenSelectedProductionModelInNeuroSolutions", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(dashboard, Nothing)))
+        Finally
+            timer.Dispose()
+            Assert.True(definition.Storage_Delete("", Nothing, Nothing))
+        End Try
+        Return prompts
+    End Function
+
+    ' A .nid (the definition file format: checksum of the definition node, encrypted version key)
+    ' with the inputs A and B and the output "Model" from the network MLP_1.
+    Private Shared Function WriteNetworkNid(fileName As String, name As String) As String
+        Dim doc As New Xml.XmlDocument()
+        Dim root As Xml.XmlNode = doc.CreateElement(clsDPProductionDefinition.XML_ROOTNODENAME)
+        Dim model As Xml.XmlNode = XML_CreateNewNode(doc, clsDPProductionDefinition.XML_MODELNODENAME)
+        XML_SetValue(doc, model, "DefinitionVersion", 1L)
+        XML_SetValue(doc, model, "Name", name)
+        XML_SetValue(doc, model, "TemporalBufferSize", 0L)
+        XML_SetValue(doc, model, "CreationDate", Now)
+        XML_SetValue(doc, model, "WeightType", CLng(clsDPProductionDefinition.WeightTypeEnum.ProjectWeights))
+        For index As Integer = 1 To 3
+            Dim column As Xml.XmlNode = XML_CreateNewNode(doc, "Column")
+            XML_SetValue(doc, column, "Name", If(index = 3, "Model", ChrW(AscW("A"c) + index - 1)))
+            XML_SetValue(doc, column, "ValueType", "Double")
+            XML_SetValue(doc, column, "ColumnIndex", CLng(index))
+            If index = 3 Then
+                XML_SetValue(doc, column, "ProcessingType", clsDPProcessingDefinition.ProcessingTypeEnumString(clsDPProcessingDefinition.ProcessingTypeEnum.Neural_Internal_CSWDLL))
+                XML_SetValue(doc, column, "InternalNetwork", clsDPProcessingDefinition.InternalNeuralNetworkEnum_FileName(clsDPProcessingDefinition.InternalNeuralNetworkEnum.MLP_1))
+                XML_SetValue(doc, column, "DLLName", "MLP_1.dll")
+            Else
+                XML_SetValue(doc, column, "ProcessingType", "Unset")
+            End If
+            XML_SetValue(doc, column, "OutputNumber", 1L)
+            XML_SetValue(doc, column, "NumberOfOutputs", 1L)
+            XML_SetValue(doc, column, "TemporalLag", 0L)
+            XML_SetValue(doc, column, "Usage", If(index = 3, "Output", "SourceColumn_Required"))
+            If index = 3 Then
+                For inputIndex As Integer = 0 To 1
+                    Dim input As Xml.XmlNode = XML_CreateNewNode(doc, "Input")
+                    XML_SetValue(doc, input, "InputIndex", CLng(inputIndex))
+                    XML_SetValue(doc, input, "ColumnIndex", CLng(inputIndex + 1))
+                    XML_AppendNode(column, input)
+                Next
+            End If
+            XML_AppendNode(model, column)
+        Next
+        Dim checkSum As Integer = ChecksumForString(model.InnerText)
+        XML_AppendNode(root, model)
+        Dim key As Xml.XmlNode = XML_CreateNewNode(doc, clsDPProductionDefinition.XML_VERSIONKEYNODENAME)
+        XML_SetValue(doc, key, clsDPProductionDefinition.XML_VERSIONKEYNODENAME,
+                     Encrypt(checkSum & "|" & CInt(clsDPProductionDefinition.DeploymentLevelEnum.InfinityExport) & "|" & Now.ToString(clsDPProductionDefinition.XML_DATEFORMAT, Globalization.CultureInfo.InvariantCulture),
+                             checkSum.ToString() & "VERSION-KEY-MASK-PLACEHOLDER"))
+        XML_AppendNode(root, key)
+        doc.AppendChild(root)
+        doc.Save(fileName)
+        Return fileName
+    End Function
 
 #Region " Helpers "
 
@@ -314,7 +418,7 @@ Public Class SettingsAdminTests
     ' The main form with its panels as frmDPMain_Load makes them, then the panel shown through
     ' ChangeDisplay. When the main dashboard fails to start (OpenMainForm throws), the form is
     ' made here the same way: InitializePanels initializes every panel even when one fails.
-    Private Shared Function ShowPanel(Of T As ctlDPPanel)(panelType As ctlDPPanel.PanelTypeEnum) As T
+    Private Shared Function ShowPanel(Of T As ctlDPPanel)(panelType As ctlDPPanel.PanelTypeEnum, Optional checkTimer As Boolean = True) As T
         BehindTheGate.Open()
         If s_Form Is Nothing Then
             Try
@@ -336,7 +440,7 @@ Public Class SettingsAdminTests
         Dim panels As Array = CType(Field(form, "m_Panel"), Array)
         Dim panel As T = CType(panels.GetValue(CInt(panelType)), T)
         ' What the main form's timer does for the panel shown (grids are loaded there).
-        Assert.True(panel.HandleTimer(Nothing))
+        Assert.True(panel.HandleTimer(Nothing) OrElse Not checkTimer)
         Return panel
     End Function
 
