@@ -3,7 +3,8 @@
 ' database is a schema of the PostgreSQL database "sqlserver". Logins are PostgreSQL roles.
 ' Settings (environment): SQLSTANDIN_PORT (1433), SQLSTANDIN_PG_HOST (127.0.0.1), SQLSTANDIN_PG_PORT
 ' (5432), SQLSTANDIN_PG_DATABASE (sqlserver), SQLSTANDIN_ADMIN_USER / SQLSTANDIN_ADMIN_PASSWORD
-' (sa / Stand-in.1433), SQLSTANDIN_TRACE=1 logs every statement and its translation.
+' (sa / Stand-in.1433), SQLSTANDIN_TRACE=1 logs every statement and its translation,
+' SQLSTANDIN_BROWSER_PORT (1434): the SQL Server Browser's UDP port, where the stand-in names its instance.
 Option Strict Off
 Option Infer On
 
@@ -43,6 +44,27 @@ Public Module Program
                ds = Dns.GetHostName().ToLowerInvariant()
     End Function
 
+    ''' <summary>The SQL Server Browser (SSRP, UDP 1434 on 127.0.0.1): answers an instance enumeration
+    ''' request (CLNT_BCAST_EX 2, CLNT_UCAST_EX 3) with this machine's default instance on the TCP port, named
+    ''' 127.0.0.1 (Mono's SqlClient cannot reach this machine by its name, error 40).
+    ''' Another stand-in that already answers keeps the port.</summary>
+    Private Sub Browser(tcpPort As Integer)
+        Try
+            Using udp As New UdpClient(New IPEndPoint(IPAddress.Loopback, CInt(Env("SQLSTANDIN_BROWSER_PORT", "1434"))))
+                Dim instances = "ServerName;127.0.0.1;InstanceName;MSSQLSERVER;IsClustered;No;Version;12.0.2000.8;tcp;" & tcpPort & ";;"
+                Dim body = System.Text.Encoding.ASCII.GetBytes(instances)
+                Dim answer = New Byte() {5, CByte(body.Length And &HFF), CByte(body.Length >> 8)}.Concat(body).ToArray()
+                Do
+                    Dim from As New IPEndPoint(IPAddress.Any, 0)
+                    Dim request = udp.Receive(from)
+                    If request.Length >= 1 AndAlso (request(0) = 2 OrElse request(0) = 3) Then udp.Send(answer, answer.Length, from)
+                Loop
+            End Using
+        Catch ex As SocketException
+            Console.Error.WriteLine("SQL Server Browser stand-in not started: " & ex.Message)
+        End Try
+    End Sub
+
     Public Function Main(args As String()) As Integer
         Dim port = CInt(Env("SQLSTANDIN_PORT", "1433"))
         Try
@@ -63,6 +85,7 @@ Public Module Program
         Dim listener As New TcpListener(IPAddress.Loopback, port)
         listener.Start(100)
         Console.Error.WriteLine("SQL Server stand-in listening on 127.0.0.1:" & port)
+        Call New Thread(Sub() Browser(port)) With {.IsBackground = True}.Start()
         Do
             Dim client = listener.AcceptTcpClient()
             Dim t As New Thread(Sub() Call New Session(client).Run()) With {.IsBackground = True}

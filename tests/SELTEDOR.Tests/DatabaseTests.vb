@@ -243,6 +243,7 @@ Public Class ChangeDatabaseTests
         Dim settingNames() As String = {"Last Database", "Last AuthType", "Last Login", "Last Settings"}
         Dim savedSettings() As String = settingNames.Select(Function(n) GetComputerSetting(n, "", False, False)).ToArray()
         Dim answered As Boolean = False
+        Dim localOffered As Boolean = False
         Dim timer As New System.Windows.Forms.Timer With {.Interval = 200}
         AddHandler timer.Tick, Sub()
                                    For Each form As Form In Application.OpenForms.Cast(Of Form).ToList()
@@ -250,6 +251,8 @@ Public Class ChangeDatabaseTests
                                        Dim prompt = TryCast(form, frmDPPromptYesNo)
                                        If serverSelect IsNot Nothing AndAlso Not answered AndAlso serverSelect.Visible Then
                                            answered = True
+                                           ' the dialog found this machine's instance through the SQL Server Browser
+                                           localOffered = serverSelect.rdoLocalServer.Enabled
                                            ' in the order that leaves Connect enabled (the server entry updates it)
                                            serverSelect.txtLogin.Text = BehindTheGate.LOGIN
                                            serverSelect.txtPassword.Text = BehindTheGate.PASSWORD
@@ -268,6 +271,7 @@ Public Class ChangeDatabaseTests
             Dim errorMessage As String = ""
             Assert.True(Engine_ChangeDatabase(errorMessage), errorMessage)
             Assert.True(answered)
+            Assert.True(localOffered)
             Assert.Equal("SelraDor", g_DBAccess.DatabasePath)
             Assert.Equal(BehindTheGate.SERVER.ToUpper, g_DBAccess.ServerName)
             ' the engine runs on the new database: this computer is registered there
