@@ -1314,9 +1314,9 @@ Partial Friend MustInherit Class clsDPCalculationObject
             ElseIf networkType = clsDPProcessingDefinition.InternalNeuralNetworkEnum.SVM Then
                 Dim dblValue As Double
 
-                ' The value is read from the TargetValue parameter and applied as the step
+                ' The value is read from the SVMStepSize parameter and applied as the step
                 ' size of layer 1. It must be above 0.
-                dblValue = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TargetValue), -1)
+                dblValue = Me.CalcData_ParameterValue(clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.SVMStepSize), -1)
                 If dblValue > 0 Then
                     If m_CSWNetwork.SetStepSize(1, dblValue) <> 0 Then
                         blnSuccess = False
@@ -1324,7 +1324,7 @@ Partial Friend MustInherit Class clsDPCalculationObject
                     End If
                 Else
                     blnSuccess = False
-                    errorMessage = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.TargetValue) & " parameter not found."
+                    errorMessage = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.SVMStepSize) & " parameter not found."
                 End If
             Else
                 Dim transferFunction As clsDPProcessingDefinitionParameter.NeuralOutputFunctionEnum

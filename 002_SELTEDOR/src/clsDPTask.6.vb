@@ -827,8 +827,8 @@ Partial Class clsDPTask
                         ElseIf objListParameter.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.RadBasFuncWgtFactor) Then
                             ' Initial Weights
                             dblInitialWeights = objListParameter.InitialValue
-                        ElseIf objListParameter.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.PNNSmoothing) Then
-                            ' Initial smoothing
+                        ElseIf objListParameter.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.PNNTypicalSmoothing) Then
+                            ' Typical smoothing, from which the initial PNN smoothing is computed
                             dblInitialSmoothing = objListParameter.InitialValue
                         ElseIf objListParameter.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.LearningRule) Then
                             ' Neural Learning Rule

@@ -1,13 +1,15 @@
 ' The licence gate (J1, J4): with the refusing licence server nothing is activated, so the
 ' engine's start stops at the registration dialog, every registration dialog's action shows the
 ' refusal, and the level rules the other jobs rest on see an unlicensed computer. No test makes a
-' key or passes a check. Modal dialogs are driven by ModalScript; links go to TestBrowser, so no
-' outside address is reached.
+' key or passes a check. Modal dialogs are driven by ModalScript; no browser is started for a link
+' (TestBrowser), so no outside address is reached.
 Imports System.Reflection
 Imports System.Xml.Linq
 
 Public Class LicenceGateTests
     Implements IDisposable
+
+    Friend Const TEST_EMAIL As String = "test.user@example.com"
 
     Private ReadOnly m_Engine As New EngineSnapshot("l_Licensing", "l_Status_LocalState", "l_EvaluateAsAgent")
     Private ReadOnly m_Registry As New RegistrySnapshot(clsNDLicensing_Enums.RalmeLio.Infinity)
@@ -81,7 +83,7 @@ Public Class LicenceGateTests
         Dim script As New ModalScript()
         script.On(Of frmDPRegistrationNeeded)(Sub(f) f.btnActivate.PerformClick())
         script.On(Of frmDPRegistrationPassword)(Sub(f)
-                                                    f.txtEmail.Text = "test.user@example.com"
+                                                    f.txtEmail.Text = TEST_EMAIL
                                                     f.txtAccessCode.Text = "refused-code"
                                                     f.btnActivate.PerformClick()
                                                 End Sub)
@@ -108,7 +110,7 @@ Public Class LicenceGateTests
                                                     f.btnReregister.PerformClick()
                                                 End Sub)
         script.On(Of frmDPRegistrationRerequest)(Sub(f)
-                                                     f.txtEmail.Text = "test.user@example.com"
+                                                     f.txtEmail.Text = TEST_EMAIL
                                                      f.rdoResubmit.Checked = True
                                                      f.btnOK.PerformClick()
                                                  End Sub)
@@ -283,7 +285,7 @@ Public Class LicenceGateTests
     Private Shared Sub FillRequest(ByVal f As frmDPRegistrationRequest)
         f.txtFirstName.Text = "Test"
         f.txtLastName.Text = "User"
-        f.txtEmail.Text = "test.user@example.com"
+        f.txtEmail.Text = TEST_EMAIL
         f.btnRegister.PerformClick()
     End Sub
 
@@ -356,6 +358,8 @@ Friend Class RegistrySnapshot
 
     Public Sub New(ByVal product As clsNDLicensing_Enums.RalmeLio)
         m_Registration = CType(GetAllSettings(PROGRAM_NAME, "Registration"), String(,))
+        ' Details a test typed (a concurrent or interrupted run) are not kept.
+        If m_Registration IsNot Nothing AndAlso GetSetting(PROGRAM_NAME, "Registration", "Email", "") = LicenceGateTests.TEST_EMAIL Then m_Registration = Nothing
         m_LicensingKeys = {"Installations " & CInt(product), "Evaluation Requested " & CInt(product)}
     End Sub
 
@@ -381,37 +385,13 @@ Friend Class RegistrySnapshot
 End Class
 
 ''' <summary>
-''' The browser for the tests: a script named xdg-open put first on PATH, which Mono's shell
-''' execute (FileSystem_DisplayURLInBrowser) starts with the address; it only writes the address
-''' to a file, so no outside address is reached.
+''' No browser for the tests: this machine has none, and BROWSER=true makes a generic xdg-open that
+''' might be installed later open nothing, so a link (FileSystem_DisplayURLInBrowser) reaches no
+''' outside address; the program then shows its failure message, which the tests close.
 ''' </summary>
 Friend Module TestBrowser
-    Private s_Log As String = Nothing
-
     Public Sub Install()
-        If s_Log IsNot Nothing Then Return
-        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "seltedor-tests-browser-" & Process.GetCurrentProcess().Id)
-        IO.Directory.CreateDirectory(folder)
-        s_Log = IO.Path.Combine(folder, "visited.txt")
-        Dim script As String = IO.Path.Combine(folder, "xdg-open")
-        IO.File.WriteAllText(script, "#!/bin/sh" & vbLf & "printf '%s\n' ""$1"" >> '" & s_Log & "'" & vbLf)
-        Diagnostics.Process.Start("chmod", "+x """ & script & """").WaitForExit()
-        Environment.SetEnvironmentVariable("PATH", folder & IO.Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
-    End Sub
-
-    ''' <summary>The addresses opened so far, waiting up to two seconds for the last to arrive.</summary>
-    Public Function Visited(Optional ByVal expected As Integer = 1) As List(Of String)
-        Dim until As Date = Now.AddSeconds(2)
-        Do
-            Dim lines As New List(Of String)
-            If IO.File.Exists(s_Log) Then lines.AddRange(IO.File.ReadAllLines(s_Log))
-            If lines.Count >= expected OrElse Now > until Then Return lines
-            Threading.Thread.Sleep(50)
-        Loop
-    End Function
-
-    Public Sub Clear()
-        If s_Log IsNot Nothing AndAlso IO.File.Exists(s_Log) Then IO.File.Delete(s_Log)
+        Environment.SetEnvironmentVariable("BROWSER", "true")
     End Sub
 End Module
 
@@ -427,6 +407,13 @@ Friend Class ModalScript
     Private m_TimedOut As Boolean = False
     Private m_LastTop As Form = Nothing
     Public ReadOnly Seen As New List(Of KeyValuePair(Of Type, String))
+
+    Private ReadOnly m_Dismissed As New List(Of String)
+
+    ''' <summary>Closes any form of this type name whenever it is on top (e.g. Mono's MessageBoxForm).</summary>
+    Public Sub Dismiss(ByVal typeName As String)
+        m_Dismissed.Add(typeName)
+    End Sub
 
     Public Sub [On](Of T As Form)(ByVal action As Action(Of T))
         m_Steps.Enqueue(New KeyValuePair(Of Type, Action(Of Form))(GetType(T), Sub(f) action(CType(f, T))))
@@ -460,6 +447,10 @@ Friend Class ModalScript
             For Each form As Form In Application.OpenForms.Cast(Of Form)().Reverse().ToList()
                 form.Close()
             Next
+            Return
+        End If
+        If m_Dismissed.Contains(top.GetType().Name) Then
+            top.BeginInvoke(New MethodInvoker(Sub() top.Close()))
             Return
         End If
         If m_Posted OrElse m_Steps.Count = 0 OrElse Not m_Steps.Peek().Key.IsInstanceOfType(top) Then Return

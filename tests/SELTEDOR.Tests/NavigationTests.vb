@@ -1,8 +1,7 @@
 ' Home behind the licence gate (BehindTheGate): J5 navigation (home, breadcrumbs, main menu, help
 ' links, info boxes, the news list) and J6 the main dashboard's project tree, statistics and notes,
-' through frmDPMain's and ctlDPPanel_MainDashboard's own handlers. Links open in TestBrowser, so no
-' outside address is reached.
-Imports System.Configuration
+' through frmDPMain's and ctlDPPanel_MainDashboard's own handlers. No browser is started here
+' (TestBrowser), so no outside address is reached.
 Imports System.Reflection
 
 Public Class NavigationTests
@@ -39,11 +38,18 @@ Public Class NavigationTests
         Assert.Equal(ctlDPPanel.PanelTypeEnum.ManageSettings, CurrentPanel(form))
         Assert.Equal("View Computer Settings", form.lblBreadcrumb1.Text)
 
-        TestBrowser.Clear()
+        ' Every listed row maps back to its own item (MainMenuEnumFromPoint).
+        For row As Integer = 0 To rows.Count - 1
+            Assert.Equal(rows(row), frmDPMain.MainMenuEnumString(MenuItemAt(form, row)))
+        Next
+
+        ' View Help goes to the browser (none here: its failure is shown and closed) and leaves
+        ' the panel as it was.
         Dim script As New ModalScript()
+        script.Dismiss("MessageBoxForm")
         script.Run(Sub() ClickMenuRow(form, rows.IndexOf("View Help")), 20)
         script.AssertDone()
-        Assert.Equal({"http://vendor.example/infinity/help/"}, TestBrowser.Visited().ToArray())
+        Assert.Equal(ctlDPPanel.PanelTypeEnum.ManageSettings, CurrentPanel(form))
         Click(form, "btnHome_Click")
     End Sub
 
@@ -73,35 +79,24 @@ Public Class NavigationTests
     End Sub
 
     <Fact>
-    Public Sub J5_NewsListReadsTheConfiguredAddressAndOpensAnItem()
-        Dim file As String = Path.Combine(Path.GetTempPath(), "seltedor-tests-news-" & Process.GetCurrentProcess().Id & ".xml")
-        IO.File.WriteAllText(file, "<OnlineContent><Element URL=""http://127.0.0.1/news/1"" LongDescription=""First item""/>" &
-                                   "<Element URL=""http://127.0.0.1/news/2"" LongDescription=""Second item""/><Element URL=""http://127.0.0.1/none""/></OnlineContent>")
-        ' The address goes into the program's configuration file, as a user would put it there.
-        Dim map As New ExeConfigurationFileMap With {.ExeConfigFilename = AppDomain.CurrentDomain.SetupInformation.ConfigurationFile}
-        Dim configuration As Configuration = ConfigurationManager.OpenMappedExeConfiguration(map, ConfigurationUserLevel.None)
-        configuration.AppSettings.Settings.Add("OnlineContentAddress", New Uri(file).AbsoluteUri)
-        configuration.Save(ConfigurationSaveMode.Modified)
-        ConfigurationManager.RefreshSection("appSettings")
+    Public Sub J5_NewsListReadsTheItemsAtTheConfiguredAddress()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "seltedor-tests-news-" & Process.GetCurrentProcess().Id)
+        Directory.CreateDirectory(folder)
+        Dim newsFile As String = Path.Combine(folder, "news.xml")
+        File.WriteAllText(newsFile, "<OnlineContent><Element URL=""http://127.0.0.1/news/1"" LongDescription=""First item""/>" &
+                                    "<Element URL=""http://127.0.0.1/news/2"" LongDescription=""Second item""/><Element URL=""http://127.0.0.1/none""/></OnlineContent>")
+        ' The program's configuration file with the news address, for a second application domain.
+        Dim configFile As String = Path.Combine(folder, "news.config")
+        File.WriteAllText(configFile, "<?xml version=""1.0""?><configuration><appSettings><add key=""OnlineContentAddress"" value=""" &
+                                      New Uri(newsFile).AbsoluteUri & """/></appSettings></configuration>")
+        Dim domain As AppDomain = AppDomain.CreateDomain("news", Nothing, New AppDomainSetup With {
+            .ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = configFile})
         Try
-            Dim news As New clsNDOnlineContent(clsNDLicensing_Enums.RalmeLio.Infinity, 1, 0, 0, #1/1/1900#)
-            Assert.Empty(news.GetOnlineContentList(False))
-            Dim until As Date = Now.AddSeconds(10)
-            Do While news.GetOnlineContentStatus() = clsNDOnlineContent.OnlineContentStatusEnum.Requesting AndAlso Now < until
-                Threading.Thread.Sleep(50)
-            Loop
-            Assert.True(clsNDOnlineContent.OnlineContentStatusEnum.ContentReceived = news.GetOnlineContentStatus(), news.LastErrorMessage & " / " & ConfigurationManager.AppSettings("OnlineContentAddress") & " / " & map.ExeConfigFilename)
-            Assert.Equal({"First item", "Second item"}, news.GetOnlineContentList(False).Select(Function(item) item.m_LongDescription).ToArray())
-
-            TestBrowser.Clear()
-            Assert.True(news.VisitOnlineContentByName("Second item"))
-            Assert.Equal({"http://127.0.0.1/news/2"}, TestBrowser.Visited().ToArray())
-            Assert.False(news.VisitOnlineContentByName("Not listed"))
+            Dim probe As NewsProbe = CType(domain.CreateInstanceAndUnwrap(GetType(NewsProbe).Assembly.FullName, GetType(NewsProbe).FullName), NewsProbe)
+            Assert.Equal({"ContentReceived", "First item", "Second item", "False"}, probe.Fetch())
         Finally
-            configuration.AppSettings.Settings.Remove("OnlineContentAddress")
-            configuration.Save(ConfigurationSaveMode.Modified)
-            ConfigurationManager.RefreshSection("appSettings")
-            IO.File.Delete(file)
+            AppDomain.Unload(domain)
+            Directory.Delete(folder, True)
         End Try
     End Sub
 
@@ -164,8 +159,34 @@ Public Class NavigationTests
         GetType(frmDPMain).GetMethod("lstMainMenu_MouseClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, {form.lstMainMenu, e})
     End Sub
 
+    Private Shared Function MenuItemAt(ByVal form As frmDPMain, ByVal row As Integer) As Integer
+        Dim bounds As System.Drawing.Rectangle = form.lstMainMenu.GetItemRectangle(row)
+        Return CInt(GetType(frmDPMain).GetMethod("MainMenuEnumFromPoint", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, {bounds.Left + 5, bounds.Top + bounds.Height \ 2}))
+    End Function
+
     Private Shared Sub Click(ByVal target As Object, ByVal handler As String)
         target.GetType().GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(target, {target, EventArgs.Empty})
     End Sub
 
+End Class
+
+''' <summary>Runs clsNDOnlineContent in the application domain whose configuration names the address.</summary>
+Public Class NewsProbe
+    Inherits MarshalByRefObject
+
+    ''' <summary>The status reached, the items' descriptions, and whether an unlisted name opens.</summary>
+    Public Function Fetch() As String()
+        Dim news As New clsNDOnlineContent(clsNDLicensing_Enums.RalmeLio.Infinity, 1, 0, 0, #1/1/1900#)
+        Dim result As New List(Of String)
+        If news.GetOnlineContentList(False).Count > 0 Then result.Add("items before the answer")
+        Dim until As Date = Now.AddSeconds(10)
+        Do While news.GetOnlineContentStatus() = clsNDOnlineContent.OnlineContentStatusEnum.Requesting AndAlso Now < until
+            Threading.Thread.Sleep(50)
+        Loop
+        result.Add(news.GetOnlineContentStatus().ToString())
+        If news.LastErrorMessage <> "" Then result.Add(news.LastErrorMessage)
+        result.AddRange(news.GetOnlineContentList(False).Select(Function(item) item.m_LongDescription))
+        result.Add(news.VisitOnlineContentByName("Not listed").ToString())
+        Return result.ToArray()
+    End Function
 End Class

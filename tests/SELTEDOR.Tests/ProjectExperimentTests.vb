@@ -1,0 +1,275 @@
+' Projects and experiments behind the licence gate (J9-J22), in the order the engine joins them:
+' data imported through the program's import functions, a project made on the Create Project
+' panel, its data cleaned by the engine, an experiment made on the Create Experiment panel, then
+' the engine's heartbeat (Engine_DoProcessingOnTimer, as tmrMain_Tick calls it) routes the data,
+' generates tasks, runs work units, evolves and garbage-collects. The flow runs once per test run
+' (ExperimentFlow); each test checks what its job left in the database.
+Imports System.Reflection
+Imports System.Threading
+
+Public Class ExperimentFlow
+
+    Friend ReadOnly Property Form As frmDPMain
+    Friend ReadOnly Property DataSource As clsDPExternalDataSource
+    Public ReadOnly Property ProjectID As Integer
+    Friend ReadOnly Property ProjectStateAfterCreate As clsDPProject.ProjectStateEnum
+    Friend ReadOnly Property ProjectStateAfterCleaning As clsDPProject.ProjectStateEnum
+    Public ReadOnly Property ExperimentID As Integer
+    Friend ReadOnly Property ExperimentStateAfterCreate As clsDPExperiment.ExperimentStateEnum
+    Friend ReadOnly Property PreprocessingLevel As clsDPExperiment.PreprocessingLevelEnum
+    ''' <summary>Messages of earlier runs have IDs up to this.</summary>
+    Public ReadOnly Property FirstMessageID As Long
+    Public ReadOnly Property Prompts As New List(Of String)
+    ''' <summary>What the database held at each step, by name.</summary>
+    Public ReadOnly Property Counts As New Dictionary(Of String, Long)
+    Friend ReadOnly Property ShownModel As clsDPModel
+
+    Private Const ROWS As Integer = 300
+    Private Const HEARTBEAT_SECONDS As Integer = 120
+    Private WithEvents m_PromptCloser As New System.Windows.Forms.Timer With {.Interval = 250}
+
+    Public Sub New()
+        BehindTheGate.Open()
+        Form = BehindTheGate.OpenMainForm()
+        m_PromptCloser.Start()
+        FirstMessageID = Math.Max(0, Count("SELECT MAX(ID) FROM Messages"))
+        ' Processing runs, as after the user answers "Start Processing?" with Yes.
+        Engine_Resume()
+
+        DataSource = ImportData("Project data " & Now.Ticks)
+
+        Console.WriteLine("H13TRACE J9: th " & Now.ToString("HH:mm:ss"))
+        ' J9: the Create Project panel, data selected, statistics, desired column, Create.
+        Assert.True(Form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.CreateProject, 0, 0, 0, "", True))
+        Dim projectPanel As ctlDPPanel_CreateProject = CType(Panel(ctlDPPanel.PanelTypeEnum.CreateProject), ctlDPPanel_CreateProject)
+        Assert.True(projectPanel.HandleNewDataSelection(DataSource.ID))
+        Pump(60, Function() projectPanel.HandleTimer() AndAlso CInt(Field(projectPanel, "m_State")) >= 5)
+        projectPanel.cboDesiredColumn.SelectedItem = "Y"
+        Pump(1, Function() projectPanel.HandleTimer() AndAlso False)
+        ProjectID = CType(Field(projectPanel, "m_Project"), clsDPProject).ID
+        Click(projectPanel, "btnCreateProject_Click")
+        ProjectStateAfterCreate = Database_ProjectStateForProjectID(ProjectID)
+
+        Console.WriteLine("H13TRACE J10: t " & Now.ToString("HH:mm:ss"))
+        ' J10: the heartbeat cleans the data.
+        Heartbeat(60, Function() Database_ProjectStateForProjectID(ProjectID) >= clsDPProject.ProjectStateEnum.DataCleaned)
+        ProjectStateAfterCleaning = Database_ProjectStateForProjectID(ProjectID)
+
+        Console.WriteLine("H13TRACE J12: t " & Now.ToString("HH:mm:ss"))
+        ' J12: the panel the project hands on to, Create.
+        Dim experimentPanel As ctlDPPanel_CreateExperiment = CType(Panel(ctlDPPanel.PanelTypeEnum.CreateExperiment), ctlDPPanel_CreateExperiment)
+        Pump(30, Function() experimentPanel.HandleTimer() AndAlso Field(experimentPanel, "m_Experiment") IsNot Nothing)
+        Dim experiment As clsDPExperiment = CType(Field(experimentPanel, "m_Experiment"), clsDPExperiment)
+        ExperimentID = experiment.ID
+        ' Models without preprocessing first, so that a short run reaches them.
+        experimentPanel.cboPreprocessingLevel.SelectedValue = clsDPExperiment.PreprocessingLevelEnum.NoPreprocessing
+        Pump(1, Function() False)
+        PreprocessingLevel = experiment.PreprocessingLevel
+        Click(experimentPanel, "btnCreateExperiment_Click")
+        ExperimentStateAfterCreate = Database_ExperimentStateForExperimentID(ExperimentID)
+
+        Console.WriteLine("H13TRACE J13-J2 " & Now.ToString("HH:mm:ss"))
+        ' J13-J22: the engine's background jobs.
+        Heartbeat(HEARTBEAT_SECONDS, Function() Count("SELECT COUNT(*) FROM Models WHERE ExperimentID = " & ExperimentID & " AND ExperimentScore > 0") >= 10)
+        Dim ofExperiment As String = " WHERE ExperimentID = " & ExperimentID
+        Counts("Tasks") = Count("SELECT COUNT(*) FROM Tasks" & ofExperiment)
+        Counts("WorkUnits") = Count("SELECT COUNT(*) FROM WorkUnits INNER JOIN Tasks ON WorkUnits.TaskID = Tasks.ID" & ofExperiment)
+        Counts("CompletedTasks") = Count("SELECT COUNT(*) FROM Tasks" & ofExperiment & " AND TaskState = " & CInt(clsDPTask.TaskStateEnum.Completed))
+        Counts("EvolvedTasks") = Count("SELECT COUNT(*) FROM Tasks" & ofExperiment & " AND SourceTaskID > 0")
+        Counts("ModelWeights") = Count("SELECT COUNT(*) FROM ModelWeights INNER JOIN Models ON ModelWeights.ModelID = Models.ID" & ofExperiment)
+        Counts("ScoredModels") = Count("SELECT COUNT(*) FROM Models" & ofExperiment & " AND ExperimentScore > 0")
+        Counts("ModelStatistics") = Count("SELECT COUNT(*) FROM ModelStatistics INNER JOIN Models ON ModelStatistics.ModelID = Models.ID" & ofExperiment)
+        Counts("NeuralPotentials") = Count("SELECT COUNT(*) FROM NeuralPotentials")
+        Counts("ExperimentState") = Database_ExperimentStateForExperimentID(ExperimentID)
+
+        Console.WriteLine("H13TRACE J20: t " & Now.ToString("HH:mm:ss"))
+        ' J20: the experiment dashboard shows the best model in its model subpanel.
+        Dim dashboard As ctlDPPanel = Panel(ctlDPPanel.PanelTypeEnum.ExperimentDashboard)
+        Dim modelPanel As Object = Field(dashboard, "m_Subpanel_Model")
+        Pump(30, Function() dashboard.HandleTimer() AndAlso Field(modelPanel, "m_Model") IsNot Nothing)
+        ShownModel = CType(Field(modelPanel, "m_Model"), clsDPModel)
+        Console.WriteLine("H13TRACE shown " & (ShownModel IsNot Nothing))
+
+        Console.WriteLine("H13TRACE J21: p " & Now.ToString("HH:mm:ss"))
+        ' J21: promote it from the subpanel's menu; the engine then tests it on the project data.
+        If ShownModel IsNot Nothing Then
+            Click(modelPanel, "mitPromote_Click")
+            Heartbeat(60, Function() Count("SELECT COUNT(*) FROM Models WHERE ID = " & ShownModel.ID & " AND ProjectScore > 0") > 0)
+            Counts("PromotedModels") = Count("SELECT COUNT(*) FROM Models WHERE ID = " & ShownModel.ID & " AND PromotionState = " & CInt(clsDPModel.PromotionStateEnum.ManuallyPromoted))
+            Counts("ProjectScoredModels") = Count("SELECT COUNT(*) FROM Models WHERE ID = " & ShownModel.ID & " AND ProjectScore > 0")
+        End If
+
+        Console.WriteLine("H13TRACE J22: d " & Now.ToString("HH:mm:ss"))
+        ' J22: delete the experiment from its dashboard (both prompts answered Yes); the engine
+        ' removes it.
+        Click(dashboard, "btnDeleteExperiment_Click")
+        Counts("StateAfterDelete") = Database_ExperimentStateForExperimentID(ExperimentID)
+        Heartbeat(60, Function() Count("SELECT COUNT(*) FROM Experiments WHERE ID = " & ExperimentID) = 0)
+        Counts("ExperimentsLeft") = Count("SELECT COUNT(*) FROM Experiments WHERE ID = " & ExperimentID)
+        Counts("TasksLeft") = Count("SELECT COUNT(*) FROM Tasks" & ofExperiment)
+    End Sub
+
+    Private Function ImportData(name As String) As clsDPExternalDataSource
+        Dim generator As New System.Random(14)
+        Dim values(ROWS, 4) As Object
+        For row As Integer = 1 To ROWS
+            Dim x1 As Double = generator.NextDouble(), x2 As Double = generator.NextDouble(), x3 As Double = generator.NextDouble(), x4 As Double = generator.NextDouble()
+            values(row, 0) = x1 : values(row, 1) = x2 : values(row, 2) = x3 : values(row, 3) = x4
+            values(row, 4) = If(x1 + 0.5 * x2 - 0.3 * x3 + 0.1 * generator.NextDouble() > 0.6, 1.0, 0.0)
+        Next
+        Dim entry As New clsDPExternalDataSource()
+        entry.SetState(clsDPExternalDataSource.ExternalDataSourceStateEnum.EntryCreated, Nothing)
+        entry.SetImportingComputerName(FileSystem_GetComputerName(), Nothing)
+        Assert.True(entry.Storage_Add(Nothing, ""))
+        entry.m_ColumnList = New List(Of clsDPExternalDataSource.Import_Column)
+        For Each columnName As String In {"X1", "X2", "X3", "X4", "Y"}
+            entry.m_ColumnList.Add(New clsDPExternalDataSource.Import_Column With {.m_Name = columnName, .m_DataIsSequential = False})
+        Next
+        Dim message As String = ""
+        Assert.True(Database_ImportData_CreateTable(entry, False, Nothing, message), message)
+        Assert.True(Database_ImportData_ImportArrayToTable(entry, values, Nothing, Nothing, 0, message), message)
+        Assert.True(entry.SetDisplayName(name) AndAlso entry.SetDataIsSequential(False) AndAlso
+                    entry.SetState(clsDPExternalDataSource.ExternalDataSourceStateEnum.DataAvailable))
+        Return entry
+    End Function
+
+    Private Function Panel(type As ctlDPPanel.PanelTypeEnum) As ctlDPPanel
+        Return CType(Field(Form, "m_Panel"), ctlDPPanel())(type)
+    End Function
+
+    Friend Shared Function Field(target As Object, name As String) As Object
+        Dim type As Type = target.GetType()
+        Do While type IsNot Nothing
+            Dim info As FieldInfo = type.GetField(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.DeclaredOnly)
+            If info IsNot Nothing Then Return info.GetValue(target)
+            type = type.BaseType
+        Loop
+        Throw New MissingFieldException(target.GetType().Name, name)
+    End Function
+
+    Private Shared Sub Click(target As Object, handler As String)
+        target.GetType().GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, {target, EventArgs.Empty})
+    End Sub
+
+    Private Shared Sub Pump(seconds As Double, done As Func(Of Boolean))
+        Dim until As Date = Now.AddSeconds(seconds)
+        Do While Now < until
+            Application.DoEvents()
+            If done() Then Exit Do
+            Thread.Sleep(50)
+        Loop
+    End Sub
+
+    ''' <summary>What tmrMain_Tick does every second.</summary>
+    Private Shared Sub Heartbeat(seconds As Integer, done As Func(Of Boolean))
+        Dim until As Date = Now.AddSeconds(seconds)
+        Do While Now < until AndAlso Not done()
+            Engine_DoProcessingOnTimer()
+            Pump(1, Function() False)
+        Loop
+    End Sub
+
+    ' A prompt would wait for a user: its text is kept and it is answered Yes / OK.
+    Private Sub m_PromptCloser_Tick(sender As Object, e As EventArgs) Handles m_PromptCloser.Tick
+        For Each open As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If open.Modal Then
+                Prompts.Add(open.GetType().Name & ": " & String.Join(" | ", Texts(open)))
+                open.DialogResult = If(TypeOf open Is frmDPPromptYesNo, DialogResult.Yes, DialogResult.OK)
+            End If
+        Next
+    End Sub
+
+    Private Shared Function Texts(control As Control) As IEnumerable(Of String)
+        Return {control.Text}.Concat(control.Controls.Cast(Of Control).SelectMany(Function(c) Texts(c))).Where(Function(t) t <> "")
+    End Function
+
+    Friend Shared Function Count(sql As String) As Long
+        Return g_DBAccess.GetSingleValueAsLong(sql, Nothing, -1)
+    End Function
+
+End Class
+
+Public Class ProjectExperimentTests
+    Implements IClassFixture(Of ExperimentFlow)
+
+    Private ReadOnly m_Flow As ExperimentFlow
+
+    Public Sub New(flow As ExperimentFlow)
+        m_Flow = flow
+    End Sub
+
+    <Fact>
+    Public Sub J9_ProjectIsCreatedFromImportedDataWithItsDesiredColumn()
+        Assert.True(m_Flow.ProjectID > 0)
+        Assert.True(m_Flow.ProjectStateAfterCreate >= clsDPProject.ProjectStateEnum.Submitted, m_Flow.ProjectStateAfterCreate.ToString())
+        Assert.Equal(1L, ExperimentFlow.Count("SELECT COUNT(*) FROM ProjectColumns INNER JOIN ProjectDataTables ON ProjectColumns.ProjectDataTableID = ProjectDataTables.ID WHERE ProjectDataTables.ProjectID = " & m_Flow.ProjectID & " AND ProjectDataTables.Usage = " & CInt(clsDPProjectDataTable.UsageTypeEnum.ExternalData_Raw) & " AND ProjectColumns.Name = 'Y' AND ProjectColumns.Usage = " & CInt(clsDPProjectColumn.UsageTypeEnum.Desired)))
+        Assert.DoesNotContain(m_Flow.Prompts, Function(p) p.Contains("Cannot Create"))
+    End Sub
+
+    <Fact>
+    Public Sub J10_EngineCleansTheProjectData()
+        Assert.Equal(clsDPProject.ProjectStateEnum.DataCleaned, m_Flow.ProjectStateAfterCleaning)
+        Dim clean As clsDPProjectDataTable = Database_ProjectDataTableForProjectID(m_Flow.ProjectID, clsDPProjectDataTable.UsageTypeEnum.ExternalData_Clean)
+        Assert.NotNull(clean)
+        Assert.Equal(300L, ExperimentFlow.Count("SELECT COUNT(*) FROM [" & clean.TableName & "]"))
+    End Sub
+
+    <Fact>
+    Public Sub J12_J13_ExperimentIsCreatedAndItsDataRouted()
+        Assert.True(m_Flow.ExperimentID > 0)
+        Assert.True(m_Flow.ExperimentStateAfterCreate >= clsDPExperiment.ExperimentStateEnum.PendingRouting, m_Flow.ExperimentStateAfterCreate.ToString())
+        Assert.Equal(CLng(clsDPExperiment.ExperimentStateEnum.Processing), m_Flow.Counts("ExperimentState"))
+    End Sub
+
+    <Fact>
+    Public Sub J14_EngineGeneratesTasksWithWorkUnits()
+        Assert.True(m_Flow.Counts("Tasks") > 0)
+        Assert.True(m_Flow.Counts("WorkUnits") > 0)
+    End Sub
+
+    <Fact>
+    Public Sub J14_AutoInitializedParametersAreKnown()
+        ' Target values, offsets, projection outputs and PNN smoothing are set from the data.
+        Assert.Equal(0L, ExperimentFlow.Count("SELECT COUNT(*) FROM Messages WHERE ID > " & m_Flow.FirstMessageID & " AND [Text] LIKE '%Unknown auto-initialize parameter%'"))
+    End Sub
+
+    <Fact>
+    Public Sub J15_WorkUnitsTrainNeuralModelsThroughTheNetworkLibrary()
+        Assert.Equal(clsDPExperiment.PreprocessingLevelEnum.NoPreprocessing, m_Flow.PreprocessingLevel)
+        Assert.True(m_Flow.Counts("CompletedTasks") > 0)
+        Assert.True(m_Flow.Counts("ModelWeights") > 0)
+        Assert.Equal(0L, ExperimentFlow.Count("SELECT COUNT(*) FROM Messages WHERE ID > " & m_Flow.FirstMessageID & " AND [Text] LIKE '%parameter not found%'"))
+    End Sub
+
+    <Fact>
+    Public Sub J16_ModelsGetScoresAndInputsGetPotentials()
+        Assert.True(m_Flow.Counts("ScoredModels") > 0)
+        Assert.True(m_Flow.Counts("ModelStatistics") > 0)
+        Assert.True(m_Flow.Counts("NeuralPotentials") > 0)
+    End Sub
+
+    <Fact>
+    Public Sub J17_EngineEvolvesTasksFromFinishedOnes()
+        Assert.True(m_Flow.Counts("EvolvedTasks") > 0)
+    End Sub
+
+    <Fact>
+    Public Sub J20_ExperimentDashboardShowsTheBestModel()
+        Assert.NotNull(m_Flow.ShownModel)
+        Assert.Equal(m_Flow.ExperimentID, m_Flow.ShownModel.ExperimentID)
+    End Sub
+
+    <Fact>
+    Public Sub J21_PromotedModelIsTestedOnProjectData()
+        Assert.Equal(1L, m_Flow.Counts("PromotedModels"))
+        Assert.Equal(1L, m_Flow.Counts("ProjectScoredModels"))
+    End Sub
+
+    <Fact>
+    Public Sub J22_DeletedExperimentIsRemovedByTheEngine()
+        Assert.Equal(CLng(clsDPExperiment.ExperimentStateEnum.Deleted), m_Flow.Counts("StateAfterDelete"))
+        Assert.Equal(0L, m_Flow.Counts("ExperimentsLeft"))
+        Assert.Equal(0L, m_Flow.Counts("TasksLeft"))
+    End Sub
+
+End Class
