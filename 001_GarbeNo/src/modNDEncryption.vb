@@ -51,8 +51,8 @@ Module modNDEncryption
     End Function
 
     ''' <summary>
-    ''' The CRC-32 of the UTF-8 text, kept to 30 bits so that it stays a positive Integer that can
-    ''' be added to small numbers.
+    ''' The CRC-32 of the UTF-8 text, kept to 16 bits: the dashboards add the checksums of all
+    ''' projects and experiments into one Integer.
     ''' </summary>
     Public Function ChecksumForString(ByVal text As String) As Integer
         Dim crc As UInteger = &HFFFFFFFFUI
@@ -67,7 +67,7 @@ Module modNDEncryption
             Next
         Next
         crc = crc Xor &HFFFFFFFFUI
-        Return CInt(crc And &H3FFFFFFFUI)
+        Return CInt(crc And &HFFFFUI)
     End Function
 
     Private Function KeyBytes(ByVal key As String) As Byte()

@@ -308,7 +308,8 @@ Public Class ProductionTests
             Assert.Equal(0, RunInspector("DEF=""" & definitionFile & """ DATA=""" & dataFile & """ OUTPUT=""" & outputFile & """"))
             Assert.Equal(run.Outputs, Column(ReadCsv(outputFile), "Model"))
         Finally
-            For Each id As Integer In InspectorProcessIDs().Where(Function(i) Not inspectorsBefore.Contains(i))
+            ' Only the inspector this deployment launched (its command line names the target folder).
+            For Each id As Integer In InspectorProcessIDs(target).Where(Function(i) Not inspectorsBefore.Contains(i))
                 Try
                     Process.GetProcessById(id).Kill()
                 Catch
@@ -360,9 +361,9 @@ Public Class ProductionTests
     ' pipeline make it: a project on the imported data A, B (raw table and columns, cleaned
     ' table), an experiment (its columns from the cleaned table), a Sum task over A and B with its
     ' output column, and the task's model.
-    Private Shared Function MakeSumModel(name As String) As clsDPModel
+    Friend Shared Function MakeSumModel(name As String, Optional allocationID As Integer = 0) As clsDPModel
         Dim data As clsDPExternalDataSource = ImportRows(name & " data")
-        Dim project As New clsDPProject(name & " " & DateTime.Now.Ticks, 0, Nothing)
+        Dim project As New clsDPProject(name & " " & DateTime.Now.Ticks, allocationID, Nothing)
         Assert.True(project.SetProjectType(clsDPProject.ProjectTypeEnum.FunctionApproximation, Nothing))
         Dim raw As New clsDPProjectDataTable(project.ID, 0, 0, data.ID, data.LocalDataTableName, clsDPProjectDataTable.UsageTypeEnum.ExternalData_Raw, Nothing)
         For Each columnName As String In {"A", "B"}
@@ -417,7 +418,7 @@ Public Class ProductionTests
         End Using
     End Function
 
-    Private Shared Function InspectorProcessIDs() As HashSet(Of Integer)
+    Private Shared Function InspectorProcessIDs(Optional folder As String = "") As HashSet(Of Integer)
         Dim result As New HashSet(Of Integer)
         For Each folder As String In Directory.GetDirectories("/proc")
             Dim id As Integer
@@ -432,7 +433,7 @@ Public Class ProductionTests
     End Function
 
     ' Invokes a handler that shows prompts, answering each (OK; Yes or No); returns their titles.
-    Private Shared Function ClickClosingPrompts(target As Object, handler As String, Optional answerYes As Boolean = True) As List(Of String)
+    Friend Shared Function ClickClosingPrompts(target As Object, handler As String, Optional answerYes As Boolean = True) As List(Of String)
         Dim titles As New List(Of String)
         Dim timer As New System.Windows.Forms.Timer()
         timer.Interval = 200
@@ -544,7 +545,7 @@ Public Class ProductionTests
     End Function
 
     ' Imported data with the columns A and B (the table import of J7).
-    Private Shared Function ImportRows(name As String) As clsDPExternalDataSource
+    Friend Shared Function ImportRows(name As String) As clsDPExternalDataSource
         Dim data As New clsDPExternalDataSource(name, clsDPExternalDataSource.ExternalDataSourceTypeEnum.LocalFile, Path.Combine(s_Work, name & ".csv"), Environment.MachineName, Nothing)
         data.m_ColumnList = New List(Of clsDPExternalDataSource.Import_Column)
         For Each columnName As String In {"A", "B"}
@@ -565,7 +566,7 @@ Public Class ProductionTests
         Return data
     End Function
 
-    Private Shared Function Field(target As Object, name As String) As Object
+    Friend Shared Function Field(target As Object, name As String) As Object
         Return target.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(target)
     End Function
 
@@ -573,7 +574,7 @@ Public Class ProductionTests
         target.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(target, value)
     End Sub
 
-    Private Shared Sub Click(target As Object, handler As String)
+    Friend Shared Sub Click(target As Object, handler As String)
         target.GetType().GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, {target, EventArgs.Empty})
     End Sub
 
