@@ -2289,7 +2289,7 @@ Friend Class clsDPExperimentColumn
       ' Rows are filtered only when an allocation, a specific set and a routing table are all
       ' given. Otherwise the query scans the whole data table.
       If Not (dataAllocation Is Nothing) AndAlso dataAllocationSet <> DataAllocationSetEnum.All AndAlso _
-         dataAllocation.RoutingTableName(connection) <> "" Then
+         dataAllocation.RoutingTableName(connection, False) <> "" Then
         ' If the set has no rows, no query is run at all. The method returns 0.0 and success stays
         ' True.
         If dataAllocation.NumberOfRows(dataAllocationSet) = 0 Then
@@ -2321,7 +2321,7 @@ Friend Class clsDPExperimentColumn
       Query &= clsDPDatabaseAccess.ConstructColumnNameForQuery("", Me.TableName(connection), m_ColumnName) & " AS DATA"
       Query &= " FROM " & Me.TableName(connection)
       If Not (dataAllocation Is Nothing) AndAlso dataAllocationSet <> DataAllocationSetEnum.All AndAlso _
-         dataAllocation.RoutingTableName(connection) <> "" Then
+         dataAllocation.RoutingTableName(connection, False) <> "" Then
         If dataAllocation.NumberOfRows(dataAllocationSet) = 0 Then
           FilterBasedOnDataAllocation = True
         Else

@@ -51,9 +51,9 @@ Partial Class clsDPModel
         Dim result As Boolean = True
 
         ' Text fields go through SetStringValue, while numbers, dates, enums and the flag go
-        ' through SetValue.
+        ' through SetValue. A project model's experiment ID of 0 is stored as NULL.
         dataWrapper.SetStringValue(s_DisplayName, m_DisplayName, 255)
-        dataWrapper.Value(s_ExperimentID) = m_ExperimentID
+        dataWrapper.Value(s_ExperimentID, True) = m_ExperimentID
         dataWrapper.Value(s_ProjectID) = m_ProjectID
         dataWrapper.Value(s_SubtaskNumber) = m_SubtaskNumber
         dataWrapper.Value(s_TaskID) = m_TaskID

@@ -9,10 +9,13 @@ Public Class ImportDataTests
 
     Private ReadOnly m_Folder As String = Path.Combine(Path.GetTempPath(), "SELTEDOR.ImportData." & Guid.NewGuid().ToString("N"))
     Private ReadOnly m_MainThreadID As Object
+    Private ReadOnly m_ExternalDataSourceID As Integer
 
     Public Sub New()
         Directory.CreateDirectory(m_Folder)
-        BehindTheGate.OpenMainForm()
+        ' An import selects its entry in the main form; the tests delete their entries, so the
+        ' selection is put back afterwards (a panel shown later would look for a deleted entry).
+        m_ExternalDataSourceID = BehindTheGate.OpenMainForm().CurrentExternalDataSourceID
         ' The panel's state changes reach its controls only on the program's main thread.
         m_MainThreadID = MainThreadField.GetValue(Nothing)
         MainThreadField.SetValue(Nothing, CurrentThreadID())
@@ -20,6 +23,7 @@ Public Class ImportDataTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         MainThreadField.SetValue(Nothing, m_MainThreadID)
+        BehindTheGate.OpenMainForm().CurrentExternalDataSourceID = m_ExternalDataSourceID
         Try
             Directory.Delete(m_Folder, True)
         Catch ex As IOException

@@ -293,7 +293,7 @@ Public Class ProductionTests
             Dim deadline As Date = Now.AddSeconds(20)
             Dim launched As List(Of Integer)
             Do
-                launched = InspectorProcessIDs().Where(Function(id) Not inspectorsBefore.Contains(id)).ToList()
+                launched = InspectorProcessIDs(target).Where(Function(id) Not inspectorsBefore.Contains(id)).ToList()
                 If launched.Count > 0 OrElse Now > deadline Then Exit Do
                 Thread.Sleep(200)
             Loop
@@ -418,13 +418,15 @@ Public Class ProductionTests
         End Using
     End Function
 
-    Private Shared Function InspectorProcessIDs(Optional folder As String = "") As HashSet(Of Integer)
+    ' Inspectors running now; given a deployment folder, only those whose command line names it.
+    Private Shared Function InspectorProcessIDs(Optional deploymentFolder As String = "") As HashSet(Of Integer)
         Dim result As New HashSet(Of Integer)
         For Each folder As String In Directory.GetDirectories("/proc")
             Dim id As Integer
             If Integer.TryParse(Path.GetFileName(folder), id) Then
                 Try
-                    If File.ReadAllText(Path.Combine(folder, "cmdline")).Contains(frmDPDeployProduction.DEPLOY_TESTPROGRAM) Then result.Add(id)
+                    Dim commandLine As String = File.ReadAllText(Path.Combine(folder, "cmdline"))
+                    If commandLine.Contains(frmDPDeployProduction.DEPLOY_TESTPROGRAM) AndAlso commandLine.Contains(deploymentFolder) Then result.Add(id)
                 Catch
                 End Try
             End If

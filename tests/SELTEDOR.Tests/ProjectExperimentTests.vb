@@ -4,6 +4,9 @@
 ' the engine's heartbeat (Engine_DoProcessingOnTimer, as tmrMain_Tick calls it) routes the data,
 ' generates tasks, runs work units, evolves and garbage-collects. The flow runs once per test run
 ' (ExperimentFlow); each test checks what its job left in the database.
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
 Imports System.Reflection
 Imports System.Threading
 
@@ -23,6 +26,10 @@ Public Class ExperimentFlow
     ''' <summary>What the database held at each step, by name.</summary>
     Public ReadOnly Property Counts As New Dictionary(Of String, Long)
     Friend ReadOnly Property ShownModel As clsDPModel
+    Public ReadOnly Property HaltedReason As String = ""
+    Public ReadOnly Property HaltConditions As String = ""
+    ''' <summary>What the SMTP sink on 127.0.0.1 received while the experiment ran.</summary>
+    Public ReadOnly Property Mail As String = ""
 
     Private Const ROWS As Integer = 300
     Private Const HEARTBEAT_SECONDS As Integer = 120
@@ -37,6 +44,13 @@ Public Class ExperimentFlow
         Engine_Resume()
 
         DataSource = ImportData("Project data " & Now.Ticks)
+
+        ' Notifications go to a sink on this machine (the settings panel's UpdateNotificationSettings);
+        ' an experiment takes the default address when it is made.
+        Dim sink As New SmtpSink()
+        Dim computer As clsDPComputer = MyComputerRecord
+        Dim previous() As Object = {computer.Notification_DefaultEmail, computer.Notification_FromEmail, computer.Notification_SMTPHostName, computer.Notification_SMTPPort, computer.Notification_SMTPRequiresAuth, computer.Notification_SMTPLoginName, computer.Notification_SMTPPassword}
+        Assert.True(computer.UpdateNotificationSettings("analyst@test.example", "selraDor@test.example", "127.0.0.1", sink.Port, False, "", ""))
 
         ' J9: the Create Project panel, data selected, statistics, desired column, Create.
         Assert.True(Form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.CreateProject, 0, 0, 0, "", True))
@@ -83,6 +97,33 @@ Public Class ExperimentFlow
         Dim modelPanel As Object = Field(dashboard, "m_Subpanel_Model")
         Pump(30, Function() dashboard.HandleTimer() AndAlso Field(modelPanel, "m_Model") IsNot Nothing)
         ShownModel = CType(Field(modelPanel, "m_Model"), clsDPModel)
+        ' The confusion matrix the subpanel shows for its data set (under Mono its grid stays
+        ' empty: Mono's DataGridView makes no columns for columns added to a bound table).
+        If ShownModel IsNot Nothing Then
+            Dim shownSet As clsDPDataAllocation.DataAllocationSetEnum = CType(Field(modelPanel, "m_DataAllocationSet"), clsDPDataAllocation.DataAllocationSetEnum)
+            Counts("ConfusionMatrixClasses") = ShownModel.NumberOfClasses
+            Counts("ConfusionMatrixTotal") = Enumerable.Range(0, ShownModel.NumberOfClasses).Sum(Function(d) Enumerable.Range(0, ShownModel.NumberOfClasses).Sum(Function(r) ShownModel.Statistics_ConfusionMatrix(shownSet, d, r)))
+        End If
+
+        ' J19: pause and resume the experiment from its dashboard.
+        Click(dashboard, "btnPausePlay_Click")
+        Counts("StateAfterPause") = Database_ExperimentStateForExperimentID(ExperimentID)
+        Click(dashboard, "btnPausePlay_Click")
+        Counts("StateAfterResume") = Database_ExperimentStateForExperimentID(ExperimentID)
+
+        ' J18: with the earliest halt trigger, the engine's alert monitor (MonitorActions) halts the
+        ' experiment once its best model is explored enough. A short run may not get there (the
+        ' input removals of the best model come last): then it is halted as the trigger does it.
+        ' The halt mails its reason to the experiment's address.
+        Assert.True(Database_ExperimentForID(ExperimentID).SetHaltExperimentTriggerLevel(clsDPExperiment.TriggerLevelEnum.Early))
+        Heartbeat(90, Function() Database_ExperimentStateForExperimentID(ExperimentID) = clsDPExperiment.ExperimentStateEnum.Halted)
+        Counts("StateAfterTrigger") = Database_ExperimentStateForExperimentID(ExperimentID)
+        HaltConditions = Database_ExperimentForID(ExperimentID).ActionDescription(True)
+        If Counts("StateAfterTrigger") <> clsDPExperiment.ExperimentStateEnum.Halted Then
+            Assert.True(Database_ExperimentForID(ExperimentID).HaltExperiment(clsDPExperiment.TriggerLevelEnumString(clsDPExperiment.TriggerLevelEnum.Early) + " halt experiment level reached."))
+        End If
+        HaltedReason = Database_ExperimentForID(ExperimentID).HaltReasonString()
+        Mail = sink.WaitForMessages(20)
 
         ' J21: promote it from the subpanel's menu (the engine may have promoted it already); the
         ' engine then tests promoted models on the project data.
@@ -91,7 +132,9 @@ Public Class ExperimentFlow
             Counts("ManuallyPromoted") = Count("SELECT COUNT(*) FROM Models WHERE ID = " & ShownModel.ID & " AND PromotionState = " & CInt(clsDPModel.PromotionStateEnum.ManuallyPromoted))
         End If
         Dim promoted As String = "SELECT COUNT(*) FROM Models" & ofExperiment & " AND PromotionState > " & CInt(clsDPModel.PromotionStateEnum.NotPromoted)
-        Heartbeat(60, Function() Count(promoted & " AND ProjectScore > 0") > 0)
+        ' The engine tests promoted models once the experiment has halted (or five minutes after
+        ' the promotion).
+        Heartbeat(120, Function() Count(promoted & " AND ProjectScore > 0") > 0)
         Counts("PromotedModels") = Count(promoted)
         Counts("ProjectScoredModels") = Count(promoted & " AND ProjectScore > 0")
 
@@ -102,6 +145,9 @@ Public Class ExperimentFlow
         Heartbeat(60, Function() Count("SELECT COUNT(*) FROM Experiments WHERE ID = " & ExperimentID) = 0)
         Counts("ExperimentsLeft") = Count("SELECT COUNT(*) FROM Experiments WHERE ID = " & ExperimentID)
         Counts("TasksLeft") = Count("SELECT COUNT(*) FROM Tasks" & ofExperiment)
+
+        sink.Dispose()
+        computer.UpdateNotificationSettings(CStr(previous(0)), CStr(previous(1)), CStr(previous(2)), CInt(previous(3)), CBool(previous(4)), CStr(previous(5)), CStr(previous(6)))
     End Sub
 
     Private Function ImportData(name As String) As clsDPExternalDataSource
@@ -182,6 +228,71 @@ Public Class ExperimentFlow
         Return g_DBAccess.GetSingleValueAsLong(sql, Nothing, -1)
     End Function
 
+    ''' <summary>An SMTP sink on 127.0.0.1 that keeps the dialogue of every message it takes.</summary>
+    Private NotInheritable Class SmtpSink
+        Implements IDisposable
+
+        Private ReadOnly m_Listener As New TcpListener(IPAddress.Loopback, 0)
+        Private ReadOnly m_Text As New Text.StringBuilder()
+        Private m_Messages As Integer
+
+        Public Sub New()
+            m_Listener.Start()
+            Dim worker As New Thread(AddressOf Serve) With {.IsBackground = True}
+            worker.Start()
+        End Sub
+
+        Public ReadOnly Property Port As Integer
+            Get
+                Return CType(m_Listener.LocalEndpoint, IPEndPoint).Port
+            End Get
+        End Property
+
+        Private Sub Serve()
+            Try
+                Do
+                    Using client As TcpClient = m_Listener.AcceptTcpClient(), stream As NetworkStream = client.GetStream(),
+                          reader As New StreamReader(stream), writer As New StreamWriter(stream) With {.AutoFlush = True, .NewLine = vbCrLf}
+                        writer.WriteLine("220 sink")
+                        Dim inData As Boolean = False
+                        Do
+                            Dim line As String = reader.ReadLine()
+                            If line Is Nothing Then Exit Do
+                            SyncLock m_Text
+                                m_Text.AppendLine(line)
+                            End SyncLock
+                            If inData Then
+                                If line = "." Then inData = False : Interlocked.Increment(m_Messages) : writer.WriteLine("250 queued")
+                            ElseIf line.StartsWith("DATA") Then
+                                inData = True : writer.WriteLine("354 go on")
+                            ElseIf line.StartsWith("QUIT") Then
+                                writer.WriteLine("221 bye") : Exit Do
+                            Else
+                                writer.WriteLine("250 ok")
+                            End If
+                        Loop
+                    End Using
+                Loop
+            Catch ex As Exception
+            End Try
+        End Sub
+
+        Public Function WaitForMessages(seconds As Integer) As String
+            Dim until As Date = Now.AddSeconds(seconds)
+            Do While m_Messages = 0 AndAlso Now < until
+                Application.DoEvents()
+                Thread.Sleep(50)
+            Loop
+            SyncLock m_Text
+                Return m_Text.ToString()
+            End SyncLock
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            m_Listener.Stop()
+        End Sub
+    End Class
+
 End Class
 
 Public Class ProjectExperimentTests
@@ -249,9 +360,25 @@ Public Class ProjectExperimentTests
     End Sub
 
     <Fact>
+    Public Sub J18_HaltedExperimentMailsTheReason()
+        Assert.Contains("halt experiment level reached", m_Flow.HaltedReason)
+        Assert.Contains("(complete)", m_Flow.HaltConditions)
+        Assert.Contains("RCPT TO:<analyst@test.example>", m_Flow.Mail)
+        Assert.Contains("halt experiment level reached", m_Flow.Mail)
+    End Sub
+
+    <Fact>
+    Public Sub J19_ExperimentIsPausedAndResumedFromItsDashboard()
+        Assert.Equal(CLng(clsDPExperiment.ExperimentStateEnum.Paused), m_Flow.Counts("StateAfterPause"))
+        Assert.Equal(CLng(clsDPExperiment.ExperimentStateEnum.Processing), m_Flow.Counts("StateAfterResume"))
+    End Sub
+
+    <Fact>
     Public Sub J20_ExperimentDashboardShowsTheBestModel()
         Assert.NotNull(m_Flow.ShownModel)
         Assert.Equal(m_Flow.ExperimentID, m_Flow.ShownModel.ExperimentID)
+        Assert.Equal(2L, m_Flow.Counts("ConfusionMatrixClasses"))
+        Assert.True(m_Flow.Counts("ConfusionMatrixTotal") > 0)
     End Sub
 
     <Fact>
