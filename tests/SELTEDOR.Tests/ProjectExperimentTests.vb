@@ -11,6 +11,7 @@ Imports System.Reflection
 Imports System.Threading
 
 Public Class ExperimentFlow
+    Implements IDisposable
 
     Friend ReadOnly Property Form As frmDPMain
     Friend ReadOnly Property DataSource As clsDPExternalDataSource
@@ -39,115 +40,120 @@ Public Class ExperimentFlow
         BehindTheGate.Open()
         Form = BehindTheGate.OpenMainForm()
         m_PromptCloser.Start()
-        FirstMessageID = Math.Max(0, Count("SELECT MAX(ID) FROM Messages"))
-        ' Processing runs, as after the user answers "Start Processing?" with Yes.
-        Engine_Resume()
+        Try
+            FirstMessageID = Math.Max(0, Count("SELECT MAX(ID) FROM Messages"))
+            ' Processing runs, as after the user answers "Start Processing?" with Yes.
+            Engine_Resume()
 
-        DataSource = ImportData("Project data " & Now.Ticks)
+            DataSource = ImportData("Project data " & Now.Ticks)
 
-        ' Notifications go to a sink on this machine (the settings panel's UpdateNotificationSettings);
-        ' an experiment takes the default address when it is made.
-        Dim sink As New SmtpSink()
-        Dim computer As clsDPComputer = MyComputerRecord
-        Dim previous() As Object = {computer.Notification_DefaultEmail, computer.Notification_FromEmail, computer.Notification_SMTPHostName, computer.Notification_SMTPPort, computer.Notification_SMTPRequiresAuth, computer.Notification_SMTPLoginName, computer.Notification_SMTPPassword}
-        Assert.True(computer.UpdateNotificationSettings("analyst@test.example", "selraDor@test.example", "127.0.0.1", sink.Port, False, "", ""))
+            ' Notifications go to a sink on this machine (the settings panel's UpdateNotificationSettings);
+            ' an experiment takes the default address when it is made.
+            Dim sink As New SmtpSink()
+            Dim computer As clsDPComputer = MyComputerRecord
+            Dim previous() As Object = {computer.Notification_DefaultEmail, computer.Notification_FromEmail, computer.Notification_SMTPHostName, computer.Notification_SMTPPort, computer.Notification_SMTPRequiresAuth, computer.Notification_SMTPLoginName, computer.Notification_SMTPPassword}
+            Assert.True(computer.UpdateNotificationSettings("analyst@test.example", "selraDor@test.example", "127.0.0.1", sink.Port, False, "", ""))
 
-        ' J9: the Create Project panel, data selected, statistics, desired column, Create.
-        Assert.True(Form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.CreateProject, 0, 0, 0, "", True))
-        Dim projectPanel As ctlDPPanel_CreateProject = CType(Panel(ctlDPPanel.PanelTypeEnum.CreateProject), ctlDPPanel_CreateProject)
-        Assert.True(projectPanel.HandleNewDataSelection(DataSource.ID))
-        Pump(60, Function() projectPanel.HandleTimer() AndAlso CInt(Field(projectPanel, "m_State")) >= 5)
-        projectPanel.cboDesiredColumn.SelectedItem = "Y"
-        Pump(1, Function() projectPanel.HandleTimer() AndAlso False)
-        ProjectID = CType(Field(projectPanel, "m_Project"), clsDPProject).ID
-        Click(projectPanel, "btnCreateProject_Click")
-        ProjectStateAfterCreate = Database_ProjectStateForProjectID(ProjectID)
+            ' J9: the Create Project panel, data selected, statistics, desired column, Create.
+            Assert.True(Form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.CreateProject, 0, 0, 0, "", True))
+            Dim projectPanel As ctlDPPanel_CreateProject = CType(Panel(ctlDPPanel.PanelTypeEnum.CreateProject), ctlDPPanel_CreateProject)
+            Assert.True(projectPanel.HandleNewDataSelection(DataSource.ID))
+            Pump(60, Function() projectPanel.HandleTimer() AndAlso CInt(Field(projectPanel, "m_State")) >= 5)
+            projectPanel.cboDesiredColumn.SelectedItem = "Y"
+            Pump(1, Function() projectPanel.HandleTimer() AndAlso False)
+            ProjectID = CType(Field(projectPanel, "m_Project"), clsDPProject).ID
+            Click(projectPanel, "btnCreateProject_Click")
+            ProjectStateAfterCreate = Database_ProjectStateForProjectID(ProjectID)
 
-        ' J10: the heartbeat cleans the data.
-        Heartbeat(60, Function() Database_ProjectStateForProjectID(ProjectID) >= clsDPProject.ProjectStateEnum.DataCleaned)
-        ProjectStateAfterCleaning = Database_ProjectStateForProjectID(ProjectID)
+            ' J10: the heartbeat cleans the data.
+            Heartbeat(60, Function() Database_ProjectStateForProjectID(ProjectID) >= clsDPProject.ProjectStateEnum.DataCleaned)
+            ProjectStateAfterCleaning = Database_ProjectStateForProjectID(ProjectID)
 
-        ' J12: the panel the project hands on to, Create.
-        Dim experimentPanel As ctlDPPanel_CreateExperiment = CType(Panel(ctlDPPanel.PanelTypeEnum.CreateExperiment), ctlDPPanel_CreateExperiment)
-        Pump(30, Function() experimentPanel.HandleTimer() AndAlso Field(experimentPanel, "m_Experiment") IsNot Nothing)
-        Dim experiment As clsDPExperiment = CType(Field(experimentPanel, "m_Experiment"), clsDPExperiment)
-        ExperimentID = experiment.ID
-        ' Models without preprocessing first, so that a short run reaches them.
-        experimentPanel.cboPreprocessingLevel.SelectedValue = clsDPExperiment.PreprocessingLevelEnum.NoPreprocessing
-        Pump(1, Function() False)
-        PreprocessingLevel = experiment.PreprocessingLevel
-        Click(experimentPanel, "btnCreateExperiment_Click")
-        ExperimentStateAfterCreate = Database_ExperimentStateForExperimentID(ExperimentID)
+            ' J12: the panel the project hands on to, Create.
+            Dim experimentPanel As ctlDPPanel_CreateExperiment = CType(Panel(ctlDPPanel.PanelTypeEnum.CreateExperiment), ctlDPPanel_CreateExperiment)
+            Pump(30, Function() experimentPanel.HandleTimer() AndAlso Field(experimentPanel, "m_Experiment") IsNot Nothing)
+            Dim experiment As clsDPExperiment = CType(Field(experimentPanel, "m_Experiment"), clsDPExperiment)
+            ExperimentID = experiment.ID
+            ' Models without preprocessing first, so that a short run reaches them.
+            experimentPanel.cboPreprocessingLevel.SelectedValue = clsDPExperiment.PreprocessingLevelEnum.NoPreprocessing
+            Pump(1, Function() False)
+            PreprocessingLevel = experiment.PreprocessingLevel
+            Click(experimentPanel, "btnCreateExperiment_Click")
+            ExperimentStateAfterCreate = Database_ExperimentStateForExperimentID(ExperimentID)
 
-        ' J13-J22: the engine's background jobs.
-        Heartbeat(HEARTBEAT_SECONDS, Function() Count("SELECT COUNT(*) FROM Models WHERE ExperimentID = " & ExperimentID & " AND ExperimentScore > 0") >= 10)
-        Dim ofExperiment As String = " WHERE ExperimentID = " & ExperimentID
-        Counts("Tasks") = Count("SELECT COUNT(*) FROM Tasks" & ofExperiment)
-        Counts("WorkUnits") = Count("SELECT COUNT(*) FROM WorkUnits INNER JOIN Tasks ON WorkUnits.TaskID = Tasks.ID" & ofExperiment)
-        Counts("CompletedTasks") = Count("SELECT COUNT(*) FROM Tasks" & ofExperiment & " AND TaskState = " & CInt(clsDPTask.TaskStateEnum.Completed))
-        Counts("EvolvedTasks") = Count("SELECT COUNT(*) FROM Tasks" & ofExperiment & " AND SourceTaskID > 0")
-        Counts("ModelWeights") = Count("SELECT COUNT(*) FROM ModelWeights INNER JOIN Models ON ModelWeights.ModelID = Models.ID" & ofExperiment)
-        Counts("ScoredModels") = Count("SELECT COUNT(*) FROM Models" & ofExperiment & " AND ExperimentScore > 0")
-        Counts("ModelStatistics") = Count("SELECT COUNT(*) FROM ModelStatistics INNER JOIN Models ON ModelStatistics.ModelID = Models.ID" & ofExperiment)
-        Counts("NeuralPotentials") = Count("SELECT COUNT(*) FROM NeuralPotentials")
-        Counts("ExperimentState") = Database_ExperimentStateForExperimentID(ExperimentID)
+            ' J13-J22: the engine's background jobs.
+            Heartbeat(HEARTBEAT_SECONDS, Function() Count("SELECT COUNT(*) FROM Models WHERE ExperimentID = " & ExperimentID & " AND ExperimentScore > 0") >= 10)
+            Dim ofExperiment As String = " WHERE ExperimentID = " & ExperimentID
+            Counts("Tasks") = Count("SELECT COUNT(*) FROM Tasks" & ofExperiment)
+            Counts("WorkUnits") = Count("SELECT COUNT(*) FROM WorkUnits INNER JOIN Tasks ON WorkUnits.TaskID = Tasks.ID" & ofExperiment)
+            Counts("CompletedTasks") = Count("SELECT COUNT(*) FROM Tasks" & ofExperiment & " AND TaskState = " & CInt(clsDPTask.TaskStateEnum.Completed))
+            Counts("EvolvedTasks") = Count("SELECT COUNT(*) FROM Tasks" & ofExperiment & " AND SourceTaskID > 0")
+            Counts("ModelWeights") = Count("SELECT COUNT(*) FROM ModelWeights INNER JOIN Models ON ModelWeights.ModelID = Models.ID" & ofExperiment)
+            Counts("ScoredModels") = Count("SELECT COUNT(*) FROM Models" & ofExperiment & " AND ExperimentScore > 0")
+            Counts("ModelStatistics") = Count("SELECT COUNT(*) FROM ModelStatistics INNER JOIN Models ON ModelStatistics.ModelID = Models.ID" & ofExperiment)
+            Counts("NeuralPotentials") = Count("SELECT COUNT(*) FROM NeuralPotentials")
+            Counts("ExperimentState") = Database_ExperimentStateForExperimentID(ExperimentID)
 
-        ' J20: the experiment dashboard shows the best model in its model subpanel.
-        Dim dashboard As ctlDPPanel = Panel(ctlDPPanel.PanelTypeEnum.ExperimentDashboard)
-        Dim modelPanel As Object = Field(dashboard, "m_Subpanel_Model")
-        Pump(30, Function() dashboard.HandleTimer() AndAlso Field(modelPanel, "m_Model") IsNot Nothing)
-        ShownModel = CType(Field(modelPanel, "m_Model"), clsDPModel)
-        ' The confusion matrix the subpanel shows for its data set (under Mono its grid stays
-        ' empty: Mono's DataGridView makes no columns for columns added to a bound table).
-        If ShownModel IsNot Nothing Then
-            Dim shownSet As clsDPDataAllocation.DataAllocationSetEnum = CType(Field(modelPanel, "m_DataAllocationSet"), clsDPDataAllocation.DataAllocationSetEnum)
-            Counts("ConfusionMatrixClasses") = ShownModel.NumberOfClasses
-            Counts("ConfusionMatrixTotal") = Enumerable.Range(0, ShownModel.NumberOfClasses).Sum(Function(d) Enumerable.Range(0, ShownModel.NumberOfClasses).Sum(Function(r) ShownModel.Statistics_ConfusionMatrix(shownSet, d, r)))
-        End If
+            ' J20: the experiment dashboard shows the best model in its model subpanel.
+            Dim dashboard As ctlDPPanel = Panel(ctlDPPanel.PanelTypeEnum.ExperimentDashboard)
+            Dim modelPanel As Object = Field(dashboard, "m_Subpanel_Model")
+            Pump(30, Function() dashboard.HandleTimer() AndAlso Field(modelPanel, "m_Model") IsNot Nothing)
+            ShownModel = CType(Field(modelPanel, "m_Model"), clsDPModel)
+            ' The confusion matrix the subpanel shows for its data set (under Mono its grid stays
+            ' empty: Mono's DataGridView makes no columns for columns added to a bound table).
+            If ShownModel IsNot Nothing Then
+                Dim shownSet As clsDPDataAllocation.DataAllocationSetEnum = CType(Field(modelPanel, "m_DataAllocationSet"), clsDPDataAllocation.DataAllocationSetEnum)
+                Counts("ConfusionMatrixClasses") = ShownModel.NumberOfClasses
+                Counts("ConfusionMatrixTotal") = Enumerable.Range(0, ShownModel.NumberOfClasses).Sum(Function(d) Enumerable.Range(0, ShownModel.NumberOfClasses).Sum(Function(r) ShownModel.Statistics_ConfusionMatrix(shownSet, d, r)))
+            End If
 
-        ' J19: pause and resume the experiment from its dashboard.
-        Click(dashboard, "btnPausePlay_Click")
-        Counts("StateAfterPause") = Database_ExperimentStateForExperimentID(ExperimentID)
-        Click(dashboard, "btnPausePlay_Click")
-        Counts("StateAfterResume") = Database_ExperimentStateForExperimentID(ExperimentID)
+            ' J19: pause and resume the experiment from its dashboard.
+            Click(dashboard, "btnPausePlay_Click")
+            Counts("StateAfterPause") = Database_ExperimentStateForExperimentID(ExperimentID)
+            Click(dashboard, "btnPausePlay_Click")
+            Counts("StateAfterResume") = Database_ExperimentStateForExperimentID(ExperimentID)
 
-        ' J18: with the earliest halt trigger, the engine's alert monitor (MonitorActions) halts the
-        ' experiment once its best model is explored enough. A short run may not get there (the
-        ' input removals of the best model come last): then it is halted as the trigger does it.
-        ' The halt mails its reason to the experiment's address.
-        Assert.True(Database_ExperimentForID(ExperimentID).SetHaltExperimentTriggerLevel(clsDPExperiment.TriggerLevelEnum.Early))
-        Heartbeat(90, Function() Database_ExperimentStateForExperimentID(ExperimentID) = clsDPExperiment.ExperimentStateEnum.Halted)
-        Counts("StateAfterTrigger") = Database_ExperimentStateForExperimentID(ExperimentID)
-        HaltConditions = Database_ExperimentForID(ExperimentID).ActionDescription(True)
-        If Counts("StateAfterTrigger") <> clsDPExperiment.ExperimentStateEnum.Halted Then
-            Assert.True(Database_ExperimentForID(ExperimentID).HaltExperiment(clsDPExperiment.TriggerLevelEnumString(clsDPExperiment.TriggerLevelEnum.Early) + " halt experiment level reached."))
-        End If
-        HaltedReason = Database_ExperimentForID(ExperimentID).HaltReasonString()
-        Mail = sink.WaitForMessages(20)
+            ' J18: with the earliest halt trigger, the engine's alert monitor (MonitorActions) halts the
+            ' experiment once its best model is explored enough. A short run may not get there (the
+            ' input removals of the best model come last): then it is halted as the trigger does it.
+            ' The halt mails its reason to the experiment's address.
+            Assert.True(Database_ExperimentForID(ExperimentID).SetHaltExperimentTriggerLevel(clsDPExperiment.TriggerLevelEnum.Early))
+            Heartbeat(90, Function() Database_ExperimentStateForExperimentID(ExperimentID) = clsDPExperiment.ExperimentStateEnum.Halted)
+            Counts("StateAfterTrigger") = Database_ExperimentStateForExperimentID(ExperimentID)
+            HaltConditions = Database_ExperimentForID(ExperimentID).ActionDescription(True)
+            If Counts("StateAfterTrigger") <> clsDPExperiment.ExperimentStateEnum.Halted Then
+                Assert.True(Database_ExperimentForID(ExperimentID).HaltExperiment(clsDPExperiment.TriggerLevelEnumString(clsDPExperiment.TriggerLevelEnum.Early) + " halt experiment level reached."))
+            End If
+            HaltedReason = Database_ExperimentForID(ExperimentID).HaltReasonString()
+            Mail = sink.WaitForMessages(20)
 
-        ' J21: promote it from the subpanel's menu (the engine may have promoted it already); the
-        ' engine then tests promoted models on the project data.
-        If ShownModel IsNot Nothing AndAlso Count("SELECT PromotionState FROM Models WHERE ID = " & ShownModel.ID) = CInt(clsDPModel.PromotionStateEnum.NotPromoted) Then
-            Click(modelPanel, "mitPromote_Click")
-            Counts("ManuallyPromoted") = Count("SELECT COUNT(*) FROM Models WHERE ID = " & ShownModel.ID & " AND PromotionState = " & CInt(clsDPModel.PromotionStateEnum.ManuallyPromoted))
-        End If
-        Dim promoted As String = "SELECT COUNT(*) FROM Models" & ofExperiment & " AND PromotionState > " & CInt(clsDPModel.PromotionStateEnum.NotPromoted)
-        ' The engine tests promoted models once the experiment has halted (or five minutes after
-        ' the promotion).
-        Heartbeat(120, Function() Count(promoted & " AND ProjectScore > 0") > 0)
-        Counts("PromotedModels") = Count(promoted)
-        Counts("ProjectScoredModels") = Count(promoted & " AND ProjectScore > 0")
+            ' J21: promote it from the subpanel's menu (the engine may have promoted it already); the
+            ' engine then tests promoted models on the project data.
+            If ShownModel IsNot Nothing AndAlso Count("SELECT PromotionState FROM Models WHERE ID = " & ShownModel.ID) = CInt(clsDPModel.PromotionStateEnum.NotPromoted) Then
+                Click(modelPanel, "mitPromote_Click")
+                Counts("ManuallyPromoted") = Count("SELECT COUNT(*) FROM Models WHERE ID = " & ShownModel.ID & " AND PromotionState = " & CInt(clsDPModel.PromotionStateEnum.ManuallyPromoted))
+            End If
+            Dim promoted As String = "SELECT COUNT(*) FROM Models" & ofExperiment & " AND PromotionState > " & CInt(clsDPModel.PromotionStateEnum.NotPromoted)
+            ' The engine tests promoted models once the experiment has halted (or five minutes after
+            ' the promotion).
+            Heartbeat(120, Function() Count(promoted & " AND ProjectScore > 0") > 0)
+            Counts("PromotedModels") = Count(promoted)
+            Counts("ProjectScoredModels") = Count(promoted & " AND ProjectScore > 0")
 
-        ' J22: delete the experiment from its dashboard (both prompts answered Yes); the engine
-        ' removes it.
-        Click(dashboard, "btnDeleteExperiment_Click")
-        Counts("StateAfterDelete") = Database_ExperimentStateForExperimentID(ExperimentID)
-        Heartbeat(60, Function() Count("SELECT COUNT(*) FROM Experiments WHERE ID = " & ExperimentID) = 0)
-        Counts("ExperimentsLeft") = Count("SELECT COUNT(*) FROM Experiments WHERE ID = " & ExperimentID)
-        Counts("TasksLeft") = Count("SELECT COUNT(*) FROM Tasks" & ofExperiment)
+            ' J22: delete the experiment from its dashboard (both prompts answered Yes); the engine
+            ' removes it.
+            Click(dashboard, "btnDeleteExperiment_Click")
+            Counts("StateAfterDelete") = Database_ExperimentStateForExperimentID(ExperimentID)
+            Heartbeat(60, Function() Count("SELECT COUNT(*) FROM Experiments WHERE ID = " & ExperimentID) = 0)
+            Counts("ExperimentsLeft") = Count("SELECT COUNT(*) FROM Experiments WHERE ID = " & ExperimentID)
+            Counts("TasksLeft") = Count("SELECT COUNT(*) FROM Tasks" & ofExperiment)
 
-        sink.Dispose()
-        computer.UpdateNotificationSettings(CStr(previous(0)), CStr(previous(1)), CStr(previous(2)), CInt(previous(3)), CBool(previous(4)), CStr(previous(5)), CStr(previous(6)))
+            sink.Dispose()
+            computer.UpdateNotificationSettings(CStr(previous(0)), CStr(previous(1)), CStr(previous(2)), CInt(previous(3)), CBool(previous(4)), CStr(previous(5)), CStr(previous(6)))
+        Catch
+            Dispose()
+            Throw
+        End Try
     End Sub
 
     Private Function ImportData(name As String) As clsDPExternalDataSource
@@ -208,6 +214,13 @@ Public Class ExperimentFlow
             Engine_DoProcessingOnTimer()
             Pump(1, Function() False)
         Loop
+    End Sub
+
+    ' The prompt closer and the processing started here would act on the test classes after this one.
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_PromptCloser.Stop()
+        m_PromptCloser.Dispose()
+        Engine_Pause()
     End Sub
 
     ' A prompt would wait for a user: its text is kept and it is answered Yes / OK.
