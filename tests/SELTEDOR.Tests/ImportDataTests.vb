@@ -226,7 +226,7 @@ Public Class ImportDataTests
 
         ' Delete: the entry and its table go.
         Assert.True(panel.btnDelete.Enabled)
-        Answering(Of frmDPPromptYesNo)(Sub(f) f.DialogResult = DialogResult.Yes, Sub() Click(panel, "btnDelete_Click"))
+        SettingsAdminTests.Answering(Of frmDPPromptYesNo)(Sub(f) f.DialogResult = DialogResult.Yes, Sub() Click(panel, "btnDelete_Click"))
         Assert.Null(Database_GetExternalDataSourceEntryForID(entry.ID, Nothing))
         Assert.False(g_DBAccess.TableExists(tableName))
         Assert.DoesNotContain(list.Rows.Cast(Of DataGridViewRow), Function(r) CInt(r.Cells("ID").Value) = entry.ID)
@@ -345,31 +345,6 @@ Public Class ImportDataTests
 
     Private Shared Sub Click(target As Object, handler As String)
         target.GetType().GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(target, {target, EventArgs.Empty})
-    End Sub
-
-    ''' <summary>Runs action; when a modal form of type F opens meanwhile, answer acts on it.</summary>
-    Private Shared Sub Answering(Of F As Form)(answer As Action(Of F), action As Action)
-        Dim answered As Boolean = False
-        Dim timer As New System.Windows.Forms.Timer With {.Interval = 200}
-        AddHandler timer.Tick,
-            Sub()
-                For Each open As Form In Application.OpenForms.Cast(Of Form).ToList()
-                    If TypeOf open Is F AndAlso open.Visible Then
-                        timer.Stop()
-                        answered = True
-                        answer(CType(open, F))
-                        Return
-                    End If
-                Next
-            End Sub
-        timer.Start()
-        Try
-            action()
-        Finally
-            timer.Stop()
-            timer.Dispose()
-        End Try
-        Assert.True(answered, "No " & GetType(F).Name & " was shown.")
     End Sub
 
 #End Region

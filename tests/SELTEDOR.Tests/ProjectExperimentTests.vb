@@ -242,7 +242,7 @@ Public Class ExperimentFlow
     End Function
 
     ''' <summary>An SMTP sink on 127.0.0.1 that keeps the dialogue of every message it takes.</summary>
-    Private NotInheritable Class SmtpSink
+    Friend NotInheritable Class SmtpSink
         Implements IDisposable
 
         Private ReadOnly m_Listener As New TcpListener(IPAddress.Loopback, 0)

@@ -1,5 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
 Imports System.Reflection
 Imports System.Threading
 
@@ -174,7 +172,7 @@ Public Class SettingsAdminTests
         release.Checked = Not release.Checked
 
         ' SMTP settings and the test e-mail, to a sink on this machine.
-        Using sink As New SmtpSink()
+        Using sink As New ExperimentFlow.SmtpSink()
             CType(Field(panel, "chkServerRequiresAuth"), CheckBox).Checked = False
             CType(Field(panel, "txtHostName"), TextBox).Text = "127.0.0.1"
             CType(Field(panel, "nudPort"), NumericUpDown).Value = sink.Port
@@ -183,7 +181,7 @@ Public Class SettingsAdminTests
             Assert.Equal("127.0.0.1", MyComputerRecord.Notification_SMTPHostName)
             Assert.Equal(sink.Port, MyComputerRecord.Notification_SMTPPort)
             Answering(Of frmDPPromptOk)(Sub(f) f.DialogResult = DialogResult.OK, Sub() Click(panel, "btnTestEmail_Click"))
-            Dim message As String = sink.WaitForMessage(20)
+            Dim message As String = sink.WaitForMessages(20)
             Assert.Contains("RCPT TO:<admin@test.example>", message)
             Assert.Contains("Test E-mail", message)
         End Using
@@ -250,7 +248,9 @@ Public Class SettingsAdminTests
         BehindTheGate.Engine("SetEngineState", state, False)
         form.WindowState = FormWindowState.Normal
 
-        ' "Stop processing" offers maintenance on the way out.
+        ' "Stop processing" offers maintenance on the way out: this computer is the one processing
+        ' (an earlier test class may have left its record processing).
+        BehindTheGate.Engine("SetEngineState", clsDPComputer.ComputerStateEnum.Connected_Processing, False)
         Dim menu As New frmDPCloseMenu
         Answering(Of frmDPCloseMenu)(
             Sub(f)
@@ -263,6 +263,7 @@ Public Class SettingsAdminTests
             Sub() menu.ShowDialog())
         Assert.Equal(frmDPCloseMenu.CloseActionEnum.StopProcessing, menu.CloseAction)
         Assert.True(menu.MaintenanceRequested)
+        BehindTheGate.Engine("SetEngineState", state, False)
     End Sub
 
     ' ---- J24: open a model in the external modelling program --------------------------------------
@@ -461,7 +462,7 @@ Public Class SettingsAdminTests
     End Sub
 
     ''' <summary>Runs action; when a modal form of type F opens meanwhile, answer acts on it.</summary>
-    Private Shared Sub Answering(Of F As Form)(answer As Action(Of F), action As Action)
+    Friend Shared Sub Answering(Of F As Form)(answer As Action(Of F), action As Action)
         Dim answered As Boolean = False
         Dim timer As New System.Windows.Forms.Timer With {.Interval = 200}
         AddHandler timer.Tick,
@@ -508,70 +509,6 @@ Public Class SettingsAdminTests
             Thread.Sleep(100)
         Loop
     End Function
-
-    ''' <summary>An SMTP sink on 127.0.0.1 that takes one message and keeps its whole dialogue.</summary>
-    Private NotInheritable Class SmtpSink
-        Implements IDisposable
-
-        Private ReadOnly m_Listener As New TcpListener(IPAddress.Loopback, 0)
-        Private ReadOnly m_Done As New ManualResetEventSlim(False)
-        Private m_Text As String = ""
-
-        Public Sub New()
-            m_Listener.Start()
-            Dim worker As New Thread(AddressOf Serve) With {.IsBackground = True}
-            worker.Start()
-        End Sub
-
-        Public ReadOnly Property Port As Integer
-            Get
-                Return CType(m_Listener.LocalEndpoint, IPEndPoint).Port
-            End Get
-        End Property
-
-        Private Sub Serve()
-            Try
-                Using client As TcpClient = m_Listener.AcceptTcpClient(), stream As NetworkStream = client.GetStream(),
-                      reader As New StreamReader(stream), writer As New StreamWriter(stream) With {.AutoFlush = True, .NewLine = vbCrLf}
-                    Dim log As New Text.StringBuilder()
-                    writer.WriteLine("220 sink")
-                    Dim inData As Boolean = False
-                    Do
-                        Dim line As String = reader.ReadLine()
-                        If line Is Nothing Then Exit Do
-                        log.AppendLine(line)
-                        If inData Then
-                            If line = "." Then inData = False : writer.WriteLine("250 queued")
-                        ElseIf line.StartsWith("EHLO") OrElse line.StartsWith("HELO") Then
-                            writer.WriteLine("250 sink")
-                        ElseIf line.StartsWith("DATA") Then
-                            inData = True : writer.WriteLine("354 go on")
-                        ElseIf line.StartsWith("QUIT") Then
-                            writer.WriteLine("221 bye") : Exit Do
-                        Else
-                            writer.WriteLine("250 ok")
-                        End If
-                    Loop
-                    m_Text = log.ToString()
-                End Using
-            Catch ex As Exception
-            End Try
-            m_Done.Set()
-        End Sub
-
-        Public Function WaitForMessage(seconds As Integer) As String
-            Dim deadline As Date = Date.UtcNow.AddSeconds(seconds)
-            Do While Not m_Done.IsSet AndAlso Date.UtcNow < deadline
-                Application.DoEvents()
-                Thread.Sleep(50)
-            Loop
-            Return m_Text
-        End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            m_Listener.Stop()
-        End Sub
-    End Class
 
 #End Region
 
