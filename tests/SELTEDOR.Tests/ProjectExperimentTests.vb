@@ -27,6 +27,7 @@ Public Class ExperimentFlow
     ''' <summary>What the database held at each step, by name.</summary>
     Public ReadOnly Property Counts As New Dictionary(Of String, Long)
     Friend ReadOnly Property ShownModel As clsDPModel
+    Public ReadOnly Property OutputValues As New List(Of String)
     Public ReadOnly Property HaltedReason As String = ""
     Public ReadOnly Property HaltConditions As String = ""
     ''' <summary>What the SMTP sink on 127.0.0.1 received while the experiment ran.</summary>
@@ -105,6 +106,20 @@ Public Class ExperimentFlow
                 Dim shownSet As clsDPDataAllocation.DataAllocationSetEnum = CType(Field(modelPanel, "m_DataAllocationSet"), clsDPDataAllocation.DataAllocationSetEnum)
                 Counts("ConfusionMatrixClasses") = ShownModel.NumberOfClasses
                 Counts("ConfusionMatrixTotal") = Enumerable.Range(0, ShownModel.NumberOfClasses).Sum(Function(d) Enumerable.Range(0, ShownModel.NumberOfClasses).Sum(Function(r) ShownModel.Statistics_ConfusionMatrix(shownSet, d, r)))
+                ' Its View Data button opens the model's outputs on the Testing set; the virtual
+                ' grid's cells are read through the panel's own CellValueNeeded handler.
+                Counts("TestingRows") = Enumerable.Range(0, ShownModel.NumberOfClasses).Sum(Function(d) Enumerable.Range(0, ShownModel.NumberOfClasses).Sum(Function(r) ShownModel.Statistics_ConfusionMatrix(clsDPDataAllocation.DataAllocationSetEnum.Testing, d, r)))
+                Click(modelPanel, "btnViewData_Click")
+                Dim outputs As ctlDPPanel_ViewOutputs = CType(Panel(ctlDPPanel.PanelTypeEnum.ViewOutputs), ctlDPPanel_ViewOutputs)
+                Counts("OutputRows") = outputs.dgvOutputValues.RowCount
+                For Each row As Integer In {0, outputs.dgvOutputValues.RowCount - 1}
+                    For column As Integer = 0 To outputs.dgvOutputValues.ColumnCount - 1
+                        Dim cell As New DataGridViewCellValueEventArgs(column, row)
+                        outputs.GetType().GetMethod("dgvOutputValues_CellValueNeeded", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(outputs, {outputs.dgvOutputValues, cell})
+                        OutputValues.Add(CStr(cell.Value))
+                    Next
+                Next
+                Click(outputs, "btnClose_Click")
             End If
 
             ' J19: pause and resume the experiment from its dashboard.
@@ -392,6 +407,14 @@ Public Class ProjectExperimentTests
         Assert.Equal(m_Flow.ExperimentID, m_Flow.ShownModel.ExperimentID)
         Assert.Equal(2L, m_Flow.Counts("ConfusionMatrixClasses"))
         Assert.True(m_Flow.Counts("ConfusionMatrixTotal") > 0)
+    End Sub
+
+    <Fact>
+    Public Sub J20_ModelOutputsViewShowsItsTestingRows()
+        Assert.True(m_Flow.Counts("TestingRows") > 0)
+        Assert.Equal(m_Flow.Counts("TestingRows"), m_Flow.Counts("OutputRows"))
+        Assert.NotEmpty(m_Flow.OutputValues)
+        Assert.All(m_Flow.OutputValues, Sub(v) Assert.False(String.IsNullOrEmpty(v)))
     End Sub
 
     <Fact>
