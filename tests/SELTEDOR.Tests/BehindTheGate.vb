@@ -129,4 +129,21 @@ Friend Module BehindTheGate
         End SyncLock
     End Function
 
+    ''' <summary>A field (or, failing that, a property) of target's class or its base classes.</summary>
+    Friend Function Field(target As Object, name As String) As Object
+        Dim t As Type = target.GetType()
+        Do
+            Dim f As FieldInfo = t.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+            If f IsNot Nothing Then Return f.GetValue(target)
+            Dim p As PropertyInfo = t.GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
+            If p IsNot Nothing Then Return p.GetValue(target)
+            t = t.BaseType
+        Loop While t IsNot Nothing
+        Throw New MissingMemberException(name)
+    End Function
+
+    ''' <summary>Calls target's event handler as its control would.</summary>
+    Friend Sub Click(target As Object, handler As String)
+        target.GetType().GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(target, {target, EventArgs.Empty})
+    End Sub
 End Module

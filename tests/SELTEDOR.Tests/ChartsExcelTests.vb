@@ -62,7 +62,7 @@ Public Class ChartsExcelTests
         ' The project dashboard's "View Raw Inputs", then column B picked in the grid.
         Dim message As String = ""
         Assert.True(main.ChangeDisplay(ctlDPPanel.PanelTypeEnum.ProjectDashboard, project.ID, , , message), message)
-        ProductionTests.Click(PanelOf(main, ctlDPPanel.PanelTypeEnum.ProjectDashboard), "btnViewRawInputs_Click")
+        Click(PanelOf(main, ctlDPPanel.PanelTypeEnum.ProjectDashboard), "btnViewRawInputs_Click")
         Dim panel As ctlDPPanel_ViewColumns = CType(PanelOf(main, ctlDPPanel.PanelTypeEnum.ViewColumns), ctlDPPanel_ViewColumns)
         Dim handle As IntPtr = panel.dgvColumns.Handle
         Dim row As DataGridViewRow = panel.dgvColumns.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(r.Cells("ID").Value) = columns(1).ID)
@@ -76,7 +76,7 @@ Public Class ChartsExcelTests
     End Sub
 
     Private Shared Function PanelOf(main As frmDPMain, type As ctlDPPanel.PanelTypeEnum) As ctlDPPanel
-        Return CType(ProductionTests.Field(main, "m_Panel"), ctlDPPanel())(type)
+        Return CType(Field(main, "m_Panel"), ctlDPPanel())(type)
     End Function
 
     ' ---- J23: the model report to Excel ----------------------------------------------------------------
@@ -91,7 +91,7 @@ Public Class ChartsExcelTests
         Dim shown As String = Path.Combine(Path.GetTempPath(), "Excel")
         Dim before As New HashSet(Of String)(If(Directory.Exists(shown), Directory.GetFiles(shown), New String() {}))
         Dim export As New frmDPExportMenuExcel(model)
-        ProductionTests.Click(export, "frmDPExportMenuExcel_Load")
+        Click(export, "frmDPExportMenuExcel_Load")
         export.chkModelOverview.Checked = True
         export.chkDesiredActual.Checked = False
         export.chkExperimentOverview.Checked = False

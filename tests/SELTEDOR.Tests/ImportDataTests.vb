@@ -333,20 +333,6 @@ Public Class ImportDataTests
         Return CType(panels.GetValue(CInt(panelType)), T)
     End Function
 
-    Private Shared Function Field(target As Object, name As String) As Object
-        Dim t As Type = target.GetType()
-        Do
-            Dim f As FieldInfo = t.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
-            If f IsNot Nothing Then Return f.GetValue(target)
-            t = t.BaseType
-        Loop While t IsNot Nothing
-        Throw New MissingMemberException(name)
-    End Function
-
-    Private Shared Sub Click(target As Object, handler As String)
-        target.GetType().GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(target, {target, EventArgs.Empty})
-    End Sub
-
 #End Region
 
 End Class

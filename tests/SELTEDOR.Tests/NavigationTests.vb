@@ -164,10 +164,6 @@ Public Class NavigationTests
         Return CInt(GetType(frmDPMain).GetMethod("MainMenuEnumFromPoint", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, {bounds.Left + 5, bounds.Top + bounds.Height \ 2}))
     End Function
 
-    Private Shared Sub Click(ByVal target As Object, ByVal handler As String)
-        target.GetType().GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(target, {target, EventArgs.Empty})
-    End Sub
-
 End Class
 
 ''' <summary>Runs clsNDOnlineContent in the application domain whose configuration names the address.</summary>

@@ -568,16 +568,8 @@ Public Class ProductionTests
         Return data
     End Function
 
-    Friend Shared Function Field(target As Object, name As String) As Object
-        Return target.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(target)
-    End Function
-
     Private Shared Sub SetField(target As Object, name As String, value As Object)
         target.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(target, value)
-    End Sub
-
-    Friend Shared Sub Click(target As Object, handler As String)
-        target.GetType().GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, {target, EventArgs.Empty})
     End Sub
 
     ' J26 as the user does it: the run panel opened for the definition (Run on the home screen's

@@ -199,20 +199,6 @@ Public Class ExperimentFlow
         Return CType(Field(Form, "m_Panel"), ctlDPPanel())(type)
     End Function
 
-    Friend Shared Function Field(target As Object, name As String) As Object
-        Dim type As Type = target.GetType()
-        Do While type IsNot Nothing
-            Dim info As FieldInfo = type.GetField(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.DeclaredOnly)
-            If info IsNot Nothing Then Return info.GetValue(target)
-            type = type.BaseType
-        Loop
-        Throw New MissingFieldException(target.GetType().Name, name)
-    End Function
-
-    Private Shared Sub Click(target As Object, handler As String)
-        target.GetType().GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, {target, EventArgs.Empty})
-    End Sub
-
     Private Shared Sub Pump(seconds As Double, done As Func(Of Boolean))
         Dim until As Date = Now.AddSeconds(seconds)
         Do While Now < until

@@ -445,22 +445,6 @@ Public Class SettingsAdminTests
         Return panel
     End Function
 
-    Private Shared Function Field(target As Object, name As String) As Object
-        Dim t As Type = target.GetType()
-        Do
-            Dim f As FieldInfo = t.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
-            If f IsNot Nothing Then Return f.GetValue(target)
-            Dim p As PropertyInfo = t.GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
-            If p IsNot Nothing Then Return p.GetValue(target)
-            t = t.BaseType
-        Loop While t IsNot Nothing
-        Throw New MissingMemberException(name)
-    End Function
-
-    Private Shared Sub Click(target As Object, handler As String)
-        target.GetType().GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(target, {target, EventArgs.Empty})
-    End Sub
-
     ''' <summary>Runs action; when a modal form of type F opens meanwhile, answer acts on it.</summary>
     Friend Shared Sub Answering(Of F As Form)(answer As Action(Of F), action As Action)
         Dim answered As Boolean = False
