@@ -109,6 +109,23 @@ Public Module Translator
 
 #Region "Tokens"
 
+    ' Reads a quoted name or string from its opening character at i to its closing character close,
+    ' a doubled closing character standing for one; i ends just after the closing character.
+    Private Function ReadQuoted(sql As String, ByRef i As Integer, close As Char) As String
+        Dim sb As New StringBuilder()
+        i += 1
+        While i < sql.Length
+            If sql(i) = close Then
+                If i + 1 < sql.Length AndAlso sql(i + 1) = close Then
+                    sb.Append(close) : i += 2 : Continue While
+                End If
+                i += 1 : Exit While
+            End If
+            sb.Append(sql(i)) : i += 1
+        End While
+        Return sb.ToString()
+    End Function
+
     Public Function Tokenize(sql As String) As List(Of Tok)
         Dim list As New List(Of Tok)
         Dim i = 0, n = sql.Length
@@ -126,45 +143,15 @@ Public Module Translator
                 i = If(e < 0, n, e + 2)
                 list.Add(New Tok With {.Kind = TokKind.Comment, .Text = sql.Substring(start, i - start)})
             ElseIf c = "["c Then
-                Dim sb As New StringBuilder()
-                i += 1
-                While i < n
-                    If sql(i) = "]"c Then
-                        If i + 1 < n AndAlso sql(i + 1) = "]"c Then
-                            sb.Append("]"c) : i += 2 : Continue While
-                        End If
-                        i += 1 : Exit While
-                    End If
-                    sb.Append(sql(i)) : i += 1
-                End While
-                list.Add(New Tok With {.Kind = TokKind.QIdent, .Text = sql.Substring(start, i - start), .Value = sb.ToString()})
+                Dim value = ReadQuoted(sql, i, "]"c)
+                list.Add(New Tok With {.Kind = TokKind.QIdent, .Text = sql.Substring(start, i - start), .Value = value})
             ElseIf c = """"c Then
-                Dim sb As New StringBuilder()
-                i += 1
-                While i < n
-                    If sql(i) = """"c Then
-                        If i + 1 < n AndAlso sql(i + 1) = """"c Then
-                            sb.Append(""""c) : i += 2 : Continue While
-                        End If
-                        i += 1 : Exit While
-                    End If
-                    sb.Append(sql(i)) : i += 1
-                End While
-                list.Add(New Tok With {.Kind = TokKind.QIdent, .Text = sql.Substring(start, i - start), .Value = sb.ToString()})
+                Dim value = ReadQuoted(sql, i, """"c)
+                list.Add(New Tok With {.Kind = TokKind.QIdent, .Text = sql.Substring(start, i - start), .Value = value})
             ElseIf c = "'"c OrElse ((c = "N"c OrElse c = "n"c) AndAlso i + 1 < n AndAlso sql(i + 1) = "'"c) Then
                 If c <> "'"c Then i += 1
-                Dim sb As New StringBuilder()
-                i += 1
-                While i < n
-                    If sql(i) = "'"c Then
-                        If i + 1 < n AndAlso sql(i + 1) = "'"c Then
-                            sb.Append("'"c) : i += 2 : Continue While
-                        End If
-                        i += 1 : Exit While
-                    End If
-                    sb.Append(sql(i)) : i += 1
-                End While
-                list.Add(New Tok With {.Kind = TokKind.Str, .Text = sql.Substring(start, i - start), .Value = sb.ToString()})
+                Dim value = ReadQuoted(sql, i, "'"c)
+                list.Add(New Tok With {.Kind = TokKind.Str, .Text = sql.Substring(start, i - start), .Value = value})
             ElseIf c = "0"c AndAlso i + 1 < n AndAlso (sql(i + 1) = "x"c OrElse sql(i + 1) = "X"c) Then
                 i += 2
                 While i < n AndAlso Uri.IsHexDigit(sql(i)) : i += 1 : End While
