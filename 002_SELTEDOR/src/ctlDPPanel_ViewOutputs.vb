@@ -87,8 +87,8 @@ Partial Friend Class ctlDPPanel_ViewOutputs
 
         Try
 
-            ' Bound once here. UpdateDisplay_LoadConfusionMatrix clears and refills this same
-            ' table rather than replacing it, so this binding stays in place.
+            ' Bound here. UpdateDisplay_LoadConfusionMatrix clears and refills this same table
+            ' rather than replacing it, and binds it again.
             dgvConfusionMatrix.DataSource = m_ConfusionTable
 
             dgvConfusionMatrix.ColumnHeadersDefaultCellStyle.Font = New Font("Segoe UI", 8.25)
@@ -372,7 +372,9 @@ Partial Friend Class ctlDPPanel_ViewOutputs
         Dim status As Boolean = True
 
         Try
-            ' Clear old data
+            ' Clear old data. The grid is bound again once the columns are rebuilt: Mono's grid
+            ' makes no columns for columns added to a table it is already bound to.
+            dgvConfusionMatrix.DataSource = Nothing
             m_ConfusionTable.Clear()
             ' Columns are rebuilt because the number of classes can change between models.
             m_ConfusionTable.Columns.Clear()
@@ -398,6 +400,7 @@ Partial Friend Class ctlDPPanel_ViewOutputs
                 newColumn.ColumnName = m_Model.ConfusionMatrixLabel(i, True, connection)
                 m_ConfusionTable.Columns.Add(newColumn)
             Next i
+            dgvConfusionMatrix.DataSource = m_ConfusionTable
 
             ' Turn off sorting for this table
             For Each col As DataGridViewColumn In dgvConfusionMatrix.Columns

@@ -46,8 +46,8 @@ Friend Class ctlDPSubpanel_Model
         Dim success As Boolean = MyBase.InitializeResources(container, errorMessage, connection)
         '
         Try
-            ' The grid is bound once to m_ConfusionTable. Later updates rebuild the table's rows
-            ' and columns in place.
+            ' The grid is bound to m_ConfusionTable. Later updates rebuild the table's rows and
+            ' columns in place and bind it again.
             dgvConfusionMatrix.DataSource = m_ConfusionTable
             dgvConfusionMatrix.ColumnHeadersDefaultCellStyle.Font = New Font("Segoe UI", 8.25!)
             dgvConfusionMatrix.DefaultCellStyle.Font = New Font("Segoe UI", 8.25!)
@@ -696,8 +696,9 @@ Friend Class ctlDPSubpanel_Model
             chtDistribution.Visible = False
             grpAnalysisBottom.Text = "Confusion Matrix"
             grpAnalysisBottom.Text2 = "Columns=Desired"
-            ' The table is emptied in place instead of replaced, so the DataSource binding made in
-            ' InitializeResources stays in effect.
+            ' The table is emptied in place and bound again once its columns are rebuilt: Mono's
+            ' grid makes no columns for columns added to a table it is already bound to.
+            dgvConfusionMatrix.DataSource = Nothing
             m_ConfusionTable.Clear()
             m_ConfusionTable.Columns.Clear()
             ' The selection colours are set equal to the normal colours, so a selected cell looks
@@ -722,6 +723,7 @@ Friend Class ctlDPSubpanel_Model
                 column.ColumnName = m_Model.ConfusionMatrixLabel(classIndex, True, connection)
                 m_ConfusionTable.Columns.Add(column)
             Next
+            dgvConfusionMatrix.DataSource = m_ConfusionTable
             ' This relies on the grid having generated its columns from the bound table. Sorting
             ' would move rows out of the result-by-desired layout that the coloring below indexes
             ' by position.

@@ -100,11 +100,13 @@ Public Class ExperimentFlow
             Dim modelPanel As Object = Field(dashboard, "m_Subpanel_Model")
             Pump(30, Function() dashboard.HandleTimer() AndAlso Field(modelPanel, "m_Model") IsNot Nothing)
             ShownModel = CType(Field(modelPanel, "m_Model"), clsDPModel)
-            ' The confusion matrix the subpanel shows for its data set (under Mono its grid stays
-            ' empty: Mono's DataGridView makes no columns for columns added to a bound table).
+            ' The confusion matrix the subpanel's grid shows for its data set, beside the model's own counts.
             If ShownModel IsNot Nothing Then
                 Dim shownSet As clsDPDataAllocation.DataAllocationSetEnum = CType(Field(modelPanel, "m_DataAllocationSet"), clsDPDataAllocation.DataAllocationSetEnum)
+                Dim grid As DataGridView = CType(Field(modelPanel, "dgvConfusionMatrix"), DataGridView)
                 Counts("ConfusionMatrixClasses") = ShownModel.NumberOfClasses
+                Counts("ConfusionMatrixColumns") = grid.ColumnCount
+                Counts("ConfusionMatrixShown") = grid.Rows.Cast(Of DataGridViewRow).Sum(Function(r) Enumerable.Range(1, Math.Max(0, grid.ColumnCount - 1)).Sum(Function(c) CLng(r.Cells(c).Value)))
                 Counts("ConfusionMatrixTotal") = Enumerable.Range(0, ShownModel.NumberOfClasses).Sum(Function(d) Enumerable.Range(0, ShownModel.NumberOfClasses).Sum(Function(r) ShownModel.Statistics_ConfusionMatrix(shownSet, d, r)))
                 ' Its View Data button opens the model's outputs on the Testing set; the virtual
                 ' grid's cells are read through the panel's own CellValueNeeded handler.
@@ -112,6 +114,7 @@ Public Class ExperimentFlow
                 Click(modelPanel, "btnViewData_Click")
                 Dim outputs As ctlDPPanel_ViewOutputs = CType(Panel(ctlDPPanel.PanelTypeEnum.ViewOutputs), ctlDPPanel_ViewOutputs)
                 Counts("OutputRows") = outputs.dgvOutputValues.RowCount
+                Counts("OutputsConfusionMatrixColumns") = outputs.dgvConfusionMatrix.ColumnCount
                 For Each row As Integer In {0, outputs.dgvOutputValues.RowCount - 1}
                     For column As Integer = 0 To outputs.dgvOutputValues.ColumnCount - 1
                         Dim cell As New DataGridViewCellValueEventArgs(column, row)
@@ -129,16 +132,12 @@ Public Class ExperimentFlow
             Counts("StateAfterResume") = Database_ExperimentStateForExperimentID(ExperimentID)
 
             ' J18: with the earliest halt trigger, the engine's alert monitor (MonitorActions) halts the
-            ' experiment once its best model is explored enough. A short run may not get there (the
-            ' input removals of the best model come last): then it is halted as the trigger does it.
-            ' The halt mails its reason to the experiment's address.
+            ' experiment once its best model is explored enough (a few minutes here: the input
+            ' removals of the best model come last). The halt mails its reason to the experiment's address.
             Assert.True(Database_ExperimentForID(ExperimentID).SetHaltExperimentTriggerLevel(clsDPExperiment.TriggerLevelEnum.Early))
-            Heartbeat(90, Function() Database_ExperimentStateForExperimentID(ExperimentID) = clsDPExperiment.ExperimentStateEnum.Halted)
+            Heartbeat(480, Function() Database_ExperimentStateForExperimentID(ExperimentID) = clsDPExperiment.ExperimentStateEnum.Halted)
             Counts("StateAfterTrigger") = Database_ExperimentStateForExperimentID(ExperimentID)
             HaltConditions = Database_ExperimentForID(ExperimentID).ActionDescription(True)
-            If Counts("StateAfterTrigger") <> clsDPExperiment.ExperimentStateEnum.Halted Then
-                Assert.True(Database_ExperimentForID(ExperimentID).HaltExperiment(clsDPExperiment.TriggerLevelEnumString(clsDPExperiment.TriggerLevelEnum.Early) + " halt experiment level reached."))
-            End If
             HaltedReason = Database_ExperimentForID(ExperimentID).HaltReasonString()
             Mail = sink.WaitForMessages(20)
 
@@ -374,9 +373,10 @@ Public Class ProjectExperimentTests
     End Sub
 
     <Fact>
-    Public Sub J18_HaltedExperimentMailsTheReason()
-        Assert.Contains("halt experiment level reached", m_Flow.HaltedReason)
-        Assert.Contains("(complete)", m_Flow.HaltConditions)
+    Public Sub J18_HaltTriggerHaltsTheExperimentAndMailsTheReason()
+        Assert.Equal(CLng(clsDPExperiment.ExperimentStateEnum.Halted), m_Flow.Counts("StateAfterTrigger"))
+        Assert.Contains("Early halt experiment level reached", m_Flow.HaltedReason)
+        Assert.DoesNotContain("currently", m_Flow.HaltConditions)
         Assert.Contains("RCPT TO:<analyst@test.example>", m_Flow.Mail)
         Assert.Contains("halt experiment level reached", m_Flow.Mail)
     End Sub
@@ -392,13 +392,16 @@ Public Class ProjectExperimentTests
         Assert.NotNull(m_Flow.ShownModel)
         Assert.Equal(m_Flow.ExperimentID, m_Flow.ShownModel.ExperimentID)
         Assert.Equal(2L, m_Flow.Counts("ConfusionMatrixClasses"))
+        Assert.Equal(3L, m_Flow.Counts("ConfusionMatrixColumns"))
         Assert.True(m_Flow.Counts("ConfusionMatrixTotal") > 0)
+        Assert.Equal(m_Flow.Counts("ConfusionMatrixTotal"), m_Flow.Counts("ConfusionMatrixShown"))
     End Sub
 
     <Fact>
     Public Sub J20_ModelOutputsViewShowsItsTestingRows()
         Assert.True(m_Flow.Counts("TestingRows") > 0)
         Assert.Equal(m_Flow.Counts("TestingRows"), m_Flow.Counts("OutputRows"))
+        Assert.Equal(3L, m_Flow.Counts("OutputsConfusionMatrixColumns"))
         Assert.NotEmpty(m_Flow.OutputValues)
         Assert.All(m_Flow.OutputValues, Sub(v) Assert.False(String.IsNullOrEmpty(v)))
     End Sub
