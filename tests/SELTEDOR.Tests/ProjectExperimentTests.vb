@@ -107,10 +107,12 @@ Public Class ExperimentFlow
                 Counts("ConfusionMatrixClasses") = ShownModel.NumberOfClasses
                 Counts("ConfusionMatrixColumns") = grid.ColumnCount
                 Counts("ConfusionMatrixShown") = grid.Rows.Cast(Of DataGridViewRow).Sum(Function(r) Enumerable.Range(1, Math.Max(0, grid.ColumnCount - 1)).Sum(Function(c) CLng(r.Cells(c).Value)))
-                Counts("ConfusionMatrixTotal") = Enumerable.Range(0, ShownModel.NumberOfClasses).Sum(Function(d) Enumerable.Range(0, ShownModel.NumberOfClasses).Sum(Function(r) ShownModel.Statistics_ConfusionMatrix(shownSet, d, r)))
+                Dim classes As IEnumerable(Of Integer) = Enumerable.Range(0, ShownModel.NumberOfClasses)
+                Dim total As Func(Of clsDPDataAllocation.DataAllocationSetEnum, Long) = Function(dataSet) classes.Sum(Function(d) classes.Sum(Function(r) CLng(ShownModel.Statistics_ConfusionMatrix(dataSet, d, r))))
+                Counts("ConfusionMatrixTotal") = total(shownSet)
                 ' Its View Data button opens the model's outputs on the Testing set; the virtual
                 ' grid's cells are read through the panel's own CellValueNeeded handler.
-                Counts("TestingRows") = Enumerable.Range(0, ShownModel.NumberOfClasses).Sum(Function(d) Enumerable.Range(0, ShownModel.NumberOfClasses).Sum(Function(r) ShownModel.Statistics_ConfusionMatrix(clsDPDataAllocation.DataAllocationSetEnum.Testing, d, r)))
+                Counts("TestingRows") = total(clsDPDataAllocation.DataAllocationSetEnum.Testing)
                 Click(modelPanel, "btnViewData_Click")
                 Dim outputs As ctlDPPanel_ViewOutputs = CType(Panel(ctlDPPanel.PanelTypeEnum.ViewOutputs), ctlDPPanel_ViewOutputs)
                 Counts("OutputRows") = outputs.dgvOutputValues.RowCount
