@@ -157,10 +157,10 @@ Public Class ExperimentFlow
             Counts("ProjectScoredModels") = Count(promoted & " AND ProjectScore > 0")
 
             ' J22: delete the experiment from its dashboard (both prompts answered Yes); the engine
-            ' removes it.
+            ' removes it row by row (about a minute here, after the run up to the halt trigger).
             Click(dashboard, "btnDeleteExperiment_Click")
             Counts("StateAfterDelete") = Database_ExperimentStateForExperimentID(ExperimentID)
-            Heartbeat(60, Function() Count("SELECT COUNT(*) FROM Experiments WHERE ID = " & ExperimentID) = 0)
+            Heartbeat(180, Function() Count("SELECT COUNT(*) FROM Experiments WHERE ID = " & ExperimentID) = 0)
             Counts("ExperimentsLeft") = Count("SELECT COUNT(*) FROM Experiments WHERE ID = " & ExperimentID)
             Counts("TasksLeft") = Count("SELECT COUNT(*) FROM Tasks" & ofExperiment)
 
