@@ -527,11 +527,12 @@ Public Class clsNDLicensing
                                                 New XElement("InstallationID", held(0)(1)))
                     Dim response As XElement = XElement.Parse(service.CheckInstallationStatus(request.ToString()))
                     If ServerAccepted(response, status.FailString) Then
-                        Dim level As Integer = CInt(Val(NDProductListElement.ValueOf(response, "ProductLevel")))
-                        If [Enum].IsDefined(GetType(clsNDLicensing_Enums.NDProductLevel), level) Then
+                        Dim levelText As String = NDProductListElement.ValueOf(response, "ProductLevel")
+                        Dim level As Integer
+                        If Integer.TryParse(levelText, level) AndAlso [Enum].IsDefined(GetType(clsNDLicensing_Enums.NDProductLevel), level) Then
                             status.Level = CType(level, clsNDLicensing_Enums.NDProductLevel)
                         Else
-                            status.FailString = "The licence server answered an unknown level " & level & "."
+                            status.FailString = "The licence server answered an unknown level """ & levelText & """."
                         End If
                         status.MaxProcessors = CInt(Val(NDProductListElement.ValueOf(response, "MaxProcessors")))
                         status.EvaluationDaysRemaining = CInt(Val(NDProductListElement.ValueOf(response, "EvaluationDaysRemaining")))

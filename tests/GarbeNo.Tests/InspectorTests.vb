@@ -3,8 +3,8 @@ Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 
 ''' <summary>
-''' The inspector GarbeNoInspector.exe (003_part, frmMain) on data\rowfunctions.nid. The window
-''' tests need a display (xvfb-run -a). The batch runs start the program under mono as its users do; its error messages
+''' The inspector GarbeNoInspector.exe (003_part, frmMain) on data\rowfunctions.nid, exported now
+''' (NidFiles.Export). The window tests need a display (xvfb-run -a). The batch runs start the program under mono as its users do; its error messages
 ''' go to the parent console through kernel32 AttachConsole, which needs the native kernel32
 ''' stand-in, so only exit codes and output files are checked here.
 ''' </summary>
@@ -32,15 +32,16 @@ Public Class InspectorTests
 
     Public Sub New()
         Directory.CreateDirectory(m_Folder)
+        Export(Path.Combine(DataFolder, "rowfunctions.nid"), Definition)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Directory.Delete(m_Folder, True)
     End Sub
 
-    Private Shared ReadOnly Property Definition As String
+    Private ReadOnly Property Definition As String
         Get
-            Return Path.Combine(DataFolder, "rowfunctions.nid")
+            Return Path.Combine(m_Folder, "rowfunctions.nid")
         End Get
     End Property
 

@@ -7,7 +7,7 @@ Imports GarbeNo
 ''' definition data\rowfunctions.nid: sources A, B (required), C (project input), D (original file
 ''' column); AbsA = Abs(A) (cleaned input), SumAB = A + B (calculated), PCA1 = PCA(A, B) (model
 ''' output), Ratio = SumAB / B and Total = Ratio + C (final outputs). The neural-network column is
-''' tested on data\neural.nid.
+''' tested on data\neural.nid. Each test loads a copy exported now (NidFiles.Export).
 ''' </summary>
 Public Class ProductionModelTests
     Implements IDisposable
@@ -16,25 +16,26 @@ Public Class ProductionModelTests
 
     Public Sub New()
         Directory.CreateDirectory(m_Folder)
+        Export(Path.Combine(DataFolder, "rowfunctions.nid"), Definition)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Directory.Delete(m_Folder, True)
     End Sub
 
-    Private Shared ReadOnly Property Definition As String
+    Private ReadOnly Property Definition As String
         Get
-            Return Path.Combine(DataFolder, "rowfunctions.nid")
+            Return Path.Combine(m_Folder, "rowfunctions.nid")
         End Get
     End Property
 
     ''' <summary>
-    ''' The test definition with a key for the given deployment level, deployed hoursAgo hours ago.
+    ''' The test definition as exported hoursAgo hours ago.
     ''' </summary>
-    Private Function StampedDefinition(ByVal deploymentLevel As Integer, ByVal hoursAgo As Double, _
-                                       Optional ByVal prepareModel As Action(Of XmlNode) = Nothing) As String
+    Private Function ExportedDefinition(ByVal hoursAgo As Double, _
+                                        Optional ByVal prepareModel As Action(Of XmlNode) = Nothing) As String
         Dim fileName As String = Path.Combine(m_Folder, Guid.NewGuid().ToString("N") & ".nid")
-        Stamp(Definition, fileName, deploymentLevel, Date.Now.AddHours(-hoursAgo), prepareModel)
+        Export(Path.Combine(DataFolder, "rowfunctions.nid"), fileName, hoursAgo, prepareModel)
         Return fileName
     End Function
 
@@ -49,14 +50,6 @@ Public Class ProductionModelTests
         Assert.True(model.GetResponse(inputs, outputs), model.GetLastErrorMessage())
         Return String.Join(";", outputs.Select(Function(value) If(value Is Nothing, "null", Convert.ToString(value, CultureInfo.InvariantCulture))))
     End Function
-
-    <Fact>
-    Public Sub LoadsDefinitionFile()
-        Dim model As New ProductionModel()
-
-        Assert.True(model.LoadDefinitionFile(Definition), model.GetLastErrorMessage())
-        Assert.Equal({"A", "B"}, model.GetInputNameList())
-    End Sub
 
     <Theory>
     <InlineData(InputColumnGroupType.RequiredInputsOnly, OutputColumnGroupType.FinalOutputsOnly, "1.75;1.75")>
@@ -79,6 +72,7 @@ Public Class ProductionModelTests
     Public Sub ListsInputAndOutputNames()
         Dim model As ProductionModel = Loaded(Definition)
 
+        Assert.Equal({"A", "B"}, model.GetInputNameList())
         Assert.Equal({"Ratio", "Total"}, model.GetOutputNameList())
         model.InputColumnGroup = InputColumnGroupType.OriginalFileColumns
         model.OutputColumnGroup = OutputColumnGroupType.AllInputAndOutputValues
@@ -86,17 +80,12 @@ Public Class ProductionModelTests
         Assert.Equal({"A", "B", "C", "D", "AbsA", "SumAB", "PCA1", "Ratio", "Total"}, model.GetOutputNameList())
     End Sub
 
-    ' Deployment levels: 1 export, 2 evaluation (24 hours), 3 licensed Infinity (72 hours),
-    ' 4 licensed deployment (no limit).
+    ' An export made without a deployment licence scores for 24 hours.
     <Theory>
-    <InlineData(4, 5000.0, False)>
-    <InlineData(3, 48.0, False)>
-    <InlineData(3, 80.0, True)>
-    <InlineData(2, 20.0, False)>
-    <InlineData(2, 30.0, True)>
-    <InlineData(1, 30.0, True)>
-    Public Sub ExpiresByDeploymentLevel(ByVal deploymentLevel As Integer, ByVal hoursAgo As Double, ByVal expired As Boolean)
-        Dim model As ProductionModel = Loaded(StampedDefinition(deploymentLevel, hoursAgo))
+    <InlineData(20.0, False)>
+    <InlineData(30.0, True)>
+    Public Sub ExportExpiresAfterADay(ByVal hoursAgo As Double, ByVal expired As Boolean)
+        Dim model As ProductionModel = Loaded(ExportedDefinition(hoursAgo))
         Dim outputs() As Object = Nothing
 
         Assert.Equal(Not expired, model.GetResponse(New Object() {"3", "4"}, outputs))
@@ -108,13 +97,15 @@ Public Class ProductionModelTests
 
     <Fact>
     Public Sub RejectsAlteredDefinition()
-        Dim fileName As String = StampedDefinition(4, 1)
+        Dim fileName As String = Definition
         Assert.True(New ProductionModel().LoadDefinitionFile(fileName))
         File.WriteAllText(fileName, File.ReadAllText(fileName).Replace("<InternalFunction>Div</InternalFunction>", "<InternalFunction>Prod</InternalFunction>"))
         Dim model As New ProductionModel()
 
         Assert.False(model.LoadDefinitionFile(fileName))
         Assert.Equal("Definition file altered.", model.GetLastErrorMessage())
+        ' The stored definition, which has no key, is refused too.
+        Assert.False(model.LoadDefinitionFile(Path.Combine(DataFolder, "rowfunctions.nid")))
     End Sub
 
     <Fact>
@@ -142,10 +133,10 @@ Public Class ProductionModelTests
         Assert.Equal("-1", Score(model, "2", "0").Split(";"c)(0))
 
         ' Without its weights the projection cannot start.
-        Dim fileName As String = StampedDefinition(4, 1, Sub(definitionNode)
-                                                              Dim weights As XmlNode = definitionNode.SelectSingleNode("Column[Name='PCA1']/WeightString")
-                                                              weights.ParentNode.RemoveChild(weights)
-                                                          End Sub)
+        Dim fileName As String = ExportedDefinition(0, Sub(definitionNode)
+                                                           Dim weights As XmlNode = definitionNode.SelectSingleNode("Column[Name='PCA1']/WeightString")
+                                                           weights.ParentNode.RemoveChild(weights)
+                                                       End Sub)
         Dim unweighted As New ProductionModel()
         Assert.False(unweighted.LoadDefinitionFile(fileName))
         Assert.Contains("Weight string not available.", unweighted.GetLastErrorMessage())
@@ -159,7 +150,7 @@ Public Class ProductionModelTests
     <Fact>
     Public Sub RecallsNeuralNetworkColumn()
         Dim fileName As String = Path.Combine(m_Folder, "neural.nid")
-        File.Copy(Path.Combine(DataFolder, "neural.nid"), fileName)
+        Export(Path.Combine(DataFolder, "neural.nid"), fileName)
         File.Copy(Path.Combine(TestFolder, "CSW DLLs", "64-Bit", "MLP_1.dll"), Path.Combine(m_Folder, "MLP_1.dll"))
         Dim model As ProductionModel = Loaded(fileName)
 

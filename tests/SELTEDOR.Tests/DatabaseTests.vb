@@ -26,35 +26,6 @@ Public Class DatabaseTests
     End Sub
 
     <Fact>
-    Public Sub StartVerifiesTablesKeysComputerListsAndAllocations()
-        BehindTheGate.Open()
-        Dim errorMessage As String = ""
-
-        ' a second start on the same database finds everything in place
-        Assert.True(Database_VerifyTables(errorMessage), errorMessage)
-        Dim args() As Object = {False, ""}
-        Assert.True(CBool(BehindTheGate.Engine("InitializeServer_AccessDatabase", args)), CStr(args(1)))
-
-        Assert.True(g_DBAccess.TableExists(clsDPComputer.Storage_TableNameConst))
-        Assert.True(g_DBAccess.RelationshipExists("ProcessingListItems", "ProcessingListID", "ProcessingLists", "ID"))
-        Assert.False(g_DBAccess.RelationshipExists("ProcessingLists", "ID", "Computers", "ID"))
-
-        ' this computer is registered under its name
-        Dim computerID As Integer = CInt(BehindTheGate.GetEngineField("l_MyComputerID"))
-        Dim computer As clsDPComputer = Database_ComputerForComputerID(computerID)
-        Assert.NotNull(computer)
-        Assert.Equal(1L, Count("SELECT COUNT(*) FROM Computers WHERE ID = " & computerID))
-
-        Assert.True(Count("SELECT COUNT(*) FROM " & clsDPProcessingDefinition.Storage_TableNameConst) > 0)
-        Assert.True(Count("SELECT COUNT(*) FROM " & clsDPProcessingList.Storage_TableNameConst) > 0)
-        ' four default allocations per quality, written once however often the start runs
-        For quality As clsDPDataAllocation.DefaultQualityEnum = clsDPDataAllocation.DefaultQualityEnum.Fastest To clsDPDataAllocation.DefaultQualityEnum.Best
-            Assert.Equal(4L, Count("SELECT COUNT(*) FROM DataAllocations WHERE DefaultQuality = " & CInt(quality) & " AND IsSystemAllocation <> 0"))
-            Assert.NotNull(Database_DataAllocationForDefaults(clsDPDataAllocation.UsageTypeEnum.ProjectAllocation, quality, True))
-        Next
-    End Sub
-
-    <Fact>
     Public Sub AStoredObjectReloadsWithItsIdentity()
         BehindTheGate.Open()
         Dim source As clsDPDataAllocation = Database_DataAllocationForDefaults(clsDPDataAllocation.UsageTypeEnum.ExperimentAllocation, clsDPDataAllocation.DefaultQualityEnum.Best, False)

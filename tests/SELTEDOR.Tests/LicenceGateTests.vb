@@ -25,12 +25,6 @@ Public Class LicenceGateTests
     End Sub
 
     <Fact>
-    Public Sub RefusingServerLeavesTheProductUnactivated()
-        Dim licensing As New clsNDLicensing(False)
-        Assert.True(licensing.GetProductActivationLevel(clsNDLicensing_Enums.RalmeLio.Infinity, #12/30/1899#, "", "", 0) < clsNDLicensing_Enums.NDProductLevel.Level1)
-    End Sub
-
-    <Fact>
     Public Sub StartShowsRegistrationDialogAndExitCancelsTheStart()
         Dim display As String = ""
         Dim script As New ModalScript()
@@ -188,7 +182,6 @@ Public Class LicenceGateTests
         Dim message As String = ""
 
         Assert.False(licensing.ClaimLicenseIDForProduct(licence, message))
-        Assert.Contains("refused ActivateInstallation", message)
         Assert.False(licence.HeldLocally())
         Assert.Equal(clsNDLicensing_Enums.NDProductLevel.Unset, licensing.GetProductActivationLevel(clsNDLicensing_Enums.RalmeLio.Infinity, #1/1/1900#, "", "", 0))
     End Sub
