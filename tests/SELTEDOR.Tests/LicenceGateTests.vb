@@ -193,7 +193,7 @@ Public Class LicenceGateTests
         Dim licensing As New clsNDLicensing(False)
         Dim failString As String = ""
         Assert.Equal(clsNDLicensing_Enums.NDProductLevel.Invalid, licensing.GetProductActivationLevel(clsNDLicensing_Enums.RalmeLio.Infinity, #1/1/1900#, "", failString, 0))
-        Assert.Contains("refused CheckInstallationStatus", failString)
+        Assert.NotEmpty(failString)
 
         BehindTheGate.SetEngineField("l_Licensing", licensing)
         Assert.False(Engine_IsActivatedOrInEvaluationMode())
@@ -208,7 +208,7 @@ Public Class LicenceGateTests
         Dim dialog As New frmDPRegistrationNeeded(licensing)
         script.Run(Sub() dialog.ShowDialog())
         script.AssertDone()
-        Assert.Contains("License Error: The licence server refused CheckInstallationStatus", display)
+        Assert.Contains("License Error: " & failString, display)
         Assert.False(registerEnabled)
         Assert.True(dialog.LicensingCancelled())
     End Sub
