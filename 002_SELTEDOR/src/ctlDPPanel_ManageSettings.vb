@@ -535,6 +535,9 @@ Partial Class ctlDPPanel_ManageSettings
         Me.Enabled = False
         If Engine_ChangeDatabase(errorMessage) Then
             Me.Enabled = True
+            ' The main timer stopped itself while the engine shut down; its next tick enables the
+            ' main window again and restarts the engine's heartbeat on the database now in use.
+            g_MainForm.tmrMain.Enabled = True
             ' Notification settings are reloaded because the computer record comes from the newly
             ' selected database.
             LoadNotificationSettings()

@@ -2033,9 +2033,9 @@ Friend Class frmDPMain
                 tmrMain.Enabled = False
                 Application.Exit()
             Else
-                ' Offline or ShutdownRequested disables the interface and stops this timer. With
-                ' the timer stopped, this handler no longer runs, so the EnableInterface branch
-                ' below cannot bring the interface back by itself.
+                ' Offline or ShutdownRequested disables the interface and stops this timer. Change
+                ' Database starts it again, and the EnableInterface branch below then brings the
+                ' interface back.
                 If Engine_Status_LocalState() = clsDPComputer.ComputerStateEnum.ShutdownRequested OrElse _
                     Engine_Status_LocalState() = clsDPComputer.ComputerStateEnum.Offline Then
                     DisableInterface()

@@ -229,62 +229,133 @@ Public Class DatabaseQueryTests
 
 End Class
 
-' J3: Change Database (Engine_ChangeDatabase, modDPEngine.vb:167) through the server selection
-' dialog, answered as a user would: another server entry, SQL Server authentication, Connect, and
-' Yes to creating the database when the server has none. The program always uses the database
-' named SelraDor on the chosen server.
+' J3: Change Database (Engine_ChangeDatabase, modDPEngine.vb:167) from the settings panel of the main
+' window, with its timer and the engine's heartbeat running, through the server selection dialog
+' answered as a user would: another server entry, SQL Server authentication, login and password,
+' Connect, and Yes to creating the database when the server has none; then once more, cancelled.
+' The program always uses the database named SelraDor on the chosen server.
 Public Class ChangeDatabaseTests
 
     <Fact>
-    Public Sub ChangeDatabaseMovesTheEngineToTheChosenServer()
-        BehindTheGate.Open()
+    Public Sub ChangeDatabaseAndItsCancelLeaveTheWindowAndTheHeartbeatRunning()
+        Dim form As frmDPMain = BehindTheGate.OpenMainForm()
+        ' The main form's thread is the main thread: the engine's waits let the main timer tick.
+        Dim mainThread As FieldInfo = GetType(modDPGlobals).GetField("g_MainThreadID", BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim mainThreadID As Object = mainThread.GetValue(Nothing)
+        mainThread.SetValue(Nothing, CurrentThreadID())
+        Dim message As String = ""
+        Assert.True(form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.ManageSettings, , , , message, True), message)
+        Dim settings As Object = CType(BehindTheGate.Field(form, "m_Panel"), Array).GetValue(CInt(ctlDPPanel.PanelTypeEnum.ManageSettings))
         Dim before As String = g_DBAccess.DatabasePath
         ' the dialog saves the choice in the computer settings; they are put back afterwards
         Dim settingNames() As String = {"Last Database", "Last AuthType", "Last Login", "Last Settings"}
         Dim savedSettings() As String = settingNames.Select(Function(n) GetComputerSetting(n, "", False, False)).ToArray()
-        Dim answered As Boolean = False
+        Dim cancelling As Boolean = False
+        Dim answered As frmDPServerSelect = Nothing
         Dim localOffered As Boolean = False
+        Dim connectEnabled As Boolean = False
+        Dim failure As String = ""
         Dim timer As New System.Windows.Forms.Timer With {.Interval = 200}
         AddHandler timer.Tick, Sub()
-                                   For Each form As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                       Dim serverSelect = TryCast(form, frmDPServerSelect)
-                                       Dim prompt = TryCast(form, frmDPPromptYesNo)
-                                       If serverSelect IsNot Nothing AndAlso Not answered AndAlso serverSelect.Visible Then
-                                           answered = True
-                                           ' the dialog found this machine's instance through the SQL Server Browser
-                                           localOffered = serverSelect.rdoLocalServer.Enabled
-                                           ' in the order that leaves Connect enabled (the server entry updates it)
-                                           serverSelect.txtLogin.Text = BehindTheGate.LOGIN
-                                           serverSelect.txtPassword.Text = BehindTheGate.PASSWORD
-                                           serverSelect.cmbAuthentication.SelectedIndex = 1
-                                           serverSelect.rdoRemoteServer.Checked = True
-                                           serverSelect.cmbServer.Text = BehindTheGate.SERVER
+                                   For Each open As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                       Dim serverSelect = TryCast(open, frmDPServerSelect)
+                                       If serverSelect IsNot Nothing AndAlso serverSelect IsNot answered AndAlso serverSelect.Visible Then
+                                           answered = serverSelect
+                                           Dim button As Button = serverSelect.btnCancel
+                                           If Not cancelling Then
+                                               ' the dialog found this machine's instance through the SQL Server Browser
+                                               localOffered = serverSelect.rdoLocalServer.Enabled
+                                               serverSelect.rdoRemoteServer.Checked = True
+                                               serverSelect.cmbServer.Text = BehindTheGate.SERVER
+                                               serverSelect.cmbAuthentication.SelectedIndex = 1
+                                               serverSelect.txtLogin.Text = BehindTheGate.LOGIN
+                                               serverSelect.txtPassword.Text = BehindTheGate.PASSWORD
+                                               connectEnabled = serverSelect.btnConnect.Enabled
+                                               If connectEnabled Then button = serverSelect.btnConnect
+                                           End If
                                            ' clicked after this tick ends: the click opens further dialogs
-                                           serverSelect.BeginInvoke(New Action(Sub() serverSelect.btnConnect.PerformClick()))
-                                       ElseIf prompt IsNot Nothing AndAlso prompt.Visible Then
-                                           prompt.btnYes.PerformClick()
+                                           serverSelect.BeginInvoke(New Action(Sub() button.PerformClick()))
+                                       ElseIf TypeOf open Is frmDPPromptYesNo AndAlso open.Visible Then
+                                           CType(open, frmDPPromptYesNo).btnYes.PerformClick()
+                                       ElseIf TypeOf open Is frmDPPromptOk AndAlso open.Visible Then
+                                           failure &= CType(open, frmDPPromptOk).rtbMessage.Text
+                                           CType(open, frmDPPromptOk).btnOK.PerformClick()
                                        End If
                                    Next
                                End Sub
+        ' as frmDPMain_Load starts it; its ticks start the engine's heartbeat (with the test
+        ' database's experiments paused)
+        Engine_Pause()
+        form.tmrMain.Enabled = True
+        Pump(30, Function() BehindTheGate.GetEngineField("l_ThreadController_BackgroundTimer") IsNot Nothing AndAlso
+                                CType(BehindTheGate.GetEngineField("l_ThreadController_BackgroundTimer"), clsDPThreadController).IsInUse)
         timer.Start()
         Try
-            Dim errorMessage As String = ""
-            Assert.True(Engine_ChangeDatabase(errorMessage), errorMessage)
-            Assert.True(answered)
+            ClickChangeDatabase(settings)
+            Assert.True(connectEnabled)
+            Assert.Equal("", failure)
             Assert.True(localOffered)
             Assert.Equal("SelraDor", g_DBAccess.DatabasePath)
             Assert.Equal(BehindTheGate.SERVER.ToUpper, g_DBAccess.ServerName)
-            ' the engine runs on the new database: this computer is registered there
-            Assert.NotNull(Database_ComputerForComputerID(CInt(BehindTheGate.GetEngineField("l_MyComputerID"))))
             Assert.Equal(BehindTheGate.SERVER, GetComputerSetting("Last Database", "", False, True))
+            WindowAndHeartbeatRun(form)
+
+            ' cancelled: the engine starts again on the database in use
+            cancelling = True
+            ClickChangeDatabase(settings)
+            Assert.Equal("", failure)
+            Assert.Equal("SelraDor", g_DBAccess.DatabasePath)
+            WindowAndHeartbeatRun(form)
         Finally
             timer.Stop()
+            form.tmrMain.Enabled = False
+            Engine_StopAllThreads()
+            mainThread.SetValue(Nothing, mainThreadID)
             For i As Integer = 0 To settingNames.Length - 1
                 SetComputerSetting(settingNames(i), savedSettings(i), False)
             Next
             BehindTheGate.Reopen()
         End Try
         Assert.Equal(before, g_DBAccess.DatabasePath)
+    End Sub
+
+    ''' <summary>The main window answers again, its timer runs, and this computer's record on the
+    ''' database in use shows the heartbeat: its state and a later LastStatusTime.</summary>
+    Private Shared Sub WindowAndHeartbeatRun(form As frmDPMain)
+        Pump(5, Function() Not form.IsDisabled())
+        Assert.False(form.IsDisabled())
+        Assert.True(form.tmrMain.Enabled)
+        Dim computerID As Integer = CInt(BehindTheGate.GetEngineField("l_MyComputerID"))
+        Dim first As Date = Database_ComputerForComputerID(computerID).LastStatusTime
+        Pump(10, Function() Database_ComputerForComputerID(computerID).LastStatusTime > first)
+        Dim record As clsDPComputer = Database_ComputerForComputerID(computerID)
+        Assert.True(record.LastStatusTime > first)
+        Assert.NotEqual(clsDPComputer.ComputerStateEnum.Offline, record.State)
+    End Sub
+
+    ''' <summary>Clicks Change Database while a processing thread runs that takes a second to stop
+    ''' once asked, as a work unit does: the engine's shutdown waits for it and lets the main
+    ''' window's messages through meanwhile.</summary>
+    Private Shared Sub ClickChangeDatabase(settings As Object)
+        Dim worker As clsDPThreadController = clsDPThreadController.GetNewThreadController(clsDPThreadController.ThreadTypeEnum.ProcessWork)
+        worker.HandleThreadEntry()
+        Dim slowStop As New Thread(Sub()
+                                       Do Until worker.StopRequested
+                                           Thread.Sleep(100)
+                                       Loop
+                                       Thread.Sleep(1000)
+                                       worker.HandleThreadExit()
+                                   End Sub)
+        slowStop.Start()
+        BehindTheGate.Click(settings, "btnChangeDatabase_Click")
+    End Sub
+
+    Private Shared Sub Pump(seconds As Double, done As Func(Of Boolean))
+        Dim until As Date = Now.AddSeconds(seconds)
+        Do While Now < until AndAlso Not done()
+            Application.DoEvents()
+            Thread.Sleep(100)
+        Loop
     End Sub
 
 End Class

@@ -228,7 +228,7 @@ Friend Class frmDPServerSelect
         UpdateControls()
     End Sub
 
-    Private Sub cmbServer_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbServer.TextChanged
+    Private Sub cmbServer_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbServer.TextChanged, txtLogin.TextChanged, txtPassword.TextChanged
         UpdateControls()
     End Sub
 
