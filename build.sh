@@ -18,10 +18,12 @@ build 003_part/src/App.vbproj "$OUT"
 build 002_SELTEDOR/src/App.vbproj "$OUT"
 dotnet build stubs/SqlServer/SqlServerStandIn.vbproj -c Release -nologo -v q -o "$OUT/sqlserver"
 for t in tests/*/*.vbproj; do build "$t" "$OUT/tests"; done
-# The deploy dialog copies GarbeNo.dll and the inspector from <program folder>/Deployment/64-Bit.
+# The deploy dialog copies GarbeNo.dll, GarbeNo.tlb and the inspector from <program folder>/Deployment/64-Bit;
+# the COM type library GarbeNo.tlb can't be made here, so a blank placeholder stands in for it.
 for d in "$OUT" "$OUT/tests"; do
   build 003_part/src/App.vbproj "$d/Deployment/64-Bit"
   cp "$OUT"/lib*32.so "$d/Deployment/64-Bit/"
+  : > "$d/Deployment/64-Bit/GarbeNo.tlb"
 done
 
 [ "${1:-}" = build ] && exit 0

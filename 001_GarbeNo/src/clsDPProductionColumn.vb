@@ -832,7 +832,8 @@ Friend Class clsDPProductionColumn
                     ' Needs exactly one input. The raw column value is read instead of
                     ' CalcData_InputValue so it can be compared as text with the value part of
                     ' EncodedValue. A null or different value yields 0. With EncodedValue
-                    ' "A|Alpha", input "A" gives 1 and "B" gives 0.
+                    ' "A|Alpha", input "A" gives 1 and "B" gives 0. With no inputs or several
+                    ' (a source column), nothing is written and the call succeeds.
                     If m_Inputs IsNot Nothing AndAlso m_Inputs.Count = 1 Then
                         value = 0
                         inputValue = m_ProductionDefinition.ColumnValue(m_Inputs(0).ColumnIndex)
@@ -844,8 +845,6 @@ Friend Class clsDPProductionColumn
 
                         returnValue = CalcData_SetOutputValue(1, value)
 
-                    Else
-                        returnValue = False
                     End If
 
                 Case clsDPProcessingDefinition.InternalProductionProcessingEnum.Classification

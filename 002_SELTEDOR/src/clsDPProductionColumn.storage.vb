@@ -24,6 +24,9 @@ Partial Friend Class clsDPProductionColumn
                 If Not input.Storage_Delete(errorMessage, connection) Then success = False
             Next
         End If
+        If (Me.IsModel OrElse Me.IsInputProjection) AndAlso Me.Storage_LoadWeights(connection) Then
+            If Not Me.m_ColumnWeights.Storage_Delete(errorMessage, connection) Then success = False
+        End If
         Me.GenerateFailMessage((success OrElse ((Not threadController Is Nothing) AndAlso threadController.StopRequested)), MethodBase.GetCurrentMethod, errorMessage)
 
         Return success

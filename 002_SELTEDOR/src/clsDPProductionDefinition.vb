@@ -153,9 +153,10 @@ Friend Class clsDPProductionDefinition
                    Optional ByRef errorMessage As String = "")
         MyBase.New(False)
 
-        ' Production definition from a definition file
+        ' Production definition from a definition file; a refused file leaves nothing stored
         If (Not LoadDefinitionFromFile(fileName, errorMessage, connection)) Then
             m_IsValid = False
+            If m_ID <> 0 Then Storage_Delete("", connection, Nothing)
         End If
 
         GenerateFailMessage(m_IsValid, System.Reflection.MethodInfo.GetCurrentMethod(), errorMessage)

@@ -86,32 +86,23 @@ Public Class ProductionTests
     End Sub
 
     <Fact>
-    Public Sub J28_AlteredDefinitionFileIsRefused()
+    Public Sub J28_AlteredDefinitionFileIsRefusedAndLeavesNothingStored()
         BehindTheGate.Open()
-        Dim fileName As String = WriteSumNid(Path.Combine(s_Work, "J28-altered.nid"), "Altered")
+        ' A network column, so that the file brings inputs, parameters and weights as well.
+        Dim mlp As clsDPProcessingDefinition = Database_ProcessingDefinitionForInternalID(clsDPProcessingDefinition.ProcessingTypeEnum.Neural_Internal_CSWDLL, clsDPProcessingDefinition.InternalNeuralNetworkEnum.MLP_1, Nothing)
+        Dim fileName As String = WriteSumNid(Path.Combine(s_Work, "J28-altered.nid"), "Altered", mlp, "0.5 0.25")
         File.WriteAllText(fileName, File.ReadAllText(fileName).Replace("<Name>A</Name>", "<Name>C</Name>"))
+        Dim tables As String() = {clsDPProductionDefinition.Storage_TableNameConst, clsDPProductionColumn.Storage_TableNameConst, clsDPProductionColumnInput.Storage_TableNameConst,
+                                  clsDPProductionColumnParameter.Storage_TableNameConst, clsDPProductionColumnWeights.Storage_TableNameConst}
+        Dim rows As Func(Of Long()) = Function() tables.Select(Function(t) g_DBAccess.GetSingleValueAsLong("SELECT COUNT(*) FROM " & t, Nothing, -1)).ToArray()
+        Dim before As Long() = rows()
         Dim errorMessage As String = ""
         Dim definition As New clsDPProductionDefinition(fileName, Nothing, errorMessage)
         Assert.False(definition.IsValid)
         Assert.Equal("Definition file altered.", errorMessage)
-    End Sub
-
-    <Fact>
-    Public Sub J28_ModelDefinitionFileScoresInTheInspector()
-        BehindTheGate.Open()
-        Dim model As clsDPModel = MakeSumModel("J28 model")
-        Assert.True(model.CreateProductionDefinition(False, Nothing))
-        Dim definition As clsDPProductionDefinition = Database_ProductionDefinitionForID(model.ProductionDefinitionID(False), Nothing)
-        Dim definitionFile As String = Path.Combine(s_Work, "J28-model.nid")
-        Dim errorMessage As String = ""
-        Assert.True(definition.ExportDefinitionToFile(definitionFile, True, errorMessage, Nothing), errorMessage)
-        Dim dataFile As String = Path.Combine(s_Work, "J28-model-data.csv")
-        File.WriteAllLines(dataFile, {"A,B"}.Concat(Enumerable.Range(0, s_Rows.GetLength(0)).Select(Function(r) s_Rows(r, 0).ToString(Globalization.CultureInfo.InvariantCulture) & "," & s_Rows(r, 1).ToString(Globalization.CultureInfo.InvariantCulture))))
-        Dim outputFile As String = Path.Combine(s_Work, "J28-model-out.csv")
-        File.Delete(outputFile)
-        ' OUTPUTSEL=2: all calculated values (the Sum column is a calculated value, not a final output).
-        Assert.Equal(0, RunInspector("DEF=""" & definitionFile & """ DATA=""" & dataFile & """ OUTPUT=""" & outputFile & """ OUTPUTSEL=2"))
-        Assert.Equal(ExpectedSums(), Column(ReadCsv(outputFile), definition.Columns(Nothing)(2).Name))
+        ' It was stored while it loaded; nothing of it stays on the production list or in the database.
+        Assert.True(definition.ID > 0)
+        Assert.Equal(before, rows())
     End Sub
 
     <Fact>
@@ -248,8 +239,23 @@ Public Class ProductionTests
     ' ---- J29: deploy ---------------------------------------------------------------------------------
 
     <Fact>
-    Public Sub J29_DeployCopiesTheDefinitionRuntimeAndDataAndLaunchesTheInspector()
-        Dim run As ProductionRun = RunOnce()
+    Public Sub J29_DeployedModelScoresInTheLaunchedInspectorAsInTheProductionRun()
+        BehindTheGate.Open()
+        ' A model the program made, put on the production list (J25) and run (J26). Its project
+        ' also holds a desired column Y, unary encoded as a classification's: the definition keeps
+        ' it as an ignored source column with the support function UnaryEncoding and no inputs.
+        Dim model As clsDPModel = MakeSumModel("J29 model")
+        Assert.True(New clsDPProjectColumn(Database_ProjectDataTableForProjectID(model.ProjectID).ID, "Y", clsDPProjectColumn.ValueTypeEnum.StringValues, clsDPProjectColumn.UsageTypeEnum.Desired, Nothing).UnaryEncoded)
+        Assert.True(model.CreateProductionDefinition(False, Nothing))
+        Dim run As New ProductionRun()
+        run.Definition = Database_ProductionDefinitionForID(model.ProductionDefinitionID(False), Nothing)
+        Dim desired As clsDPProductionColumn = run.Definition.Columns(Nothing).Single(Function(c) c.Name = "Y")
+        Assert.Equal(clsDPProductionColumn.ColumnUsageEnum.SourceColumn_Ignored, desired.Usage)
+        Assert.Equal(clsDPProcessingDefinition.ProcessingTypeEnum.Function_Internal_Support, desired.ProcessingType)
+        Dim sum As String = run.Definition.Columns(Nothing).Single(Function(c) c.ProcessingType = clsDPProcessingDefinition.ProcessingTypeEnum.Function_Internal).Name
+        run.Data = ImportRows("J29 data")
+        run.Outputs = RunThroughPanel(run.Definition, run.Data, sum)
+        Assert.Equal(ExpectedSums(), run.Outputs)
         Dim target As String = Path.Combine(s_Work, "Deploy " & DateTime.Now.Ticks)
         ' Unlicensed, the dialog allows a few time-limited deployments (counted in the computer's
         ' settings and the database); each successful one here uses one up.
@@ -269,16 +275,7 @@ Public Class ProductionTests
         deploy.cboExternalData.SelectedIndex = deploy.cboExternalData.Items.Cast(Of clsNDComboValue)().ToList().FindIndex(Function(v) v.Value_Integer = run.Data.ID)
         Assert.True(deploy.chkLaunchTestProgram.Checked)
         Dim inspectorsBefore As HashSet(Of Integer) = InspectorProcessIDs()
-        ' The COM type library GarbeNo.tlb can't be made here (README); the dialog only copies it,
-        ' so an empty file stands in for it during this test.
-        Dim typeLibrary As String = Path.Combine(DeploymentSourcePath(False), frmDPDeployProduction.DEPLOY_TLBNAME)
-        File.WriteAllBytes(typeLibrary, New Byte() {})
-        Dim prompts As List(Of String)
-        Try
-            prompts = ClickClosingPrompts(deploy, "btnDeploy_Click")
-        Finally
-            File.Delete(typeLibrary)
-        End Try
+        Dim prompts As List(Of String) = ClickClosingPrompts(deploy, "btnDeploy_Click")
         Try
             Assert.StartsWith("Model Deployed:", prompts.Single())
             Assert.Equal(remaining - 1, Engine_DeploymentEvaluationsRemaining())
@@ -303,10 +300,11 @@ Public Class ProductionTests
             Dim commandLine As String = File.ReadAllText("/proc/" & launched(0) & "/cmdline").Replace(ChrW(0), " ")
             Assert.Contains("DEF=" & definitionFile, commandLine)
             Assert.Contains("DATA=" & dataFile, commandLine)
-            ' The deployed definition scores the deployed data as the production run did.
+            ' The deployed definition scores the deployed data as the production run did (OUTPUTSEL=2:
+            ' all calculated values, the model's Sum column among them).
             Dim outputFile As String = Path.Combine(target, "scored.csv")
-            Assert.Equal(0, RunInspector("DEF=""" & definitionFile & """ DATA=""" & dataFile & """ OUTPUT=""" & outputFile & """"))
-            Assert.Equal(run.Outputs, Column(ReadCsv(outputFile), "Model"))
+            Assert.Equal(0, RunInspector("DEF=""" & definitionFile & """ DATA=""" & dataFile & """ OUTPUT=""" & outputFile & """ OUTPUTSEL=2"))
+            Assert.Equal(run.Outputs, Column(ReadCsv(outputFile), sum))
         Finally
             ' Only the inspector this deployment launched (its command line names the target folder).
             For Each id As Integer In InspectorProcessIDs(target).Where(Function(i) Not inspectorsBefore.Contains(i))
@@ -322,12 +320,19 @@ Public Class ProductionTests
     Public Sub J29_DeployWithoutTheTypeLibraryStopsAfterTheDefinitionFile()
         Dim run As ProductionRun = RunOnce()
         Assert.True(File.Exists(Path.Combine(DeploymentSourcePath(False), frmDPDeployProduction.DEPLOY_DLLNAME)), "No deployment source folder beside the tests.")
-        Assert.False(File.Exists(Path.Combine(DeploymentSourcePath(False), frmDPDeployProduction.DEPLOY_TLBNAME)))
+        ' The build's placeholder for the type library set aside.
+        Dim typeLibrary As String = Path.Combine(DeploymentSourcePath(False), frmDPDeployProduction.DEPLOY_TLBNAME)
+        File.Move(typeLibrary, typeLibrary & ".aside")
         Dim target As String = Path.Combine(s_Work, "Deploy without TLB " & DateTime.Now.Ticks)
         Dim deploy As New frmDPDeployProduction(run.Definition)
         deploy.Show()
         deploy.txtTargetFolder.Text = target
-        Dim prompts As List(Of String) = ClickClosingPrompts(deploy, "btnDeploy_Click")
+        Dim prompts As List(Of String)
+        Try
+            prompts = ClickClosingPrompts(deploy, "btnDeploy_Click")
+        Finally
+            File.Move(typeLibrary & ".aside", typeLibrary)
+        End Try
         Assert.Contains("The deployment support TLB could not be found.", prompts.Single())
         Assert.True(File.Exists(Path.Combine(target, run.Definition.Name & ".nid")))
         Assert.True(File.Exists(Path.Combine(target, "GarbeNo.dll")))
@@ -574,9 +579,9 @@ Public Class ProductionTests
 
     ' J26 as the user does it: the run panel opened for the definition (Run on the home screen's
     ' production list), the data selected in its grid, "Run Data" pressed; after the production
-    ' thread the panel's timer shows the output grid. Returns the output column "Model" of the
-    ' output table in row order.
-    Private Shared Function RunThroughPanel(definition As clsDPProductionDefinition, data As clsDPExternalDataSource) As List(Of Double)
+    ' thread the panel's timer shows the output grid. Returns the output column "Model" (or the
+    ' one named) of the output table in row order.
+    Private Shared Function RunThroughPanel(definition As clsDPProductionDefinition, data As clsDPExternalDataSource, Optional outputColumn As String = "Model") As List(Of Double)
         Dim main As frmDPMain = BehindTheGate.OpenMainForm()
         main.CurrentProductionDefinitionID = definition.ID
         Dim message As String = ""
@@ -595,15 +600,15 @@ Public Class ProductionTests
         panel.HandleTimer(Nothing)
         Assert.Equal("Export Data", panel.btnProductionAction.Text)
         Assert.Equal(s_Rows.GetLength(0), panel.dgvOutputData.Rows.Cast(Of DataGridViewRow)().Count(Function(r) Not r.IsNewRow))
-        Return OutputValues(definition, data)
+        Return OutputValues(definition, data, outputColumn)
     End Function
 
-    Private Shared Function OutputValues(definition As clsDPProductionDefinition, data As clsDPExternalDataSource) As List(Of Double)
+    Private Shared Function OutputValues(definition As clsDPProductionDefinition, data As clsDPExternalDataSource, outputColumn As String) As List(Of Double)
         Dim result As New List(Of Double)
         Dim wrapper As clsDPDataSetWrapper = g_DBAccess.GetDataSetWrapper(definition.OutputQuery(data.ID, True, False, Nothing), Nothing, clsDPDataSetWrapper.LockTypeEnum.ReadOnly_NoLock, 30, True, False)
         Assert.NotNull(wrapper)
         Do Until wrapper.EOF
-            result.Add(CDbl(wrapper("Model")))
+            result.Add(CDbl(wrapper(outputColumn)))
             wrapper.MoveNext()
         Loop
         wrapper.Close()
