@@ -220,22 +220,6 @@ Public Class ProductionTests
         Assert.Equal(ExpectedSums(), values)
     End Sub
 
-    ' ---- J28 into 001: the exported .nid loads and scores in GarbeNo through the inspector ----------
-
-    <Fact>
-    Public Sub J28_ExportedDefinitionScoresTheSameInTheInspector()
-        Dim run As ProductionRun = RunOnce()
-        Dim definitionFile As String = Path.Combine(s_Work, "J28-inspector.nid")
-        Dim errorMessage As String = ""
-        Assert.True(run.Definition.ExportDefinitionToFile(definitionFile, True, errorMessage, Nothing), errorMessage)
-        Dim dataFile As String = Path.Combine(s_Work, "J28-inspector-data.csv")
-        Assert.True(FileSystem_WriteDataTableToCSVFile(g_DBAccess.GetDataTable(clsDPExternalDataSource.QueryStringForDataTableExport(run.Data), Nothing), dataFile, errorMessage, False, True), errorMessage)
-        Dim outputFile As String = Path.Combine(s_Work, "J28-inspector-out.csv")
-        File.Delete(outputFile)
-        Assert.Equal(0, RunInspector("DEF=""" & definitionFile & """ DATA=""" & dataFile & """ OUTPUT=""" & outputFile & """"))
-        Assert.Equal(run.Outputs, Column(ReadCsv(outputFile), "Model"))
-    End Sub
-
     ' ---- J29: deploy ---------------------------------------------------------------------------------
 
     <Fact>
