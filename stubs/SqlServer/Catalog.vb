@@ -1,6 +1,6 @@
 ' Stand-in for SQL Server's case-insensitive object names: PostgreSQL holds every name lower-cased
 ' and tds.names keeps the spelling the program gave tables, columns and databases, which result
-' columns and the sys.* views give back. Also caches identity columns and linked servers.
+' columns and the sys.* views give back. Also caches identity columns, primary keys and linked servers.
 Option Strict Off
 Option Infer On
 
@@ -11,6 +11,7 @@ Public Module Catalog
     Private ReadOnly s_Names As New ConcurrentDictionary(Of String, String)(StringComparer.Ordinal)
     Private ReadOnly s_AnyColumn As New ConcurrentDictionary(Of String, String)(StringComparer.Ordinal)
     Private ReadOnly s_Identity As New ConcurrentDictionary(Of String, String)(StringComparer.Ordinal)
+    Private ReadOnly s_Keys As New ConcurrentDictionary(Of String, String())(StringComparer.Ordinal)
     Private s_Linked As HashSet(Of String)
     Private ReadOnly s_Lock As New Object()
 
@@ -108,6 +109,7 @@ Public Module Catalog
     ''' <summary>After DDL: identity columns may have changed.</summary>
     Public Sub Invalidate()
         s_Identity.Clear()
+        s_Keys.Clear()
     End Sub
 
     ''' <summary>The identity column of a table, or Nothing.</summary>
@@ -122,6 +124,21 @@ Public Module Catalog
         End Using
         s_Identity(k) = v
         Return If(v = "", Nothing, v)
+    End Function
+
+    ''' <summary>The primary-key columns of a table as a statement in database sch names it (PostgreSQL SQL),
+    ''' quoted, in key order; none for a view or a table without a key.</summary>
+    Public Function PrimaryKey(conn As NpgsqlConnection, sch As String, table As String) As String()
+        Return s_Keys.GetOrAdd(sch & "|" & table, Function(k)
+            Using cmd As New NpgsqlCommand("SELECT quote_ident(a.attname) FROM pg_index i CROSS JOIN LATERAL unnest(i.indkey) WITH ORDINALITY AS c(att, n) JOIN pg_attribute a ON a.attrelid = i.indrelid AND a.attnum = c.att WHERE i.indrelid = to_regclass(@t) AND i.indisprimary ORDER BY c.n", conn)
+                cmd.Parameters.AddWithValue("t", table)
+                Using r = cmd.ExecuteReader()
+                    Dim key As New List(Of String)
+                    While r.Read() : key.Add(r.GetString(0)) : End While
+                    Return key.ToArray()
+                End Using
+            End Using
+        End Function)
     End Function
 
     Public Function LinkedServerNames() As ICollection(Of String)

@@ -477,6 +477,7 @@ Public Class Session
         Return New TranslateContext With {
             .Schema = m_Database.ToLowerInvariant(), .FmtOnly = m_FmtOnly, .Spid = m_Spid, .ScopeIdentity = m_ScopeIdentity,
             .RowCount = m_RowCount, .TranCount = If(m_Tx Is Nothing, 0, 1), .TableOid = AddressOf TableOid,
+            .PrimaryKey = Function(table) Catalog.PrimaryKey(m_Pg, m_Database.ToLowerInvariant(), table),
             .LinkedServers = Catalog.LinkedServerNames()}
     End Function
 

@@ -80,6 +80,8 @@ Public Class TranslateContext
     ''' <summary>Looks up the object id (PostgreSQL oid) of a table: (schema or "", table) -> oid or 0.</summary>
     Public TableOid As Func(Of String, String, Integer)
     Public LinkedServers As ICollection(Of String) = New List(Of String)
+    ''' <summary>The primary-key columns of a table (named as the statement names it), in key order.</summary>
+    Public PrimaryKey As Func(Of String, String()) = Function(table) {}
 End Class
 
 Public Module Translator
@@ -106,6 +108,11 @@ Public Module Translator
 
     Private ReadOnly ClauseEnd As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "FROM", "WHERE", "GROUP", "HAVING", "ORDER", "UNION", "EXCEPT", "INTERSECT", "INTO", "FOR", "OPTION"}
+
+    ' Words that give a SELECT an order or rows of its own, anywhere in it (ISNULL(MAX(ID), 0)): no key order is added.
+    Private ReadOnly NoKeyOrder As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
+        "DISTINCT", "GROUP", "HAVING", "ORDER", "UNION", "EXCEPT", "INTERSECT", "COUNT", "COUNT_BIG", "SUM", "MAX", "MIN", "AVG",
+        "STDEV", "STDEVP", "VAR", "VARP", "CHECKSUM_AGG"}
 
 #Region "Tokens"
 
@@ -621,6 +628,9 @@ Public Module Translator
                     If depth = 0 AndAlso s(j).IsWord("FROM") Then Exit For
                 Next
             End If
+            If i = 0 AndAlso plan.Verb = "SELECT" AndAlso plan.ReturnsRows AndAlso Not ctx.FmtOnly Then
+                s(scopeEnd).Out = If(s(scopeEnd).Out, Emit({s(scopeEnd)})) & KeyOrder(s.Skip(i + 1).Take(scopeEnd - i).ToList(), ctx)
+            End If
             If limitText IsNot Nothing Then
                 If ctx.FmtOnly AndAlso i = 0 Then limitText = " LIMIT 0"
                 Dim last = s(scopeEnd)
@@ -628,6 +638,28 @@ Public Module Translator
             End If
         Next
     End Sub
+
+    ''' <summary>SQL Server reads a table with a clustered primary key in key order, and so gives the rows of a
+    ''' SELECT of one table that names no order: " ORDER BY" that key for such a SELECT, else "".</summary>
+    Private Function KeyOrder(s As List(Of Tok), ctx As TranslateContext) As String
+        Dim q = s.Where(Function(t) t.Out Is Nothing OrElse t.Out <> "").ToList()
+        Dim depth = 0, fromIdx = -1, whereIdx = q.Count
+        For j = 0 To q.Count - 1
+            If q(j).IsSym("(") Then depth += 1
+            If q(j).IsSym(")") Then depth -= 1
+            If q(j).Kind = TokKind.Word AndAlso NoKeyOrder.Contains(q(j).Text) Then Return ""
+            If depth = 0 AndAlso fromIdx < 0 AndAlso q(j).IsWord("FROM") Then fromIdx = j
+            If depth = 0 AndAlso whereIdx = q.Count AndAlso q(j).IsWord("WHERE") Then whereIdx = j
+        Next
+        If fromIdx < 0 OrElse fromIdx + 1 >= whereIdx OrElse Not q(fromIdx + 1).IsName Then Return ""
+        Dim table = Emit({q(fromIdx + 1)})
+        ' FROM table [[AS] alias] alone: no join, no second table, no table function
+        Dim rest = q.Skip(fromIdx + 2).Take(whereIdx - fromIdx - 2).ToList()
+        If table.Contains("(") OrElse Not rest.All(Function(t) t.IsName) OrElse rest.Count > If(rest.Count > 0 AndAlso rest(0).IsWord("AS"), 2, 1) Then Return ""
+        Dim key = ctx.PrimaryKey(table)
+        Dim qualifier = If(rest.Count > 0, Emit({rest.Last()}), table)
+        Return If(key.Length = 0, "", " ORDER BY " & String.Join(", ", key.Select(Function(c) qualifier & "." & c)))
+    End Function
 
     Private Function EmitRange(toks As List(Of Tok), a As Tok, b As Tok) As String
         Dim ia = toks.IndexOf(a), ib = toks.IndexOf(b)

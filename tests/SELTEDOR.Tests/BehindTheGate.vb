@@ -4,7 +4,7 @@
 ' the licensing object the settings read (the refusing one, as Engine_Initialize makes it),
 ' computer settings, the login that the command line's "login" option would give (SQL
 ' authentication on the SQL Server stand-in 127.0.0.1, sa), the program's access object for the
-' test database (env SELTEDOR_TEST_DB, default SelraDorTest), created when missing as
+' test database (env SELTEDOR_TEST_DB, default SelraDorTest), deleted at a run's first Open and created as
 ' frmDPServerSelect's create does, InitializeServer_AccessDatabase (tables, indexes, keys,
 ' computer registration, version, processing lists, default data allocations), the accelerator
 ' check and the test CSW DLL. OpenMainForm adds frmDPMain's panels, menu and main dashboard.
@@ -19,6 +19,7 @@ Friend Module BehindTheGate
     Public Const PASSWORD As String = "Stand-in.1433"
 
     Private s_Opened As Boolean = False
+    Private s_Fresh As Boolean = False
     Private s_MainForm As frmDPMain = Nothing
     Private ReadOnly s_Lock As New Object
 
@@ -66,6 +67,9 @@ Friend Module BehindTheGate
                     GetType(modDPEngine).GetMethod("HandleMessageGenerated", BindingFlags.NonPublic Or BindingFlags.Static)), clsDPDatabaseAccess.Delegate_MessageGenerated)
                 SetEngineField("l_DB_MessageGenerated_Delegate", handler)
                 g_DBAccess.NotifyOnMessageGenerated(handler)
+                ' A run starts its test database afresh: nothing an earlier run left (locks held by ended processes, data) is read.
+                If Not s_Fresh AndAlso Not g_DBAccess.DeleteDatabaseOnServer() Then Throw New Exception("Could not delete the test database of an earlier run.")
+                s_Fresh = True
             End If
 
             ' frmDPServerSelect: the database exists, or the user agrees to create it.

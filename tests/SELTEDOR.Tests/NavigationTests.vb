@@ -109,6 +109,14 @@ Public Class NavigationTests
         Dim project As New clsDPProject(name, 0)
         Assert.True(project.ID > 0)
         Assert.True(project.SetState(clsDPProject.ProjectStateEnum.Submitted))
+        ' Its raw data names the imported data; the raw data's row is written again after the routing table's.
+        Dim data As New clsDPExternalDataSource()
+        Assert.True(data.Storage_Add(Nothing, "") AndAlso data.SetDisplayName("Data of " & name))
+        Dim raw As New clsDPProjectDataTable(project.ID, 0, 0, CInt(data.ID), "", clsDPProjectDataTable.UsageTypeEnum.ExternalData_Raw)
+        Assert.True(New clsDPProjectDataTable(project.ID, 0, 0, 0, "", clsDPProjectDataTable.UsageTypeEnum.RoutingTable).ID > raw.ID)
+        Assert.True(raw.SetState(clsDPProjectDataTable.DataTableStateEnum.CleanData))
+        ' The maintenance's shrink, as on a database in use for a while: the server knows the table's size.
+        Assert.True(g_DBAccess.ShrinkDatabase())
         Try
             ' The tree raises its selection events once it has a window, as on the shown form.
             Dim handle As IntPtr = dashboard.tvProjectTree.Handle
@@ -120,6 +128,7 @@ Public Class NavigationTests
             dashboard.tvProjectTree.SelectedNode = node
             Assert.Equal("Selected Project: " & name, dashboard.grpSelectedProject.Text)
             Assert.Equal("Notes on " & name, dashboard.grpNotes.Text)
+            Assert.Equal("Data of " & name, dashboard.lblExternalData.Text)
             Assert.Equal("None", dashboard.lblModelCount.Text)
             Assert.Equal("None", dashboard.lblInputCount.Text)
 
