@@ -106,7 +106,7 @@ Public Module Catalog
         SetName(conn, sch, lname, "", newName)
     End Sub
 
-    ''' <summary>After DDL: identity columns may have changed.</summary>
+    ''' <summary>After DDL: identity columns and primary keys may have changed.</summary>
     Public Sub Invalidate()
         s_Identity.Clear()
         s_Keys.Clear()
