@@ -150,4 +150,14 @@ Friend Module BehindTheGate
     Friend Sub Click(target As Object, handler As String)
         target.GetType().GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(target, {target, EventArgs.Empty})
     End Sub
+
+    ''' <summary>Lets the window messages through for up to seconds, until done.</summary>
+    Friend Sub Pump(seconds As Double, done As Func(Of Boolean))
+        Dim until As Date = Now.AddSeconds(seconds)
+        Do While Now < until
+            Application.DoEvents()
+            If done() Then Exit Do
+            Threading.Thread.Sleep(50)
+        Loop
+    End Sub
 End Module

@@ -321,12 +321,4 @@ Public Class ChangeDatabaseTests
         BehindTheGate.Click(settings, "btnChangeDatabase_Click")
     End Sub
 
-    Private Shared Sub Pump(seconds As Double, done As Func(Of Boolean))
-        Dim until As Date = Now.AddSeconds(seconds)
-        Do While Now < until AndAlso Not done()
-            Application.DoEvents()
-            Thread.Sleep(100)
-        Loop
-    End Sub
-
 End Class

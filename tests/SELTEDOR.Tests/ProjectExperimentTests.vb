@@ -200,15 +200,6 @@ Public Class ExperimentFlow
         Return CType(Field(Form, "m_Panel"), ctlDPPanel())(type)
     End Function
 
-    Private Shared Sub Pump(seconds As Double, done As Func(Of Boolean))
-        Dim until As Date = Now.AddSeconds(seconds)
-        Do While Now < until
-            Application.DoEvents()
-            If done() Then Exit Do
-            Thread.Sleep(50)
-        Loop
-    End Sub
-
     ''' <summary>What tmrMain_Tick does every second.</summary>
     Private Shared Sub Heartbeat(seconds As Integer, done As Func(Of Boolean))
         Dim until As Date = Now.AddSeconds(seconds)
