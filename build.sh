@@ -18,12 +18,17 @@ build 003_part/src/App.vbproj "$OUT"
 build 002_SELTEDOR/src/App.vbproj "$OUT"
 dotnet build stubs/SqlServer/SqlServerStandIn.vbproj -c Release -nologo -v q -o "$OUT/sqlserver"
 for t in tests/*/*.vbproj; do build "$t" "$OUT/tests"; done
+# The modelling program is handed a breadboard from <program folder>/CSW DLLs/Breadboards, <network>.nsb in lower
+# case for each network that clsDPProcessingDefinition.InternalNeuralNetworkEnum_FileName names: blank placeholders.
+NETWORKS=$(sed -n '/InternalNeuralNetworkEnum_FileName() As String =/,/}/s/^ *"\(.*\)".*/\L\1/p' 002_SELTEDOR/src/clsDPProcessingDefinition.vb | grep -vx error)
 # The deploy dialog copies GarbeNo.dll, GarbeNo.tlb and the inspector from <program folder>/Deployment/64-Bit;
 # the COM type library GarbeNo.tlb can't be made here, so a blank placeholder stands in for it.
 for d in "$OUT" "$OUT/tests"; do
   build 003_part/src/App.vbproj "$d/Deployment/64-Bit"
   cp "$OUT"/lib*32.so "$d/Deployment/64-Bit/"
   : > "$d/Deployment/64-Bit/GarbeNo.tlb"
+  mkdir -p "$d/CSW DLLs/Breadboards"
+  for n in $NETWORKS; do : > "$d/CSW DLLs/Breadboards/$n.nsb"; done
 done
 
 [ "${1:-}" = build ] && exit 0

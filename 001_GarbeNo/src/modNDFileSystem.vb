@@ -125,7 +125,7 @@ Module modNDFileSystem
     ''' Whether the folder exists; createIfMissing makes it first when it does not.
     ''' </summary>
     Public Function FileSystem_FolderExists(ByVal folder As String, _
-                                            Optional ByVal createIfMissing As Boolean = False, _
+                                            Optional ByVal createIfMissing As Boolean = True, _
                                             Optional ByVal displayErrors As Boolean = False, _
                                             Optional ByVal retryCount As Integer = 0, _
                                             Optional ByVal retryDelaySeconds As Single = 0, _

@@ -110,7 +110,7 @@ Partial Class frmDPPromptYesNo
         Me.MinimizeBox = False
         Me.Name = "frmDPPromptYesNo"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
-        Me.Text = "NeuroSolutions Infinity"
+        Me.Text = "Question"
         Me.TopMost = True
         Me.grpClose.ResumeLayout(False)
         Me.ResumeLayout(False)

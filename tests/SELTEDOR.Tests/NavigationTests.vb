@@ -58,7 +58,7 @@ Public Class NavigationTests
         Dim form As frmDPMain = BehindTheGate.OpenMainForm()
         Assert.True(form.RestoreInfoBoxes())
         Assert.True(form.SetInfoBox(frmDPMain.InfoBoxIndexEnum.Main_NoProjects, frmDPMain.InfoBoxLocationEnum.TopCenter))
-        Assert.Equal("Welcome to NeuroSolutions Infinity!" & vbNewLine & "To get started analyzing data, press Create New Project.", form.lblInfo.Text)
+        Assert.Equal(frmDPMain.InfoBoxIndexEnumString(frmDPMain.InfoBoxIndexEnum.Main_NoProjects).Replace("<BR>", vbNewLine), form.lblInfo.Text)
         Assert.Equal(frmDPMain.InfoBoxLocationEnum.TopCenter, InfoBoxLocation(form))
 
         Click(form, "btnCloseInfo_Click")

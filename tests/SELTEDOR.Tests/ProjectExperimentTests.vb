@@ -32,6 +32,8 @@ Public Class ExperimentFlow
     Public ReadOnly Property HaltConditions As String = ""
     ''' <summary>What the SMTP sink on 127.0.0.1 received while the experiment ran.</summary>
     Public ReadOnly Property Mail As String = ""
+    ''' <summary>What the modelling program's stand-in received from the model subpanel, then from the main dashboard.</summary>
+    Public ReadOnly Property Receipts As New List(Of String)
 
     Private Const ROWS As Integer = 300
     Private Const HEARTBEAT_SECONDS As Integer = 120
@@ -132,6 +134,30 @@ Public Class ExperimentFlow
             Counts("StateAfterPause") = Database_ExperimentStateForExperimentID(ExperimentID)
             Click(dashboard, "btnPausePlay_Click")
             Counts("StateAfterResume") = Database_ExperimentStateForExperimentID(ExperimentID)
+
+            ' J24: the model on the production list, "Open Model in ..." of the model subpanel and of the
+            ' main dashboard's production list, with the modelling program registered; its stand-in writes
+            ' what it received beside each breadboard copy.
+            If ShownModel IsNot Nothing Then
+                Dim setAside As Boolean = CType(Field(modelPanel, "m_DataAllocationSet"), clsDPDataAllocation.DataAllocationSetEnum) = clsDPDataAllocation.DataAllocationSetEnum.SetAside
+                SettingsAdminTests.WithModellingProgramRegistered("7005",
+                    Sub()
+                        If Not ShownModel.CreateProductionDefinition(setAside) Then Return
+                        Dim definition As clsDPProductionDefinition = ShownModel.ProductionDefinition(setAside)
+                        Dim main As ctlDPPanel = Panel(ctlDPPanel.PanelTypeEnum.MainDashboard)
+                        GetType(ctlDPPanel_MainDashboard).GetField("m_SelectedProductionDefinition", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(main, definition)
+                        Dim openModel As Func(Of Object, String, String, String) =
+                            Function(target, handler, folder)
+                                Dim receipt As String = Path.Combine(Folder_BreadboardTarget(), folder, definition.Name & ".nsb.received.txt")
+                                File.Delete(receipt)
+                                Click(target, handler)
+                                Return SettingsAdminTests.WaitForFile(receipt, "Weights:", 20)
+                            End Function
+                        Receipts.Add(openModel(modelPanel, "mitNeuroSolutions_Click", definition.Name))
+                        Receipts.Add(openModel(main, "mitOpenInNeuroSolutions_Click", ""))
+                        ShownModel.Storage_DeleteProductionDefinition(setAside)
+                    End Sub)
+            End If
 
             ' J18: with the earliest halt trigger, the engine's alert monitor (MonitorActions) halts the
             ' experiment once its best model is explored enough (a few minutes here: the input
@@ -411,6 +437,18 @@ Public Class ProjectExperimentTests
         Assert.Equal(CLng(clsDPExperiment.ExperimentStateEnum.Deleted), m_Flow.Counts("StateAfterDelete"))
         Assert.Equal(0L, m_Flow.Counts("ExperimentsLeft"))
         Assert.Equal(0L, m_Flow.Counts("TasksLeft"))
+    End Sub
+
+    <Fact>
+    Public Sub J24_OpenModelHandsBreadboardDataAndWeightsToTheModellingProgram()
+        Assert.Equal(2, m_Flow.Receipts.Count)
+        For Each receipt As String In m_Flow.Receipts
+            Assert.Contains("Breadboard: ", receipt)
+            Assert.Contains("Data set Training, inputFile ", receipt)
+            Assert.Contains("Data set Testing, desiredFile ", receipt)
+            Assert.Contains("Weights: ", receipt)
+            Assert.DoesNotContain("(missing)", receipt)
+        Next
     End Sub
 
 End Class

@@ -3,7 +3,7 @@ Imports System.Threading
 
 ' Settings and administration behind the licence gate, driven through the panels' own handlers:
 ' J31 data allocation schemes, J32 processing lists, J33 computer settings, J34 maintenance and the
-' error log, J24 opening a model in the external modelling program (its stand-in in
+' error log, J24's release check for the external modelling program (its stand-in in
 ' stubs/ModellingProgram, found through the registry).
 Public Class SettingsAdminTests
 
@@ -267,46 +267,26 @@ Public Class SettingsAdminTests
     End Sub
 
     ' ---- J24: open a model in the external modelling program --------------------------------------
-    ' The program is found through the registry (release and folder), started through
-    ' CreateObject and handed the breadboard and definition files (a definition imported from a
-    ' file has no source model, so no training data files go with it).
-
-    <Fact>
-    Public Sub J24_ModellingProgramReceivesTheFiles()
-        WithModellingProgramRegistered("7005",
-            Sub()
-                Assert.True(NDProduct_NeuroSolutions_IsInstalled())
-                Dim name As String = "H15 model " & Guid.NewGuid().ToString("N").Substring(0, 8)
-                Dim breadboard As String = Path.Combine(Folder_BreadboardTarget(), name & ".nsb")
-                Dim written As String = Path.Combine(Folder_BreadboardTarget(), name & ".nid")
-                File.Delete(breadboard & ".received.txt")
-                Assert.Empty(OpenFromDashboard(name))
-
-                Dim receipt As String = WaitForFile(breadboard & ".received.txt", "Weights:", 20)
-                Assert.Contains("Breadboard: " & breadboard, receipt)
-                Assert.Contains("Weights: " & written, receipt)
-                Dim errorMessage As String = ""
-                Assert.True(New clsDPProductionDefinition(written, Nothing, errorMessage).IsValid, errorMessage)
-                For Each workFile As String In {breadboard, breadboard & ".received.txt", written}
-                    File.Delete(workFile)
-                Next
-            End Sub)
-    End Sub
+    ' The program is found through the registry (release and folder); the files it receives are
+    ' checked in the experiment flow (ProjectExperimentTests), where a trained model is at hand.
 
     <Fact>
     Public Sub J24_ReleaseBelow7005IsRefused()
+        Dim dashboard As ctlDPPanel_MainDashboard = ShowPanel(Of ctlDPPanel_MainDashboard)(ctlDPPanel.PanelTypeEnum.MainDashboard, False)
+        Dim title As String = ""
         WithModellingProgramRegistered("7004",
-            Sub()
-                Dim name As String = "H15 model " & Guid.NewGuid().ToString("N").Substring(0, 8)
-                Assert.Equal({"NeuroSolutions 7.0.0.5 Or Later Required"}, OpenFromDashboard(name).Select(Function(p) p.Split(":"c)(0)).ToArray())
-                Assert.False(File.Exists(Path.Combine(Folder_BreadboardTarget(), name & ".nsb")))
-            End Sub)
+            Sub() Answering(Of frmDPPromptOk)(Sub(prompt)
+                                                  title = prompt.lblTitle.Text
+                                                  prompt.DialogResult = DialogResult.OK
+                                              End Sub,
+                                              Sub() Click(dashboard, "mitOpenInNeuroSolutions_Click")))
+        Assert.EndsWith(" 7.0.0.5 Or Later Required", title)
     End Sub
 
-    ' The registry entry an installation makes (Mono's file registry) for the release given; an
-    ' entry already there is put back afterwards.
-    Private Shared Sub WithModellingProgramRegistered(release As String, action As Action)
-        Const KEY As String = "SOFTWARE\GallaVan, Inc.\NeuroSolutions"
+    ' The registry entry an installation makes (Mono's file registry) for the release given, naming
+    ' the tests' folder, where the stand-in is; an entry already there is put back afterwards.
+    Friend Shared Sub WithModellingProgramRegistered(release As String, action As Action)
+        Const KEY As String = ModellingProgram.Program.REGISTRY_KEY
         Dim before As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(KEY)
         Dim previous As Dictionary(Of String, Object) = If(before Is Nothing, Nothing, before.GetValueNames().ToDictionary(Function(n) n, Function(n) before.GetValue(n)))
         If before IsNot Nothing Then before.Close()
@@ -327,90 +307,6 @@ Public Class SettingsAdminTests
             End If
         End Try
     End Sub
-
-    ' The main dashboard's "Open Model in NeuroSolutions" for a production definition with a
-    ' network column (imported from a .nid): the breadboard installed for its network is copied
-    ' to the breadboard folder with the definition written beside it, and both go to the program.
-    ' Returns the prompts shown ("title: message"), each closed with OK.
-    Private Shared Function OpenFromDashboard(name As String) As List(Of String)
-        Dim work As String = Path.Combine(Path.GetTempPath(), "SELTEDOR.Tests.Modelling")
-        Directory.CreateDirectory(work)
-        Dim errorMessage As String = ""
-        Dim definition As New clsDPProductionDefinition(WriteNetworkNid(Path.Combine(work, name & ".nid"), name), Nothing, errorMessage)
-        Assert.True(definition.IsValid, errorMessage)
-        Dim installed As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CSW DLLs", "Breadboards")
-        Directory.CreateDirectory(installed)
-        File.WriteAllText(Path.Combine(installed, "mlp_1.nsb"), "breadboard")
-
-        Dim dashboard As ctlDPPanel_MainDashboard = ShowPanel(Of ctlDPPanel_MainDashboard)(ctlDPPanel.PanelTypeEnum.MainDashboard, False)
-        GetType(ctlDPPanel_MainDashboard).GetField("m_SelectedProductionDefinition", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(dashboard, definition)
-        Dim prompts As New List(Of String)
-        Dim timer As New System.Windows.Forms.Timer With {.Interval = 200}
-        AddHandler timer.Tick,
-            Sub()
-                For Each prompt As frmDPPromptOk In Application.OpenForms.OfType(Of frmDPPromptOk).Where(Function(f) f.Visible).ToList()
-                    prompts.Add(CType(Field(prompt, "lblTitle"), Label).Text & ": " & CType(Field(prompt, "rtbMessage"), RichTextBox).Text)
-                    prompt.DialogResult = DialogResult.OK
-                Next
-            End Sub
-        timer.Start()
-        Try
-            Assert.True(CBool(GetType(ctlDPPanel_MainDashboard).GetMethod("OpenSelectedProductionModelInNeuroSolutions", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(dashboard, Nothing)))
-        Finally
-            timer.Dispose()
-            Assert.True(definition.Storage_Delete("", Nothing, Nothing))
-        End Try
-        Return prompts
-    End Function
-
-    ' A .nid (the definition file format: checksum of the definition node, encrypted version key)
-    ' with the inputs A and B and the output "Model" from the network MLP_1.
-    Private Shared Function WriteNetworkNid(fileName As String, name As String) As String
-        Dim doc As New Xml.XmlDocument()
-        Dim root As Xml.XmlNode = doc.CreateElement(clsDPProductionDefinition.XML_ROOTNODENAME)
-        Dim model As Xml.XmlNode = XML_CreateNewNode(doc, clsDPProductionDefinition.XML_MODELNODENAME)
-        XML_SetValue(doc, model, "DefinitionVersion", 1L)
-        XML_SetValue(doc, model, "Name", name)
-        XML_SetValue(doc, model, "TemporalBufferSize", 0L)
-        XML_SetValue(doc, model, "CreationDate", Now)
-        XML_SetValue(doc, model, "WeightType", CLng(clsDPProductionDefinition.WeightTypeEnum.ProjectWeights))
-        For index As Integer = 1 To 3
-            Dim column As Xml.XmlNode = XML_CreateNewNode(doc, "Column")
-            XML_SetValue(doc, column, "Name", If(index = 3, "Model", ChrW(AscW("A"c) + index - 1)))
-            XML_SetValue(doc, column, "ValueType", "Double")
-            XML_SetValue(doc, column, "ColumnIndex", CLng(index))
-            If index = 3 Then
-                XML_SetValue(doc, column, "ProcessingType", clsDPProcessingDefinition.ProcessingTypeEnumString(clsDPProcessingDefinition.ProcessingTypeEnum.Neural_Internal_CSWDLL))
-                XML_SetValue(doc, column, "InternalNetwork", clsDPProcessingDefinition.InternalNeuralNetworkEnum_FileName(clsDPProcessingDefinition.InternalNeuralNetworkEnum.MLP_1))
-                XML_SetValue(doc, column, "DLLName", "MLP_1.dll")
-            Else
-                XML_SetValue(doc, column, "ProcessingType", "Unset")
-            End If
-            XML_SetValue(doc, column, "OutputNumber", 1L)
-            XML_SetValue(doc, column, "NumberOfOutputs", 1L)
-            XML_SetValue(doc, column, "TemporalLag", 0L)
-            XML_SetValue(doc, column, "Usage", If(index = 3, "Output", "SourceColumn_Required"))
-            If index = 3 Then
-                For inputIndex As Integer = 0 To 1
-                    Dim input As Xml.XmlNode = XML_CreateNewNode(doc, "Input")
-                    XML_SetValue(doc, input, "InputIndex", CLng(inputIndex))
-                    XML_SetValue(doc, input, "ColumnIndex", CLng(inputIndex + 1))
-                    XML_AppendNode(column, input)
-                Next
-            End If
-            XML_AppendNode(model, column)
-        Next
-        Dim checkSum As Integer = ChecksumForString(model.InnerText)
-        XML_AppendNode(root, model)
-        Dim key As Xml.XmlNode = XML_CreateNewNode(doc, clsDPProductionDefinition.XML_VERSIONKEYNODENAME)
-        XML_SetValue(doc, key, clsDPProductionDefinition.XML_VERSIONKEYNODENAME,
-                     Encrypt(checkSum & "|" & CInt(clsDPProductionDefinition.DeploymentLevelEnum.InfinityExport) & "|" & Now.ToString(clsDPProductionDefinition.XML_DATEFORMAT, Globalization.CultureInfo.InvariantCulture),
-                             checkSum.ToString() & "VERSION-KEY-MASK-PLACEHOLDER"))
-        XML_AppendNode(root, key)
-        doc.AppendChild(root)
-        doc.Save(fileName)
-        Return fileName
-    End Function
 
 #Region " Helpers "
 
@@ -479,7 +375,7 @@ Public Class SettingsAdminTests
         Return Nothing
     End Function
 
-    Private Shared Function WaitForFile(fileName As String, mark As String, seconds As Integer) As String
+    Friend Shared Function WaitForFile(fileName As String, mark As String, seconds As Integer) As String
         Dim deadline As Date = Date.UtcNow.AddSeconds(seconds)
         Do
             Try

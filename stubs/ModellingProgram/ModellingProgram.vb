@@ -1,27 +1,27 @@
-' Stand-in for the external modelling program NeuroSolutions (a host program that cannot be had
-' here). SELTEDOR finds it through the registry (HKLM\SOFTWARE\GallaVan, Inc.\NeuroSolutions:
-' CurrentRelease, InstallDirectory; modNDProducts) and drives it late-bound through
-' CreateObject("NeuroSolutions.Application"): openBreadboard(file), then Send(command) for the
-' input, desired and weights files. There is no COM here: Mono's CreateObject makes the class
-' below (its ProgId) from the program's folder; that object starts the program named by the
-' registry and hands it each call as a line on its standard input. The program checks each file
-' it receives and says so, on its standard output and in "<breadboard>.received.txt".
-'   NeuroSolutions.exe /register     writes the registry entry (release 7005, its own folder)
-'   NeuroSolutions.exe /unregister   removes it
-'   NeuroSolutions.exe               reads "open<TAB>file" / "send<TAB>command" lines until end of input
+' Stand-in for the external modelling program (a host program that cannot be had here). SELTEDOR
+' finds it through the registry (the key that modNDProducts reads: CurrentRelease,
+' InstallDirectory) and drives it late-bound through CreateObject with the ProgId below:
+' openBreadboard(file), then Send(command) for the input, desired and weights files. There is no
+' COM here: Mono's CreateObject makes the class below (its ProgId) from the program's folder; that
+' object starts the program named by the registry and hands it each call as a line on its
+' standard input. The program checks each file it receives and says so, on its standard output
+' and in "<breadboard>.received.txt".
+'   ModellingProgram.exe /register     writes the registry entry (release 7005, its own folder)
+'   ModellingProgram.exe /unregister   removes it
+'   ModellingProgram.exe               reads "open<TAB>file" / "send<TAB>command" lines until end of input
 
 Imports System.Diagnostics
 Imports System.Runtime.InteropServices
 Imports System.Text.RegularExpressions
 Imports Microsoft.Win32
 
-Namespace NeuroSolutions
+Namespace ModellingProgram
 
     Public Module Program
 
         Public Const REGISTRY_KEY As String = "SOFTWARE\GallaVan, Inc.\NeuroSolutions"
         Public Const RELEASE As String = "7005"
-        Public Const PROGRAM_FILE As String = "NeuroSolutions.exe"
+        Public Const PROGRAM_FILE As String = "ModellingProgram.exe"
 
         Private ReadOnly s_AddFile As New Regex("^(inputFile|desiredFile)\.addFile\(""(.*)"",\s*FALSE\)$")
         Private ReadOnly s_DataSet As New Regex("^(inputFile|desiredFile)\.setDataSetForActiveFile\(""(.*)""\)$")
@@ -89,7 +89,7 @@ Namespace NeuroSolutions
                 If key IsNot Nothing Then folder = CStr(key.GetValue("InstallDirectory"))
             End Using
             If String.IsNullOrEmpty(folder) OrElse Not File.Exists(Path.Combine(folder, Program.PROGRAM_FILE)) Then
-                Throw New FileNotFoundException("NeuroSolutions is not installed.")
+                Throw New FileNotFoundException("The modelling program is not installed.")
             End If
             Dim start As New ProcessStartInfo(Path.Combine(folder, Program.PROGRAM_FILE)) With {
                 .UseShellExecute = False, .RedirectStandardInput = True, .WorkingDirectory = folder}
