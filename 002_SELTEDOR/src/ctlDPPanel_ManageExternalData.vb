@@ -146,6 +146,9 @@ Friend Class ctlDPPanel_ManageExternalData
         success = False
       End If
       m_GridWrapper_ExternalData.Refresh(CurrentExternalDataSourceID, False, False, False, connection)
+      ' The refresh selects its row while selection changes are ignored: the highlighted row is
+      ' loaded here as a click on it would load it.
+      dgvExternalData_SelectionChanged(dgvExternalData, EventArgs.Empty)
     End If
 
 		Return success

@@ -224,6 +224,10 @@ Friend Class ctlDPPanel_RunProduction
                 If m_ProductionDefinition.LastExternalDataSourceID <> 0 Then
                     HandleNewDataSelection(m_ProductionDefinition.LastExternalDataSourceID, True, False, connection)
                 End If
+                ' The refresh selects its row while selection changes are ignored, and a row already
+                ' highlighted raises no SelectionChanged when selected again: the highlighted row is
+                ' loaded here.
+                HandleNewDataSelection(m_GridWrapper_ExternalData.SelectedID, False, False, connection)
             End If
             If Not UpdateDisplay(connection) Then UpdateContext = False
         End If

@@ -205,13 +205,12 @@ Public Class ImportDataTests
     Public Sub J8_ImportedDataShowsRenamesAndDeletes()
         Dim name As String = "Imported manage " & Unique()
         Dim entry As clsDPExternalDataSource = ImportFile(Function(p) p.rdoTextFile, WriteCsv("manage.csv", 30), name)
-        Dim tableName As String = entry.LocalDataTableName
 
-        ' Show: listed in the upper grid; selected, its rows fill the lower grid.
+        ' Show: after the import its entry is highlighted in the upper grid and its rows fill the lower grid.
         Dim panel As ctlDPPanel_ManageExternalData = ShowPanel(Of ctlDPPanel_ManageExternalData)(ctlDPPanel.PanelTypeEnum.ManageExternalData)
         Dim list As DataGridView = panel.dgvExternalData
-        Assert.Contains(list.Rows.Cast(Of DataGridViewRow), Function(r) CInt(r.Cells("ID").Value) = entry.ID AndAlso CStr(r.Cells("Name").Value) = name)
-        Assert.True(panel.HandleNewDataSelection(entry.ID, False))
+        Assert.Equal(entry.ID, CInt(list.SelectedRows(0).Cells("ID").Value))
+        Assert.Equal(name, CStr(list.SelectedRows(0).Cells("Name").Value))
         Assert.True(panel.HandleTimer())
         Assert.Equal(30, panel.dgvSelectedData.Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
         Dim nameBox As TextBox = panel.txtDataName
@@ -224,12 +223,24 @@ Public Class ImportDataTests
         Click(panel, "btnChangeName_Click")
         Assert.Equal(newName, Database_GetExternalDataSourceEntryForID(entry.ID, Nothing).DisplayName)
 
-        ' Delete: the entry and its table go.
+        ' Delete: another import from the panel's Add comes back highlighted; Delete asks for that
+        ' entry, and it and its table go while the renamed one stays.
+        Click(panel, "btnAdd_Click")
+        Dim other As clsDPExternalDataSource = ImportFile(Function(p) p.rdoTextFile, WriteCsv("other.csv", 30), name & " other")
+        Assert.True(BehindTheGate.OpenMainForm().PanelIsVisible(panel))
+        Assert.Equal(other.ID, CInt(list.SelectedRows(0).Cells("ID").Value))
         Assert.True(panel.btnDelete.Enabled)
-        SettingsAdminTests.Answering(Of frmDPPromptYesNo)(Sub(f) f.DialogResult = DialogResult.Yes, Sub() Click(panel, "btnDelete_Click"))
-        Assert.Null(Database_GetExternalDataSourceEntryForID(entry.ID, Nothing))
-        Assert.False(g_DBAccess.TableExists(tableName))
-        Assert.DoesNotContain(list.Rows.Cast(Of DataGridViewRow), Function(r) CInt(r.Cells("ID").Value) = entry.ID)
+        Dim question As String = ""
+        SettingsAdminTests.Answering(Of frmDPPromptYesNo)(Sub(f)
+                                                              question = f.rtbMessage.Text
+                                                              f.DialogResult = DialogResult.Yes
+                                                          End Sub, Sub() Click(panel, "btnDelete_Click"))
+        Assert.Equal("Do you want to delete '" & name & " other'?", question)
+        Assert.Null(Database_GetExternalDataSourceEntryForID(other.ID, Nothing))
+        Assert.False(g_DBAccess.TableExists(other.LocalDataTableName))
+        Assert.DoesNotContain(list.Rows.Cast(Of DataGridViewRow), Function(r) CInt(r.Cells("ID").Value) = other.ID)
+        Assert.Equal(newName, Database_GetExternalDataSourceEntryForID(entry.ID, Nothing).DisplayName)
+        entry.Storage_Delete("", Nothing, Nothing)
     End Sub
 
 #Region " Helpers "

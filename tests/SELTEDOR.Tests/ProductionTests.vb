@@ -155,6 +155,15 @@ Public Class ProductionTests
         BehindTheGate.Open()
         Dim definition As clsDPProductionDefinition = ImportSumDefinition("J26")
         Dim data As clsDPExternalDataSource = ImportRows("J26 data")
+        ' The run panel as frmDPMain.InitializePanels makes it at the program's start, so that this is
+        ' its first opening: for a new definition, the data just imported is highlighted and runs.
+        Dim main As frmDPMain = BehindTheGate.OpenMainForm()
+        Dim panels() As ctlDPPanel = CType(Field(main, "m_Panel"), ctlDPPanel())
+        Dim fresh As New ctlDPPanel_RunProduction With {.Dock = DockStyle.Fill, .Visible = False}
+        main.pnlFrame.Controls.Remove(panels(ctlDPPanel.PanelTypeEnum.RunProduction))
+        main.pnlFrame.Controls.Add(fresh)
+        Assert.True(fresh.InitializeResources(main))
+        panels(ctlDPPanel.PanelTypeEnum.RunProduction) = fresh
         Dim outputs As List(Of Double) = RunThroughPanel(definition, data)
         Assert.Equal(ExpectedSums(), outputs)
     End Sub
@@ -562,16 +571,20 @@ Public Class ProductionTests
     End Sub
 
     ' J26 as the user does it: the run panel opened for the definition (Run on the home screen's
-    ' production list), the data selected in its grid, "Run Data" pressed; after the production
+    ' production list) after the data's import, which leaves the data selected; its row clicked
+    ' in the grid unless it is highlighted already, "Run Data" pressed; after the production
     ' thread the panel's timer shows the output grid. Returns the output column "Model" (or the
     ' one named) of the output table in row order.
     Private Shared Function RunThroughPanel(definition As clsDPProductionDefinition, data As clsDPExternalDataSource, Optional outputColumn As String = "Model") As List(Of Double)
         Dim main As frmDPMain = BehindTheGate.OpenMainForm()
         main.CurrentProductionDefinitionID = definition.ID
+        main.CurrentExternalDataSourceID = data.ID
         Dim message As String = ""
         Assert.True(main.ChangeDisplay(ctlDPPanel.PanelTypeEnum.RunProduction, 0, 0, 0, message), message)
         Dim panel As ctlDPPanel_RunProduction = CType(CType(Field(main, "m_Panel"), ctlDPPanel())(ctlDPPanel.PanelTypeEnum.RunProduction), ctlDPPanel_RunProduction)
-        Assert.True(panel.HandleNewDataSelection(data.ID, False, False, Nothing))
+        Dim row As DataGridViewRow = panel.dgvExternalData.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(r.Cells("ID").Value) = data.ID)
+        If Not row.Selected Then panel.dgvExternalData.CurrentCell = row.Cells(1)
+        Assert.Equal("Selected Data: " & data.DisplayName, panel.grpProductionData.Text)
         Assert.Equal("ValidDataSelected", Field(panel, "m_ProductionState").ToString())
         Click(panel, "btnProductionAction_Click")
         Dim controller As clsDPThreadController = CType(Field(panel, "m_ThreadController_RunProduction"), clsDPThreadController)
