@@ -871,9 +871,9 @@ Friend Class ctlDPSubpanel_Model
         '
         If (m_DataAllocationSet = clsDPDataAllocation.DataAllocationSetEnum.Testing) Then
             If Not theModel Is Nothing Then
-                ' This depends on the enum order: every state from ProjectProcessingPending upward
-                ' counts as having data, except GarbageCollected.
-                hasData = (theModel.State >= clsDPModel.ModelStateEnum.ProjectProcessingPending) AndAlso (theModel.State <> clsDPModel.ModelStateEnum.GarbageCollected)
+                ' This depends on the enum order: every state from ExperimentProcessingCompleted
+                ' upward counts as having data, except GarbageCollected.
+                hasData = (theModel.State >= clsDPModel.ModelStateEnum.ExperimentProcessingCompleted) AndAlso (theModel.State <> clsDPModel.ModelStateEnum.GarbageCollected)
             End If
         Else
             ' For Leave-N-Out, the inputs shown come from the model produced by the project task

@@ -116,6 +116,9 @@ Friend Module BehindTheGate
             If s_MainForm Is Nothing Then
                 Dim form As New frmDPMain
                 g_MainForm = form
+                ' The start names it the application's main form (OnCreateMainForm), by which IsMainThread knows the main thread.
+                Dim app As Object = GetType(frmDPMain).Assembly.GetType("My.MyProject").GetProperty("Application", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+                CType(app, ApplicationServices.WindowsFormsApplicationBase).ApplicationContext.MainForm = form
                 Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
                 For Each stepName As String In {"InitializePanels", "InitializeMainMenu"}
                     Dim args() As Object = {""}
@@ -132,6 +135,18 @@ Friend Module BehindTheGate
             Return s_MainForm
         End SyncLock
     End Function
+
+    ''' <summary>Runs look with the main form shown as a user sees it, then leaves the form as OpenMainForm made it (never
+    ''' shown: no window). Its Load (Engine_Initialize, the licence gate) is not raised: OpenMainForm did what follows the gate.</summary>
+    Public Sub WithMainFormShown(form As frmDPMain, look As Action)
+        Dim events As ComponentModel.EventHandlerList = CType(GetType(ComponentModel.Component).GetProperty("Events", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), ComponentModel.EventHandlerList)
+        Dim load As Object = GetType(Form).GetField("LoadEvent", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        events.RemoveHandler(load, events(load))
+        form.Show()
+        look()
+        form.Hide()
+        GetType(Control).GetMethod("DestroyHandle", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form, Nothing)
+    End Sub
 
     ''' <summary>A field (or, failing that, a property) of target's class or its base classes.</summary>
     Friend Function Field(target As Object, name As String) As Object

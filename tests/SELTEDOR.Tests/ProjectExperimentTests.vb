@@ -56,10 +56,18 @@ Public Class ExperimentFlow
             Assert.True(computer.UpdateNotificationSettings("analyst@test.example", "selraDor@test.example", "127.0.0.1", sink.Port, False, "", ""))
 
             ' J9: the Create Project panel, data selected, statistics, desired column, Create.
+            ' The imported data is the current one, as the Import Data panel leaves it, so the panel's grid highlights it.
+            Form.CurrentExternalDataSourceID = DataSource.ID
             Assert.True(Form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.CreateProject, 0, 0, 0, "", True))
             Dim projectPanel As ctlDPPanel_CreateProject = CType(Panel(ctlDPPanel.PanelTypeEnum.CreateProject), ctlDPPanel_CreateProject)
             Assert.True(projectPanel.HandleNewDataSelection(DataSource.ID))
             Pump(60, Function() projectPanel.HandleTimer() AndAlso CInt(Field(projectPanel, "m_State")) >= 5)
+            ' The "Data Settings and Analysis" tab, in the shown window, lists the project's columns.
+            BehindTheGate.WithMainFormShown(Form, Sub()
+                                                      projectPanel.tctCreateProject.SelectedTab = projectPanel.tabCreateProjectData
+                                                      Pump(10, Function() projectPanel.HandleTimer() AndAlso projectPanel.dgvProjectColumns.RowCount > 0)
+                                                      Counts("ProjectColumnsShown") = projectPanel.dgvProjectColumns.RowCount
+                                                  End Sub)
             projectPanel.cboDesiredColumn.SelectedItem = "Y"
             Pump(1, Function() projectPanel.HandleTimer() AndAlso False)
             ProjectID = CType(Field(projectPanel, "m_Project"), clsDPProject).ID
@@ -102,6 +110,9 @@ Public Class ExperimentFlow
             ShownModel = CType(Field(modelPanel, "m_Model"), clsDPModel)
             ' The confusion matrix the subpanel's grid shows for its data set, beside the model's own counts.
             If ShownModel IsNot Nothing Then
+                ' Its Model Inputs list shows the model's inputs.
+                Counts("ModelInputs") = ShownModel.Inputs.Count
+                Counts("ModelInputsShown") = CType(Field(modelPanel, "lvInputs"), ListView).Items.Count
                 Dim shownSet As clsDPDataAllocation.DataAllocationSetEnum = CType(Field(modelPanel, "m_DataAllocationSet"), clsDPDataAllocation.DataAllocationSetEnum)
                 Dim grid As DataGridView = CType(Field(modelPanel, "dgvConfusionMatrix"), DataGridView)
                 Counts("ConfusionMatrixClasses") = ShownModel.NumberOfClasses
@@ -316,6 +327,7 @@ Public Class ProjectExperimentTests
         Assert.True(m_Flow.ProjectStateAfterCreate >= clsDPProject.ProjectStateEnum.Submitted, m_Flow.ProjectStateAfterCreate.ToString())
         Assert.Equal(1L, ExperimentFlow.Count("SELECT COUNT(*) FROM ProjectColumns INNER JOIN ProjectDataTables ON ProjectColumns.ProjectDataTableID = ProjectDataTables.ID WHERE ProjectDataTables.ProjectID = " & m_Flow.ProjectID & " AND ProjectDataTables.Usage = " & CInt(clsDPProjectDataTable.UsageTypeEnum.ExternalData_Raw) & " AND ProjectColumns.Name = 'Y' AND ProjectColumns.Usage = " & CInt(clsDPProjectColumn.UsageTypeEnum.Desired)))
         Assert.DoesNotContain(m_Flow.Prompts, Function(p) p.Contains("Cannot Create"))
+        Assert.Equal(5L, m_Flow.Counts("ProjectColumnsShown"))
     End Sub
 
     <Fact>
@@ -384,6 +396,8 @@ Public Class ProjectExperimentTests
     Public Sub J20_ExperimentDashboardShowsTheBestModel()
         Assert.NotNull(m_Flow.ShownModel)
         Assert.Equal(m_Flow.ExperimentID, m_Flow.ShownModel.ExperimentID)
+        Assert.True(m_Flow.Counts("ModelInputs") > 0)
+        Assert.Equal(m_Flow.Counts("ModelInputs"), m_Flow.Counts("ModelInputsShown"))
         Assert.Equal(2L, m_Flow.Counts("ConfusionMatrixClasses"))
         Assert.Equal(3L, m_Flow.Counts("ConfusionMatrixColumns"))
         Assert.True(m_Flow.Counts("ConfusionMatrixTotal") > 0)
