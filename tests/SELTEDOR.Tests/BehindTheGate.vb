@@ -148,6 +148,9 @@ Friend Module BehindTheGate
         GetType(Control).GetMethod("DestroyHandle", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form, Nothing)
     End Sub
 
+    ''' <summary>modDPGlobals.g_MainThreadID, the thread IsMainThread takes for the main thread.</summary>
+    Friend ReadOnly Property MainThreadField As FieldInfo = GetType(modDPGlobals).GetField("g_MainThreadID", BindingFlags.NonPublic Or BindingFlags.Static)
+
     ''' <summary>A field (or, failing that, a property) of target's class or its base classes.</summary>
     Friend Function Field(target As Object, name As String) As Object
         Dim t As Type = target.GetType()

@@ -211,7 +211,7 @@ Public Class ChangeDatabaseTests
     Public Sub ChangeDatabaseAndItsCancelLeaveTheWindowAndTheHeartbeatRunning()
         Dim form As frmDPMain = BehindTheGate.OpenMainForm()
         ' The main form's thread is the main thread: the engine's waits let the main timer tick.
-        Dim mainThread As FieldInfo = GetType(modDPGlobals).GetField("g_MainThreadID", BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim mainThread As FieldInfo = BehindTheGate.MainThreadField
         Dim mainThreadID As Object = mainThread.GetValue(Nothing)
         mainThread.SetValue(Nothing, CurrentThreadID())
         Dim message As String = ""

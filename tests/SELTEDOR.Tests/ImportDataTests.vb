@@ -17,12 +17,12 @@ Public Class ImportDataTests
         ' selection is put back afterwards (a panel shown later would look for a deleted entry).
         m_ExternalDataSourceID = BehindTheGate.OpenMainForm().CurrentExternalDataSourceID
         ' The panel's state changes reach its controls only on the program's main thread.
-        m_MainThreadID = MainThreadField.GetValue(Nothing)
-        MainThreadField.SetValue(Nothing, CurrentThreadID())
+        m_MainThreadID = BehindTheGate.MainThreadField.GetValue(Nothing)
+        BehindTheGate.MainThreadField.SetValue(Nothing, CurrentThreadID())
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        MainThreadField.SetValue(Nothing, m_MainThreadID)
+        BehindTheGate.MainThreadField.SetValue(Nothing, m_MainThreadID)
         BehindTheGate.OpenMainForm().CurrentExternalDataSourceID = m_ExternalDataSourceID
         Try
             Directory.Delete(m_Folder, True)
@@ -244,12 +244,6 @@ Public Class ImportDataTests
     End Sub
 
 #Region " Helpers "
-
-    Private Shared ReadOnly Property MainThreadField As FieldInfo
-        Get
-            Return GetType(modDPGlobals).GetField("g_MainThreadID", BindingFlags.NonPublic Or BindingFlags.Static)
-        End Get
-    End Property
 
     Private Shared Function Unique() As String
         Return Guid.NewGuid().ToString("N").Substring(0, 8)

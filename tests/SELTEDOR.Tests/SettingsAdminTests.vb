@@ -327,9 +327,9 @@ Public Class SettingsAdminTests
                     GetType(frmDPMain).GetMethod(stepName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(s_Form, {""})
                 Next
             End Try
-            ' The thread of the main form is the main thread (IsMainThread learns it from the
-            ' application's main form, which the test runner has not).
-            GetType(modDPGlobals).GetField("g_MainThreadID", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, CurrentThreadID())
+            ' The thread of the main form is the main thread (IsMainThread keeps the first thread that
+            ' asks while the main form has no window, which may be another test's).
+            BehindTheGate.MainThreadField.SetValue(Nothing, CurrentThreadID())
         End If
         Dim form As frmDPMain = s_Form
         Dim message As String = ""
