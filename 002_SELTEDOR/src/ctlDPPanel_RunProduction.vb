@@ -224,9 +224,8 @@ Friend Class ctlDPPanel_RunProduction
                 If m_ProductionDefinition.LastExternalDataSourceID <> 0 Then
                     HandleNewDataSelection(m_ProductionDefinition.LastExternalDataSourceID, True, False, connection)
                 End If
-                ' The refresh selects its row while selection changes are ignored, and a row already
-                ' highlighted raises no SelectionChanged when selected again: the highlighted row is
-                ' loaded here.
+                ' With no data last run (a definition imported from a file), the row the refresh
+                ' selected while selection changes were ignored is loaded here.
                 HandleNewDataSelection(m_GridWrapper_ExternalData.SelectedID, False, False, connection)
             End If
             If Not UpdateDisplay(connection) Then UpdateContext = False
@@ -396,6 +395,9 @@ Friend Class ctlDPPanel_RunProduction
                     'Can't be adding output to something that doesn't exist
                 End If
             Else
+                ' Forgotten, so that the row selected next loads even if it is the same one: the
+                ' grid's first showing clears its selection, then selects the row again.
+                m_SelectedExternalData = Nothing
                 grpProductionData.Text = "No Data Selected"
                 grpProductionData.ClearText2()
                 m_ProductionState = ProductionStateEnum.NoDataSelected

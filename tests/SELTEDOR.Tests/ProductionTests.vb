@@ -153,10 +153,14 @@ Public Class ProductionTests
     <Fact>
     Public Sub J26_RunProductionWritesOneOutputRowPerInputRow()
         BehindTheGate.Open()
-        Dim definition As clsDPProductionDefinition = ImportSumDefinition("J26")
-        Dim data As clsDPExternalDataSource = ImportRows("J26 data")
+        ' A model put on the production list (J25): the data last run with its definition is the
+        ' model's project data.
+        Dim model As clsDPModel = MakeSumModel("J26")
+        Assert.True(model.CreateProductionDefinition(False, Nothing))
+        Dim definition As clsDPProductionDefinition = Database_ProductionDefinitionForID(model.ProductionDefinitionID(False), Nothing)
+        Dim data As clsDPExternalDataSource = Database_GetExternalDataSourceEntryForID(definition.LastExternalDataSourceID, Nothing)
         ' The run panel as frmDPMain.InitializePanels makes it at the program's start, so that this is
-        ' its first opening: for a new definition, the data just imported is highlighted and runs.
+        ' its first opening, in the shown window: that data is highlighted, loaded and runs.
         Dim main As frmDPMain = BehindTheGate.OpenMainForm()
         Dim panels() As ctlDPPanel = CType(Field(main, "m_Panel"), ctlDPPanel())
         Dim fresh As New ctlDPPanel_RunProduction With {.Dock = DockStyle.Fill, .Visible = False}
@@ -164,7 +168,9 @@ Public Class ProductionTests
         main.pnlFrame.Controls.Add(fresh)
         Assert.True(fresh.InitializeResources(main))
         panels(ctlDPPanel.PanelTypeEnum.RunProduction) = fresh
-        Dim outputs As List(Of Double) = RunThroughPanel(definition, data)
+        Dim sum As String = definition.Columns(Nothing).Single(Function(c) c.ProcessingType = clsDPProcessingDefinition.ProcessingTypeEnum.Function_Internal).Name
+        Dim outputs As List(Of Double) = Nothing
+        BehindTheGate.WithMainFormShown(main, Sub() outputs = RunThroughPanel(definition, data, sum))
         Assert.Equal(ExpectedSums(), outputs)
     End Sub
 
@@ -571,10 +577,10 @@ Public Class ProductionTests
     End Sub
 
     ' J26 as the user does it: the run panel opened for the definition (Run on the home screen's
-    ' production list) after the data's import, which leaves the data selected; its row clicked
-    ' in the grid unless it is highlighted already, "Run Data" pressed; after the production
-    ' thread the panel's timer shows the output grid. Returns the output column "Model" (or the
-    ' one named) of the output table in row order.
+    ' production list) after the data's import, which leaves the data selected; the highlighted row
+    ' is the data loaded; the data's row clicked unless it is highlighted already, "Run Data"
+    ' pressed; after the production thread the panel's timer shows the output grid. Returns the
+    ' output column "Model" (or the one named) of the output table in row order.
     Private Shared Function RunThroughPanel(definition As clsDPProductionDefinition, data As clsDPExternalDataSource, Optional outputColumn As String = "Model") As List(Of Double)
         Dim main As frmDPMain = BehindTheGate.OpenMainForm()
         main.CurrentProductionDefinitionID = definition.ID
@@ -582,6 +588,7 @@ Public Class ProductionTests
         Dim message As String = ""
         Assert.True(main.ChangeDisplay(ctlDPPanel.PanelTypeEnum.RunProduction, 0, 0, 0, message), message)
         Dim panel As ctlDPPanel_RunProduction = CType(CType(Field(main, "m_Panel"), ctlDPPanel())(ctlDPPanel.PanelTypeEnum.RunProduction), ctlDPPanel_RunProduction)
+        Assert.Equal("Selected Data: " & CStr(panel.dgvExternalData.SelectedRows(0).Cells("Name").Value), panel.grpProductionData.Text)
         Dim row As DataGridViewRow = panel.dgvExternalData.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(r.Cells("ID").Value) = data.ID)
         If Not row.Selected Then panel.dgvExternalData.CurrentCell = row.Cells(1)
         Assert.Equal("Selected Data: " & data.DisplayName, panel.grpProductionData.Text)
