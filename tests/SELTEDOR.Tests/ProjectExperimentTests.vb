@@ -28,6 +28,8 @@ Public Class ExperimentFlow
     Public ReadOnly Property Counts As New Dictionary(Of String, Long)
     Friend ReadOnly Property ShownModel As clsDPModel
     Public ReadOnly Property OutputValues As New List(Of String)
+    ''' <summary>The Name cells of View Columns, opened from the project dashboard, then from the experiment dashboard, and any thread exception.</summary>
+    Public ReadOnly Property ColumnsShown As New List(Of String)
     Public ReadOnly Property HaltedReason As String = ""
     Public ReadOnly Property HaltConditions As String = ""
     ''' <summary>What the SMTP sink on 127.0.0.1 received while the experiment ran.</summary>
@@ -139,6 +141,22 @@ Public Class ExperimentFlow
                 Next
                 Click(outputs, "btnClose_Click")
             End If
+
+            ' J20: View Raw Inputs of the project dashboard, Close, then of the experiment dashboard, in the shown window;
+            ' an exception while it paints is kept, as frmDPMain_Load's handler would log it.
+            Dim onThreadException As ThreadExceptionEventHandler = Sub(sender, e) ColumnsShown.Add("Thread exception: " & e.Exception.Message)
+            AddHandler Application.ThreadException, onThreadException
+            BehindTheGate.WithMainFormShown(Form, Sub()
+                                                      For Each context As ctlDPPanel.PanelTypeEnum In {ctlDPPanel.PanelTypeEnum.ProjectDashboard, ctlDPPanel.PanelTypeEnum.ExperimentDashboard}
+                                                          Assert.True(Form.ChangeDisplay(context, ProjectID, If(context = ctlDPPanel.PanelTypeEnum.ExperimentDashboard, ExperimentID, 0)))
+                                                          Click(Panel(context), "btnViewRawInputs_Click")
+                                                          Dim view As ctlDPPanel_ViewColumns = CType(Panel(ctlDPPanel.PanelTypeEnum.ViewColumns), ctlDPPanel_ViewColumns)
+                                                          Pump(1, Function() False)
+                                                          ColumnsShown.Add(If(view.dgvColumns.Columns.Contains("Name"), String.Join(",", view.dgvColumns.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("Name").Value))), ""))
+                                                          Click(view, "btnClose_Click")
+                                                      Next
+                                                  End Sub)
+            RemoveHandler Application.ThreadException, onThreadException
 
             ' J19: pause and resume the experiment from its dashboard.
             Click(dashboard, "btnPausePlay_Click")
@@ -437,6 +455,11 @@ Public Class ProjectExperimentTests
         Assert.Equal(3L, m_Flow.Counts("OutputsConfusionMatrixColumns"))
         Assert.NotEmpty(m_Flow.OutputValues)
         Assert.All(m_Flow.OutputValues, Sub(v) Assert.False(String.IsNullOrEmpty(v)))
+    End Sub
+
+    <Fact>
+    Public Sub J20_ViewColumnsListsTheColumnsOfTheProjectThenOfTheExperiment()
+        Assert.Equal({"X1,X2,X3,X4,Y", "X1,X2,X3,X4,Y"}, m_Flow.ColumnsShown)
     End Sub
 
     <Fact>
