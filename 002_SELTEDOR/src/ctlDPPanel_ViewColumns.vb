@@ -163,7 +163,7 @@ Friend Class ctlDPPanel_ViewColumns
 	''' <param name="e"></param>
 	''' <remarks></remarks>
 	Private Sub dgvColumns_SelectionChanged(ByVal sender As Object, ByVal e As EventArgs) Handles dgvColumns.SelectionChanged
-		If Not m_GridWrapper_Columns.IgnoreSelectionChanges AndAlso dgvColumns.CurrentRow IsNot Nothing AndAlso dgvColumns.CurrentRow.Cells("ID") IsNot Nothing Then
+		If dgvColumns.CurrentRow IsNot Nothing AndAlso Not m_GridWrapper_Columns.IgnoreSelectionChanges AndAlso dgvColumns.CurrentRow.Cells("ID") IsNot Nothing Then
 			Dim intID As Int32 = dgvColumns.CurrentRow.Cells("ID").Value
 
 			' A row with ID 0 is ignored, and the chart keeps the previous column.
