@@ -1,6 +1,7 @@
 ' Stand-in for SQL Server's case-insensitive object names: PostgreSQL holds every name lower-cased
 ' and tds.names keeps the spelling the program gave tables, columns and databases, which result
-' columns and the sys.* views give back. Also caches identity columns, primary keys and linked servers.
+' columns and the sys.* views give back. Also caches identity columns, primary keys, linked servers and
+' what a result column of a table is (ColumnOrigin).
 Option Strict Off
 Option Infer On
 
@@ -12,6 +13,7 @@ Public Module Catalog
     Private ReadOnly s_AnyColumn As New ConcurrentDictionary(Of String, String)(StringComparer.Ordinal)
     Private ReadOnly s_Identity As New ConcurrentDictionary(Of String, String)(StringComparer.Ordinal)
     Private ReadOnly s_Keys As New ConcurrentDictionary(Of String, String())(StringComparer.Ordinal)
+    Private ReadOnly s_Origins As New ConcurrentDictionary(Of UInteger, Dictionary(Of Short, TableColumn))
     Private s_Linked As HashSet(Of String)
     Private ReadOnly s_Lock As New Object()
 
@@ -106,11 +108,45 @@ Public Module Catalog
         SetName(conn, sch, lname, "", newName)
     End Sub
 
-    ''' <summary>After DDL: identity columns and primary keys may have changed.</summary>
-    Public Sub Invalidate()
+    ''' <summary>After DDL: identity columns and primary keys may have changed. What a table's columns are
+    ''' (ColumnOrigin) changes only with ALTER TABLE or a rename, not with CREATE, DROP or TRUNCATE of a
+    ''' table (a new table or column is asked for when first seen).</summary>
+    Public Sub Invalidate(Optional keepColumnOrigins As Boolean = False)
         s_Identity.Clear()
         s_Keys.Clear()
+        If Not keepColumnOrigins Then s_Origins.Clear()
     End Sub
+
+    ''' <summary>The table column a result column (table OID and column number of its RowDescription) reads:
+    ''' what Npgsql's CommandBehavior.KeyInfo asks PostgreSQL for on every result set, asked here once per
+    ''' table (see Invalidate). Nothing for an expression or a column of pg_catalog / information_schema.
+    ''' The reader holds the session's connection, so a clone of it asks (as KeyInfo does).</summary>
+    Public Function ColumnOrigin(session As NpgsqlConnection, tableOid As UInteger, attnum As Short) As TableColumn
+        If tableOid = 0 Then Return Nothing
+        Dim columns As Dictionary(Of Short, TableColumn) = Nothing
+        Dim origin As TableColumn = Nothing
+        If s_Origins.TryGetValue(tableOid, columns) AndAlso columns.TryGetValue(attnum, origin) Then Return origin
+        columns = New Dictionary(Of Short, TableColumn)
+        Using conn = CType(CType(session, ICloneable).Clone(), NpgsqlConnection)
+            conn.Open()
+            Using cmd As New NpgsqlCommand("SELECT a.attnum, n.nspname::text, c.relname::text, a.attname::text, a.attnotnull, " &
+                                           "a.attidentity <> '' OR coalesce((SELECT pg_get_expr(d.adbin, d.adrelid) FROM pg_attrdef d WHERE d.adrelid = c.oid AND d.adnum = a.attnum), '') LIKE 'nextval(%', " &
+                                           "EXISTS (SELECT 1 FROM pg_index i WHERE i.indrelid = c.oid AND i.indisprimary AND a.attnum = ANY (i.indkey)) " &
+                                           "FROM pg_attribute a JOIN pg_class c ON c.oid = a.attrelid JOIN pg_namespace n ON n.oid = c.relnamespace " &
+                                           "WHERE a.attrelid = @t AND a.attnum > 0 AND NOT a.attisdropped AND c.relkind IN ('r', 'v', 'm') AND n.nspname NOT IN ('pg_catalog', 'information_schema')", conn)
+                cmd.Parameters.AddWithValue("t", NpgsqlTypes.NpgsqlDbType.Oid, tableOid)
+                Using r = cmd.ExecuteReader()
+                    While r.Read()
+                        columns(r.GetInt16(0)) = New TableColumn With {.Schema = r.GetString(1), .Table = r.GetString(2), .Column = r.GetString(3),
+                                                                         .NotNull = r.GetBoolean(4), .IsIdentity = r.GetBoolean(5), .IsKey = r.GetBoolean(6)}
+                    End While
+                End Using
+            End Using
+        End Using
+        ' A table another session has just made or altered in its open transaction is asked for again next time.
+        If columns.TryGetValue(attnum, origin) Then s_Origins(tableOid) = columns
+        Return origin
+    End Function
 
     ''' <summary>The identity column of a table, or Nothing.</summary>
     Public Function IdentityColumn(conn As NpgsqlConnection, sch As String, tbl As String) As String
@@ -140,6 +176,11 @@ Public Module Catalog
             End Using
         End Function)
     End Function
+
+    Public Class TableColumn
+        Public Schema As String, Table As String, Column As String
+        Public NotNull As Boolean, IsIdentity As Boolean, IsKey As Boolean
+    End Class
 
     Public Function LinkedServerNames() As ICollection(Of String)
         SyncLock s_Lock

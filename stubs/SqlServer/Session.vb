@@ -674,8 +674,7 @@ Public Class Session
                 If m_AttentionPending Then Throw New OperationCanceledException()
                 m_CurrentCommand = cmd
             End SyncLock
-            Dim behavior = CommandBehavior.KeyInfo   ' nullability of result columns (NOT NULL columns go out as fixed types)
-            Using rdr = cmd.ExecuteReader(behavior)
+            Using rdr = cmd.ExecuteReader()
                 If consume IsNot Nothing Then
                     consume(rdr)
                 End If
@@ -766,10 +765,12 @@ Public Class Session
         Dim tableIndex(n - 1) As Integer
         For i = 0 To n - 1
             Dim c = schema(i)
+            ' nullability of the table column (NOT NULL columns go out as fixed types), its table and name
+            Dim origin = Catalog.ColumnOrigin(m_Pg, c.TableOID, c.ColumnAttributeNumber.GetValueOrDefault())
             Dim pgType = rdr.GetPostgresType(i)
-            Dim ct = ColType.FromPostgres(pgType.InternalName, c.ColumnSize, c.NumericPrecision, c.NumericScale, c.AllowDBNull)
+            Dim ct = ColType.FromPostgres(pgType.InternalName, c.ColumnSize, c.NumericPrecision, c.NumericScale, If(origin Is Nothing, Nothing, CType(Not origin.NotNull, Boolean?)))
             Dim label = rdr.GetName(i)
-            Dim baseCol = c.BaseColumnName, baseTable = c.BaseTableName, baseSchema = c.BaseSchemaName
+            Dim baseCol = origin?.Column, baseTable = origin?.Table, baseSchema = origin?.Schema
             Dim display As String = Nothing
             If baseCol IsNot Nothing AndAlso baseTable IsNot Nothing AndAlso label = baseCol Then
                 display = Catalog.GetName(baseSchema, baseTable, baseCol)
@@ -777,8 +778,8 @@ Public Class Session
             If display Is Nothing AndAlso Not plan.Labels.TryGetValue(label, display) Then display = If(Catalog.GetAnyColumnName(label), label)
             If label = "?column?" Then display = ""   ' SQL Server leaves an expression without alias unnamed
             ct.Name = display
-            ct.IsIdentity = c.IsIdentity.GetValueOrDefault() OrElse c.IsAutoIncrement.GetValueOrDefault()
-            ct.IsKey = c.IsKey.GetValueOrDefault()
+            ct.IsIdentity = origin IsNot Nothing AndAlso origin.IsIdentity
+            ct.IsKey = origin IsNot Nothing AndAlso origin.IsKey
             tableIndex(i) = 0
             If baseTable IsNot Nothing AndAlso baseCol IsNot Nothing Then
                 Dim tname = If(Catalog.GetName(baseSchema, baseTable, ""), baseTable)
@@ -860,7 +861,7 @@ Public Class Session
 
     Private Sub AfterDdl(plan As StmtPlan)
         Dim sch = If(plan.CreatedSchema, m_Database.ToLowerInvariant())
-        Catalog.Invalidate()
+        Catalog.Invalidate(plan.Verb <> "ALTER")
         Try
             If plan.CreatedTable IsNot Nothing Then
                 Catalog.SetName(m_Pg, sch, plan.CreatedTable, "", plan.CreatedTableOriginal)
