@@ -433,8 +433,8 @@ Partial Friend Class ctlDPPanel_ExperimentDashboard
         ' Selection changes are not forwarded while the wrapper's IgnoreSelectionChanges flag is
         ' set.
         If (dgvOverviewInputs.CurrentRow IsNot Nothing) AndAlso
-            (dgvOverviewInputs.CurrentRow.Cells("ID") IsNot Nothing) AndAlso
-            Not (m_GridWrapper_OverviewInputs.IgnoreSelectionChanges) Then
+            Not (m_GridWrapper_OverviewInputs.IgnoreSelectionChanges) AndAlso
+            (dgvOverviewInputs.CurrentRow.Cells("ID") IsNot Nothing) Then
 
             Dim inputExperimentColumnID As Integer = CInt(dgvOverviewInputs.CurrentRow.Cells("ID").Value)
 
@@ -447,8 +447,8 @@ Partial Friend Class ctlDPPanel_ExperimentDashboard
 
     Private Sub dgvOverviewModels_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles dgvOverviewModels.SelectionChanged
         If (dgvOverviewModels.CurrentRow IsNot Nothing) AndAlso
-            (dgvOverviewModels.CurrentRow.Cells("ID") IsNot Nothing) AndAlso
-            Not (m_GridWrapper_OverviewModels.IgnoreSelectionChanges) AndAlso tctExperimentTabs.SelectedTab IsNot tabModels Then
+            Not (m_GridWrapper_OverviewModels.IgnoreSelectionChanges) AndAlso
+            (dgvOverviewModels.CurrentRow.Cells("ID") IsNot Nothing) AndAlso tctExperimentTabs.SelectedTab IsNot tabModels Then
 
             Dim modelID As Integer = CInt(dgvOverviewModels.CurrentRow.Cells("ID").Value)
 

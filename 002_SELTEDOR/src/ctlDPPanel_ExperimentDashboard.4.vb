@@ -310,7 +310,7 @@ Partial Friend Class ctlDPPanel_ExperimentDashboard
     ''' </summary>
     Private Sub dgvModels_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles dgvModelGrid.SelectionChanged
         'This can be an automated refresh due to selection being cleared
-        If dgvModelGrid.CurrentRow IsNot Nothing AndAlso dgvModelGrid.CurrentRow.Cells("ID") IsNot Nothing AndAlso Not m_GridWrapper_Models.IgnoreSelectionChanges Then
+        If dgvModelGrid.CurrentRow IsNot Nothing AndAlso Not m_GridWrapper_Models.IgnoreSelectionChanges AndAlso dgvModelGrid.CurrentRow.Cells("ID") IsNot Nothing Then
             'Only a true user action can cause the selection to be cleared to nothing so handle that case
             If tctExperimentTabs.SelectedTab Is tabModels Then
                 Dim intModelID As Integer = dgvModelGrid.CurrentRow.Cells("ID").Value
@@ -370,7 +370,7 @@ Partial Friend Class ctlDPPanel_ExperimentDashboard
     ''' </summary>
     Private Sub dgvInputs_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles dgvInputs.SelectionChanged
         'This can be an automated refresh due to selection being cleared
-        If dgvInputs.CurrentRow IsNot Nothing AndAlso dgvInputs.CurrentRow.Cells("ID") IsNot Nothing AndAlso Not m_GridWrapper_Inputs.IgnoreSelectionChanges Then
+        If dgvInputs.CurrentRow IsNot Nothing AndAlso Not m_GridWrapper_Inputs.IgnoreSelectionChanges AndAlso dgvInputs.CurrentRow.Cells("ID") IsNot Nothing Then
             'Only a true user action can cause the selection to be cleared to nothing so handle that case
             Dim intExpInputColID As Integer = dgvInputs.CurrentRow.Cells("ID").Value
             If intExpInputColID <> 0 Then
