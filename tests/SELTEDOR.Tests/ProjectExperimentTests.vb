@@ -30,6 +30,8 @@ Public Class ExperimentFlow
     Public ReadOnly Property OutputValues As New List(Of String)
     ''' <summary>The Name cells of View Columns, opened from the project dashboard, then from the experiment dashboard, and any thread exception.</summary>
     Public ReadOnly Property ColumnsShown As New List(Of String)
+    ''' <summary>What the experiment dashboard showed for the first experiment, the second one made from the project dashboard, then the first again, with any thread exception and "Failed in" message.</summary>
+    Public ReadOnly Property SwitchSeen As New List(Of String)
     Public ReadOnly Property HaltedReason As String = ""
     Public ReadOnly Property HaltConditions As String = ""
     ''' <summary>What the SMTP sink on 127.0.0.1 received while the experiment ran.</summary>
@@ -187,6 +189,42 @@ Public Class ExperimentFlow
                         ShownModel.Storage_DeleteProductionDefinition(setAside)
                     End Sub)
             End If
+
+            ' J12, J19, J6: with a Best Models row selected, a second experiment made from the project dashboard
+            ' opens its own dashboard, then the first's lists its best models again, in the shown window.
+            Dim lastMessageID As Long = Count("SELECT MAX(ID) FROM Messages")
+            Dim onSwitchException As ThreadExceptionEventHandler = Sub(sender, e) SwitchSeen.Add("Thread exception: " & e.Exception.Message)
+            AddHandler Application.ThreadException, onSwitchException
+            BehindTheGate.WithMainFormShown(Form, Sub()
+                                                      Dim bestModels As DataGridView = CType(Field(dashboard, "dgvOverviewModels"), DataGridView)
+                                                      Dim look As Func(Of Integer, String) =
+                                                          Function(experimentID)
+                                                              Pump(3, Function() dashboard.HandleTimer() AndAlso False)
+                                                              Dim shown As clsDPModel = CType(Field(modelPanel, "m_Model"), clsDPModel)
+                                                              Dim ids As String = String.Join(",", bestModels.Rows.Cast(Of DataGridViewRow).Where(Function(r) bestModels.Columns.Contains("ID")).Select(Function(r) CStr(r.Cells("ID").Value)).Concat({"0"}))
+                                                              Return "models " & bestModels.RowCount & ", of others " & Count("SELECT COUNT(*) FROM Models WHERE ExperimentID <> " & experimentID & " AND ID IN (" & ids & ")") &
+                                                                     ", selected of others " & If(shown IsNot Nothing AndAlso shown.ExperimentID <> experimentID, 1, 0) & ", status " & CType(Field(dashboard, "rtbExperimentStatus"), RichTextBox).Text
+                                                          End Function
+                                                      Form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.ExperimentDashboard, ProjectID, ExperimentID)
+                                                      Pump(30, Function() dashboard.HandleTimer() AndAlso bestModels.RowCount > 0)
+                                                      CType(Field(dashboard, "m_GridWrapper_OverviewModels"), clsDPDataGridViewWrapper).SelectRowIndex(0, True)
+                                                      SwitchSeen.Add(look(ExperimentID))
+                                                      Form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.ProjectDashboard, ProjectID)
+                                                      Click(Panel(ctlDPPanel.PanelTypeEnum.ProjectDashboard), "btnAddExperiment_Click")
+                                                      Dim second As ctlDPPanel_CreateExperiment = CType(Panel(ctlDPPanel.PanelTypeEnum.CreateExperiment), ctlDPPanel_CreateExperiment)
+                                                      Pump(30, Function() second.HandleTimer() AndAlso Field(second, "m_Experiment") IsNot Nothing)
+                                                      Dim secondID As Integer = CType(Field(second, "m_Experiment"), clsDPExperiment).ID
+                                                      Click(second, "btnCreateExperiment_Click")
+                                                      SwitchSeen.Add(look(secondID))
+                                                      ' Paused once processing, so that the first experiment's run keeps the engine.
+                                                      Heartbeat(60, Function() Database_ExperimentStateForExperimentID(secondID) >= clsDPExperiment.ExperimentStateEnum.Processing)
+                                                      Click(dashboard, "btnPausePlay_Click")
+                                                      Form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.ProjectDashboard, ProjectID)
+                                                      Form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.ExperimentDashboard, ProjectID, ExperimentID)
+                                                      SwitchSeen.Add(look(ExperimentID))
+                                                  End Sub)
+            RemoveHandler Application.ThreadException, onSwitchException
+            SwitchSeen.Add("Failed in messages " & Count("SELECT COUNT(*) FROM Messages WHERE ID > " & lastMessageID & " AND [Text] LIKE '%Failed in%'"))
 
             ' J18: with the earliest halt trigger, the engine's alert monitor (MonitorActions) halts the
             ' experiment once its best model is explored enough (a few minutes here: the input
@@ -460,6 +498,19 @@ Public Class ProjectExperimentTests
     <Fact>
     Public Sub J20_ViewColumnsListsTheColumnsOfTheProjectThenOfTheExperiment()
         Assert.Equal({"X1,X2,X3,X4,Y", "X1,X2,X3,X4,Y"}, m_Flow.ColumnsShown)
+    End Sub
+
+    <Fact>
+    Public Sub J12_J19_J6_SecondExperimentsDashboardShowsItsOwnThenTheFirstsAgain()
+        Dim seen As String = String.Join(" | ", m_Flow.SwitchSeen)
+        Assert.True(m_Flow.SwitchSeen.Count = 4, seen)
+        Assert.DoesNotContain("models 0,", m_Flow.SwitchSeen(0))
+        Assert.Contains(", of others 0, selected of others 0, status ", m_Flow.SwitchSeen(1))
+        Dim status As Func(Of Integer, String) = Function(i) m_Flow.SwitchSeen(i).Substring(m_Flow.SwitchSeen(i).IndexOf(", status "))
+        Assert.NotEqual(status(0), status(1))
+        Assert.DoesNotContain("models 0,", m_Flow.SwitchSeen(2))
+        Assert.Contains(", of others 0, selected of others 0, status ", m_Flow.SwitchSeen(2))
+        Assert.Equal("Failed in messages 0", m_Flow.SwitchSeen(3))
     End Sub
 
     <Fact>
