@@ -490,7 +490,7 @@ Friend Class ctlDPPanel_ProjectDashboard
         ' Reacts only while the Overview tab is shown and the wrapper is not changing the
         ' selection itself. A row with ID 0 clears m_SelectedModel but leaves CurrentModelID as it
         ' was.
-        If dgvOverviewModels.CurrentRow IsNot Nothing AndAlso dgvOverviewModels.CurrentRow.Cells("ID") IsNot Nothing AndAlso m_GridWrapper_OverviewModels.IgnoreSelectionChanges = False AndAlso tctProjectTabs.SelectedTab Is tabOverview Then
+        If dgvOverviewModels.CurrentRow IsNot Nothing AndAlso m_GridWrapper_OverviewModels.IgnoreSelectionChanges = False AndAlso dgvOverviewModels.CurrentRow.Cells("ID") IsNot Nothing AndAlso tctProjectTabs.SelectedTab Is tabOverview Then
             Dim selectedModelID As Integer = CInt(dgvOverviewModels.CurrentRow.Cells("ID").Value)
             If selectedModelID <> 0 Then
                 HandleNewModelSelection(selectedModelID, ModelSelectionSourceEnum.OverviewModels)
@@ -516,7 +516,7 @@ Friend Class ctlDPPanel_ProjectDashboard
     Private Sub dgvOverviewExperiments_SelectionChanged(sender As Object, e As EventArgs) Handles dgvOverviewExperiments.SelectionChanged
         ' Unlike the model grids, this has no tab check. A row with ID 0 leaves the current
         ' experiment selected.
-        If dgvOverviewExperiments.CurrentRow IsNot Nothing AndAlso dgvOverviewExperiments.CurrentRow.Cells("ID") IsNot Nothing AndAlso m_GridWrapper_OverviewExperiments.IgnoreSelectionChanges = False Then
+        If dgvOverviewExperiments.CurrentRow IsNot Nothing AndAlso m_GridWrapper_OverviewExperiments.IgnoreSelectionChanges = False AndAlso dgvOverviewExperiments.CurrentRow.Cells("ID") IsNot Nothing Then
             Dim selectedExperimentID As Integer = m_GridWrapper_OverviewExperiments.SelectedID
             If selectedExperimentID <> 0 Then
                 HandleNewExperimentSelection(selectedExperimentID)
@@ -743,7 +743,7 @@ Friend Class ctlDPPanel_ProjectDashboard
     Private Sub dgvModels_SelectionChanged(sender As Object, e As EventArgs) Handles dgvModels.SelectionChanged
         ' Reacts only while the Promoted Models tab is shown and the wrapper is not changing the
         ' selection itself.
-        If dgvModels.CurrentRow IsNot Nothing AndAlso dgvModels.CurrentRow.Cells("ID") IsNot Nothing AndAlso m_GridWrapper_Models.IgnoreSelectionChanges = False AndAlso tctProjectTabs.SelectedTab Is tabModels Then
+        If dgvModels.CurrentRow IsNot Nothing AndAlso m_GridWrapper_Models.IgnoreSelectionChanges = False AndAlso dgvModels.CurrentRow.Cells("ID") IsNot Nothing AndAlso tctProjectTabs.SelectedTab Is tabModels Then
             Dim selectedModelID As Integer = CInt(dgvModels.CurrentRow.Cells("ID").Value)
             If selectedModelID <> 0 Then
                 HandleNewModelSelection(selectedModelID, ModelSelectionSourceEnum.ModelsGrid)
