@@ -32,6 +32,8 @@ Public Class ExperimentFlow
     Public ReadOnly Property ColumnsShown As New List(Of String)
     ''' <summary>What the experiment dashboard showed for the first experiment, the second one made from the project dashboard, then the first again, with any thread exception and "Failed in" message.</summary>
     Public ReadOnly Property SwitchSeen As New List(Of String)
+    ''' <summary>What the project dashboard's Experiments grid listed for the first project, a second one, then the first again, with any "Failed in" message.</summary>
+    Public ReadOnly Property ProjectSwitchSeen As New List(Of String)
     Public ReadOnly Property HaltedReason As String = ""
     Public ReadOnly Property HaltConditions As String = ""
     ''' <summary>What the SMTP sink on 127.0.0.1 received while the experiment ran.</summary>
@@ -225,6 +227,34 @@ Public Class ExperimentFlow
                                                   End Sub)
             RemoveHandler Application.ThreadException, onSwitchException
             SwitchSeen.Add("Failed in messages " & Count("SELECT COUNT(*) FROM Messages WHERE ID > " & lastMessageID & " AND [Text] LIKE '%Failed in%'"))
+
+            ' J11: a second project made on the Create Project panel, opened from the main dashboard in the shown window
+            ' while an Experiments row of the first project's dashboard is selected, then the first again.
+            Form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.MainDashboard)
+            Form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.CreateProject, 0, 0, 0, "", True)
+            Assert.True(projectPanel.HandleNewDataSelection(DataSource.ID))
+            Pump(60, Function() projectPanel.HandleTimer() AndAlso CInt(Field(projectPanel, "m_State")) >= 5)
+            projectPanel.cboDesiredColumn.SelectedItem = "Y"
+            Pump(1, Function() projectPanel.HandleTimer() AndAlso False)
+            Dim otherProjectID As Integer = CType(Field(projectPanel, "m_Project"), clsDPProject).ID
+            Click(projectPanel, "btnCreateProject_Click")
+            lastMessageID = Count("SELECT MAX(ID) FROM Messages")
+            Dim onProjectSwitchException As ThreadExceptionEventHandler = Sub(sender, e) ProjectSwitchSeen.Add("Thread exception: " & e.Exception.Message)
+            AddHandler Application.ThreadException, onProjectSwitchException
+            BehindTheGate.WithMainFormShown(Form, Sub()
+                                                      Dim projectDashboard As ctlDPPanel = Panel(ctlDPPanel.PanelTypeEnum.ProjectDashboard)
+                                                      Dim experiments As DataGridView = CType(Field(projectDashboard, "dgvOverviewExperiments"), DataGridView)
+                                                      For Each shownProjectID As Integer In {ProjectID, otherProjectID, ProjectID}
+                                                          Form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.MainDashboard)
+                                                          Form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.ProjectDashboard, shownProjectID)
+                                                          Pump(3, Function() projectDashboard.HandleTimer() AndAlso False)
+                                                          Dim ids As String = String.Join(",", experiments.Rows.Cast(Of DataGridViewRow).Where(Function(r) experiments.Columns.Contains("ID")).Select(Function(r) CStr(r.Cells("ID").Value)).Concat({"0"}))
+                                                          ProjectSwitchSeen.Add("experiments " & experiments.RowCount & ", of others " & Count("SELECT COUNT(*) FROM Experiments WHERE ProjectID <> " & shownProjectID & " AND ID IN (" & ids & ")"))
+                                                          If experiments.RowCount > 0 Then CType(Field(projectDashboard, "m_GridWrapper_OverviewExperiments"), clsDPDataGridViewWrapper).SelectRowIndex(0, True)
+                                                      Next
+                                                  End Sub)
+            RemoveHandler Application.ThreadException, onProjectSwitchException
+            ProjectSwitchSeen.Add("Failed in messages " & Count("SELECT COUNT(*) FROM Messages WHERE ID > " & lastMessageID & " AND [Text] LIKE '%Failed in%'"))
 
             ' J18: with the earliest halt trigger, the engine's alert monitor (MonitorActions) halts the
             ' experiment once its best model is explored enough (a few minutes here: the input
@@ -511,6 +541,11 @@ Public Class ProjectExperimentTests
         Assert.DoesNotContain("models 0,", m_Flow.SwitchSeen(2))
         Assert.Contains(", of others 0, selected of others 0, status ", m_Flow.SwitchSeen(2))
         Assert.Equal("Failed in messages 0", m_Flow.SwitchSeen(3))
+    End Sub
+
+    <Fact>
+    Public Sub J11_AnotherProjectsDashboardListsItsOwnExperimentsThenTheFirstsAgain()
+        Assert.Equal({"experiments 2, of others 0", "experiments 0, of others 0", "experiments 2, of others 0", "Failed in messages 0"}, m_Flow.ProjectSwitchSeen)
     End Sub
 
     <Fact>
