@@ -203,8 +203,7 @@ Public Class ExperimentFlow
                                                           Function(experimentID)
                                                               Pump(3, Function() dashboard.HandleTimer() AndAlso False)
                                                               Dim shown As clsDPModel = CType(Field(modelPanel, "m_Model"), clsDPModel)
-                                                              Dim ids As String = String.Join(",", bestModels.Rows.Cast(Of DataGridViewRow).Where(Function(r) bestModels.Columns.Contains("ID")).Select(Function(r) CStr(r.Cells("ID").Value)).Concat({"0"}))
-                                                              Return "models " & bestModels.RowCount & ", of others " & Count("SELECT COUNT(*) FROM Models WHERE ExperimentID <> " & experimentID & " AND ID IN (" & ids & ")") &
+                                                              Return "models " & bestModels.RowCount & ", of others " & Count("SELECT COUNT(*) FROM Models WHERE ExperimentID <> " & experimentID & " AND ID IN (" & ShownIDs(bestModels) & ")") &
                                                                      ", selected of others " & If(shown IsNot Nothing AndAlso shown.ExperimentID <> experimentID, 1, 0) & ", status " & CType(Field(dashboard, "rtbExperimentStatus"), RichTextBox).Text
                                                           End Function
                                                       Form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.ExperimentDashboard, ProjectID, ExperimentID)
@@ -226,7 +225,7 @@ Public Class ExperimentFlow
                                                       SwitchSeen.Add(look(ExperimentID))
                                                   End Sub)
             RemoveHandler Application.ThreadException, onSwitchException
-            SwitchSeen.Add("Failed in messages " & Count("SELECT COUNT(*) FROM Messages WHERE ID > " & lastMessageID & " AND [Text] LIKE '%Failed in%'"))
+            SwitchSeen.Add(FailedInMessagesSince(lastMessageID))
 
             ' J11: a second project made on the Create Project panel, opened from the main dashboard in the shown window
             ' while an Experiments row of the first project's dashboard is selected, then the first again.
@@ -248,13 +247,12 @@ Public Class ExperimentFlow
                                                           Form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.MainDashboard)
                                                           Form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.ProjectDashboard, shownProjectID)
                                                           Pump(3, Function() projectDashboard.HandleTimer() AndAlso False)
-                                                          Dim ids As String = String.Join(",", experiments.Rows.Cast(Of DataGridViewRow).Where(Function(r) experiments.Columns.Contains("ID")).Select(Function(r) CStr(r.Cells("ID").Value)).Concat({"0"}))
-                                                          ProjectSwitchSeen.Add("experiments " & experiments.RowCount & ", of others " & Count("SELECT COUNT(*) FROM Experiments WHERE ProjectID <> " & shownProjectID & " AND ID IN (" & ids & ")"))
+                                                          ProjectSwitchSeen.Add("experiments " & experiments.RowCount & ", of others " & Count("SELECT COUNT(*) FROM Experiments WHERE ProjectID <> " & shownProjectID & " AND ID IN (" & ShownIDs(experiments) & ")"))
                                                           If experiments.RowCount > 0 Then CType(Field(projectDashboard, "m_GridWrapper_OverviewExperiments"), clsDPDataGridViewWrapper).SelectRowIndex(0, True)
                                                       Next
                                                   End Sub)
             RemoveHandler Application.ThreadException, onProjectSwitchException
-            ProjectSwitchSeen.Add("Failed in messages " & Count("SELECT COUNT(*) FROM Messages WHERE ID > " & lastMessageID & " AND [Text] LIKE '%Failed in%'"))
+            ProjectSwitchSeen.Add(FailedInMessagesSince(lastMessageID))
 
             ' J18: with the earliest halt trigger, the engine's alert monitor (MonitorActions) halts the
             ' experiment once its best model is explored enough (a few minutes here: the input
@@ -355,6 +353,15 @@ Public Class ExperimentFlow
 
     Friend Shared Function Count(sql As String) As Long
         Return g_DBAccess.GetSingleValueAsLong(sql, Nothing, -1)
+    End Function
+
+    ''' <summary>The ID cells of a grid's rows and 0, for an IN list; only 0 while the grid has no ID column.</summary>
+    Private Shared Function ShownIDs(grid As DataGridView) As String
+        Return String.Join(",", grid.Rows.Cast(Of DataGridViewRow).Where(Function(r) grid.Columns.Contains("ID")).Select(Function(r) CStr(r.Cells("ID").Value)).Concat({"0"}))
+    End Function
+
+    Private Shared Function FailedInMessagesSince(messageID As Long) As String
+        Return "Failed in messages " & Count("SELECT COUNT(*) FROM Messages WHERE ID > " & messageID & " AND [Text] LIKE '%Failed in%'")
     End Function
 
     ''' <summary>An SMTP sink on 127.0.0.1 that keeps the dialogue of every message it takes.</summary>
