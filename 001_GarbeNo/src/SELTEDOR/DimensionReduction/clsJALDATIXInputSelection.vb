@@ -586,7 +586,7 @@ Public Class clsJALDATIXInputSelection
                     ' Start a new minimum distance cluster and leastCluster
                     If dblDistance < minDistance Then
                         minDistance = dblDistance
-                        minCluster = curCluster
+                        minCluster = New Cluster(curCluster)
                         minCluster.clusterNumber = -1
                     ElseIf (dblDistance = minDistance) Then
                         ' There is a tie with the minimum distance - combine the two
@@ -599,7 +599,12 @@ Public Class clsJALDATIXInputSelection
                     ' If there is no match, the minimum distance cluster
                     ' gives the prediction
                     If (minCluster.clusterNumber = -1) Then
-                        curTestCluster.prediction = minCluster.classCountVector.Max() - minCluster.classCountVector.First()
+                        curTestCluster.prediction = 0
+                        For n = 1 To numClasses - 1
+                            If minCluster.classCountVector(n) > minCluster.classCountVector(CInt(curTestCluster.prediction)) Then
+                                curTestCluster.prediction = n
+                            End If
+                        Next
                         ' Define the cluster number as negative to indicate that it is the least distance reference
                         curTestCluster.clusterNumber = -1
                     End If
@@ -700,13 +705,13 @@ BayesRecall:
         dblMinimum = CDbl(clsJALDATIXUtility.MinElement(dblInputArray, inputArrayOffset, iDim + inputArrayOffset))
 
         ' Get an interval difference value
-        dblDelta = (dblMaximum - dblMinimum) / CDbl(iNumOfIntervals - 2)
+        dblDelta = (dblMaximum - dblMinimum) / CDbl(Math.Max(iNumOfIntervals - 2, 1))
 
         ' Fill the bound array
         For i = 0 To iNumOfIntervals - 2
             ' Example: with 10 intervals, minimum 0 and maximum 80, delta is 80 / 8 = 10. The 9
             ' bounds are 0, 10, ..., 80, so the first bound equals the minimum and the last equals
-            ' the maximum. With 2 intervals the divisor is 0.
+            ' the maximum. With 2 intervals the divisor is held at 1.
             dblBoundsArray(i) = dblMinimum + CDbl(i) * dblDelta
         Next
 
@@ -749,12 +754,12 @@ BayesRecall:
 
         ' Get the starting position so that event is equispaced in intervals in
         ' increasing order of standard deviation.
-        dblStart = dblMean - CDbl((dblStdev * CDbl(iNumberOfIntervals)) / 2.0)
+        dblStart = dblMean - CDbl((dblStdev * CDbl(iNumberOfIntervals - 2)) / 2.0)
 
         ' Fill the bound array
         For i = 0 To iNumberOfIntervals - 2
-            ' Example: mean 50, standard deviation 10 and 4 intervals give a start of 50 - 20 = 30
-            ' and the 3 bounds 30, 40 and 50.
+            ' Example: mean 50, standard deviation 10 and 4 intervals give a start of 50 - 10 = 40
+            ' and the 3 bounds 40, 50 and 60.
             dblBoundsArray(i) = dblStart + CDbl(i) * dblStdev
         Next
 
@@ -784,7 +789,8 @@ BayesRecall:
             Return ProjectionRC.BadFunctionParameters
         End If
 
-        ' Sort the input array
+        ' Sort a copy of the input array
+        dblInputArray = CType(dblInputArray.Clone(), Double())
         clsJALDATIXUtility.Sort(dblInputArray, iDim, inputArrayOffset)
 
         ' Get the spacing
@@ -1097,7 +1103,7 @@ Termination:
 
         For i = 0 To iNumberOfRows - 1
             For j = iStartColumn To iEndColumn
-                dblSumArray(j) = dblSumArray(j) + dblInputArray(i * iNumberOfColumns + j)
+                dblSumArray(i) = dblSumArray(i) + dblInputArray(i * iNumberOfColumns + j)
             Next
         Next
 
@@ -1153,7 +1159,7 @@ Termination:
         dblEntropy = 0.0
         ' Calculate entropy
         For i = 0 To iDim - 1
-            ' As with counts, a zero probability makes its term NaN rather than 0.
+            ' A zero probability makes its term NaN rather than 0.
             dblEntropy += (-dblProbArray(i) * log2(dblProbArray(i)))
         Next
 
@@ -1176,9 +1182,10 @@ Termination:
         ' Summation with one column adds iDim consecutive values starting at index 0.
         dblTotalCount = Summation(dblCountArray, iDim, 1, 0)
         For i = 0 To iDim - 1
-            ' A zero count makes the term 0 * log2(0), which is NaN in floating point, and the NaN
-            ' carries into the sum.
-            dblEntropy += (-dblCountArray(i) / dblTotalCount * log2(dblCountArray(i) / dblTotalCount))
+            ' A zero count contributes nothing, as 0 * log2(0) is taken as 0.
+            If (dblCountArray(i) > 0.0) Then
+                dblEntropy += (-dblCountArray(i) / dblTotalCount * log2(dblCountArray(i) / dblTotalCount))
+            End If
         Next
 
         Return dblEntropy
@@ -1231,8 +1238,8 @@ Termination:
         Select Case jet
             Case (JointEntropyType.InputInput)
                 For Each cur1Cluster In derivedTable
-                    ' Same clamp as the other modes: a cluster with totalCount 0 is treated as
-                    ' holding one point when its share of the i samples is taken.
+                    ' A cluster with totalCount 0 is treated as holding one point when its share
+                    ' of the i samples is taken.
                     returnValue = returnValue - (CDbl(Math.Max(cur1Cluster.totalCount, 1)) / CDbl(i) * log2(CDbl(Math.Max(cur1Cluster.totalCount, 1)) / CDbl(i)))
                 Next
                 Exit Select
@@ -1240,10 +1247,11 @@ Termination:
                 For Each curCluster In derivedTable
                     ' Get entrpoy for each count
                     For j = 0 To curCluster.classCountVector.Size() - 1
-                        ' A zero count is raised to 1 before the log, so log2 never sees 0. The
-                        ' total i is not adjusted for this. For class counts (4, 0) over 4 points
-                        ' the sum is -(1 * log2 1) - (0.25 * log2 0.25) = 0.5 instead of 0.
-                        returnValue = returnValue - (Math.Max(curCluster.classCountVector(j), 1.0) / i * log2(Math.Max(curCluster.classCountVector(j), 1.0) / i))
+                        ' A zero count is skipped, so log2 never sees 0. For class counts (4, 0)
+                        ' over 4 points the sum is -(1 * log2 1) = 0.
+                        If (curCluster.classCountVector(j) > 0.0) Then
+                            returnValue = returnValue - (curCluster.classCountVector(j) / i * log2(curCluster.classCountVector(j) / i))
+                        End If
                     Next
                 Next
                 Exit Select
@@ -1256,7 +1264,9 @@ Termination:
                 Next
 
                 For j = 0 To numClasses - 1
-                    returnValue = returnValue - (CDbl(Math.Max(clusterVector(j), 1)) / CDbl(i) * log2(CDbl(Math.Max(clusterVector(j), 1)) / CDbl(i)))
+                    If (clusterVector(j) > 0) Then
+                        returnValue = returnValue - (CDbl(clusterVector(j)) / CDbl(i) * log2(CDbl(clusterVector(j)) / CDbl(i)))
+                    End If
                 Next
                 Exit Select
         End Select
@@ -1368,9 +1378,7 @@ Termination:
                 End While
 
                 ' Add the entropy of the remaining counts
-                For j = 0 To numClasses - 1
-                    dblTotalLeftEntropy += EntropyCount(dblTotalLeftCount, numClasses)
-                Next
+                dblTotalLeftEntropy += EntropyCount(dblTotalLeftCount, numClasses)
 
                 ' Update the minimum entropy 
                 If dblTotalLeftEntropy < dblMinimumEntropyValue Then
@@ -2058,6 +2066,7 @@ Termination:
 
         ' Get the optimal input set
         result = GetOptimalInputSet(vChosenInputs, bestTheta)
+        m_vChosenInputs = vChosenInputs
 
         Return result
     End Function
@@ -2159,6 +2168,7 @@ Termination:
 
         ' Get the optimal input set
         result = GetOptimalInputSet(vChosenInputs, bestTheta)
+        m_vChosenInputs = vChosenInputs
 
         Return result
     End Function
