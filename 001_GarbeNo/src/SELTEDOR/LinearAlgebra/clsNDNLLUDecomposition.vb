@@ -179,7 +179,7 @@ Public Class clsNDNLLUDecomposition
                 For i = column + 1 To Rows() - 1
                     ' These become the multipliers of L below the diagonal. L's unit diagonal is
                     ' not stored.
-                    m_LU(i)(column) *= tmp
+                    m_LU(i)(column) /= m_LU(column)(column)
                 Next i
             End If
         Next column
