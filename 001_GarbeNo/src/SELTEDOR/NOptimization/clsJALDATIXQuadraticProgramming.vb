@@ -140,7 +140,7 @@ Public Class clsJALDATIXQuadraticProgramming
         dmax = Max(dmax, m_b.MaxAbs)
         dmax = Max(dmax, m_d.MaxAbs)
         m_dmax = dmax
-        si = (rmax + ri) / dmax
+        si = (rmax + Abs(ri)) / dmax
         m_si.Add(si)
         mu = m_s.DotProduct(m_z) / nm
         m_mu.Add(mu)
@@ -196,7 +196,7 @@ Public Class clsJALDATIXQuadraticProgramming
     End Function
     ''' <summary>
     ''' Always returns Success. z and s start at sqrt of the largest data magnitude, and one full
-    ''' Newton step is taken. Both are then shifted by 1000 + 2·max(0, -(z_i + s_i)), so every z_i +
+    ''' Newton step is taken. Both are then shifted by 1000 + 2·max(0, -z_i, -s_i), so every z_i +
     ''' s_i ends at least 2000. All-zero data gives z = s = 0 here, and Zinv then divides by zero.
     ''' </summary>
     Public Function InitializeStartPoint() As ProjectionRC
@@ -232,10 +232,10 @@ Public Class clsJALDATIXQuadraticProgramming
         nm = m_matrixC.Rows
         max0 = 0.0#
         For i1 = 0 To nm - 1
-            If (-m_z(i1) - m_s(i1)) <= 0.0# Then
+            If Max(-m_z(i1), -m_s(i1)) <= 0.0# Then
                 gama = 0
             Else
-                gama = -m_z(i1) - m_s(i1)
+                gama = Max(-m_z(i1), -m_s(i1))
             End If
             If max0 <= gama Then
                 max0 = gama
