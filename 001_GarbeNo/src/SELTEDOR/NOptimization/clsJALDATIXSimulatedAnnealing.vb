@@ -229,11 +229,11 @@ Friend Class clsJALDATIXSimulatedAnnealing
                 Next
                 Favg = Favg / l
                 For k = Me.m_Iter - l + 1 To Me.m_Iter
-                    Fvar += Math.Abs(Me.Statistics(k).OptValue - Favg)
+                    Fvar += Math.Abs(Me.Statistics(k).OptValue - Me.Statistics(Me.m_Iter - l + 1).OptValue)
                 Next
                 ' Stops only when the best value did not change across the window, no uphill move
-                ' was accepted, and accepted moves reach 100 times the moves per temperature.
-                If Fvar <= eps AndAlso uphill = 0 AndAlso total >= 100.0# * Me.NumberOfMovesPerTemperature Then
+                ' was accepted, and accepted moves reach l times the moves per temperature.
+                If Fvar <= eps AndAlso uphill = 0 AndAlso total >= l * Me.NumberOfMovesPerTemperature Then
                     Return True
                 End If
             End If
@@ -303,18 +303,19 @@ Friend Class clsJALDATIXSimulatedAnnealing
 
             'Generate random point in the neighborhood
             If Me.Parameters(i).Type = Datatype.INTEGER Then 'Integer
-                ' The integer step is drawn from the bounds themselves, not around zero, and then
-                ' added to mu: mu 5, bounds 0 to 10 and a draw of 7 give 12, clamped to 10.
-                v1(i) = Me.m_rnd.NextInt(lb, v2)
+                ' A new value is drawn from the bounds, upper bound included, and the step is its
+                ' distance from mu; the sum is still clamped below.
+                v1(i) = Me.m_rnd.NextInt(lb, v2 + 1) - mu(i)
             ElseIf Me.Parameters(i).Type = Datatype.BOOLEAN Then 'Boolean parameters
-                v1(i) = Me.m_rnd.NextBool()
+                ' CInt(True) is -1 in Visual Basic, so it is negated to give a new value of 0 or 1.
+                v1(i) = -CInt(Me.m_rnd.NextBool()) - mu(i)
             Else
                 If Me.Parameters(i).Distribution = DeviationType.CAUCHY Then 'Double + Cauchy distribution
                     ' The Cauchy step is centered on zero with the temperature as scale, so steps
                     ' shrink as the schedule cools; bounds are enforced only by the clamp below.
                     v1(i) = Me.m_rnd.NextDoubleCauchy(0.0#, temp)
                 Else 'Double + Uniform distribution
-                    v1(i) = Me.m_rnd.NextDouble(lb, v2)
+                    v1(i) = Me.m_rnd.NextDouble(lb, v2) - mu(i)
                 End If
             End If
 
