@@ -66,7 +66,7 @@ Namespace SELTEDOR.PatternRecognition
             m_Samples = New clsJALDATIXMatrix(a, m, n, rowwise, 0)
 
             ' initialize the embedded set
-            m_Embedding = New clsJALDATIXMatrix(dimEmb, If(rowwise, m, n))
+            m_Embedding = New clsJALDATIXMatrix(dimEmb, NumberOfSamples())
 
         End Sub 'New
 
