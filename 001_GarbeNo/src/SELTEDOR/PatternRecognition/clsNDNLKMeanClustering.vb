@@ -227,11 +227,11 @@ Friend Class clsNDNLKMeanClustering
             Dim Vn As Int32 = 0
             Dim IsIdenticalToCluster As Boolean = False
 
-            ' Centroid 0 is always sample 0 in storage, whatever the shuffle. The loop then starts
+            ' Centroid 0 is the sample at list position 0. The loop then starts
             ' at list position 1.
-            ResultCode = clsJALDATIXUtility.CopyVector(centroid, m_Samples, NoInputs, 0, 0)
+            ResultCode = clsJALDATIXUtility.CopyVector(centroid, m_Samples, NoInputs, 0, VectorNumbers(0) * NoInputs)
 
-            If ResultCode = ProjectionRC.Success Then
+            If ResultCode = ProjectionRC.Success AndAlso KNum < k Then
                 Dim minDist As Double = Double.MaxValue
                 For i = 1 To NoVectors - 1
                     ' A candidate is compared only with the KNum centroids filled so far. A sample
