@@ -20,11 +20,11 @@ Public Class clsJALDATIXMultiDimMatrix
 
         If nDim > 0 AndAlso depth > 0 Then
             m_Values = InitializeWithDefaultInstances(n)
-        End If
 
-        For i = 0 To n - 1
-            m_Values(i) = value
-        Next
+            For i = 0 To n - 1
+                m_Values(i) = value
+            Next
+        End If
     End Sub
 
     ''' <summary>
@@ -39,11 +39,11 @@ Public Class clsJALDATIXMultiDimMatrix
 
         If nDim > 0 AndAlso depth > 0 Then
             m_Values = InitializeWithDefaultInstances(n)
-        End If
 
-        For i = 0 To n - 1
-            m_Values(i) = valueArray(i)
-        Next
+            For i = 0 To n - 1
+                m_Values(i) = valueArray(i)
+            Next
+        End If
     End Sub
 
     ''' <summary>
@@ -82,7 +82,7 @@ Public Class clsJALDATIXMultiDimMatrix
                 divisor = dividend
                 dividend = CInt(Math.Pow(depthValue, dimCount - i))
                 rest = unit Mod dividend
-                index(i) = If(unit = divisor, 1.0, rest / divisor)
+                index(i) = If(unit = divisor, 1.0, rest \ divisor)
             Else
                 index(i) = 0
             End If
