@@ -183,7 +183,7 @@ Public Class clsJALDATIXUtility
 
         ' Example: {3, 4} with p = 2 gives sqrt(9 + 16) = 5.
         For i = 0 To nDim - 1
-            normVal += Math.Pow(point(i), p)
+            normVal += Math.Pow(Math.Abs(point(i)), p)
         Next
 
         normVal = Math.Pow(normVal, 1 / p)
@@ -198,7 +198,7 @@ Public Class clsJALDATIXUtility
 
         ' Each array must hold its offset + nDim elements.
         For i = 0 To nDim - 1
-            res += Math.Pow(firstPoint(i + firstPointOffset) - secondPoint(i + secondPointOffset), p)
+            res += Math.Pow(Math.Abs(firstPoint(i + firstPointOffset) - secondPoint(i + secondPointOffset)), p)
         Next
 
         res = Math.Pow(res, 1 / p)
