@@ -213,7 +213,7 @@ Friend MustInherit Class clsDPObject
             ' copies. On success it stays set until Copy_EndCopy.
             If Not returnValue Then
                 Me.m_CopyIsInProgress = False
-                failReason = "Copy_Object failed."
+                If failReason = "" Then failReason = "Copy_Object failed."
             End If
         Else
             returnValue = False
