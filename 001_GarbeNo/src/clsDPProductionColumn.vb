@@ -903,7 +903,7 @@ Friend Class clsDPProductionColumn
 
                             If CalcData_InputValueIsNull(i * 2 - 1) OrElse CalcData_InputValueIsNull(i * 2) Then
                                 'One or both values null
-                                returnValue = CalcData_SetOutputValueToNull(i)
+                                returnValue = CalcData_SetOutputValueToNull(i) AndAlso returnValue
                             Else
 
                                 baseValue = CalcData_InputValue(i * 2 - 1)
@@ -911,10 +911,10 @@ Friend Class clsDPProductionColumn
 
                                 If internalID = clsDPProcessingDefinition.InternalProductionProcessingEnum.ResultOfChange Then
                                     'Processing by adding base and scalar
-                                    returnValue = CalcData_SetOutputValue(i, finalValue + baseValue)
+                                    returnValue = CalcData_SetOutputValue(i, finalValue + baseValue) AndAlso returnValue
                                 Else
                                     'Processing the delta scalar by final * (1 + base).
-                                    returnValue = CalcData_SetOutputValue(i, finalValue + (finalValue * baseValue))
+                                    returnValue = CalcData_SetOutputValue(i, finalValue + (finalValue * baseValue)) AndAlso returnValue
                                 End If
                             End If
                         Next i
@@ -927,9 +927,9 @@ Friend Class clsDPProductionColumn
                     Else
                         For i = 1 To Me.NumberOfOutputs
                             If (CalcData_InputValueIsNull(i)) Then
-                                returnValue = CalcData_SetOutputValueToNull(i)
+                                returnValue = CalcData_SetOutputValueToNull(i) AndAlso returnValue
                             Else
-                                returnValue = CalcData_SetOutputValue(i, CalcData_InputValue(i))
+                                returnValue = CalcData_SetOutputValue(i, CalcData_InputValue(i)) AndAlso returnValue
                             End If
                         Next
                     End If
