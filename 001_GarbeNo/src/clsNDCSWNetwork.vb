@@ -892,6 +892,7 @@ Friend Class clsNDCSWNetwork
             ' path; a relative one makes the load fail with error 87, which is handled below as
             ' not found.
             m_hDLL = LoadLibraryEx(m_DLLPathName, IntPtr.Zero, LoadLibraryExFlags.LOAD_LIBRARY_SEARCH_DLL_LOAD_DIR Or LoadLibraryExFlags.LOAD_LIBRARY_SEARCH_DEFAULT_DIRS)
+            Dim loadError As Integer = Err.LastDllError
             ' Dialogs are suppressed for the load only; the mode is set to SEM_NONE straight after
             ' it.
             SetErrorMode(SetErrorModeFlags.SEM_NONE)
@@ -900,7 +901,7 @@ Friend Class clsNDCSWNetwork
                 m_NetworkError = NetworkErrorEnum.None
                 m_DLLError = 0
             Else
-                m_DLLError = Err.LastDllError
+                m_DLLError = loadError
                 ' Any code other than the three handled here is stored negated, outside the named
                 ' members. Error 5, for instance, becomes -5, which matches no entry of
                 ' NetworkErrorEnumString.
