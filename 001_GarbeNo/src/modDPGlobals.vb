@@ -176,7 +176,7 @@ Module modDPGlobals
 
     Try
       ' Stored as 1 or 0, so read it back with the Integer overload of GetComputerSetting.
-      modDPGlobals.SetComputerSetting(name, IIf(value = True, 1, 0))
+      success = modDPGlobals.SetComputerSetting(name, IIf(value = True, 1, 0))
     Catch ex As Exception
       success = False
     End Try
@@ -188,7 +188,7 @@ Module modDPGlobals
     Dim success As Boolean = True
 
     Try
-      modDPGlobals.SetComputerSetting(name, value.ToString, False)
+      success = modDPGlobals.SetComputerSetting(name, value.ToString, False)
     Catch ex As Exception
       success = False
     End Try
