@@ -86,8 +86,8 @@ Module modNDXML
         Dim node As System.Xml.XmlNode
 
         node = parentDoc.Item(name)
-        ' Falls back to searching one level below the document's first node.
-        If node Is Nothing Then node = parentDoc.FirstChild.Item(name)
+        ' Falls back to searching one level below the document's root element.
+        If node Is Nothing Then node = parentDoc.DocumentElement.Item(name)
 
         Return node
     End Function
@@ -303,8 +303,8 @@ Module modNDXML
             If Not (child Is Nothing) Then
                 nodeFound = True
                 Dim sValueFromXML As Date
-                ' CDate throws on text it cannot read as a date.
-                sValueFromXML = CDate(child.InnerText)
+                ' Parsing is invariant to match the writer and throws on text it cannot read as a date.
+                sValueFromXML = Date.Parse(child.InnerText, CultureInfo.InvariantCulture)
 
                 ' With compareDateOnly, only the calendar date is compared, so 1 Mar 10:00 matches
                 ' 1 Mar 18:30.
