@@ -119,12 +119,12 @@ Friend Class clsJALDATIXSimulatedAnnealing
                 For j = m_Iter - maxIterationsWithoutImprovement_ + 1 To m_Iter
                     ' This is a sum of absolute deviations, compared only with zero, so the test
                     ' passes only when every energy in the window is identical.
-                    stdDev += Math.Abs(Statistics(j).OptValue - avg)
+                    stdDev += Math.Abs(Statistics(j).OptValue - Statistics(m_Iter - maxIterationsWithoutImprovement_ + 1).OptValue)
                 Next j
                 If stdDev <= Double.Epsilon Then
                     ' With a window of 100 and 50 moves per temperature, 5000 acceptances are
                     ' needed, which is every move; equal-energy moves count as downhill.
-                    If UphillAcceptance = 0 AndAlso TotalAcceptance >= 100 * NumberOfMovesPerTemperature Then Return True
+                    If UphillAcceptance = 0 AndAlso TotalAcceptance >= maxIterationsWithoutImprovement_ * NumberOfMovesPerTemperature Then Return True
                 End If
             End If
         End If
@@ -343,16 +343,16 @@ Friend Class clsJALDATIXSimulatedAnnealing
             lowerBound = Parameters(i).LowerBound
             upperBound = Parameters(i).UpperBound
             If (Parameters(i).Type = Datatype.INTEGER) Then
-                ' The step itself is drawn from the bounds and then added to mu, so the sum is
-                ' clamped below.
-                dRm(i) = m_rnd.NextInt(CInt(lowerBound), CInt(upperBound))
+                ' A new value is drawn from the bounds, upper bound included, and the step is its
+                ' distance from mu; the sum is still clamped below.
+                dRm(i) = m_rnd.NextInt(CInt(lowerBound), CInt(upperBound) + 1) - mu(i)
             ElseIf Parameters(i).Type = Datatype.BOOLEAN Then
-                ' CInt(True) is -1 in Visual Basic, so a boolean step is 0 or -1.
-                dRm(i) = CInt(m_rnd.NextBool())
+                ' CInt(True) is -1 in Visual Basic, so it is negated to give a new value of 0 or 1.
+                dRm(i) = -CInt(m_rnd.NextBool()) - mu(i)
             Else
                 'We generate random moves for all other types of variables
                 If Not Parameters(i).Distribution = DeviationType.CAUCHY Then
-                    dRm(i) = m_rnd.NextDouble(lowerBound, upperBound)
+                    dRm(i) = m_rnd.NextDouble(lowerBound, upperBound) - mu(i)
                 Else
                     'Usually deviation == temp as specified
                     'in Van Laarhoven & Aarts 1997
@@ -483,7 +483,7 @@ Friend Class clsJALDATIXSimulatedAnnealing
             ' Iteration 1 runs at the estimated T0, and iteration k + 1 runs at c^k * T0 floored
             ' at MinTemp.
             T = ExpCoolingTemp(m_Iter)
-            progressDelegate(0.5 + m_Iter / m_MaxIterations)
+            progressDelegate(0.5 + m_Iter / m_MaxIterations / 2)
         Loop While Not Terminate() AndAlso res = ProjectionRC.Success
 
         Return res
