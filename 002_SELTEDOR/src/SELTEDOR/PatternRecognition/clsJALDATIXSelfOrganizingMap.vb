@@ -199,7 +199,7 @@ Friend Class clsJALDATIXSelfOrganizingMap
                 off.CopyFrom(lattice.UnitToIndex(j), 0)
 
                 'calculate the current neighbor index by grid index+lattice offset-stencil shift
-                off = ind + (off - ShapeRadius)
+                off = ind + (off - r)
 
                 Dim inGrid As Boolean = True
                 'for all dimensions
