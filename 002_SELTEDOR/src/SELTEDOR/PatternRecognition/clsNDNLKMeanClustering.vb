@@ -221,7 +221,7 @@ Namespace SELTEDOR.PatternRecognition
 		End Function
 
 		''' <summary>
-		''' The first centroid is always sample 0, and indexes(0) is never visited. A sample is
+		''' The first centroid is the sample at indexes(0). A sample is
 		''' added only if it does not coincide with a centroid already chosen. With fewer than k
 		''' distinct samples, the remaining centroids stay zero and Success is still returned.
 		''' </summary>
@@ -257,9 +257,9 @@ Namespace SELTEDOR.PatternRecognition
 				nearcentroid = 0
 				converged = False
 
-				ReturnCode = clsJALDATIXUtility.CopyVector(centroid, Me.m_Samples, iNumberOfInputs, 0, 0)
+				ReturnCode = clsJALDATIXUtility.CopyVector(centroid, Me.m_Samples, iNumberOfInputs, 0, indexes(0) * iNumberOfInputs)
 
-				If ReturnCode = ProjectionRC.Success Then
+				If ReturnCode = ProjectionRC.Success AndAlso counter < k Then
 
 					distance = Double.MaxValue
 
