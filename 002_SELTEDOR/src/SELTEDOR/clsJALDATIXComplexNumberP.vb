@@ -30,16 +30,16 @@ Namespace SELTEDOR
         End Sub
 
         ''' <summary>
-        ''' Overwrites arg with its value in (-pi, pi] and returns it. Example: 3pi/2 becomes -pi/2,
-        ''' and -pi becomes pi.
+        ''' Overwrites arg with its value in (lowerbound, lowerbound + 2pi], by default (-pi, pi],
+        ''' and returns it. Example with the default: 3pi/2 becomes -pi/2, and -pi becomes pi.
         ''' </summary>
         Public Function ArgToPrincipleValue(Optional ByVal lowerbound As Double = -PI) As Double
             Dim reduceArg As Double
 
-            ' Floor rounds toward minus infinity, so negative phases also land in [0, 2pi); -pi/2
-            ' gives 3pi/2.
-            reduceArg = arg - (Floor(arg / (2 * PI)) * 2 * PI)
-            If (reduceArg > PI) Then
+            ' Floor rounds toward minus infinity, so lower phases also land in
+            ' [lowerbound + pi, lowerbound + 3pi); with the default, -pi/2 gives 3pi/2.
+            reduceArg = arg - (Floor((arg - (lowerbound + PI)) / (2 * PI)) * 2 * PI)
+            If (reduceArg > lowerbound + 2 * PI) Then
                 arg = (-2 * PI) + reduceArg
             Else
                 arg = reduceArg
