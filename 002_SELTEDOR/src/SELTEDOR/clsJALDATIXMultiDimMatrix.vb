@@ -24,11 +24,11 @@ Public Class clsJALDATIXMultiDimMatrix
 
         If (nDim > 0 AndAlso depth > 0) Then
             ReDim m_Values(m_Length - 1)
-        End If
 
-        For i = 0 To m_Length - 1
-            m_Values(i) = value
-        Next
+            For i = 0 To m_Length - 1
+                m_Values(i) = value
+            Next
+        End If
     End Sub
     ''' <summary>
     ''' Copies the first Depth^Dims entries of valueArray one at a time. valueArray must be at least
@@ -44,11 +44,11 @@ Public Class clsJALDATIXMultiDimMatrix
 
         If (nDim > 0 AndAlso depth > 0) Then
             ReDim m_Values(m_Length - 1)
-        End If
 
-        For i = 0 To m_Length - 1
-            m_Values(i) = valueArray(i)
-        Next
+            For i = 0 To m_Length - 1
+                m_Values(i) = valueArray(i)
+            Next
+        End If
     End Sub
     Public Sub Dispose()
         If (m_Values IsNot Nothing) Then
@@ -79,7 +79,7 @@ Public Class clsJALDATIXMultiDimMatrix
                 z = CInt(Math.Pow(d, (nDims - i)))
                 x = unit Mod z
 
-                index(i) = If(unit = y, 1, x / y)
+                index(i) = If(unit = y, 1, x \ y)
             Else
                 index(i) = 0
             End If
