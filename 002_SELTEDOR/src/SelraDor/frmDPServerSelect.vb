@@ -113,7 +113,7 @@ Friend Class frmDPServerSelect
         Else
             ' A saved server that equals the resolved local name reselects the local option; any
             ' other name is treated as remote.
-            If cmbServer.Text = m_LocalServerName Then
+            If m_LocalServerName <> "" AndAlso cmbServer.Text = m_LocalServerName Then
                 rdoLocalServer.Checked = True
                 rdoLocalServer.Enabled = True
             Else
@@ -375,6 +375,7 @@ Friend Class frmDPServerSelect
                                                     Login, Password, errorMessage)
         Catch ex As Exception
             General_GenerateExceptionMessage(ex, MethodBase.GetCurrentMethod, "", "")
+            success = False
         End Try
 
         ' Clock Wait Status
@@ -590,7 +591,7 @@ Friend Class frmDPServerSelect
             currentIndex += 1
         Next
         ' Setting SelectedIndex raises SelectedIndexChanged, which runs UpdateControls.
-        cmbServer.SelectedIndex = indexToSelect
+        If cmbServer.Items.Count > 0 Then cmbServer.SelectedIndex = indexToSelect
 
 
         lblStatus.Visible = False
