@@ -437,8 +437,8 @@ Friend Class clsDPComputer
 	Public Function SendNotificiation(ByVal subject As String, ByVal message As String, ByVal toAddress As String, Optional ByVal errorMessage As String = "") As Boolean
 		'Sends a notification to all registered clients via e-mail notification
 		
-		Dim mailClient As SmtpClient
-		Dim mailMsg As Net.Mail.MailMessage
+		Dim mailClient As SmtpClient = Nothing
+		Dim mailMsg As Net.Mail.MailMessage = Nothing
 		Dim success As Boolean = True
 		Dim rcpt As String
 		
@@ -490,12 +490,17 @@ Friend Class clsDPComputer
 					' SendAsync returns once the send has started, with the message as the user
 					' token. A True result therefore only means the send began; delivery errors
 					' surface through the client's SendCompleted event, not through this method.
+					AddHandler mailClient.SendCompleted, AddressOf MailClient_SendCompleted
 					mailClient.SendAsync(mailMsg, mailMsg)
 				Catch ex As Exception
+					mailMsg.Dispose()
+					mailClient.Dispose()
 					success = False
 					errorMessage = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod(), "inner", "")
 				End Try
 			Catch ex As Exception
+				If mailMsg IsNot Nothing Then mailMsg.Dispose()
+				If mailClient IsNot Nothing Then mailClient.Dispose()
 				success = False
 				errorMessage = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod(), "outer", "")
 			End Try
@@ -507,6 +512,11 @@ Friend Class clsDPComputer
 		GenerateFailMessage(success, System.Reflection.MethodBase.GetCurrentMethod(), errorMessage, "")
 		SendNotificiation = success
 	End Function
+
+	Private Sub MailClient_SendCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
+		DirectCast(e.UserState, MailMessage).Dispose()
+		DirectCast(sender, SmtpClient).Dispose()
+	End Sub
 	
 	Public Function UpdateNotificationSettings(ByVal defaultEmail As String, ByVal fromEmail As String, ByVal smtpHostName As String, ByVal smtpPort As Integer, ByVal smtpRequiresAuth As Boolean, ByVal smtpLoginName As String, ByVal smtpPassword As String, Optional ByRef connection As clsDPDatabaseConnectionWrapper = Nothing) As Boolean
 		Dim success As Boolean = True
