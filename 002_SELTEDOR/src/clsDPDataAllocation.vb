@@ -1380,15 +1380,15 @@ Friend Class clsDPDataAllocation
     End Function
 
     ''' <summary>
-    ''' For leave-N-out, the result is the row's position modulo the testing block size (row 23 with
-    ''' 10 testing rows gives 3). Otherwise it is the set number from DataAllocationSetForRow.
+    ''' For leave-N-out, the result is the index of the testing-sized block holding the row (row 23
+    ''' with 10 testing rows gives 2). Otherwise it is the set number from DataAllocationSetForRow.
     ''' </summary>
     Public Function SegmentForRow(ByVal rowNumber As Long, _
                                   Optional ByVal overrideRoutingTable As Boolean = False, _
                                   Optional ByRef connection As clsDPDatabaseConnectionWrapper = Nothing) As Integer
         If (m_AllocationType = AllocationTypeEnum.LeaveNOut) Then
             If (m_TestingSetRows > 0) Then
-                Return CInt(rowNumber Mod m_TestingSetRows)
+                Return CInt(rowNumber \ m_TestingSetRows)
             Else
                 Return 0
             End If
@@ -1893,18 +1893,19 @@ Friend Class clsDPDataAllocation
 
                     stratSegments = New List(Of StratificationSegment)
                     ' Leave-N-out uses one segment per rotation. Each segment is the size of the
-                    ' testing block and they are laid end to end. The last one is trimmed so the
-                    ' counts never exceed the total rows and the fractions never exceed 1.
+                    ' testing block and they are laid end to end from the first available row. The
+                    ' last one is trimmed so the counts never exceed the available rows and the
+                    ' fractions never exceed 1.
                     If (Me.AllocationType = AllocationTypeEnum.LeaveNOut) Then
                         failMessage = "Set up stratification - leave-N-out"
-                        Dim desiredRowMatch As Integer = 0
+                        Dim desiredRowMatch As Integer = CInt(m_FirstAvailableRow)
                         Dim pctMatch As Double = 0
                         For segment = 0 To Me.LeaveNOutSegments - 1
                             Dim desiredSegmentCount As Integer = CInt(m_TestingSetRows)
                             Dim segmentPct As Double = m_TestingSetPercent / 100
                             ' Trims the final segment to the rows that remain.
-                            If (desiredRowMatch + desiredSegmentCount > m_TotalRows) Then
-                                desiredSegmentCount = CInt(m_TotalRows - desiredRowMatch)
+                            If (desiredRowMatch + desiredSegmentCount > m_FirstAvailableRow + m_TotalAvailableRows) Then
+                                desiredSegmentCount = CInt(m_FirstAvailableRow + m_TotalAvailableRows - desiredRowMatch)
                             End If
                             If (pctMatch + segmentPct) > 1 Then
                                 segmentPct = 1 - pctMatch
@@ -1916,20 +1917,20 @@ Friend Class clsDPDataAllocation
                         Next
                     Else
                         ' The standard split uses three segments, for training, validation and
-                        ' testing, at consecutive offsets from 0 in target space.
+                        ' testing, at consecutive offsets from the first available row in target space.
                         failMessage = "Set up stratification - normal"
                         stratSegments.Add(New StratificationSegment(CInt(m_TrainingSetRows), _
                                                                     m_TrainingSetPercent / 100, _
                                                                     m_RandomizationSeed, _
-                                                                    0))
+                                                                    m_TrainingSetFirstRow))
                         stratSegments.Add(New StratificationSegment(CInt(m_CrossValidationSetRows), _
                                                                     m_CrossValidationSetPercent / 100, _
                                                                     m_RandomizationSeed, _
-                                                                    m_TrainingSetRows))
+                                                                    m_CrossValidationSetFirstRow))
                         stratSegments.Add(New StratificationSegment(CInt(m_TestingSetRows), _
                                                                     m_TestingSetPercent / 100, _
                                                                     m_RandomizationSeed, _
-                                                                    m_TrainingSetRows + m_CrossValidationSetRows))
+                                                                    m_TestingSetFirstRow))
                     End If
 
                     ' Classes are initialised in dictionary order and share the segment objects,
