@@ -166,6 +166,7 @@ Friend Class clsDPDataGridViewWrapper
         formatString = ""
         If IndexOfFormatChar > -1 Then
             formatString = columnName.Substring(IndexOfFormatChar + 1)
+            If formatString.IndexOf(HEADERCHAR_WEIGHT) > -1 Then formatString = formatString.Substring(0, formatString.IndexOf(HEADERCHAR_WEIGHT))
             currentNewColumnName = columnName.Substring(0, IndexOfFormatChar).Trim
         End If
 
@@ -176,7 +177,8 @@ Friend Class clsDPDataGridViewWrapper
         ' A weight that does not convert to an integer is ignored, and the default of 100 is kept.
         If IndexOfWeightChar > -1 Then
             forWeight = columnName.Substring(IndexOfWeightChar + 1)
-            currentNewColumnName = columnName.Substring(0, IndexOfWeightChar).Trim
+            If forWeight.IndexOf(HEADERCHAR_FORMAT) > -1 Then forWeight = forWeight.Substring(0, forWeight.IndexOf(HEADERCHAR_FORMAT))
+            If IndexOfFormatChar = -1 OrElse IndexOfWeightChar < IndexOfFormatChar Then currentNewColumnName = columnName.Substring(0, IndexOfWeightChar).Trim
             Try
                 columnWeight = CInt(forWeight)
             Catch ex As Exception
@@ -262,8 +264,10 @@ Friend Class clsDPDataGridViewWrapper
             m_DataGridView.DefaultCellStyle.Font = New System.Drawing.Font("Segoe UI", 8.25)
             m_DataGridView.EditMode = DataGridViewEditMode.EditOnEnter
             m_DataGridView.ForeColor = System.Drawing.SystemColors.ControlText
-            m_DataGridView.DefaultCellStyle.SelectionForeColor = System.Drawing.SystemColors.ControlText
-            m_DataGridView.DefaultCellStyle.SelectionBackColor = System.Drawing.SystemColors.GradientInactiveCaption
+            If Not m_HideSelection Then
+                m_DataGridView.DefaultCellStyle.SelectionForeColor = System.Drawing.SystemColors.ControlText
+                m_DataGridView.DefaultCellStyle.SelectionBackColor = System.Drawing.SystemColors.GradientInactiveCaption
+            End If
         End If
 
         General_GenerateFailMessage(functionReturnValue, System.Reflection.MethodBase.GetCurrentMethod())
@@ -317,6 +321,10 @@ Friend Class clsDPDataGridViewWrapper
                         ' ID is remembered yet, or the caller wants a different ID and did not
                         ' limit the change to an empty selection.
                         Dim targetDataTable As Int32 = 0
+                        If m_ActiveDataTableIndex = 0 Then
+                            targetDataTable = 1
+                        End If
+                        m_DataTable(targetDataTable) = Nothing
 
                         dataSet = g_DBAccess.GetDataSetWrapper(m_Query, connection, clsDPDataSetWrapper.LockTypeEnum.ReadOnly_NoLock, 5, True)
                         If dataSet IsNot Nothing Then
@@ -833,6 +841,7 @@ Friend Class clsDPDataGridViewWrapper
                 ' turn selection events back on early.
                 Dim ignoreSelection As Boolean = m_IgnoreSelectionChanges
                 m_IgnoreSelectionChanges = True
+                Try
                 If m_DataGridView.CurrentRow IsNot Nothing Then
                     m_DataGridView.CurrentRow.Selected = False
                 End If
@@ -845,7 +854,9 @@ Friend Class clsDPDataGridViewWrapper
                     m_DataGridView.CurrentRow.Selected = False
                     m_DataGridView.CurrentRow.Selected = True
                 End If
-                m_IgnoreSelectionChanges = ignoreSelection
+                Finally
+                    m_IgnoreSelectionChanges = ignoreSelection
+                End Try
 
             Else
                 functionReturnValue = False
