@@ -335,6 +335,7 @@ MustInherit Class clsDPDataSetWrapper
             m_Adapter.Dispose()
             m_Adapter = Nothing
         End If
+        m_Semaphore_Refresh.Close()
 
         If Not m_DatabaseAccess Is Nothing Then
             ' m_GotConnection, set when the connection was obtained, is passed back so the release
@@ -657,6 +658,10 @@ MustInherit Class clsDPDataSetWrapper
 
             Loop
 
+            If Not m_DataSet.Tables.Contains(WRAPPER_SOURCETABLE) Then
+                m_DataSet.Tables.Add(WRAPPER_SOURCETABLE)
+            End If
+
         End If
 
         Return (m_DataSet.Tables(WRAPPER_SOURCETABLE))
@@ -885,7 +890,7 @@ MustInherit Class clsDPDataSetWrapper
             If Not newValue Is Nothing Then
                 If newValue.Length > maxLength Then
                     Dim originalValue As String = newValue
-                    newValue = newValue.Substring(0, maxLength - 1)
+                    newValue = newValue.Substring(0, maxLength)
                 End If
                 Value(name) = newValue
             End If

@@ -312,7 +312,7 @@ Friend Class clsDPMessage
     Protected Overrides Sub Storage_VerifyTable_ClassSpecific(ByRef success As Boolean, ByRef connection As clsDPDatabaseConnectionWrapper, ByRef errorMessage As String, ByRef tableChanged As Boolean)
         ' check to see if the table is OK; add columns if necessary
 
-        Storage_VerifyColumn_String(success, connection, s_Text, MESSAGE_MAXLENGTH + 1, errorMessage, tableChanged, "", False)		' (need an extra character since we don't allow 254 characters to be stored)
+        Storage_VerifyColumn_String(success, connection, s_Text, MESSAGE_MAXLENGTH + 1, errorMessage, tableChanged, "", False)
         Storage_VerifyColumn_Integer(success, connection, s_Severity, errorMessage, tableChanged, 0, False)
         ' Same zero date that Clear sets, so a cleared date and a stored empty date match.
         Storage_VerifyColumn_Date(success, connection, s_TimeStamp, errorMessage, tableChanged, #12/30/1899#)
