@@ -29,7 +29,7 @@ Class clsDPDataSetWrapper_SQLServer
         If Not m_CommandObject Is Nothing Then
             Try
                 With CType(m_CommandObject, System.Data.SqlClient.SqlCommand)
-                    If .Parameters(parameterName) IsNot Nothing Then
+                    If .Parameters.Contains(parameterName) Then
                         .Parameters(parameterName).Value = value
                     Else
                         .Parameters.AddWithValue(parameterName, value)
