@@ -170,7 +170,7 @@ Partial Module modDPDatabase
     If g_DBAccess IsNot Nothing Then
       Try
         'Make sure that the database has all required tables.
-        If Not g_DBAccess.GlobalState_VerifyTableExists(True) Then
+        If Not g_DBAccess.GlobalState_VerifyTableExists(True, connection) Then
           success = False
           errorMessage = "Global state table failed."
           ' The jump skips the version check when the global state table is not usable.
@@ -421,6 +421,7 @@ Module modDPDatabase_MigrateDB
     End Try
 
     l_MigrationConnection = Nothing
+    l_PerformingMigration = False
 
     Return mayContinue
 
