@@ -978,10 +978,10 @@ Friend MustInherit Class clsDPDatabaseAccess
                     Dim longValue As Long = 0
                     If Not value Is Nothing AndAlso Not (IsDBNull(value)) Then
                         Try
-                            ' Values go through Convert.ToInt32, so a value outside the Int32
-                            ' range, such as 3000000000, becomes valueOnFail, and fractions round
+                            ' Values go through Convert.ToInt64, so a value outside the Int64
+                            ' range becomes valueOnFail, and fractions round
                             ' to even: 2.5 gives 2 and 3.5 gives 4.
-                            longValue = Convert.ToInt32(value)
+                            longValue = Convert.ToInt64(value)
                         Catch ex As Exception
                             longValue = valueOnFail
                         End Try
@@ -1154,10 +1154,10 @@ Friend MustInherit Class clsDPDatabaseAccess
         Dim longValue As Long
         If Not sourceVariableValue Is Nothing AndAlso Not (IsDBNull(sourceVariableValue)) Then
             Try
-                ' Convert.ToInt32 limits the result to the Int32 range even though the return type
-                ' is Int64; larger values give valueOnFail. Fractions round to even, so 2.5 gives
+                ' Convert.ToInt64 limits the result to the Int64 range, matching the return type;
+                ' larger values give valueOnFail. Fractions round to even, so 2.5 gives
                 ' 2.
-                longValue = Convert.ToInt32(sourceVariableValue)
+                longValue = Convert.ToInt64(sourceVariableValue)
             Catch ex As Exception
                 longValue = valueOnFail
                 errorMessage = "Exception: " & ex.Message
@@ -2342,7 +2342,7 @@ Friend MustInherit Class clsDPDatabaseAccess
             End If
         End If
         Try
-            success = CreateIndex(tableName, columnArray, makePrimaryKey, indexNumber, True, rebuildFragmentationThreshold, connection, errorMessage)
+            success = CreateIndex(tableName, columnArray, makePrimaryKey, indexNumber, forceRebuildIfExists, rebuildFragmentationThreshold, connection, errorMessage)
         Catch ex As Exception
             success = False
             GenerateMessage("Exception during VerifyIndex for " & tableName & ": " & ex.Message, clsDPMessage.MessageSeverity.Severity_Debug_Error)
