@@ -156,13 +156,13 @@ Friend Class clsDPDatabaseSemaphore
     End Property
 
     ''' <summary>
-    ''' Returns False when the record is free (computer ID 0), held by this computer, or held by
-    ''' this thread ID. Otherwise it is True only while the hold has not lapsed.
+    ''' Returns False when the record is free (computer ID 0), or held by this thread ID on this
+    ''' computer. Otherwise it is True only while the hold has not lapsed.
     ''' </summary>
     Public ReadOnly Property IsHeldOnAnotherThreadOrComputer(ByVal myComputerID As Integer, ByVal myThreadID As Integer) As Boolean
         Get
             'See if the semaphore is being held on another thread/computer ( if not being held, returned value is false )
-            If m_HeldByComputerID = 0 OrElse m_HeldByComputerID = myComputerID OrElse m_HeldByThreadID = myThreadID Then
+            If m_HeldByComputerID = 0 OrElse (m_HeldByComputerID = myComputerID AndAlso m_HeldByThreadID = myThreadID) Then
                 Return False
             Else
                 ' The expiry uses the database clock rather than the local one, so every computer
