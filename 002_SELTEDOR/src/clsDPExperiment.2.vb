@@ -93,6 +93,9 @@ Partial Class clsDPExperiment
                             data.Close()
                             data = Nothing
                         End Try
+                    Else
+                        data.Close()
+                        data = Nothing
                     End If
                 End If
             End If
@@ -319,7 +322,9 @@ Partial Class clsDPExperiment
                     m_DataAllocationID = value
                     ' Clearing the cached allocation makes DataAllocation load the new one on its
                     ' next read.
+                    If m_DataAllocation IsNot Nothing AndAlso m_DataAllocationLoadedLocally Then m_DataAllocation.ReleaseResources()
                     m_DataAllocation = Nothing
+                    m_DataAllocationLoadedLocally = False
                     blnSuccess = HandleChange(connection)
                     ' Condition information depends on the allocation, so it is dropped and
                     ' rebuilt by the next UpdateConditionInformation.
@@ -356,7 +361,7 @@ Partial Class clsDPExperiment
             ' less return 0. With 4 desired columns, indexes 1 to 3 return an ID.
             If partialModelIndex > 0 Then
                 Dim desiredColumns As List(Of clsDPExperimentColumn) = Columns(clsDPExperimentColumn.ColumnUsageTypeEnum.Desired, , , , connection)
-                If partialModelIndex < desiredColumns.Count Then
+                If desiredColumns IsNot Nothing AndAlso partialModelIndex < desiredColumns.Count Then
                     intReturn = CInt(desiredColumns(partialModelIndex - 1).ID)
                 End If
             End If
