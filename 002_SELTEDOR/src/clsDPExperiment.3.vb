@@ -92,7 +92,7 @@ Partial Friend Class clsDPExperiment
 
             ' A single desired column means no partial models. With two or more, each desired
             ' column counts as one.
-            If colDesireds.Count > 1 Then
+            If colDesireds IsNot Nothing AndAlso colDesireds.Count > 1 Then
                 Return colDesireds.Count
             Else
                 Return 0
