@@ -483,6 +483,7 @@ Partial Friend Class clsDPExperiment
             Dim objNew As New clsDPTask(Me, m_ProjectID, processingDef, listItem, inputList, desiredList, m_ConditionInformation, modelPartialIndex, specialCaseType, True, connection)
             If objNew.IsValidUnderExperimentFilters(m_PreprocessingLevel, NeuralProcessingLevelEnum.LimitedSettings, m_TemporalProcessingLevel, connection) = True Then
                 If objNew.Storage_AddIfUniqueVariation(tasksAdded, connection) = False Then
+                    blnSuccess = False
                     strMessage = "Storage_AddIfUniqueVariation failed."
                 End If
             Else
