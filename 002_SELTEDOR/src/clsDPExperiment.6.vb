@@ -818,6 +818,9 @@ Partial Friend Class clsDPExperiment
 
                     End If
 
+                    If partialModel IsNot Nothing Then partialModel.ReleaseResources()
+                    If bestCombinedModel IsNot Nothing Then bestCombinedModel.ReleaseResources()
+
                 Next
 
                 Dim columnModelCount As Integer
@@ -867,6 +870,7 @@ Partial Friend Class clsDPExperiment
 
                                 If tempTask IsNot Nothing Then
                                     numberOfBanks = tempTask.NumberOfOutputs(connection)
+                                    tempTask.ReleaseResources()
                                 End If
 
                                 ' A column is sent for collection only when project rows times its
