@@ -294,7 +294,15 @@ Partial Friend Class clsDPExperiment
 
                     End Try
 
+                Else
+
+                    success = False
+
                 End If
+
+            Else
+
+                success = False
 
             End If
 
@@ -585,6 +593,7 @@ Partial Friend Class clsDPExperiment
 
                 m_DataAllocation = Database_DataAllocationForID(m_DataAllocationID, connection)
                 m_DataAllocationLoadedLocally = True
+                If m_DataAllocation Is Nothing Then success = False
 
             Else
 
