@@ -416,7 +416,7 @@ Partial Friend Class clsDPExperiment
 
                 text &= vbCrLf & "   " & Chr(149) & "   " & (TriggerLevelHalt_PercentTopologiesTried(m_HaltExperimentTriggerLevel) * 100) & "% topologies of the best model attempted"
                 If BestModelVariationCount(worstComplete, validVariations, percentComplete, clsDPTask.EvolutionTypeEnum.Topology, connection, MINIMUM_VARIATIONSOFBEST_TOPOLOGY) Then
-                    If percentComplete < TriggerLevelHalt_PercentVariationsTried(m_HaltExperimentTriggerLevel) Then
+                    If percentComplete < TriggerLevelHalt_PercentTopologiesTried(m_HaltExperimentTriggerLevel) Then
                         text &= " (currently " & (percentComplete * 100).ToString("F1") & "%)"
                     Else
                         text &= " (complete)"
@@ -425,7 +425,7 @@ Partial Friend Class clsDPExperiment
 
                 text &= vbCrLf & "   " & Chr(149) & "   " & (TriggerLevelHalt_ModelsTriedSinceBestPerProcessor(m_HaltExperimentTriggerLevel) * numberOfProcessorsActive) & " models tried since best"
                 Dim modelsSinceBestCount As Integer = ModelsSinceBest(connection)
-                If modelsSinceBestCount < TriggerLevelHalt_ModelsTriedSinceBestPerProcessor(m_HaltExperimentTriggerLevel) Then
+                If modelsSinceBestCount < TriggerLevelHalt_ModelsTriedSinceBestPerProcessor(m_HaltExperimentTriggerLevel) * numberOfProcessorsActive Then
                     text &= " (currently " & ModelsSinceBest(connection) & ")"
                 Else
                     text &= " (complete)"
@@ -463,12 +463,12 @@ Partial Friend Class clsDPExperiment
 
             If Not forHaltPanel Then
                 If m_AdjustExperimentTriggerLevel = TriggerLevelEnum.Never Then
-                    text &= "Do not adjust experiment."
+                    text &= vbCrLf & vbCrLf & "Do not adjust experiment."
                 Else
                     text &= vbCrLf & vbCrLf & "Adjust experiment when the following is true:"
                     text &= vbCrLf & "   " & Chr(149) & "   " & (TriggerLevelAdjust_ModelsTriedSincePlateauPerProcessor(m_AdjustExperimentTriggerLevel) * numberOfProcessorsActive) & " models tried during plateau"
                     Dim plateauModelCount As Integer = ModelsDuringPlateau(ADJUST_THRESHOLDS_PER_ENTRY, connection)
-                    If plateauModelCount < TriggerLevelAdjust_ModelsTriedSincePlateauPerProcessor(m_AdjustExperimentTriggerLevel) Then
+                    If plateauModelCount < TriggerLevelAdjust_ModelsTriedSincePlateauPerProcessor(m_AdjustExperimentTriggerLevel) * numberOfProcessorsActive Then
                         text &= " (currently " & plateauModelCount & ")"
                     Else
                         text &= " (complete)"
