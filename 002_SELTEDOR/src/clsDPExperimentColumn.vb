@@ -61,8 +61,8 @@ Friend Class clsDPExperimentColumn
                                                     "Desired", _
                                                     "Preprocessing Output", _
                                                     "Neural Output", _
-                                                    "Classification Output", _
-                                                    "Input Or Preprocessing"}
+                                                    "Input Or Preprocessing", _
+                                                    "Classification Output"}
 
   ''' <summary>
   ''' QueryStringForBestImprovementChainScore leaves Unscored and DuplicateVariation columns out of
@@ -956,9 +956,13 @@ Friend Class clsDPExperimentColumn
           If m_State >= ColumnStateEnum.SinglePassStatisticsAvailable Then 'At this state, values must be available
             ' The score is recomputed only from SinglePassStatisticsAvailable onward. It is
             ' deferred so that the HandleChange below saves the state and the score together.
-            Success = UpdateScore(connection, False, True)
+            If Not UpdateScore(connection, False, True) Then
+              Success = False
+            End If
           End If
-          Success = HandleChange(connection)
+          If Not HandleChange(connection) Then
+            Success = False
+          End If
         End If
 
       Catch Excep As Exception
@@ -2070,24 +2074,36 @@ Friend Class clsDPExperimentColumn
 
     InputMultiplier = 0.0
     Dim InputString As String = ""
-    ' The top model contribution is cached on the object after the first lookup and reused by
-    ' later calls.
-    If m_TopNeuralModelContribution Is Nothing Then
-      m_TopNeuralModelContribution = modDPDatabase.Database_BestNeuralModelContributionlForInput(m_ID, modelPartialIndex, connection)
+    ' In lockstep mode the top model contribution is cached on the object after the first lookup
+    ' and reused by later calls. A partitioned lookup is not cached.
+    Dim TopModelContribution As clsDPNeuralModelContribution
+    If modelPartialIndex = 0 Then
+      If m_TopNeuralModelContribution Is Nothing Then
+        m_TopNeuralModelContribution = modDPDatabase.Database_BestNeuralModelContributionlForInput(m_ID, modelPartialIndex, connection)
+      End If
+      TopModelContribution = m_TopNeuralModelContribution
+    Else
+      TopModelContribution = modDPDatabase.Database_BestNeuralModelContributionlForInput(m_ID, modelPartialIndex, connection)
     End If
-    If Not (m_TopNeuralModelContribution Is Nothing) Then
-      InputMultiplier = m_TopNeuralModelContribution.InputScoreMultiplier(InputString)
+    If Not (TopModelContribution Is Nothing) Then
+      InputMultiplier = TopModelContribution.InputScoreMultiplier(InputString)
       If modelPartialIndex = 0 Then 'In lockstep only - get WHICH model was best
-        m_BestNeuralContributionModelID = m_TopNeuralModelContribution.ModelID
+        m_BestNeuralContributionModelID = TopModelContribution.ModelID
       End If
     End If
 
     If InputMultiplier = 0.0 Then 'No model contribution found - move onto output contribution
-      If m_TopNeuralOutputContribution Is Nothing Then
-        m_TopNeuralOutputContribution = modDPDatabase.Database_BestNeuralOutputContributionlForInput(m_ID, desiredColumnID, connection)
+      Dim TopOutputContribution As clsDPNeuralOutputContribution
+      If modelPartialIndex = 0 Then
+        If m_TopNeuralOutputContribution Is Nothing Then
+          m_TopNeuralOutputContribution = modDPDatabase.Database_BestNeuralOutputContributionlForInput(m_ID, desiredColumnID, connection)
+        End If
+        TopOutputContribution = m_TopNeuralOutputContribution
+      Else
+        TopOutputContribution = modDPDatabase.Database_BestNeuralOutputContributionlForInput(m_ID, desiredColumnID, connection)
       End If
-      If Not (m_TopNeuralOutputContribution Is Nothing) Then
-        InputMultiplier = m_TopNeuralOutputContribution.InputScoreMultiplier(InputString)
+      If Not (TopOutputContribution Is Nothing) Then
+        InputMultiplier = TopOutputContribution.InputScoreMultiplier(InputString)
       End If
     End If
 
@@ -2231,9 +2247,10 @@ Friend Class clsDPExperimentColumn
 
             If Success Then
               If SetState(ColumnStateEnum.GarbageCollected, connection) = False Then
-                columnGarbageCollected = True
                 Success = False
                 FailMessage = "Set state failed."
+              Else
+                columnGarbageCollected = True
               End If
             End If
 
@@ -2763,7 +2780,7 @@ Friend Class clsDPExperimentColumn
 
     Dim FailMessage As String = ""
     Dim Success As Boolean = True
-    Dim NoStatisticsExpected As Boolean = True
+    Dim NoStatisticsExpected As Boolean = False
     Dim SetIndex As DataAllocationSetEnum
 
     For SetIndex = DataAllocationSetEnum.Training To DataAllocationSetEnum.SetAside
@@ -3072,7 +3089,8 @@ Friend Class clsDPExperimentColumn
                                                                            ByVal numberOfColumns As Integer) As String
 
     Return "SELECT AVG(" & ConstructColumnNameForQuery("", Storage_TableNameConst, s_NeuralContributionCount) & _
-           ") FROM ExperimentColumns WHERE " & ConstructColumnNameForQuery("", Storage_TableNameConst, s_NeuralContributionCount) & _
+           ") FROM ExperimentColumns WHERE " & ConstructColumnNameForQuery("", Storage_TableNameConst, s_ExperimentID) & _
+           " = " & experimentID & " AND " & ConstructColumnNameForQuery("", Storage_TableNameConst, s_NeuralContributionCount) & _
            " IN (SELECT TOP " & numberOfColumns & " " & ConstructColumnNameForQuery("", Storage_TableNameConst, s_NeuralContributionCount) & _
            " FROM ExperimentColumns WHERE " & ConstructColumnNameForQuery("", Storage_TableNameConst, s_ExperimentID) & _
            " = " & experimentID & " ORDER BY " & ConstructColumnNameForQuery("", Storage_TableNameConst, s_NeuralContributionCount) & _
