@@ -158,10 +158,11 @@ Friend Class clsDPListBoxWrapper
 				strReason = "Could not get dataWrapper for: " & m_Query
 			End If
 
-			' Rebinds only when a slot is empty or the two tables differ in row count, first ID or
-			' last ID. A change to middle rows alone, with the same ends, is not shown. Both
-			' tables need an "ID" column.
-			If m_DataTable(0) Is Nothing OrElse _
+			' Rebinds only after a successful load, and when the query changed, a slot is empty or
+			' the two tables differ in row count, first ID or last ID. A change to middle rows
+			' alone, with the same ends, is not shown. Both tables need an "ID" column.
+			If bResult AndAlso (m_QueryChanged OrElse _
+			 m_DataTable(0) Is Nothing OrElse _
 			 m_DataTable(1) Is Nothing OrElse _
 			 m_DataTable(0).Rows.Count <> m_DataTable(1).Rows.Count OrElse _
 			 (m_DataTable(0).Rows.Count > 0 AndAlso _
@@ -169,8 +170,10 @@ Friend Class clsDPListBoxWrapper
 			   m_DataTable(0).Rows(m_DataTable(0).Rows.Count - 1).Item("ID") <> m_DataTable(1).Rows(m_DataTable(0).Rows.Count - 1).Item("ID") _
 			  ) _
 			 ) _
+			) _
 			Then
 				m_ListBox.SuspendLayout()
+				m_QueryChanged = False
 
 				'--- Get the existing topIndex and selectedValue
 				Dim existingTopIndex As Integer = m_ListBox.TopIndex
