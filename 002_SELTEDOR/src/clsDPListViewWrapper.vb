@@ -172,7 +172,7 @@ Friend Class clsDPListViewWrapper
 					strReason = "Could not acces query: " & g_DBAccess.GetLastError("")
 				End If
 
-				If m_DataTable(newDataTableIndex) IsNot Nothing Then
+				If bResult AndAlso m_DataTable(newDataTableIndex) IsNot Nothing Then
 					m_ListView.SuspendLayout()
 
 					'--- Get the existing topIndex and selectedIndex
@@ -184,6 +184,8 @@ Friend Class clsDPListViewWrapper
 					Dim selectedID As Integer = -1
 					If selectedIndex >= 0 Then selectedID = IDForIndex(selectedIndex)
 					Dim selectionMade As Boolean = False
+					Dim targetID As Integer = selectedID
+					If updateSelectionID <> 0 AndAlso Not (onlyUpdateSelectionIDIfNoneSelected AndAlso selectedID > 0) Then targetID = updateSelectionID
 
 
 					m_IgnoreSelectionChanges = True
@@ -194,7 +196,7 @@ Friend Class clsDPListViewWrapper
 
 						'--- Add the columns
 						Try
-							m_ListView.Clear()
+							m_ListView.Items.Clear()
 							ReDim columnNames(m_DataTable(newDataTableIndex).Columns.Count - 1)
 							ReDim ignoreColumns(m_DataTable(newDataTableIndex).Columns.Count - 1)
 
@@ -228,6 +230,7 @@ Friend Class clsDPListViewWrapper
 							Next
 							m_QueryChanged = False
 							m_ActiveDataTableIndex = newDataTableIndex
+							If updateSelectionID <> 0 Then m_LastSelectedID = updateSelectionID
 
 							'--- Add the rows
 							Dim row() As String
@@ -240,17 +243,18 @@ Friend Class clsDPListViewWrapper
 										' stay in the list.
 										row(iColumn) = Double.Parse(CStr(dataRow(columnNames(iColumn)))).ToString(ignoreColumns(iColumn), System.Globalization.CultureInfo.InvariantCulture)
 									Else
-										row(iColumn) = CStr(dataRow(columnNames(iColumn)))
+										row(iColumn) = If(IsDBNull(dataRow(columnNames(iColumn))), "", CStr(dataRow(columnNames(iColumn))))
 									End If
 								Next
 
 								Dim newItem As New ListViewItem(row)
-								' The previous selection is restored by ID first. The old index is
-								' used only when that ID is not found.
-								If selectedID > 0 AndAlso dataRow("ID") = selectedID Then
+								' The requested ID, or else the previous selection, is restored by ID
+								' first. The old index is used only when that ID is not found.
+								If targetID > 0 AndAlso dataRow("ID") = targetID Then
 									'--- Re-select the same ID
 									newItem.Selected = True
 									selectionMade = True
+									If targetID = updateSelectionID Then selectionIDFound = True
 								End If
 								m_ListView.Items.Add(newItem)
 							Next
