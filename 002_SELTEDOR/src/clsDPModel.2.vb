@@ -24,7 +24,7 @@ Partial Friend Class clsDPModel
             If Storage_LoadProject(False, connection) Then
                 Return m_Project.PredictionType
             Else
-                Return CType(CInt(""), clsDPProject.PredictionTypeEnum)
+                Return CType(0, clsDPProject.PredictionTypeEnum)
             End If
         End Get
     End Property
