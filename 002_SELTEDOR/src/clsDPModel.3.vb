@@ -810,7 +810,7 @@ Partial Class clsDPModel
                 '  indexed in the database
                 score = score * 100
 
-                If (score <> m_ExperimentScore OrElse scoreBasis <> m_ExperimentScoreBasisString) Then
+                If success AndAlso (score <> m_ExperimentScore OrElse scoreBasis <> m_ExperimentScoreBasisString) Then
 
                     ' The basis string and processing seconds are updated only together with a
                     ' changed score. A changed basis alone leaves the record untouched.
@@ -889,7 +889,7 @@ Partial Class clsDPModel
                     '  indexed in the database
                     score = score * 100
 
-                    If score <> m_ProjectScore OrElse scoreBasis <> m_ProjectScoreBasisString Then
+                    If success AndAlso (score <> m_ProjectScore OrElse scoreBasis <> m_ProjectScoreBasisString) Then
 
                         If score <> m_ProjectScore Then m_ProjectScore = score
                         ' Unlike the experiment score, the basis string is taken here even when
