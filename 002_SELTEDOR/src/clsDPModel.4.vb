@@ -376,6 +376,7 @@ ExportCompleted:
             Else
                 success = False
             End If
+            If Not success Then m_Inputs = Nothing
         End If
 
         GenerateFailMessage(success, System.Reflection.MethodBase.GetCurrentMethod())
