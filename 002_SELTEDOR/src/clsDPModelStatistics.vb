@@ -941,7 +941,7 @@ Friend Class clsDPModelStatistics
     errorMessage = ""
 
     ' only attempt to load it once per session.
-    If m_ConfusionMatrix.GetUpperBound(0) < 1 OrElse m_ConfusionMatrix(0, 0) Is Nothing Then
+    If m_ConfusionMatrix(0, 0) Is Nothing Then
 
       ' set value to the SQL command required to get the confusion matrix entries for this statistics object
       dataStatement = clsDPModelStatisticsConfusion.QueryStringForModelStatisticsID(m_ID)
