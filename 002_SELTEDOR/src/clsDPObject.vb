@@ -237,7 +237,7 @@ Friend MustInherit Class clsDPObject
             If Not success Then
 
                 Me.m_CopyIsInProgress = False
-                errorMessage = "Copy_Object failed."
+                If errorMessage = "" Then errorMessage = "Copy_Object failed."
 
             End If
         Else
@@ -1040,7 +1040,7 @@ Friend MustInherit Class clsDPObject
                                     Me.m_RecordLockDepth = 1
                                 Else
                                     success = False
-                                    Storage_ReleaseRecordLock(connection)
+                                    Storage_SetRecordLockValue(0, errorVerify, connection)
                                     errorMessage = "Refresh failed."
                                 End If
                             Else
@@ -1092,7 +1092,7 @@ Friend MustInherit Class clsDPObject
                                     Else
                                         success = False
                                         Me.GenerateMessage("Refresh failed after obtained lock for " & Me.Object_ClassFriendlyName & ", releasing and retrying.", clsDPMessage.MessageSeverity.Severity_Error)
-                                        If Not Storage_ReleaseRecordLock(connection) Then Me.GenerateMessage("Release failed after failed refresh for " & Me.Object_ClassFriendlyName & ", releasing and retrying.", clsDPMessage.MessageSeverity.Severity_Error)
+                                        If Not Storage_SetRecordLockValue(0, errorVerify, connection) Then Me.GenerateMessage("Release failed after failed refresh for " & Me.Object_ClassFriendlyName & ", releasing and retrying.", clsDPMessage.MessageSeverity.Severity_Error)
                                         errorMessage &= "Refresh failed: CurrentID=" & lockThreadID & ", MyID=" & MyComputerThreadID()
                                     End If
 
