@@ -1104,6 +1104,8 @@ Friend Class clsDPProcessingData
               End If
             End If
           Next dataTable
+        Else
+          IsPastEndOfData = True
         End If
       Else
         IsPastEndOfData = True
@@ -1463,7 +1465,7 @@ Friend Class clsDPProcessingData
               query += " THEN '" & RecallQuery_EncodingValue(index).Replace("'", "''") & "'"
             Next
 
-            query += " ELSE '" + RecallQuery_EncodingValue(m_DesiredColumns.Count - 1).Replace("'", "''") + "'"
+            query += " ELSE '" + RecallQuery_EncodingValue(m_OutputColumns.Count - 1).Replace("'", "''") + "'"
           End If
 
           'Handle our plain-English qualities.
@@ -2224,6 +2226,7 @@ Friend Class clsDPProcessingData
 
     'Close the data if we failed to keep source data open.
     If Not success Then
+      m_ProcessingType = processingType
       CloseData(False, True, Nothing)
     End If
 
