@@ -213,6 +213,7 @@ Friend Class clsDPProcessingDataColumn
         Else
             If checkAvailability Then
                 If Not m_ExperimentColumn.IsAvailable Then
+                    blnSuccess = False
                     errorMessage = "Experiment column not available."
                 End If
             End If
@@ -425,7 +426,7 @@ Friend Class clsDPProcessingDataColumn
                     value:=CurrentValue,
                     valueIsNull:=CurrentValueIsNull,
                     otherColumnID:=otherColumn.m_ExperimentColumn.ID,
-                    otherValue:=otherColumn.m_CurrentValue,
+                    otherValue:=otherColumn.CurrentValue,
                     otherValueIsNull:=otherColumn.m_CurrentValueIsNull,
                     otherMean:=otherColumn.Statistics_Mean(dataAllocationSet, connection),
                     dataAllocationSet:=dataAllocationSet,
