@@ -775,6 +775,9 @@ Friend Class clsDPProcessingDefinition
                         Dim hadMatchingParameter As Boolean
                         ' Matching is by BriefName, so order in either list does not matter.
                         ' Duplicate names in the target would leave later duplicates untouched.
+                        If (Storage_LoadParameters(connection) = False) OrElse (def.Storage_LoadParameters(connection) = False) Then
+                            success = False
+                        End If
                         For Each defParam In def.m_Parameters
                             hadMatchingParameter = False
                             For Each targetParam In m_Parameters
@@ -807,7 +810,7 @@ Friend Class clsDPProcessingDefinition
                     End Try
 
                     ' Seeding writes the finished copy, including its parameters, to storage.
-                    If (copyReason = CopyReasonEnum.CreateDatabaseEntryFromSeed) Then
+                    If (success) AndAlso (copyReason = CopyReasonEnum.CreateDatabaseEntryFromSeed) Then
                         success = Storage_Write(connection, False, False, "")
                     End If
                 End If
@@ -993,8 +996,8 @@ Friend Class clsDPProcessingDefinition
         Dim haveZeros As Boolean
         Dim haveMean As Boolean
         Dim haveStddev As Boolean
-        Dim acceptableExp As Boolean
-        Dim acceptableNExp As Boolean
+        Dim acceptableExp As Double
+        Dim acceptableNExp As Double
 
         ' Reset so the caller sees only this call's outcome.
         pendingProcessing = False
@@ -1004,8 +1007,8 @@ Friend Class clsDPProcessingDefinition
             haveZeros = False
             haveMean = True 'True = a bug yet to manifest.
             haveStddev = True 'True = a bug yet to manifest.
-            acceptableExp = True 'True = a bug yet to manifest.
-            acceptableNExp = True
+            acceptableExp = Double.MinValue 'Raised to the largest training maximum below.
+            acceptableNExp = Double.MaxValue
 
             For Each inputCol In inputList
 
@@ -1061,10 +1064,10 @@ Friend Class clsDPProcessingDefinition
                     (ValueSignRequirement = ValueSignRequirementEnum.ExpRequiredAndNoZeros)) Then
                     If (inputCol.State >= ProjectColumnStateEnum.Evaluated) Then
                         If (inputCol.Statistics_MaxValue(clsDPDataAllocation.DataAllocationSetEnum.Training) > acceptableExp) Then
-                            acceptableExp = (inputCol.Statistics_MaxValue(clsDPDataAllocation.DataAllocationSetEnum.Training, connection) <> 0)
+                            acceptableExp = inputCol.Statistics_MaxValue(clsDPDataAllocation.DataAllocationSetEnum.Training, connection)
                         End If
                         If (inputCol.Statistics_MinValue(clsDPDataAllocation.DataAllocationSetEnum.Training) < acceptableNExp) Then
-                            acceptableNExp = (inputCol.Statistics_MinValue(clsDPDataAllocation.DataAllocationSetEnum.Training, connection) <> 0)
+                            acceptableNExp = inputCol.Statistics_MinValue(clsDPDataAllocation.DataAllocationSetEnum.Training, connection)
                         End If
                     End If
                 End If
