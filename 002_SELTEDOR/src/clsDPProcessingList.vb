@@ -54,12 +54,15 @@ Friend Class clsDPProcessingList
 
         Dim objResult As Boolean = True
 
-        ' m_Items must already exist on this path, because Clear is called on it directly with no
-        ' load first.
+        ' Items are not loaded on this path; an empty list is used when none were loaded before.
         If clearItems Then
             ' Just clear the list of items, do not reload (and change name to default later in function)
             '  (this will occur if we reload list of items and there's a problem... we just don't want to use that list)
-            m_Items.Clear()
+            If m_Items Is Nothing Then
+                m_Items = New List(Of clsDPProcessingListItem)
+            Else
+                m_Items.Clear()
+            End If
         Else
             ' Load the list of items for correctly copying below (all items replicated below must be loaded).
             objResult = Storage_LoadItems()
@@ -750,7 +753,7 @@ Friend Class clsDPProcessingList
 
             Dim strQuery As String = clsDPProcessingListItem.QueryStringForListID(CInt(Me.ID), False)
             If strQuery <> "" Then
-                Dim objDataWrapper As clsDPDataSetWrapper = g_DBAccess.GetDataSetWrapper(strQuery, Nothing, clsDPDataSetWrapper.LockTypeEnum.ReadOnly_NoLock, 30, True, False)
+                Dim objDataWrapper As clsDPDataSetWrapper = g_DBAccess.GetDataSetWrapper(strQuery, connection, clsDPDataSetWrapper.LockTypeEnum.ReadOnly_NoLock, 30, True, False)
 
                 If objDataWrapper IsNot Nothing Then
                     Try
