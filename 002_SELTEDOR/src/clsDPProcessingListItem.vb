@@ -820,7 +820,7 @@ Friend Class clsDPProcessingListItem
       For Each ParameterListItem As clsDPProcessingListItemParameter In Parameters
         If ParameterListItem.Name(connection) = clsDPProcessingDefinitionParameter.ParameterEnum_BriefName(clsDPProcessingDefinitionParameter.ParameterEnum.Priority) Then
           ' condition must be set to unconditioned priority
-          If (ParameterListItem.Condition1Type = clsDPProcessingListItemParameter.ConditionTypeEnum.None) AndAlso (ParameterListItem.Condition2Type = clsDPProcessingListItemParameter.ConditionTypeEnum.None) Then
+          If (ParameterListItem.Condition1Type = clsDPProcessingListItemParameter.ConditionTypeEnum.None) AndAlso (ParameterListItem.Condition2Type = clsDPProcessingListItemParameter.ConditionTypeEnum.None) AndAlso (ParameterListItem.Condition3Type = clsDPProcessingListItemParameter.ConditionTypeEnum.None) Then
             PriorityNew = CType(CInt(ParameterListItem.InitialValue), clsDPProcessingDefinitionParameter.ProcessingPriorityEnum)
             Exit For
           End If
