@@ -658,6 +658,11 @@ Friend Class clsDPProcessingListItemParameter
             Try
                 If MyBase.Copy_StartCopy(parm, copyReason) Then
                     Try
+                        If Me.m_ProcessingDefinitionParameterLoadedLocally AndAlso Not Me.m_ProcessingDefinitionParameter Is Nothing _
+                                AndAlso Not Me.m_ProcessingDefinitionParameter Is parm.m_ProcessingDefinitionParameter Then
+                            Me.m_ProcessingDefinitionParameter.ReleaseResources()
+                        End If
+                        Me.m_ProcessingDefinitionParameterLoadedLocally = False
                         Me.m_ProcessingListItemID = parm.m_ProcessingListItemID
                         Me.m_ProcessingDefinitionParameterID = parm.m_ProcessingDefinitionParameterID
                         Me.m_ProcessingDefinitionParameter = parm.m_ProcessingDefinitionParameter
@@ -681,10 +686,11 @@ Friend Class clsDPProcessingListItemParameter
                         End If
                     End Try
 
-                    ' The two seed reasons also write the result at once, after Copy_EndCopy and
-                    ' still under the semaphore. Any other reason leaves the database alone.
-                    If copyReason = CopyReasonEnum.CreateDatabaseEntryFromSeed _
-                            OrElse copyReason = CopyReasonEnum.UpdateDatabaseEntryFromSeed Then
+                    ' The two seed reasons also write the result at once when the copy succeeded,
+                    ' after Copy_EndCopy and still under the semaphore. Any other reason leaves the
+                    ' database alone.
+                    If success AndAlso (copyReason = CopyReasonEnum.CreateDatabaseEntryFromSeed _
+                            OrElse copyReason = CopyReasonEnum.UpdateDatabaseEntryFromSeed) Then
                         success = Me.Storage_Write(connection)
                     End If
 
