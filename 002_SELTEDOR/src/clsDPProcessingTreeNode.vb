@@ -116,7 +116,7 @@ Friend Class clsDPProcessingTreeNode
 
 	Public Overrides ReadOnly Property Object_ClassID As clsDPObject.ObjectClassIDEnum
 		Get
-			Return ObjectClassIDEnum.ProcessingDefinitionParameter
+			Return ObjectClassIDEnum.ProcessingTreeNode
 		End Get
 	End Property
 
