@@ -18,11 +18,15 @@ Partial Friend Class clsDPProductionColumn
             For Each parameter As clsDPProductionColumnParameter In Me.m_Parameters
                 If Not parameter.Storage_Delete(errorMessage, connection) Then success = False
             Next
+        Else
+            success = False
         End If
         If Me.Storage_LoadInputs(connection) Then
             For Each input As clsDPProductionColumnInput In Me.m_Inputs
                 If Not input.Storage_Delete(errorMessage, connection) Then success = False
             Next
+        Else
+            success = False
         End If
         If (Me.IsModel OrElse Me.IsInputProjection) AndAlso Me.Storage_LoadWeights(connection) Then
             If Not Me.m_ColumnWeights.Storage_Delete(errorMessage, connection) Then success = False
@@ -68,6 +72,7 @@ Partial Friend Class clsDPProductionColumn
             Else
                 success = False
             End If
+            If Not success Then Me.m_Inputs = Nothing
         End If
 
         Return success
@@ -105,6 +110,7 @@ Partial Friend Class clsDPProductionColumn
             Else
                 success = False
             End If
+            If Not success Then Me.m_Parameters = Nothing
         End If
 
         Return success
