@@ -357,14 +357,14 @@ Partial Friend Class clsDPProductionColumn
                         For outputNumber = 1 To Me.NumberOfOutputs
                             If Me.CalcData_InputValueIsNull(outputNumber * 2 - 1) _
                                     OrElse Me.CalcData_InputValueIsNull(outputNumber * 2) Then
-                                success = Me.CalcData_SetOutputValueToNull(outputNumber)
+                                success = Me.CalcData_SetOutputValueToNull(outputNumber) AndAlso success
                             Else
                                 previousInputValue = Me.CalcData_InputValue(outputNumber * 2 - 1)
                                 currentInputValue = Me.CalcData_InputValue(outputNumber * 2)
                                 If Me.m_InternalID = clsDPProcessingDefinition.InternalProductionProcessingEnum.ResultOfChange Then
-                                    success = Me.CalcData_SetOutputValue(outputNumber, currentInputValue + previousInputValue)
+                                    success = Me.CalcData_SetOutputValue(outputNumber, currentInputValue + previousInputValue) AndAlso success
                                 Else
-                                    success = Me.CalcData_SetOutputValue(outputNumber, currentInputValue + (currentInputValue * previousInputValue))
+                                    success = Me.CalcData_SetOutputValue(outputNumber, currentInputValue + (currentInputValue * previousInputValue)) AndAlso success
                                 End If
                             End If
                         Next
@@ -379,9 +379,9 @@ Partial Friend Class clsDPProductionColumn
                     Else
                         For outputNumber = 1 To Me.NumberOfOutputs
                             If Me.CalcData_InputValueIsNull(outputNumber) Then
-                                success = Me.CalcData_SetOutputValueToNull(outputNumber)
+                                success = Me.CalcData_SetOutputValueToNull(outputNumber) AndAlso success
                             Else
-                                success = Me.CalcData_SetOutputValue(outputNumber, Me.CalcData_InputValue(outputNumber))
+                                success = Me.CalcData_SetOutputValue(outputNumber, Me.CalcData_InputValue(outputNumber)) AndAlso success
                             End If
                         Next outputNumber
                     End If
