@@ -2008,6 +2008,9 @@ Friend Class clsDPProductionDefinition
             End If
         End If
 
+        ' Keep nothing from a failed load so a later call tries again
+        If Not returnCode Then m_Columns = Nothing
+
         GenerateFailMessage(returnCode, System.Reflection.MethodInfo.GetCurrentMethod())
         Storage_LoadColumns = returnCode
     End Function
