@@ -259,7 +259,9 @@ Friend Class clsDPProject
                 Try
                     If value <> m_DataAllocationID Then
                         m_DataAllocationID = value
+                        If m_DataAllocation IsNot Nothing AndAlso m_DataAllocationLoadedLocally Then m_DataAllocation.ReleaseResources()
                         m_DataAllocation = Nothing
+                        m_DataAllocationLoadedLocally = False
                         success = HandleChange(connection)
                     End If
                 Catch ex As Exception
@@ -964,6 +966,7 @@ Friend Class clsDPProject
             If m_DataAllocationID <> 0 Then
                 m_DataAllocation = Database_DataAllocationForID(m_DataAllocationID, connection)
                 m_DataAllocationLoadedLocally = True
+                If m_DataAllocation Is Nothing Then success = False
             Else
                 success = False
             End If
