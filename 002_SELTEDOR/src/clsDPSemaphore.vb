@@ -365,11 +365,11 @@ Public Class clsDPSemaphore
 					m_MainThreadIsWaiting = True
 					m_MainThreadWaitingLabel = label
 				End If
-				m_WaitingCount += 1
+				Interlocked.Increment(m_WaitingCount)
 				' Blocks with no timeout. In this mode a holder that keeps the lock is never taken
 				' over.
 				m_Semaphore.WaitOne()
-				m_WaitingCount -= 1
+				Interlocked.Decrement(m_WaitingCount)
 				m_HeldByThreadID = CurrentThreadID()
 				If m_SampleWaitingThreadID = m_HeldByThreadID Then m_SampleWaitingThreadID = 0
 				If m_MainThreadIsWaiting AndAlso IsMainThread(0) Then
