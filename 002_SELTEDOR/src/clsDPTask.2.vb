@@ -606,7 +606,7 @@ Partial Friend Class clsDPTask
             ' Even when the priority rules pass, the definition must still accept this task's
             ' current input columns.
             If returnValue Then
-                If Storage_LoadProcessingDefinition(False, connection) Then
+                If Storage_LoadProcessingDefinition(False, connection) AndAlso Storage_LoadColumns(connection, False) Then
                     inputs = New List(Of clsDPExperimentColumn)
 
                     For Each column In InputColumns(connection)
