@@ -628,10 +628,14 @@ Partial Friend Class clsDPTask
                                     ' When UpdateImprovementOutputScore sets bScorePropagated, the
                                     ' stored ScorePropagated flag is cleared and saved under the
                                     ' same lock.
+                                    Dim bOldScorePropagated As Boolean = m_ScorePropagated
                                     m_ScorePropagated = False
 
                                     ' Keep this here as the last step before releasing the record lock
-                                    Me.HandleChange(connection)
+                                    If Not Me.HandleChange(connection) Then
+                                        m_ScorePropagated = bOldScorePropagated
+                                        bSuccess = False
+                                    End If
                                 End If
                             End If
                         Catch ex As Exception
