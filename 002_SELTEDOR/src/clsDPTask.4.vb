@@ -530,6 +530,7 @@ Partial Class clsDPTask
                                     If task.Storage_AddIfUniqueVariation(tasksAdded, connection, , , m_Evolve_CurrentBestModelTaskID) = False Then
                                         success = False
                                         tempString = "Could not add add-input variation: " & task.DisplayName
+                                        task.ReleaseResources()
                                         Exit For
                                     End If
                                 End If
@@ -595,6 +596,7 @@ Partial Class clsDPTask
                                     If task.Storage_AddIfUniqueVariation(tasksAdded, connection, , , m_Evolve_CurrentBestModelTaskID) = False Then
                                         success = False
                                         tempString = "Could not add remove-input variation: " & task.DisplayName
+                                        task.ReleaseResources()
                                         Exit For
                                     End If
                                 End If
@@ -791,6 +793,7 @@ Partial Class clsDPTask
                                             If task.Storage_AddIfUniqueVariation(tasksAdded, connection, , , m_Evolve_CurrentBestModelTaskID) = False Then
                                                 success = False
                                                 tempString = "Could not add input-simplification variation: " & task.DisplayName
+                                                task.ReleaseResources()
                                                 Exit For
                                             End If
                                         End If
