@@ -39,6 +39,7 @@ Partial Friend Class clsDPTask
     Dim success As Boolean = True
     Dim failReason As String = ""
     Dim variationAdded As Boolean = False
+    Dim variationFailed As Boolean = False
 
     ' This runs once. Exit Do jumps to the shared fail message and return.
     Do
@@ -129,6 +130,7 @@ Partial Friend Class clsDPTask
         Dim nearestHigherValue As Double = Double.MinValue
         Dim nearestHigherValueIsEvolving As Boolean = False
         ' A failed neighbour lookup skips this parameter.
+        If Not success Then variationFailed = True
         success = Evolve_DetermineNearestParameterVariations(parameter.ProcessingDefinitionParameterID(connection), nearestLowerValue, nearestLowerValueIsEvolving, nearestHigherValue, nearestHigherValueIsEvolving, connection)
         If Not success Then Continue For
 
@@ -216,6 +218,7 @@ Partial Friend Class clsDPTask
         variationAdded = True
 
       Next parameter
+      If variationFailed Then success = False
 
     Loop While False
 
@@ -401,7 +404,7 @@ Partial Friend Class clsDPTask
                     If columnSamples < betterTaskSamples Then
                       Dim newTask = Database_TaskForID(columnWrapper.SourceTaskID, connection)
                       ' Only neural tasks from this same experiment are taken as donors.
-                      If newTask.IsNeuralProcessing(Nothing) AndAlso newTask.ExperimentID(False, Nothing) = m_ExperimentID Then
+                      If (Not newTask Is Nothing) AndAlso newTask.IsNeuralProcessing(Nothing) AndAlso newTask.ExperimentID(False, Nothing) = m_ExperimentID Then
                         betterTaskID = newTask.ID
                         betterTask = newTask
                         betterTaskSamples = columnSamples
@@ -540,6 +543,8 @@ Partial Friend Class clsDPTask
       End If
     End If
 
+    newTask.ReleaseResources()
+
     GenerateFailMessage(success, System.Reflection.MethodInfo.GetCurrentMethod(), failReason)
 
     Return success
@@ -660,6 +665,7 @@ Partial Friend Class clsDPTask
                     If newTask.IsValidUnderExperimentFilters(m_Experiment.PreprocessingLevel, m_Experiment.NeuralProcessingLevel, m_Experiment.TemporalProcessingLevel, connection) Then
                       ' # Add to database if this is a unique variation
                       If Not newTask.Storage_AddIfUniqueVariation(tasksAdded, connection, 0, False, m_Evolve_CurrentBestModelTaskID) Then
+                        success = False
                         failReason = "Storage_AddIfUniqueVariation failed."
                       End If
                     End If
