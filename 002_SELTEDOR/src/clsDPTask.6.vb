@@ -610,6 +610,8 @@ Partial Class clsDPTask
                         If intOutputIndex = -1 Then
                             blnSuccess = False
                             strErrorMessage = "Could not locate input column ID in its source task."
+                            objTaskForColumn.ReleaseResources()
+                            objSourceTask.ReleaseResources()
                             Exit For
                         Else
                             Dim intColumnIDToUse As Integer
