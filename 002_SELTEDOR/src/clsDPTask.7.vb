@@ -85,9 +85,9 @@ Partial Class clsDPTask
                                 'If we have Weight information, add the SamplesToWeights information if possible as it might be more appropriate
                                 If conditionInformation.ValueAvailable(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.Weights) AndAlso conditionInformation.ValueAvailable(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.TrainingRows) Then
                                     If conditionInformation(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.TrainingRows) > 0 Then
-                                        conditionInformation(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.SamplesToWeights) = CDbl(conditionInformation(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.SamplesToWeights) = CDbl(conditionInformation.ValueAvailable(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.Weights)) / CDbl(conditionInformation.ValueAvailable(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.TrainingRows)))
+                                        conditionInformation(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.SamplesToWeights) = CDbl(conditionInformation(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.TrainingRows)) / CDbl(conditionInformation(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.Weights))
                                     Else
-                                        conditionInformation(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.SamplesToWeights) = CDbl(conditionInformation(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.SamplesToWeights) = 0)
+                                        conditionInformation(clsDPProcessingListItemParameter.ConditionInformationClass.InformationTypeEnum.SamplesToWeights) = 0
                                     End If
                                 End If
 
