@@ -27,6 +27,20 @@ Partial Class clsDPTask
                     success = False
                     errorMessage = "LoadProcessingDefinition failed."
                 Else
+                    ' The three score updates defer HandleChange and OR their changes into
+                    ' scoreChanged. The single write below then covers them. They run while this
+                    ' method still holds the record lock.
+                    If Not UpdateImprovementInputScore(connection, True, scoreChanged) Then
+                        success = False
+                        errorMessage = "UpdateImprovementInputScore failed."
+                    ElseIf Not UpdateImprovementInputDeclineCount(connection, True, scoreChanged) Then
+                        success = False
+                        errorMessage = "UpdateImprovementInputDeclineCount failed."
+                    ElseIf Not UpdateImprovementOutputScore(False, connection, True, scoreChanged) Then
+                        success = False
+                        errorMessage = "UpdateImprovementOutputScore failed."
+                    End If
+
                     Dim rawImportance As Double = 0
                     Dim importance As Double = 0
                     Dim basisString As String = CStr(0)
@@ -134,20 +148,6 @@ Partial Class clsDPTask
                                 basisString = basisString & "*Part(" & PENALTY_NOTBESTPARTIALMODEL.ToString("F3") & ")"
                             End If
                         End If
-                    End If
-
-                    ' The three score updates defer HandleChange and OR their changes into
-                    ' scoreChanged. The single write below then covers them. They run while this
-                    ' method still holds the record lock.
-                    If Not UpdateImprovementInputScore(connection, True, scoreChanged) Then
-                        success = False
-                        errorMessage = "UpdateImprovementInputScore failed."
-                    ElseIf Not UpdateImprovementInputDeclineCount(connection, True, scoreChanged) Then
-                        success = False
-                        errorMessage = "UpdateImprovementInputDeclineCount failed."
-                    ElseIf Not UpdateImprovementOutputScore(False, connection, True, scoreChanged) Then
-                        success = False
-                        errorMessage = "UpdateImprovementOutputScore failed."
                     End If
 
                     If scoreChanged Then
