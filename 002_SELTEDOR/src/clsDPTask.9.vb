@@ -34,8 +34,8 @@ Partial Class clsDPTask
 
             'Parameters
             If Storage_LoadParameters(connection) Then
-                ' Reached only when the parameters loaded. A failed parameter load leaves retVal
-                ' unchanged, and deletion moves on to the columns.
+                ' Reached only when the parameters loaded. A failed parameter load sets retVal to
+                ' False, and deletion still moves on to the columns.
                 For Each param As clsDPTaskParameter In m_Parameters
                     ' The controller is checked before every item, so after a stop the rest of the
                     ' list is walked without deleting anything.
@@ -49,6 +49,9 @@ Partial Class clsDPTask
                         errorMessage = "Could not delete parameter " & param.ReportString & ": " & errorMessage
                     End If
                 Next
+            Else
+                retVal = False
+                errorMessage = "Could not load parameters."
             End If
 
             'Columns
@@ -83,7 +86,7 @@ Partial Class clsDPTask
                     End If
                 Next
             Else
-                ' Unlike a failed parameter load, a failed column load blocks every later stage.
+                ' Like a failed parameter load, a failed column load blocks every later stage.
                 retVal = False
                 errorMessage = "Could not load columns."
             End If
