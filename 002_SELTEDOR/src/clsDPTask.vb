@@ -552,6 +552,9 @@ Partial Friend Class clsDPTask
                     m_Parameters.Add(New clsDPTaskParameter(otherParameter, copyReason, True, connection))
                   Next
                 End If
+              Else
+                allOK = False
+                errMsg = "Load parameters failed."
               End If
             End If
 
