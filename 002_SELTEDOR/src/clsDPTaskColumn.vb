@@ -237,7 +237,11 @@ Friend Class clsDPTaskColumn
             m_ExperimentColumnID = expColumnID
             ' Dropping the cache makes the next accessor call reload the column for the new ID.
             ' HandleChange runs only when the ID actually differs.
+            If m_ExperimentColumnLoadedLocally AndAlso m_ExperimentColumn IsNot Nothing Then
+                Call m_ExperimentColumn.ReleaseResources()
+            End If
             m_ExperimentColumn = Nothing
+            m_ExperimentColumnLoadedLocally = False
 
             result = HandleChange(connection)
         End If
