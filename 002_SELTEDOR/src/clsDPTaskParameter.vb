@@ -244,7 +244,7 @@ Friend Class clsDPTaskParameter
     Get
       Dim txt As String
 
-      Select Case ParameterType()
+      Select Case ParameterType(connection)
         Case clsDPProcessingDefinitionParameter.ParameterTypeEnum.Numeric_Double
           ' Three decimals, e.g. 2.5 becomes "2.500".
           txt = m_Value.ToString("F3")
