@@ -275,6 +275,9 @@ Class clsDPThreadController
 						If m_ThreadType = ThreadTypeEnum.ProcessWork AndAlso s_WorkUnitThreadCount > 0 Then
 							s_WorkUnitThreadCount -= 1
 						End If
+						If m_ThreadType = ThreadTypeEnum.ProcessWork AndAlso m_State = StateEnum.Running AndAlso s_WorkUnitActiveThreadCount > 0 Then
+							s_WorkUnitActiveThreadCount -= 1
+						End If
 						m_State = StateEnum.Deregistered
 					Else
 						result = False
@@ -401,15 +404,28 @@ Class clsDPThreadController
 	End Function
 
 	Public Shared Function ActiveThreadReport() As String
-		Dim result As String
+		Dim result As String = ""
+		Dim retVal As Boolean = True
 
-		If s_ThreadControllerList.Count = 0 Then
-			result = "No threads running."
+		If s_ThreadControllerListSemaphore.WaitOne(System.Reflection.MethodInfo.GetCurrentMethod, "", False) Then
+			Try
+				If s_ThreadControllerList.Count = 0 Then
+					result = "No threads running."
+				Else
+					' Only the first registered controller is named, as in "3 threads running, including
+					' Cleaner."
+					result = s_ThreadControllerList.Count & " threads running, including " & s_ThreadControllerList(0).Name & "."
+				End If
+			Catch ex As Exception
+				retVal = False
+			Finally
+				s_ThreadControllerListSemaphore.Release()
+			End Try
 		Else
-			' Only the first registered controller is named, as in "3 threads running, including
-			' Cleaner."
-			result = s_ThreadControllerList.Count & " threads running, including " & s_ThreadControllerList(0).Name & "."
+			retVal = False
 		End If
+
+		General_GenerateFailMessage(retVal, System.Reflection.MethodInfo.GetCurrentMethod, "", "")
 
 		Return result
 	End Function
