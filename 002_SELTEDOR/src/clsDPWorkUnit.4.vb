@@ -112,8 +112,8 @@ Partial Friend Class clsDPWorkUnit
                                         If dblNetOutputNormalArray(nOutput) > dblSensitivityMaxByDesired(nOutput) Then dblSensitivityMaxByDesired(nOutput) = dblNetOutputNormalArray(nOutput)
                                         dblSensitivitySumByDesired(nOutput) += dblNetOutputNormalArray(nOutput)
                                         dblSensitivitySumSqByDesired(nOutput) += dblNetOutputNormalArray(nOutput) * dblNetOutputNormalArray(nOutput)
-                                        nNumValueRecords += 1
                                     Next nOutput
+                                    nNumValueRecords += 1
                                 End If
 
                             End If
@@ -485,6 +485,7 @@ Partial Friend Class clsDPWorkUnit
 
                                             If m_Data.AdvanceCurrentRow Then
                                                 If Not UpdatePercentComplete(m_Data.CurrentRowPercent, objConnection) Then
+                                                    bSuccess = False
                                                     strMessage = "UpdatePercentComplete(2) failed."
                                                 End If
                                             Else
