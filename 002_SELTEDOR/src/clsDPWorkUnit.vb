@@ -169,10 +169,6 @@ Partial Friend Class clsDPWorkUnit
     m_TaskID = sourceTask.ID
 
     m_DisplayName = sourceTask.DisplayName(connection)
-    If subtaskNumber > 0 Then
-      ' m_Task must already be set here because SubtaskName reads the task's data allocation.
-      m_DisplayName &= " " & SubtaskName(connection)
-    End If
 
     If sourceTask.IsNeuralProcessing(connection) Then
 
@@ -182,6 +178,11 @@ Partial Friend Class clsDPWorkUnit
         m_SpecialProcessingType = SpecialProcessingTypeEnum.Neural
       End If
 
+    End If
+
+    If subtaskNumber > 0 Then
+      ' m_Task must already be set here because SubtaskName reads the task's data allocation.
+      m_DisplayName &= " " & SubtaskName(connection)
     End If
 
     m_State = WorkUnitStateEnum.Pending
