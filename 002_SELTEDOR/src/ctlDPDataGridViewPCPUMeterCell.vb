@@ -10,7 +10,7 @@ Class ctlDPDataGridViewPCPUMeterCell
 
 
     Public Sub New()
-        Me.ValueType = Type.GetType("Integer")
+        Me.ValueType = GetType(Integer)
     End Sub
 
     ''' <summary>
@@ -43,24 +43,31 @@ Class ctlDPDataGridViewPCPUMeterCell
         g.FillRectangle(blank, cellBounds.X, cellBounds.Y + yOffset + meterHeight + 2, cellBounds.Width - 1, cellBounds.Height - (yOffset + meterHeight + 3))
         g.FillRectangle(blank, cellBounds.X, cellBounds.Y + yOffset, xOffset, 13)
         g.FillRectangle(blank, cellBounds.X + xOffset + meterWidth + 2, cellBounds.Y + yOffset, cellBounds.Width - (xOffset + meterWidth + 3), 13)
+        blank.Dispose()
 
         Dim partColor As New Pen(Color.FromArgb(128, 128, 128), 1) ' gray
-        g.DrawLine(partColor, cellBounds.X + xOffset, cellBounds.Y + yOffset + meterWidth + 2, cellBounds.X + xOffset, cellBounds.Y + yOffset)
+        g.DrawLine(partColor, cellBounds.X + xOffset, cellBounds.Y + yOffset + meterHeight + 2, cellBounds.X + xOffset, cellBounds.Y + yOffset)
         g.DrawLine(partColor, cellBounds.X + xOffset, cellBounds.Y + yOffset, cellBounds.X + xOffset + meterWidth + 1, cellBounds.Y + yOffset)
+        partColor.Dispose()
 
         Dim otherColor As New Pen(Color.FromArgb(192, 192, 192), 1) ' gray
         g.DrawLine(otherColor, cellBounds.X + xOffset + 1, cellBounds.Y + yOffset + meterHeight + 2, cellBounds.X + xOffset + meterWidth + 1, cellBounds.Y + yOffset + meterHeight + 2)
         g.DrawLine(otherColor, cellBounds.X + xOffset + meterWidth + 1, cellBounds.Y + yOffset + meterHeight + 2, cellBounds.X + xOffset + meterWidth + 1, cellBounds.Y + yOffset)
+        otherColor.Dispose()
 
         Dim barHeight As Integer
         ' 11 pixels make 100%, e.g. 50 gives 5.5, which rounds to 6 lit pixels. The darker fill
         ' covers the rest of the box.
         barHeight = cpuPercent * 11
         If barHeight < meterHeight Then
-            g.FillRectangle(New SolidBrush(Color.FromArgb(0, 128, 0)), cellBounds.X + xOffset + 1, cellBounds.Y + yOffset + 1, meterWidth, meterHeight - barHeight)
+            Using darkBrush As New SolidBrush(Color.FromArgb(0, 128, 0))
+                g.FillRectangle(darkBrush, cellBounds.X + xOffset + 1, cellBounds.Y + yOffset + 1, meterWidth, meterHeight - barHeight)
+            End Using
         End If
         If barHeight > 0 Then
-            g.FillRectangle(New SolidBrush(Color.FromArgb(0, 255, 0)), cellBounds.X + xOffset + 1, cellBounds.Y + yOffset + (12 - barHeight), meterWidth, barHeight)
+            Using litBrush As New SolidBrush(Color.FromArgb(0, 255, 0))
+                g.FillRectangle(litBrush, cellBounds.X + xOffset + 1, cellBounds.Y + yOffset + (12 - barHeight), meterWidth, barHeight)
+            End Using
         End If
 
     End Sub
