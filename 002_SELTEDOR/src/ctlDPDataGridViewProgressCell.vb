@@ -6,7 +6,7 @@ Class ctlDPDataGridViewProgressCell
     Inherits DataGridViewImageCell
 
     Public Sub New()
-        Me.ValueType = Type.GetType("Integer")
+        Me.ValueType = GetType(Integer)
     End Sub
 
     ''' <summary>
@@ -24,8 +24,8 @@ Class ctlDPDataGridViewProgressCell
         Dim progressValue As Integer
         Dim progressPercent As Single
 
-        ' Nothing converts to 0. A DBNull value throws here.
-        progressValue = CInt(value)
+        ' Nothing and DBNull convert to 0.
+        progressValue = If(IsDBNull(value), 0, CInt(value))
         progressPercent = progressValue / 100
 
         MyBase.Paint(g, clipBounds, cellBounds, rowIndex, cellState, value, formattedValue, errorText, cellStyle, advancedBorderStyle, (paintParts))
@@ -35,7 +35,7 @@ Class ctlDPDataGridViewProgressCell
 
             ' The bar scales with the cell and sits 6 pixels above the bottom edge, e.g. 50% in a
             ' 100-pixel cell gives 0.5*100-4 = 46 pixels.
-            g.FillRectangle(New SolidBrush(Color.Blue), cellBounds.X + 2, cellBounds.Y + cellBounds.Height - 6, System.Convert.ToInt32(progressPercent * cellBounds.Width - 4), 2)
+            g.FillRectangle(Brushes.Blue, cellBounds.X + 2, cellBounds.Y + cellBounds.Height - 6, System.Convert.ToInt32(progressPercent * cellBounds.Width - 4), 2)
 
             Dim paintRectangle As New Rectangle(cellBounds.X, cellBounds.Y, cellBounds.Width, cellBounds.Height - 6)
             ' The label is centred in the cell area above the bar.
