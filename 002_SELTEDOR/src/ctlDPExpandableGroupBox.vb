@@ -109,11 +109,15 @@ Friend Class ctlDPExpandableGroupBox
 
         ' Setup Icon
         If (m_ExpansionState = ExpansionStateEnum.Collapsed) Then
-            e.Graphics.DrawImage(My.Resources.checkPlus,
-                                 1, 1, 13, 13)
+            Using iconImage As Image = My.Resources.checkPlus
+                e.Graphics.DrawImage(iconImage,
+                                     1, 1, 13, 13)
+            End Using
         Else
-            e.Graphics.DrawImage(My.Resources.checkMinus,
-                                 1, 1, 13, 13)
+            Using iconImage As Image = My.Resources.checkMinus
+                e.Graphics.DrawImage(iconImage,
+                                     1, 1, 13, 13)
+            End Using
         End If
 
         ' Improve the drawing of the graphics and text.
@@ -174,7 +178,7 @@ Friend Class ctlDPExpandableGroupBox
             labelBrush = New SolidBrush(text2Color)
             labelFont = New Font(Me.Font, FontStyle.Regular)
 
-            labelRect = New Rectangle(18, 1, rightMargin, labelHeight)
+            labelRect = New Rectangle(18, 1, rightMargin - 18, labelHeight)
             ' 18 accounts for check box icon
             e.Graphics.DrawString(Text,
               labelFont,
