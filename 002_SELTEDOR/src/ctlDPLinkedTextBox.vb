@@ -90,6 +90,7 @@ ByRef lParam As Point) As Integer
     Private m_Updating As Boolean
 
     Private m_ToolTipControl As ToolTip
+    Private m_StyledFonts As New Dictionary(Of FontStyle, Font)
 
     Public Sub New()
         MyBase.New()
@@ -182,7 +183,8 @@ ByRef lParam As Point) As Integer
                 If (Not style = Drawing.FontStyle.Regular) Then
 
                     ' Set font.
-                    Me.SelectionFont = New Font(Me.Font, style)
+                    If Not m_StyledFonts.ContainsKey(style) Then m_StyledFonts(style) = New Font(Me.Font, style)
+                    Me.SelectionFont = m_StyledFonts(style)
                 Else
 
                     ' Set regular font.
@@ -366,7 +368,7 @@ ByRef lParam As Point) As Integer
 
         Try
             If (m_HideLinksUntilMouseover) Then
-                Me.Select(startIndex, endIndex - startIndex + 1)
+                Me.Select(startIndex, endIndex - startIndex)
 
                 ' Recoloring works through the selection, so it moves SelectionStart away from the
                 ' end of the text.
@@ -452,6 +454,16 @@ ByRef lParam As Point) As Integer
 
         Return (success)
     End Function
+
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        MyBase.Dispose(disposing)
+        If disposing Then
+            For Each styledFont As Font In m_StyledFonts.Values
+                styledFont.Dispose()
+            Next
+            m_StyledFonts.Clear()
+        End If
+    End Sub
 
 End Class
 
