@@ -435,7 +435,9 @@ Friend Class ctlDPPanel
 					Else
 						' Error message must be connected to failure to be raised
 						success = False
-						errorString = "Could not access query: " & g_DBAccess.GetLastError("")
+						If Not (g_DBAccess Is Nothing) Then
+							errorString = "Could not access query: " & g_DBAccess.GetLastError("")
+						End If
 					End If
 
 				End If
