@@ -389,7 +389,7 @@ Partial Class ctlDPPanel_CreateExperiment
 
         Try
 
-            success = UpdateStatisticsThread_Stop()
+            If Not UpdateStatisticsThread_Stop() Then success = False
 
             '------------------------------------------------------------
             ' Release our datagridview columns
@@ -606,7 +606,7 @@ Partial Class ctlDPPanel_CreateExperiment
                         Dim processingListID As Integer = Database_ProcessingListIDForSingleProcessingDefID(-experimentColumn.ProcessingListID, True)
 
                         If processingListID > 0 Then
-                            success = experimentColumn.SetProcessingListID(processingListID)
+                            If Not experimentColumn.SetProcessingListID(processingListID) Then success = False
                         Else
                             success = False
                         End If
