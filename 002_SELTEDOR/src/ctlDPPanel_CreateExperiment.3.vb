@@ -676,7 +676,7 @@ Partial Class ctlDPPanel_CreateExperiment
             End Try
         End If
 
-        General_GenerateFailMessage(result, MethodBase.GetCurrentMethod, "", "")
+        General_GenerateFailMessage(result, MethodBase.GetCurrentMethod, errMsg, "")
 
         Return result
 
