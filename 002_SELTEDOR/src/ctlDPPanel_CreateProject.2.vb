@@ -361,7 +361,7 @@ Partial Class ctlDPPanel_CreateProject
         blnSuccess = MyBase.ReleaseResources()
 
         Try
-            blnSuccess = UpdateStatisticsThread_Stop()
+            If Not UpdateStatisticsThread_Stop() Then blnSuccess = False
 
             If Not m_DataWrapper_ProjectColumns Is Nothing Then
                 ' The grid is detached before its data wrapper is closed.
@@ -854,7 +854,7 @@ Partial Class ctlDPPanel_CreateProject
                 m_Project = New clsDPProject()
                 m_Project.SetState(clsDPProject.ProjectStateEnum.EntryCreated, Nothing)
                 m_Project.Storage_Add(connection, "")
-            Else
+            ElseIf blnSuccess Then
                 'Clear out all assocaited project data
                 blnSuccess = m_Project.Storage_Delete_ProjectData("", connection, Nothing)
             End If
