@@ -261,7 +261,7 @@ Partial Class ctlDPPanel_CreateProject
                         ' the total row count, every row would be removed.
                         If ((LoopC.m_Column.MissingValueProcessingType = clsDPProjectColumn.MissingValueProcessingTypeEnum.RemoveRow) AndAlso (LoopC.m_Column.Statistics_NullCount >= m_RowCount)) Then
                             haveAllNulls = True
-                        ElseIf ((LoopC.m_Column.OutlierProcessingType = clsDPProjectColumn.OutlierProcessingTypeEnum.RemoveRow) AndAlso (LoopC.m_Column.Statistics_OutliersHigh + LoopC.m_Column.Statistics_OutliersHigh >= m_RowCount)) Then
+                        ElseIf ((LoopC.m_Column.OutlierProcessingType = clsDPProjectColumn.OutlierProcessingTypeEnum.RemoveRow) AndAlso (LoopC.m_Column.Statistics_OutliersLow + LoopC.m_Column.Statistics_OutliersHigh >= m_RowCount)) Then
                             haveAllNulls = True
                         End If
 
