@@ -142,12 +142,14 @@ Partial Friend Class ctlDPPanel_ErrorLog
         Dim success As Boolean = True
         Dim errorMessage As String = ""
 
-        Dim confirmDialog As New frmDPPromptYesNo("Clear Error Log?", "Are you sure you want to clear the contents of the error log?")
+        Using confirmDialog As New frmDPPromptYesNo("Clear Error Log?", "Are you sure you want to clear the contents of the error log?")
 
-        ' Anything but Yes, including closing the dialog, cancels without touching the table.
-        If confirmDialog.ShowDialog() <> System.Windows.Forms.DialogResult.Yes Then
-            Exit Sub
-        End If
+            ' Anything but Yes, including closing the dialog, cancels without touching the table.
+            If confirmDialog.ShowDialog() <> System.Windows.Forms.DialogResult.Yes Then
+                Exit Sub
+            End If
+
+        End Using
 
         Me.Cursor = Cursors.WaitCursor
 
@@ -169,8 +171,9 @@ Partial Friend Class ctlDPPanel_ErrorLog
         End Try
 
         If Not success Then
-            Dim d As New frmDPPromptOk("Could Not Clear Log", "An error occurred clearing the error log:" & vbCrLf & vbCrLf & errorMessage)
-            d.ShowDialog()
+            Using d As New frmDPPromptOk("Could Not Clear Log", "An error occurred clearing the error log:" & vbCrLf & vbCrLf & errorMessage)
+                d.ShowDialog()
+            End Using
         End If
 
     End Sub
@@ -217,8 +220,9 @@ Partial Friend Class ctlDPPanel_ErrorLog
         End Try
 
         If Not success Then
-            Dim d As New frmDPPromptOk("Could Not Copy Log", "An error occurred copying the error log to the clipboard." & vbCrLf & vbCrLf & "You may need to copy only a subset of the log." & vbCrLf & vbCrLf & errorMessage)
-            Call d.ShowDialog()
+            Using d As New frmDPPromptOk("Could Not Copy Log", "An error occurred copying the error log to the clipboard." & vbCrLf & vbCrLf & "You may need to copy only a subset of the log." & vbCrLf & vbCrLf & errorMessage)
+                Call d.ShowDialog()
+            End Using
         End If
 
     End Sub
@@ -245,8 +249,9 @@ Partial Friend Class ctlDPPanel_ErrorLog
         End Try
 
         If Not success Then
-            Dim d As New frmDPPromptOk("Could Not Copy Log", "An error occurred copying the error log to the clipboard." & vbCrLf & vbCrLf & "You may need to copy the entire log." & vbCrLf & vbCrLf & errorMessage)
-            Call d.ShowDialog()
+            Using d As New frmDPPromptOk("Could Not Copy Log", "An error occurred copying the error log to the clipboard." & vbCrLf & vbCrLf & "You may need to copy the entire log." & vbCrLf & vbCrLf & errorMessage)
+                Call d.ShowDialog()
+            End Using
         End If
 
     End Sub
