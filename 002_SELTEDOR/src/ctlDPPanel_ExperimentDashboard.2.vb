@@ -414,16 +414,16 @@ Partial Class ctlDPPanel_ExperimentDashboard
             success = False
           End If
 
+          If Not m_GridWrapper_OverviewInputs.SetQuery(clsDPExperimentColumn.QueryStringForExperimentBriefInputDisplay(CurrentExperimentID, True), connection, False, False) Then
+            success = False
+          End If
+
           If m_AutoselectBestInput Then
             If CurrentInputExperimentColumnID <> BestInputID() Then
               If Not HandleNewInputSelection(BestInputID(), ItemSelectionSourceEnum.AutoselectBest, Nothing) Then
                 success = False
               End If
             End If
-          End If
-
-          If Not m_GridWrapper_OverviewInputs.SetQuery(clsDPExperimentColumn.QueryStringForExperimentBriefInputDisplay(CurrentExperimentID, True), connection, False, False) Then
-            success = False
           End If
 
           If Not m_GridWrapper_WorkUnits.SetQuery(clsDPWorkUnit.QueryStringForDisplay(CurrentProjectID, CurrentExperimentID), connection, False, False) Then
@@ -467,7 +467,10 @@ Partial Class ctlDPPanel_ExperimentDashboard
     success = MyBase.ReleaseResources()
 
     Try
-      ' Only the processing subpanel is released here.
+      ' Both the model and processing subpanels are released here.
+      If Not m_Subpanel_Model Is Nothing AndAlso Not m_Subpanel_Model.ReleaseResources() Then
+        success = False
+      End If
       If Not m_Subpanel_Processing Is Nothing AndAlso Not m_Subpanel_Processing.ReleaseResources() Then
         success = False
       End If
