@@ -86,7 +86,7 @@ Partial Friend Class ctlDPPanel_ExperimentDashboard
 
             desiredScale = DesiredBestOverTimeScale(connection)
             If desiredScale <> m_BestOverTime_Scale Then
-                blnSuccess = InitializeBestOverTime(desiredScale)
+                If Not InitializeBestOverTime(desiredScale) Then blnSuccess = False
             End If
 
             divisor = BestOverTimeScaleEnumDivisor(m_BestOverTime_Scale)
@@ -577,13 +577,13 @@ Partial Friend Class ctlDPPanel_ExperimentDashboard
                     objTreeNode = parentCollection.Item(intKeyIndex)
                     If objTreeNode.Text <> snNode.Name Then objTreeNode.Text = snNode.Name
                     ' A node found at a different index is removed and reinserted at k, and it
-                    ' becomes the selected node.
+                    ' stays selected if it was selected before.
                     If intKeyIndex <> k Then
                         'Item moved
                         newSelectionState = objTreeNode.IsSelected
                         parentCollection.RemoveByKey(snNode.ID)
                         parentCollection.Insert(k, objTreeNode)
-                        tvSearchTree.SelectedNode = objTreeNode
+                        If newSelectionState Then tvSearchTree.SelectedNode = objTreeNode
                     End If
                 Else
                     'Item not found - add it
