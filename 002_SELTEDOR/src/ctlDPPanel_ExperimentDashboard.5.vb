@@ -55,7 +55,7 @@ Partial Class ctlDPPanel_ExperimentDashboard
             Finally
                 ' This is in Finally, so the thread exit is recorded even after an exception or an
                 ' Exit Try.
-                If (Not threadController.HandleThreadExit() AndAlso Not success) Then
+                If (Not threadController.HandleThreadExit()) AndAlso (success) Then
                     success = False
                     resultMessage = "HandleThreadExit failed."
                 End If
@@ -293,7 +293,7 @@ Partial Class ctlDPPanel_ExperimentDashboard
 
                             ' Each call goes one level deeper under the node just created or
                             ' found. The first failing child stops its remaining siblings.
-                            success = UpdateInternalSearchTreeNode(node, currentTask, hadUpdate, threadController, connection)
+                            success = UpdateInternalSearchTreeNode(node, currentTask, hadUpdate, threadController, connection, locatedLocateID)
                             currentTask.ReleaseResources()
 
                             dataSetWrapper.MoveNext()
@@ -476,6 +476,7 @@ Partial Class ctlDPPanel_ExperimentDashboard
                     End If
 
                 Catch ex As System.Exception
+                    General_GenerateFailMessage(False, Reflection.MethodBase.GetCurrentMethod(), clsDPMessage.GenerateExceptionMessageText(ex, Reflection.MethodBase.GetCurrentMethod(), "", ""), "")
                 Finally
                     Cursor = Cursors.Default
                 End Try
@@ -695,7 +696,7 @@ Partial Class ctlDPPanel_ExperimentDashboard
     End Sub
 
     Private Sub dgvOverviewModels_CellMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles dgvOverviewModels.CellMouseClick
-        If (e.Button = MouseButtons.Right) Then
+        If (e.Button = MouseButtons.Right) AndAlso (e.RowIndex > -1) Then
             m_GridWrapper_OverviewModels.SelectRowIndex(e.RowIndex, True)
             m_ContextMenuID = m_GridWrapper_OverviewModels.SelectedID
             mnuModelsTab.Show(Cursor.Position.X, Cursor.Position.Y)
