@@ -13,7 +13,7 @@ Partial Friend Class ctlDPPanel_ExperimentDashboard
 
 
     Private Sub dgvInputs_CellMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles dgvInputs.CellMouseClick
-        If (e.Button = MouseButtons.Right) Then
+        If (e.Button = MouseButtons.Right) AndAlso (e.RowIndex > -1) Then
             ' Select the clicked row first so SelectedID returns that row's ID, not the previous
             ' selection's.
             m_GridWrapper_Inputs.SelectRowIndex(e.RowIndex, True)
@@ -22,21 +22,21 @@ Partial Friend Class ctlDPPanel_ExperimentDashboard
         End If
     End Sub
     Private Sub dgvModels_CellMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles dgvModelGrid.CellMouseClick
-        If (e.Button = MouseButtons.Right) Then
+        If (e.Button = MouseButtons.Right) AndAlso (e.RowIndex > -1) Then
             m_GridWrapper_Models.SelectRowIndex(e.RowIndex, True)
             m_ContextMenuID = m_GridWrapper_Models.SelectedID
             mnuModelsTab.Show(Cursor.Position.X, Cursor.Position.Y)
         End If
     End Sub
     Private Sub dgvWorkHistory_CellMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles dgvWorkHistory.CellMouseClick
-        If (e.Button = MouseButtons.Right) Then
+        If (e.Button = MouseButtons.Right) AndAlso (e.RowIndex > -1) Then
             m_GridWrapper_WorkHistory.SelectRowIndex(e.RowIndex, True)
             m_ContextMenuID = m_GridWrapper_WorkHistory.SelectedID
             mnuWorkHistoryTab.Show(Cursor.Position.X, Cursor.Position.Y)
         End If
     End Sub
     Private Sub dgvWorkQueue_CellMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles dgvWorkQueue.CellMouseClick
-        If (e.Button = MouseButtons.Right) Then
+        If (e.Button = MouseButtons.Right) AndAlso (e.RowIndex > -1) Then
             m_GridWrapper_WorkUnits.SelectRowIndex(e.RowIndex, True)
             m_ContextMenuID = m_GridWrapper_WorkUnits.SelectedID
             mnuWorkQueueTab.Show(Cursor.Position.X, Cursor.Position.Y)
@@ -205,11 +205,15 @@ Partial Friend Class ctlDPPanel_ExperimentDashboard
         If (m_ContextMenuID > 0) Then
             objWorkUnit = Database_WorkUnitForID(m_ContextMenuID)
             If (Not (objWorkUnit Is Nothing)) Then
-                frmDialog = New frmDPExportMenuExcel(objWorkUnit)
-                frmDialog.ShowDialog()
-                ' The dialog is modal, so the work unit is released only after the export dialog
-                ' has closed.
-                objWorkUnit.ReleaseResources()
+                Try
+                    frmDialog = New frmDPExportMenuExcel(objWorkUnit)
+                    frmDialog.ShowDialog()
+                Finally
+                    If (Not (frmDialog Is Nothing)) Then frmDialog.Dispose()
+                    ' The dialog is modal, so the work unit is released only after the export dialog
+                    ' has closed.
+                    objWorkUnit.ReleaseResources()
+                End Try
             End If
         End If
 
@@ -558,6 +562,8 @@ Partial Friend Class ctlDPPanel_ExperimentDashboard
             End If
 
         Catch ex As Exception
+            Interface_SetWindowRedraw(lvExperimentStatistics.Handle, True)
+            If (Not (objModel Is Nothing)) Then objModel.ReleaseResources()
             bolReturnValue = False
         End Try
 
@@ -757,6 +763,7 @@ Partial Friend Class ctlDPPanel_ExperimentDashboard
             End If
 
         Catch ex As Exception
+            rtbExperimentStatus.EndUpdate()
             bolReturnValue = False
         End Try
 
