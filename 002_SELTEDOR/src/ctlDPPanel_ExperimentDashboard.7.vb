@@ -114,6 +114,8 @@ Partial Friend Class ctlDPPanel_ExperimentDashboard
                 End While
 
             Catch ex As Exception
+                General_GenerateExceptionMessage(ex, Reflection.MethodBase.GetCurrentMethod())
+                TotalWork = 0
 
             Finally
                 WorkItems.Close()
