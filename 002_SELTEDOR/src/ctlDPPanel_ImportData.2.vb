@@ -941,6 +941,8 @@ Partial Friend Class ctlDPPanel_ImportData
 
         If SetExternalDataSourceFromDatabaseControls(True) Then
             HandleNewTableSelection = RequestDataAnalysis(True)
+        Else
+            HandleNewTableSelection = False
         End If
 
     End Function
