@@ -434,8 +434,9 @@ Partial Friend Class ctlDPPanel_ImportData
 
                               ' rowContainsData is set only for blank or "null" cells. lastRowD
                               ' starts below lastRowA only after a partial load, and then each
-                              ' such row extends the scan by one row, never past lastRowA.
-                              If rowContainsData AndAlso (lastRowD < lastRowA) Then
+                              ' such row extends the scan by one row, never past lastRowA or the
+                              ' last loaded row.
+                              If rowContainsData AndAlso (lastRowD < lastRowA) AndAlso (lastRowD < sheetData.GetUpperBound(0)) Then
                                 lastRowD += 1
                               End If
 
