@@ -28,7 +28,7 @@ Partial Friend Class ctlDPPanel_ImportData
         If Not Import_TextFile_ImportDataToTable_Fast(threadController, connection, sFailMessage) Then
 
             'OK, that didn't work. Drop back to importing a table without bulk import, reverting back to row-by-row importing (slow but tolerant)
-            If Not Import_TextFile_ImportDataToTable_Slow(threadController, connection, sFailMessage) Then
+            If threadController.StopRequested() OrElse Not Import_TextFile_ImportDataToTable_Slow(threadController, connection, sFailMessage) Then
 
                 bSuccess = False
 
@@ -140,9 +140,13 @@ Partial Friend Class ctlDPPanel_ImportData
 
         Catch ex As Exception
             bSuccess = False
-            ' An exception skips the temporary table drop and every state change after the point
-            ' where it was thrown.
+            ' An exception skips every state change after the point where it was thrown; the
+            ' temporary table is still dropped here.
             errorMessage = GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod(), "", "")
+            Try
+                g_DBAccess.DeleteTable(m_ExternalDataSource.LocalDataTableName(True), connection)
+            Catch
+            End Try
         End Try
 
         'Reporting on failure here as, if we continue based on error, this is handled lower in process
