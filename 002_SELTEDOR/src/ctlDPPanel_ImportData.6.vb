@@ -174,7 +174,10 @@ Partial Class ctlDPPanel_ImportData
 								End If
 							Else
 								Dim strSplit() As String = SplitWithQuotes(strRowData, strColumnSeparator)
-								If (strSplit.Count > 0) Then
+								If (strSplit.Count > 1) OrElse ((strSplit.Count > 0) AndAlso (blnHasDataBeenFound = True)) Then
+									If (blnHasDataBeenFound = False) Then
+										intDataStartOK = intLineNumber
+									End If
 									blnFirstRowWithDataHasBeenFound = True
 								End If
 							End If
