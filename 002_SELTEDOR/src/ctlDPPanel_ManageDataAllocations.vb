@@ -437,7 +437,8 @@ Friend Class ctlDPPanel_ManageDataAllocations
                 End If
             End If
         Else
-            grpModifyAllocation.Text = "Selected Data Allocation"
+            moduleValue = Me.UpdateModifyControls()
+            grpModifyAllocation.Text = "Selected Data Allocation: " & m_SelectedAllocation.Name
         End If
 
         Return moduleValue
