@@ -177,6 +177,8 @@ Friend Class ctlDPPanel_ManageExternalData
     If m_SelectedExternalData IsNot Nothing Then
       ' Saves the pending display name set by txtDataName_TextChanged.
       m_SelectedExternalData.Storage_Write(Nothing, False, False, "")
+      grpSelectedData.Text = "Selected Data: " & m_SelectedExternalData.DisplayName
+      UpdateModifyControls()
     End If
 
   End Sub
@@ -333,6 +335,9 @@ Friend Class ctlDPPanel_ManageExternalData
           Dim dataID As Integer = m_SelectedExternalData.ID
           m_SelectedExternalData.Storage_Delete("", Nothing, Nothing)
           m_SelectedExternalData = Nothing
+          grpSelectedData.Text = "Selected Data"
+          txtDataName.Text = ""
+          UpdateModifyControls(Nothing)
           m_GridWrapper_SelectedData.Clear()
           m_GridWrapper_ExternalData.Refresh(dataID, False, False, False, Nothing)
           ' Reset so later refreshes do not try to keep the deleted row selected.
