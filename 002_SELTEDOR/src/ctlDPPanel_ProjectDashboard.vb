@@ -207,6 +207,7 @@ Friend Class ctlDPPanel_ProjectDashboard
             If m_Project Is Nothing OrElse m_Project.ID <> CurrentProjectID OrElse m_RefreshDisplay Then
                 ' NEW PROJECT. Update all project-specific information and queries 
                 m_Project = Database_ProjectForID(CurrentProjectID)
+                m_RefreshDisplay = False
 
                 'Project has changed, so is this experiment still valid?
                 If m_SelectedExperiment IsNot Nothing AndAlso m_SelectedExperiment.ProjectID <> CurrentProjectID Then
@@ -309,6 +310,7 @@ Friend Class ctlDPPanel_ProjectDashboard
         returnValue = MyBase.ReleaseResources
 
         Try
+            If m_Subpanel_Model IsNot Nothing AndAlso m_Subpanel_Model.ReleaseResources = False Then returnValue = False
             If m_Subpanel_Processing IsNot Nothing AndAlso m_Subpanel_Processing.ReleaseResources = False Then returnValue = False
         Catch ex As Exception
             returnValue = False
@@ -675,13 +677,14 @@ Friend Class ctlDPPanel_ProjectDashboard
                                 m_SelectedExperiment = Nothing
                             End If
                         Catch ex As Exception
+                            DeleteSelectedExperiment = False
 
                         End Try
 
                         btnDeleteExperiment.Enabled = False
                         btnOpenExperiment.Enabled = False
                         btnAddExperiment.Enabled = True
-                        CurrentExperimentID = 0
+                        If DeleteSelectedExperiment Then CurrentExperimentID = 0
 
                         m_GridWrapper_OverviewExperiments.Refresh()
 
