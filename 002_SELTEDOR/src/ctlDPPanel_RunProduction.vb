@@ -131,7 +131,7 @@ Friend Class ctlDPPanel_RunProduction
                 ' thread only when none is in use.
                 If m_ProductionState = ProductionStateEnum.RunRequested_PendingStop Then
                     If Not RunProductionThread_IsInUse() Then
-                        btnProductionAction.PerformClick()
+                        btnProductionAction_Click(btnProductionAction, EventArgs.Empty)
                     End If
                 ElseIf (m_ProductionState = ProductionStateEnum.RunUnderway) OrElse (m_ProductionState = ProductionStateEnum.RunCompleted) Then
                     Dim strQuery As String
@@ -179,6 +179,7 @@ Friend Class ctlDPPanel_RunProduction
                 Else
                     ' In every other production state the output grid is emptied on each tick.
                     If Not m_GridWrapper_OutputData.Clear Then HandleTimer = False
+                    If (m_OutputDisplayState <> OutputDisplayStateEnum.NoDataToDisplay) AndAlso (Not UpdateDisplay(connection)) Then HandleTimer = False
                     m_OutputDisplayState = OutputDisplayStateEnum.NoDataToDisplay
                 End If
 
@@ -385,13 +386,13 @@ Friend Class ctlDPPanel_RunProduction
                     If Not HandleNewOutputSelection(connection) Then HandleNewDataSelection = False
                 Else
                     m_InputDisplayState = OutputDisplayStateEnum.NoDataToDisplay
+                    m_ProductionState = ProductionStateEnum.NoDataSelected
                     If Not m_GridWrapper_InputData.Clear Then
                         HandleNewDataSelection = False
                         m_ProductionState = ProductionStateEnum.InternalError
                     End If
                     grpProductionData.Text = "No Data Selected"
                     grpProductionData.ClearText2()
-                    m_ProductionState = ProductionStateEnum.NoDataSelected
                     'Can't be adding output to something that doesn't exist
                 End If
             Else
@@ -452,6 +453,8 @@ Friend Class ctlDPPanel_RunProduction
             Finally
                 g_DBAccess.CloseConnectionIfNeeded(connection, blnOpenedConnection, True, False)
             End Try
+        Else
+            CanUseSelectedData = False
         End If
 
     End Function
@@ -595,7 +598,7 @@ Friend Class ctlDPPanel_RunProduction
                     Dim blnOpenedConnection As Boolean = False
                     If Database_OpenConnectionIfNeeded(connection, blnOpenedConnection, True, True, "", 0) Then
                         Try
-                            Dim pOutputTable As clsDPProductionOutput = m_ProductionDefinition.OutputTableForExternalDataSource(m_SelectedExternalData.ID, True, connection)
+                            Dim pOutputTable As clsDPProductionOutput = m_ProductionDefinition.OutputTableForExternalDataSource(lngExternalDataID, True, connection)
                             If pOutputTable IsNot Nothing Then
                                 Select Case pOutputTable.State
                                     ' These states start from an empty output table, so the
@@ -653,7 +656,7 @@ Friend Class ctlDPPanel_RunProduction
                                                     Dim rs_Input As clsDPDataSetWrapper = g_DBAccess.GetDataSetWrapper(strSQLInput, connection, clsDPDataSetWrapper.LockTypeEnum.ReadOnly_NoLock, 30, True, False)
                                                     If rs_Input IsNot Nothing Then
                                                         Try
-                                                            Dim strSQLOutput As String = m_ProductionDefinition.OutputQuery(m_SelectedExternalData.ID, True, True, connection)
+                                                            Dim strSQLOutput As String = m_ProductionDefinition.OutputQuery(lngExternalDataID, True, True, connection)
                                                             Dim rsOutputData As clsDPDataSetWrapper = g_DBAccess.GetDataSetWrapper(strSQLOutput, connection, clsDPDataSetWrapper.LockTypeEnum.InsertOnly, 30, True, False)
                                                             If rsOutputData IsNot Nothing Then
                                                                 Try
@@ -788,7 +791,7 @@ Friend Class ctlDPPanel_RunProduction
                 strErrorMessage = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod, "", "")
             Finally
                 If Not threadController.HandleThreadExit Then
-                    If Not booIsStopping Then
+                    If booIsStopping Then
                         booIsStopping = False
                         strErrorMessage = "HandleThreadExit failed."
                     End If
@@ -797,6 +800,10 @@ Friend Class ctlDPPanel_RunProduction
         Else
             booIsStopping = False
             strErrorMessage = "HandleThreadEntry failed."
+        End If
+
+        If (Not booIsStopping) AndAlso (m_ProductionState = ProductionStateEnum.RunUnderway) Then
+            m_ProductionState = ProductionStateEnum.InternalError
         End If
 
         ' No failure message is raised when every step succeeded or a stop was requested.
