@@ -73,6 +73,7 @@ Friend Class ctlDPPanel_ViewColumns
 
 		' Hidden panels skip the reload; the grid refreshes on the next update while visible.
 		If PanelIsVisible() Then
+			m_SelectedColumnID = 0
 			' An experiment takes precedence over a project when both IDs are set.
 			If CurrentExperimentID > 0 Then
 				Dim lstCombosForExperimentColumns As List(Of clsNDComboColumn) = New List(Of clsNDComboColumn)
@@ -115,7 +116,7 @@ Friend Class ctlDPPanel_ViewColumns
 					m_GridWrapper_Columns = New clsDPDataGridViewWrapper(dgvColumns, False, lstCombosForProjectColumns)
 					blnSuccess = m_GridWrapper_Columns.SetQuery(clsDPProjectColumn.QueryStringForDisplay(m_RawProjectDataTableID), connection, False, False)
 				Else
-					blnSuccess = m_GridWrapper_Columns.Clear()
+					blnSuccess = m_GridWrapper_Columns Is Nothing OrElse m_GridWrapper_Columns.Clear()
 				End If
 
 				If Not SetInfoBox(frmDPMain.InfoBoxIndexEnum.ViewColumns_Project, frmDPMain.InfoBoxLocationEnum.TopRight) Then
@@ -124,7 +125,7 @@ Friend Class ctlDPPanel_ViewColumns
 
 
 			Else
-				blnSuccess = m_GridWrapper_Columns.Clear()
+				blnSuccess = m_GridWrapper_Columns Is Nothing OrElse m_GridWrapper_Columns.Clear()
 			End If
 
 
@@ -268,7 +269,9 @@ Friend Class ctlDPPanel_ViewColumns
 									End While
 
 								Catch ex As Exception
-									' Any points already added stay on the chart.
+									' Any points already added are removed from the chart.
+									chtDistribution.Series(0).Points.Clear()
+									General_GenerateMessage(clsDPMessage.GenerateExceptionMessageText(ex, Reflection.MethodBase.GetCurrentMethod(), "", ""), clsDPMessage.MessageSeverity.Severity_Error, Nothing)
 									blnSuccess = False
 								Finally
 									objDataSetWrapper.Close()
