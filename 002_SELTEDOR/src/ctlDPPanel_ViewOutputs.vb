@@ -592,6 +592,17 @@ Partial Friend Class ctlDPPanel_ViewOutputs
                         sqlStatement = sqlStatement.Substring(0, newIndex + 3) & _
                                        (oldIndex + lowerPageBoundary) & _
                                        sqlStatement.Substring(tempIndex)
+                    Else
+                        ' No lower row ID bound to move, so read up to the end of the page and
+                        ' drop the rows before the page start.
+                        sqlStatement = "SELECT TOP " & (lowerPageBoundary + rowsPerPage) & " " & m_Query.Substring(7)
+                        Dim pageTable As DataTable = g_DBAccess.GetDataTable(sqlStatement, connection)
+                        If pageTable IsNot Nothing Then
+                            For i As Integer = Math.Min(lowerPageBoundary, pageTable.Rows.Count) - 1 To 0 Step -1
+                                pageTable.Rows.RemoveAt(i)
+                            Next i
+                        End If
+                        Return pageTable
                     End If
 
                     ' Load the data.
