@@ -311,7 +311,7 @@ Friend Class ctlDPSubpanel_Model
     End Sub
     '
     Public Function HandleWriteModelReportToExcel() As Boolean
-        Dim success As Boolean
+        Dim success As Boolean = True
         '
         Try
             If (Not m_Model Is Nothing) AndAlso (Not ModelStatisticsPending()) Then
@@ -534,7 +534,7 @@ Friend Class ctlDPSubpanel_Model
     End Function
     '
     Public Function HandleModelProductionListCommand() As Boolean
-        Dim success As Boolean
+        Dim success As Boolean = True
         '
         Try
             If (Not m_Model Is Nothing) Then
@@ -616,11 +616,11 @@ Friend Class ctlDPSubpanel_Model
                     ' of hours. ToLongTimeString carries no date, so an older timestamp would be
                     ' misleading.
                     If (m_Model.PromotionTime <> #1/1/1900#) Then
-                        ' Hours is the hour component of the TimeSpan, not the total. A gap of 25
-                        ' hours gives 1 and 47 hours gives 23. The comparison uses database time,
+                        ' TotalHours is the whole elapsed time of the TimeSpan, so a gap of 25
+                        ' hours gives 25. The comparison uses database time,
                         ' not the local clock.
                         If (m_Model.PromotionTime.Date = g_DBAccess.GetDatabaseTime(connection).Date) OrElse _
-                           (g_DBAccess.GetDatabaseTime(connection).Subtract(m_Model.PromotionTime).Hours < 2) Then
+                           (g_DBAccess.GetDatabaseTime(connection).Subtract(m_Model.PromotionTime).TotalHours < 2) Then
                             lblStatisticsPending.Text &= vbCrLf & vbCrLf & "Model promoted at " & m_Model.PromotionTime.ToLongTimeString & "."
                             If (m_Model.State = clsDPModel.ModelStateEnum.ProjectProcessingPending) Then
                                 lblStatisticsPending.Text &= vbCrLf & "Project statistics tasks started."
@@ -904,7 +904,7 @@ Friend Class ctlDPSubpanel_Model
                 '
                 lvInputs.Items.Add(New ListViewItem(fields))
             Next
-            grpInputs.Text = modelPrefix & "Model Inputs (" & m_Model.Inputs.Count & ")"
+            grpInputs.Text = modelPrefix & "Model Inputs (" & theModel.Inputs.Count & ")"
             grpInputs.Text2 = ""
         Else
             grpInputs.Text = modelPrefix & "Model Inputs"
@@ -972,6 +972,7 @@ Friend Class ctlDPSubpanel_Model
         '
         lvStatistics.Enabled = True
         lvStatistics.Items.Clear()
+        m_VariationsTried_Index = 0
         ReDim fields(1)
         title = ""
         '
