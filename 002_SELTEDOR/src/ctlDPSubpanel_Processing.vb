@@ -549,7 +549,7 @@ Friend Class ctlDPSubpanel_Processing
 
         Next
 
-        While rowNumber < dgvProcessing.RowCount
+        While rowNumber <= dgvProcessing.RowCount
           Me.dgvProcessing.Rows.RemoveAt(dgvProcessing.RowCount - 1)
         End While
 
