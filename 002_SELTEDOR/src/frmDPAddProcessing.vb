@@ -238,7 +238,7 @@ Friend Class frmDPAddProcessing
                 Else
                     ' This strips a count suffix left by an earlier pass so that suffixes do not
                     ' stack up on a reload.
-                    If treeNode.Text.EndsWith("}") Then
+                    If treeNode.Text.EndsWith("}") AndAlso treeNode.Text.LastIndexOf("   {") >= 0 Then
                         treeNode.Text = treeNode.Text.Substring(0, treeNode.Text.LastIndexOf("   {"))
                     End If
 
