@@ -285,6 +285,8 @@ Partial Friend Class frmDPDeployProduction
                     If FileSystem_FileExists(FileSystem_PathNameOfFileInFolder(Me.txtTargetFolder.Text, "gpuapi.dll"), False, 10, 1.0F, True) Then
                         If Not FileSystem_RemoveFile(FileSystem_PathNameOfFileInFolder(Me.txtTargetFolder.Text, "gpuapi.dll"), "", False) Then
                             bProblemWithGpuApiDll = True
+                            bSuccess = False
+                            sMessage = "The existing gpuapi.dll in the target folder could not be removed."
                         End If
                     End If
 
