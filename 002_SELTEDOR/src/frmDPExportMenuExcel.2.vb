@@ -92,7 +92,7 @@ Partial Class frmDPExportMenuExcel
                     ' The scores table goes far to the right at column 20, where it acts as the
                     ' chart's source data, away from the input and model tables.
                     XLFillCellSuccessive(blnSuccess, "Model Scores Over Time", objSheet, 34, 20)
-                    objSheet.Range(objSheet.Cells(11, 13), objSheet.Cells(34, 13)).Font.bold = True
+                    objSheet.Range(objSheet.Cells(34, 20), objSheet.Cells(34, 20)).Font.bold = True
 
                     Dim nReportDataCount As Integer = 0
                     strQuery = clsDPModel.QueryStringForExperimentReport_BestOverTime(m_Model.ExperimentID, clsDPDataAllocation.DataAllocationSetEnum.Testing, True)
