@@ -109,6 +109,7 @@ Partial Friend Class frmDPExportMenuExcel
                     End If
 
                     ' fill color
+                    If colColor.Length > 0 Then
                     For i = 0 To m_Model.NumberOfClasses - 1
                         ' Row startRow+1 holds the table's header row and column startColumn holds
                         ' the row labels, so class cells start one row and one column further in.
@@ -118,6 +119,7 @@ Partial Friend Class frmDPExportMenuExcel
                                         objXLSheet.Cells(startRow + 2 + i, startColumn + 1 + j)).Interior.Color = colColor(i, j)
                         Next j
                     Next i
+                    End If
 
 
                     ' format the first column to bold
