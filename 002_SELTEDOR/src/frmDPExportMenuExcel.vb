@@ -292,7 +292,7 @@ Partial Friend Class frmDPExportMenuExcel
         chkInputsWithOutputs.Checked = False
         chkModelOverview.Checked = False
         ' Setting this to True fires chkPreprocessingValues_CheckedChanged, which checks and
-        ' enables chkTagForTraining.
+        ' enables chkTagForTraining when the add-in is installed.
         chkPreprocessedValues.Checked = True
         chkRawData.Checked = False
         chkTagForTraining.Checked = True
@@ -304,11 +304,15 @@ Partial Friend Class frmDPExportMenuExcel
     ElseIf Not m_WorkUnit Is Nothing Then
       grpExportSelection.Enabled = True
       btnExport.Enabled = True
-      ' The options that need a model are disabled here. Export_DesiredVersusActual fails with
-      ' "Model not available." when m_Model is Nothing.
+      ' The options that need a model are unchecked and disabled here. Export_DesiredVersusActual
+      ' fails with "Model not available." when m_Model is Nothing.
+      chkExperimentOverview.Checked = False
       chkExperimentOverview.Enabled = False
+      chkModelOverview.Checked = False
       chkModelOverview.Enabled = False
+      chkDesiredActual.Checked = False
       chkDesiredActual.Enabled = False
+      chkInputsWithOutputs.Checked = False
       chkInputsWithOutputs.Enabled = False
       chkPreprocessedValues.Checked = True
 
@@ -316,6 +320,7 @@ Partial Friend Class frmDPExportMenuExcel
         chkTagForTraining.Enabled = True
         chkTagForTraining.Checked = True
       Else
+        chkTagForTraining.Checked = False
         chkTagForTraining.Enabled = False
       End If
     Else
@@ -333,7 +338,7 @@ Partial Friend Class frmDPExportMenuExcel
   Private Sub chkPreprocessingValues_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) _
       Handles chkPreprocessedValues.CheckedChanged
 
-    If chkPreprocessedValues.Checked Then
+    If chkPreprocessedValues.Checked AndAlso modNDProducts.NDProduct_NSExcel_IsInstalled() Then
       chkTagForTraining.Checked = True
       chkTagForTraining.Enabled = True
     Else
