@@ -194,7 +194,7 @@ Friend Class frmDPMain
     Private m_ClientInitialized As Boolean = False
     Private m_DisplayInitialized As Boolean = False
 
-    Private m_LastGeneralStatusRefreshUTCTime As Date = Now()
+    Private m_LastGeneralStatusRefreshUTCTime As Date = Date.UtcNow()
 
     Private m_CurrentInfoBoxIndex As InfoBoxIndexEnum = InfoBoxIndexEnum.None
     Private m_CurrentInfoBoxLocation As InfoBoxLocationEnum = InfoBoxLocationEnum.NotDisplayed
@@ -634,7 +634,7 @@ Friend Class frmDPMain
 
                     If Not m_Panel(panelIndex).InitializeResources(Me, errorMessage, Nothing) Then
                         success = False
-                        errorMessage &= " Failed to initialized panel #" & CInt(panelIndex) & ": " & errorMessage
+                        errorMessage = " Failed to initialized panel #" & CInt(panelIndex) & ": " & errorMessage
                     End If
 
                 End If
@@ -694,6 +694,9 @@ Friend Class frmDPMain
                          Not forceUpdate) Then
                 If m_Panel(panelType).PanelReturnsToStack OrElse CanChangePanels() Then
                     If Not m_Panel(panelType).PanelReturnsToStack Then
+                        If contextProjectID <> m_CurrentProjectID OrElse contextExperimentID <> m_CurrentExperimentID Then
+                            forceUpdate = True
+                        End If
                         m_CurrentProjectID = contextProjectID
                         m_CurrentExperimentID = contextExperimentID
                     End If
@@ -1060,6 +1063,8 @@ Friend Class frmDPMain
                         lblBreadcrumb3.Text = modDPDatabase.Database_ExperimentNameForExperimentID(m_CurrentExperimentID, Nothing)
                         lblBreadcrumb3.Visible = True
                         m_Breadcrumb3HasLink = True
+                    Else
+                        lblBreadcrumb3.Visible = False
                     End If
                 Else
                     lblBreadcrumb1.Visible = False
@@ -1079,6 +1084,8 @@ Friend Class frmDPMain
                         lblBreadcrumb3.Text = modDPDatabase.Database_ExperimentNameForExperimentID(m_CurrentExperimentID, Nothing)
                         lblBreadcrumb3.Visible = True
                         m_Breadcrumb3HasLink = True
+                    Else
+                        lblBreadcrumb3.Visible = False
                     End If
                 Else
                     lblBreadcrumb1.Visible = False
