@@ -24,12 +24,12 @@ Public Class frmDPPromptOk
     Interface_AdjustLabelFont(lblTitle, 0)
   End Sub
 
-  Private Sub btnOK_Click(sender As System.Object, e As System.EventArgs)
+  Private Sub btnOK_Click(sender As System.Object, e As System.EventArgs) Handles btnOK.Click
     Me.DialogResult = vbYes
     Me.Close()
   End Sub
 
-  Private Sub btnNo_Click(sender As System.Object, e As System.EventArgs) Handles btnOK.Click
+  Private Sub btnNo_Click(sender As System.Object, e As System.EventArgs)
     Me.DialogResult = vbNo
     Me.Close()
   End Sub
