@@ -121,6 +121,7 @@ Friend Class frmDPPromptStatus
     m_Value = 0
     m_ValueMax = 100
     m_Description = ""
+    m_StatusVisible = False
 
     If modDPGlobals.IsMainThread(0) Then
       prgStatus.Visible = False
@@ -134,6 +135,9 @@ Friend Class frmDPPromptStatus
 
   Public Function SetStatusMaximum(ByVal count As Integer) As Boolean
     m_ValueMax = count
+    If (m_Value > m_ValueMax) Then
+      m_Value = 0
+    End If
     m_StatusVisible = True
 
     If modDPGlobals.IsMainThread(0) Then
