@@ -12,6 +12,9 @@ Public Class frmDPSplashScreen
         If Engine_IsBetaVersion() Then
             lblVersion.Text &= " (Beta)"
         End If
+        If m_DisplayedNDMode Then
+            lblVersion.Text &= " - ndmode"
+        End If
         lblVersion.Visible = True
 
         lblCopyright.Text = My.Application.Info.Copyright
