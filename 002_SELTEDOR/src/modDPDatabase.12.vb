@@ -20,7 +20,7 @@ Partial Friend Module modDPDatabase
         query = clsDPExperimentColumn.QueryStringForID(experimentColumnID)
 
         ' Every failure, including an exception while reading the row, returns 0, the same as not
-        ' found, and nothing is reported.
+        ' found; only an exception while reading the row raises a fail message.
         If query <> "" AndAlso g_DBAccess IsNot Nothing Then
             Dim ds As clsDPDataSetWrapper = g_DBAccess.GetDataSetWrapper(query, connection, clsDPDataSetWrapper.LockTypeEnum.ReadOnly_NoLock, 30, True, False)
             If ds IsNot Nothing Then
@@ -32,7 +32,8 @@ Partial Friend Module modDPDatabase
                     End If
 
                 Catch ex As Exception
-                    ' Ignore any exceptions here
+                    ' Report the exception; 0 is still returned
+                    General_GenerateFailMessage(False, MethodBase.GetCurrentMethod(), clsDPMessage.GenerateExceptionMessageText(ex, MethodBase.GetCurrentMethod(), "", ""), "")
                 Finally
                     ' Runs even when building the object throws, so the data set is closed on
                     ' every path once it was returned.
@@ -418,7 +419,8 @@ Partial Friend Module modDPDatabase
                         End With
                     End If
                 Catch ex As Exception
-                    ' Ignore any exceptions here
+                    ' Report the exception; 0 is still returned
+                    General_GenerateFailMessage(False, MethodBase.GetCurrentMethod(), clsDPMessage.GenerateExceptionMessageText(ex, MethodBase.GetCurrentMethod(), "", ""), "")
                 Finally
                     ds.Close()
                     ds = Nothing
