@@ -238,6 +238,9 @@ Partial Module modDPDatabase
             Database_ColumnStatistics_RangeCount_Clause = Database_ColumnStatistics_RangeCount_Clause & "(" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "", columnName, False) & " < " & g_DBAccess.DatabaseValue_Double(highValue) & ")"
           End If
         End If
+        If (lowValue = Double.MinValue) AndAlso (highValue = Double.MaxValue) Then
+          Database_ColumnStatistics_RangeCount_Clause = Database_ColumnStatistics_RangeCount_Clause & "(" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "", columnName, False) & " IS NOT NULL)"
+        End If
         Database_ColumnStatistics_RangeCount_Clause = Database_ColumnStatistics_RangeCount_Clause & " THEN 1 ELSE 0 END)"
       End If
     End If
