@@ -287,7 +287,7 @@ Partial Module modDPDatabase
 
 			queryString = clsDPExperiment.QueryStringForDeletePending()
 			If queryString <> "" Then
-				hasItems = g_DBAccess.QueryHasData(queryString, connection, False, True, Nothing)
+				hasItems = hasItems OrElse g_DBAccess.QueryHasData(queryString, connection, False, True, Nothing)
 			Else
 				success = False
 			End If
@@ -296,7 +296,7 @@ Partial Module modDPDatabase
 			success = False
 		End If
 
-		Return success
+		Return success AndAlso hasItems
 
 	End Function
 
