@@ -484,10 +484,9 @@ Partial Module modDPDatabase
                 ' and baseName is kept whole. The first collision then yields baseName & " #1".
                 If (Int32.TryParse(trailingString, Globalization.NumberStyles.Any, CultureInfo.InvariantCulture, suffixValue)) Then
                     If suffixValue > 0 Then
-                        ' The "- 1" also drops the character just before "#", which is expected to
-                        ' be the space that this method writes. For example, "Grid #3" becomes
-                        ' "Grid".
-                        baseName = baseName.Substring(0, baseName.LastIndexOf("#") - 1).Trim
+                        ' Trim removes the space that this method writes before "#". For
+                        ' example, "Grid #3" becomes "Grid".
+                        baseName = baseName.Substring(0, baseName.LastIndexOf("#")).Trim
                     Else
                         ' A zero or negative suffix is treated like no suffix, so the first retry
                         ' is " #2".
