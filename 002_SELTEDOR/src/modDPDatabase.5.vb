@@ -7,8 +7,11 @@ Partial Module modDPDatabase
         Dim result As Boolean = False
         Dim sqlString As String
         ' The cutoff uses the database's time, not this computer's clock.
-        sqlString = clsDPComputer.QueryStringForActiveProcessingComputers( _
-          g_DBAccess.GetDatabaseTime(connection))
+        sqlString = ""
+        If g_DBAccess IsNot Nothing Then
+            sqlString = clsDPComputer.QueryStringForActiveProcessingComputers( _
+              g_DBAccess.GetDatabaseTime(connection))
+        End If
         ' Returns False when no query is available or no database access exists.
         If sqlString <> "" Then
             If g_DBAccess IsNot Nothing Then
@@ -43,7 +46,10 @@ Partial Module modDPDatabase
         Dim result As Boolean = False
         Dim sqlString As String
         ' The overdue test uses the database's time.
-        sqlString = clsDPProjectDataTable.QueryStringForDelinquent(g_DBAccess.GetDatabaseTime(connection))
+        sqlString = ""
+        If g_DBAccess IsNot Nothing Then
+            sqlString = clsDPProjectDataTable.QueryStringForDelinquent(g_DBAccess.GetDatabaseTime(connection))
+        End If
 
         If sqlString <> "" Then
             If g_DBAccess IsNot Nothing Then
@@ -403,7 +409,7 @@ Done:
                             dataSet.MoveNext()
                             ' Progress runs from 0 at the first row to 1 at the last, e.g. first
                             ' 1, last 101, offset 51 gives 0.5.
-                            importProgess = (offset - dataSourceEntry.NonDatabase_FirstRow) / (lastRowIndex - dataSourceEntry.NonDatabase_FirstRow)
+                            importProgess = If(lastRowIndex = dataSourceEntry.NonDatabase_FirstRow, 1.0#, (offset - dataSourceEntry.NonDatabase_FirstRow) / (lastRowIndex - dataSourceEntry.NonDatabase_FirstRow))
                             offset += 1
                         Loop
 
