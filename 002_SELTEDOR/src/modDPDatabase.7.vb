@@ -743,10 +743,7 @@ Partial Module modDPDatabase
 
         If g_DBAccess IsNot Nothing Then
 
-            ' The existence check is called without the caller's connection, here and in the other
-            ' linked-server routines, so it runs on the default connection rather than the one
-            ' passed in.
-            If Database_LinkedServers_ServerExists(serverName) Then
+            If Database_LinkedServers_ServerExists(serverName, connection:=connection) Then
                 '  modify authentication credentials
                 SQL = "sp_addlinkedsrvlogin '" & Replace(serverName, "'", "''") & "','false',null,'" & Replace(username, "'", "''") & "','" & Replace(password, "'", "''") & "'"
                 ' sp_addlinkedsrvlogin with useself 'false' and a null local login maps every
@@ -783,7 +780,7 @@ Partial Module modDPDatabase
 
         If g_DBAccess IsNot Nothing Then
 
-            If Database_LinkedServers_ServerExists(serverName) Then
+            If Database_LinkedServers_ServerExists(serverName, connection:=connection) Then
                 '  modify authentication credentials
                 SQL = "sp_addlinkedsrvlogin '" & Replace(serverName, "'", "''") & "','true'"
                 ' useself 'true' with no local login makes every local login connect to the linked
@@ -822,7 +819,7 @@ Partial Module modDPDatabase
         If g_DBAccess IsNot Nothing Then
 
             ' Verify that server does not exist
-            If Not Database_LinkedServers_ServerExists(serverName) Then
+            If Not Database_LinkedServers_ServerExists(serverName, connection:=connection) Then
                 ' Add the server
                 SQL = "sp_addlinkedserver '" & Replace(serverName, "'", "''") & "'"
                 success = g_DBAccess.ExecuteSQL(SQL, errorMessage, connection, True, 30, False, False, 0)
@@ -853,7 +850,7 @@ Partial Module modDPDatabase
 
         If g_DBAccess IsNot Nothing Then
 
-            If Database_LinkedServers_ServerExists(serverName) Then
+            If Database_LinkedServers_ServerExists(serverName, connection:=connection) Then
                 ' Drop the logins
                 SQL = "sp_droplinkedsrvlogin '" & Replace(serverName, "'", "''") & "'"
                 success = g_DBAccess.ExecuteSQL(SQL, errorMessage, connection, True, 30, False, False, 0)
@@ -887,7 +884,7 @@ Partial Module modDPDatabase
 
         If g_DBAccess IsNot Nothing Then
 
-            If Database_LinkedServers_ServerExists(serverName) Then
+            If Database_LinkedServers_ServerExists(serverName, connection:=connection) Then
                 'Drop the server
                 SQL = "sp_dropserver '" & Replace(serverName, "'", "''") & "','droplogins'"
                 ' The 'droplogins' option removes the server's login mappings along with it, so
@@ -947,7 +944,7 @@ Partial Module modDPDatabase
 
         If g_DBAccess IsNot Nothing Then
 
-            If Database_LinkedServers_ServerExists(serverName) Then
+            If Database_LinkedServers_ServerExists(serverName, connection:=connection) Then
                 ' sp_testlinkedserver takes the name as an identifier rather than a string, so it
                 ' is wrapped in brackets and "]" is doubled: a]b becomes [a]]b].
                 SQL = "sp_testlinkedserver [" & Replace(serverName, "]", "]]") & "]"
