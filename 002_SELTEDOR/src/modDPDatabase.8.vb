@@ -754,6 +754,7 @@ Partial Module modDPDatabase
 
         ' Whether a computer is active is judged against the database's time rather than this
         ' computer's clock.
+        If g_DBAccess Is Nothing Then Return numberOfComputers
         sql = clsDPComputer.QueryStringForActiveProcessingComputers(g_DBAccess.GetDatabaseTime(connection, False), False)
 
         If sql <> "" Then
