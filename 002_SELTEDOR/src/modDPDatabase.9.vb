@@ -79,7 +79,7 @@ Partial Module modDPDatabase
 				newState = CType(clsDPTask.TaskStateEnum.TaskMaker_Processing, Integer)
 			End If
 			filter &= " AND " & criteria
-			success = g_DBAccess.SetEntireColumnToValue("Tasks", "TaskState", newState, filter, False, False, connection)
+			success = success And g_DBAccess.SetEntireColumnToValue("Tasks", "TaskState", newState, filter, False, False, connection)
 		Else
 			success = False
 		End If
@@ -506,6 +506,9 @@ Partial Module modDPDatabase
 						End While
 					Catch ex As Exception
 						success = False
+						encodingValuesList.Clear()
+						encodingProjectColumnIDs.Clear()
+						General_GenerateFailMessage(False, MethodBase.GetCurrentMethod(), clsDPMessage.GenerateExceptionMessageText(ex, MethodBase.GetCurrentMethod(), "", ""), "")
 					Finally
 						projectColumnDS.Close()
 						projectColumnDS = Nothing
