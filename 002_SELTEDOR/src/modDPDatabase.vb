@@ -360,6 +360,8 @@ Partial Module modDPDatabase
                     myDataSet.Close()
                     myDataSet = Nothing
                 End Try
+            Else
+                result = False
             End If
         Else
             result = False
