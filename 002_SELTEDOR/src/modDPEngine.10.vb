@@ -98,6 +98,7 @@ Partial Module modDPEngine
                   ' run instead of being deleted under active work.
                   If (Not g_DBAccess.QueryHasData(clsDPWorkUnit.QueryStringForProjectIDRunning(CInt(project2delete.ID)), connection, False, True)) Then
                     If (Not project2delete.Storage_Delete(, connection, threadController)) Then
+                      success = False
                       errorMsg = "Project Storage_Delete failed."
                     End If
                   End If
@@ -136,6 +137,7 @@ Partial Module modDPEngine
                     ' is not deleted in this run.
                     If (Not g_DBAccess.QueryHasData(clsDPWorkUnit.QueryStringForExperimentID(CInt(experiment2delete.ID), clsDPWorkUnit.WorkUnitStateEnum.Running), connection, False, True)) Then
                       If (Not experiment2delete.Storage_Delete(, connection, threadController)) Then
+                        success = False
                         errorMsg = "Experiment Storage_Delete failed."
                       End If
                     End If
@@ -165,7 +167,7 @@ Partial Module modDPEngine
         errorMsg = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodInfo.GetCurrentMethod)
       Finally
         ' HandleThreadExit always runs, even after an exception in the body.
-        If (Not threadController.HandleThreadExit AndAlso Not success) Then
+        If (Not threadController.HandleThreadExit AndAlso success) Then
           success = False
           errorMsg = "HandleThreadExit failed."
         End If
@@ -358,7 +360,7 @@ Partial Module modDPEngine
         success = False
         errorMsg = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodInfo.GetCurrentMethod)
       Finally
-        If (Not threadController.HandleThreadExit AndAlso Not success) Then
+        If (Not threadController.HandleThreadExit AndAlso success) Then
           success = False
           errorMsg = "HandleThreadExit failed."
         End If
@@ -474,7 +476,7 @@ Partial Module modDPEngine
         success = False
         errorMsg = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodInfo.GetCurrentMethod)
       Finally
-        If (Not threadController.HandleThreadExit AndAlso Not success) Then
+        If (Not threadController.HandleThreadExit AndAlso success) Then
           success = False
           errorMsg = "HandleThreadExit failed."
         End If
@@ -519,8 +521,8 @@ Partial Module modDPEngine
             [resume] = True
           End If
 
-        Case clsDPComputer.ComputerStateEnum.Hibernating_DatabaseFail
-        Case clsDPComputer.ComputerStateEnum.Hibernating_DatabaseFull
+        Case clsDPComputer.ComputerStateEnum.Hibernating_DatabaseFail,
+             clsDPComputer.ComputerStateEnum.Hibernating_DatabaseFull
           ' Resumes once usage is below 99%, which is above the 90% reporting threshold.
           If (g_DBAccess.DatabasePercentMaxSize() < 0.99) Then
             [resume] = True
