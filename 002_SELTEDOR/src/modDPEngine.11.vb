@@ -195,7 +195,7 @@ Partial Friend Module modDPEngine
             ' Clears the status text only if this call set it.
             If text <> "" Then Status_ClearGeneralStatusText()
 
-            Status_Sleep = Now >= timeUp
+            success = Now >= timeUp
 
         Catch ex As Exception
 
