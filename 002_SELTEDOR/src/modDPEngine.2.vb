@@ -60,10 +60,10 @@ Partial Module modDPEngine
             'Check for new accelerator install
             If result Then
                 Dim accelMessage As String = ""
-                ' The accelerator message is not passed on, so this failure leaves errorMessage
-                ' unchanged.
+                ' The accelerator message is passed on as the error message on failure.
                 If Not Engine_EnableAcceleratorIfNew(accelMessage) Then
                     result = False
+                    errorMessage = accelMessage
                 End If
             End If
 
@@ -553,28 +553,24 @@ Partial Module modDPEngine
                         Status_Sleep(1, "Waiting to replace previous client...", True, False, Nothing)
 
                     Case Else
-                        If splitCommand(ind).Length > 5 AndAlso splitCommand(ind).Substring(0, 5).ToLower = COMMANDLINE_LOGIN Then
+                        If splitCommand(ind).Length > 6 AndAlso splitCommand(ind).Substring(0, 5).ToLower = COMMANDLINE_LOGIN Then
                             ' The argument is taken to be "login" plus one separator character,
                             ' then the details, then one closing character: the first six
                             ' characters and the last one are dropped. For an argument of 20
                             ' characters this keeps the 13 characters from index 6 to index 18. An
-                            ' argument of exactly six characters passes the length test but makes
-                            ' Substring throw; the exception reaches the Catch in
-                            ' Engine_Initialize.
+                            ' argument must be longer than six characters to be read as a login.
                             Dim loginString As String = splitCommand(ind).Substring(6, splitCommand(ind).Length - 7)
                             Dim loginParts() As String = loginString.Split(","c)
                             For Ind2 As Int32 = 0 To loginParts.Length - 1
-                                If loginParts(Ind2).ToLower.Contains(LOGININFO_SERVER) Then
-                                    ' Each part is matched with Contains but cut with
+                                If loginParts(Ind2).ToLower.StartsWith(LOGININFO_SERVER) Then
+                                    ' Each part is matched with StartsWith and cut with
                                     ' Substring(key length + 1), so the key must open the part and
-                                    ' be followed by exactly one separator character. The order of
-                                    ' the tests matters: a part that contains "server" anywhere is
-                                    ' always taken as the server, even if it also contains "user"
-                                    ' or "pwd".
+                                    ' be followed by exactly one separator character. Key text
+                                    ' inside a value does not change how the part is taken.
                                     l_Startup_DB_Server = loginParts(Ind2).Substring(LOGININFO_SERVER.Length + 1).Trim
-                                ElseIf loginParts(Ind2).ToLower.Contains(LOGININFO_USER) Then
+                                ElseIf loginParts(Ind2).ToLower.StartsWith(LOGININFO_USER) Then
                                     l_Startup_DB_Username = loginParts(Ind2).Substring(LOGININFO_USER.Length + 1).Trim
-                                ElseIf loginParts(Ind2).ToLower.Contains(LOGININFO_PWD) Then
+                                ElseIf loginParts(Ind2).ToLower.StartsWith(LOGININFO_PWD) Then
                                     l_Startup_DB_Password = loginParts(Ind2).Substring(LOGININFO_PWD.Length + 1).Trim
                                 End If
                             Next
