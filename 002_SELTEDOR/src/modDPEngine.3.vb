@@ -389,9 +389,9 @@ Partial Friend Module modDPEngine
                         If onCreate Then
                             sleep = True
                             Status_Sleep(1, , True, True)
-                            ' While creating, a failed open only schedules another attempt. The
-                            ' error message set above is left in place.
-                            success = True
+                            ' While creating, a failed open before the last attempt only schedules
+                            ' another attempt. The error message set above is left in place.
+                            success = (connectedCount < 5)
                         End If
                     End If
                 End While
