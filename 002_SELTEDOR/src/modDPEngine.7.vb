@@ -506,9 +506,9 @@ Partial Module modDPEngine
                 strMessage = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod, "thread", "")
 
             Finally
-                If Not threadController.HandleThreadExit() AndAlso blnSuccess = False Then
+                If Not threadController.HandleThreadExit() Then
                     blnSuccess = False
-                    strMessage = "HandleThreadExit failed."
+                    strMessage &= " HandleThreadExit failed."
                 End If
 
             End Try
@@ -691,9 +691,9 @@ Partial Module modDPEngine
                 strMessage = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod, "", "")
 
             Finally
-                If Not threadController.HandleThreadExit() AndAlso blnSuccess = False Then
+                If Not threadController.HandleThreadExit() Then
                     blnSuccess = False
-                    strMessage = "HandleThreadExit failed."
+                    strMessage &= " HandleThreadExit failed."
                 End If
 
             End Try
@@ -819,9 +819,9 @@ Partial Module modDPEngine
 
 
             Finally
-                If Not threadController.HandleThreadExit() AndAlso blnSuccess = False Then
+                If Not threadController.HandleThreadExit() Then
                     blnSuccess = False
-                    strMessage = "HandleThreadExit failed."
+                    strMessage &= " HandleThreadExit failed."
                 End If
 
             End Try
