@@ -207,7 +207,7 @@ Partial Module modDPEngine
                 strFailureMessage = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod)
 
             Finally
-                If Not threadController.HandleThreadExit() AndAlso Not blnSuccess Then
+                If Not threadController.HandleThreadExit() AndAlso blnSuccess Then
                     blnSuccess = False
                     strFailureMessage = "HandleThreadExit failed."
                 End If
@@ -381,7 +381,7 @@ Partial Module modDPEngine
                 strFailureMessage = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod)
 
             Finally
-                If Not threadController.HandleThreadExit() AndAlso Not blnSuccess Then
+                If Not threadController.HandleThreadExit() AndAlso blnSuccess Then
                     blnSuccess = False
                     strFailureMessage = "HandleThreadExit failed."
                 End If
