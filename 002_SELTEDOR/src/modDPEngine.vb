@@ -549,6 +549,7 @@ TidyUpAndExit:
                     SetComputerSetting("Accelerator Devices Enabled", 1)
                     SetComputerSetting("Accelerator Device1", 0)
                 End If
+                Call networkTester.ReleaseResources()
             End If
         Catch ex As Exception
             returnValue = False
