@@ -628,11 +628,11 @@ Module modNDExcelAccess
                     If bFormat Then
                         If dt.Columns(i).ColumnName.Contains("%") Then
                             objXLWorksheet.Columns(startingCol + i).NumberFormat = "#.00%;[Red]#.00%"
-                        ElseIf dt.Columns(i).DataType.Name = "System.Date" Then
+                        ElseIf dt.Columns(i).DataType.Name = "DateTime" Then
                             objXLWorksheet.Columns(startingCol + i).NumberFormat = "mm/dd/yyyy"
-                        ElseIf dt.Columns(i).DataType.Name = "System.String" Then
+                        ElseIf dt.Columns(i).DataType.Name = "String" Then
                             objXLWorksheet.Columns(startingCol + i).NumberFormat = "@"
-                        ElseIf dt.Columns(i).DataType.Name = "System.Int32" Then
+                        ElseIf dt.Columns(i).DataType.Name = "Int32" Then
                             objXLWorksheet.Columns(startingCol + i).NumberFormat = "0"
                         ElseIf dt.Columns(i).ColumnName.Contains("$") Then
                             objXLWorksheet.Columns(startingCol + i).NumberFormat = "$#,##0.00;[Red]$#,##0.00"
