@@ -56,8 +56,9 @@ Module modNDInterface
                 ' shrinks; a 9 pt label that first fits at 8 pt takes five measurements (9, 8.75,
                 ' 8.5, 8.25, 8).
                 While keepTesting
-                    Dim font As New Font(label.Font.FontFamily, fontSizeTest)
+                    Dim font As New Font(label.Font.FontFamily, fontSizeTest, label.Font.Style)
                     Dim regions() As Region = g.MeasureCharacterRanges(labelText, font, label.ClientRectangle, format)
+                    font.Dispose()
                     If regions(0) IsNot Nothing Then
                         Dim measureRect As RectangleF = regions(0).GetBounds(g)
                         If (measureRect.Width <= iLabelWidth) AndAlso (measureRect.Height <= iLabelHeight) Then
@@ -71,12 +72,15 @@ Module modNDInterface
                     Else
                         keepTesting = False
                     End If
+                    For Each rgn As Region In regions
+                        If rgn IsNot Nothing Then rgn.Dispose()
+                    Next
                 End While
+                g.Dispose()
 
-                ' The new font is built from the family and size only, so the label's existing
-                ' style is not carried over.
+                ' The new font is built from the family, size and the label's existing style.
                 If fontSizeTest < fontSize Then
-                    label.Font = New Font(label.Font.FontFamily, fontSizeTest)
+                    label.Font = New Font(label.Font.FontFamily, fontSizeTest, label.Font.Style)
                 End If
             End If
         Catch ex As Exception
