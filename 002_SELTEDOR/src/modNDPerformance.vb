@@ -128,8 +128,8 @@ Module modNDPerformance
         Dim retval As ULong = 0
 
         Try
-            ' This is the available physical memory.
-            retval = My.Computer.Info.AvailablePhysicalMemory
+            ' This is the total physical memory minus the available physical memory.
+            retval = My.Computer.Info.TotalPhysicalMemory - My.Computer.Info.AvailablePhysicalMemory
         Catch ex As Exception
             l_MemoryMonitor_HadError = True
             l_MemoryMonitor_LastError = "Exception in Performance_ComputerMemoryInUse: " & ex.Message
@@ -157,7 +157,7 @@ Module modNDPerformance
         Dim totalPhysicalMemory As ULong = Performance_ComputerPhysicalMemory()
         If totalPhysicalMemory > 0 Then
             Dim availableMemory As ULong = Performance_ComputerMemoryInUse()
-            ' Ratio from 0 to 1 of available to total memory; 4 GB of 16 GB gives 0.25. It is 0
+            ' Ratio from 0 to 1 of in-use to total memory; 4 GB of 16 GB gives 0.25. It is 0
             ' when the total cannot be read.
             percentInUse = availableMemory / totalPhysicalMemory
         Else
@@ -173,7 +173,7 @@ Module modNDPerformance
         Dim totalPhysicalMemory As ULong = Performance_ComputerPhysicalMemory()
         Dim currentMemoryInUse As ULong = Performance_ComputerMemoryInUse()
 
-        ' Nonzero only when the available reading exceeds the total; either reading being 0 also
+        ' Nonzero only when the in-use reading exceeds the total; either reading being 0 also
         ' gives 0.
         If (totalPhysicalMemory > 0) And (currentMemoryInUse > 0) And (currentMemoryInUse > totalPhysicalMemory) Then
             retval = currentMemoryInUse - totalPhysicalMemory
@@ -212,9 +212,9 @@ Module modNDPerformance
                 System.GC.Collect()
                 Status_SetGeneralStatusText("Waiting for .NET garbage collection...")
                 System.GC.WaitForPendingFinalizers()
-                ' This is after minus before, so a shrinking heap gives a negative number: 50 MB
-                ' falling to 30 MB returns about -20 MB.
-                memoryFreed = System.GC.GetTotalMemory(False) - before
+                ' This is before minus after, so a shrinking heap gives a positive number: 50 MB
+                ' falling to 30 MB returns about 20 MB.
+                memoryFreed = before - System.GC.GetTotalMemory(False)
             Catch ex As Exception
 
             End Try
