@@ -24,14 +24,14 @@ Namespace SELTEDOR
 		End Sub
 
 		''' <summary>
-		''' Changes arg in place and also returns it. The result lies in (-pi, pi]: -pi becomes pi,
-		''' and 4 becomes 4 - 2pi, about -2.28.
+		''' Changes arg in place and also returns it. The result lies in (lowerbound, lowerbound +
+		''' 2pi], by default (-pi, pi]: -pi becomes pi, and 4 becomes 4 - 2pi, about -2.28.
 		''' </summary>
 		Public Function ArgToPrincipleValue(Optional ByVal lowerbound As Double = -System.Math.PI) As Double
 			'will convert the arg value to 2pi principal value, randing -pi...pi
 			Dim principalValue As Double = 0.0
-			principalValue = arg - System.Math.Floor(arg / (2 * System.Math.PI)) * 2 * System.Math.PI
-			If principalValue > System.Math.PI Then
+			principalValue = arg - System.Math.Floor((arg - (lowerbound + System.Math.PI)) / (2 * System.Math.PI)) * 2 * System.Math.PI
+			If principalValue > lowerbound + 2 * System.Math.PI Then
 				arg = -2 * System.Math.PI + principalValue
 			Else
 				arg = principalValue
