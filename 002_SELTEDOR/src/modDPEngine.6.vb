@@ -433,7 +433,7 @@ Partial Module modDPEngine
             failMessage = clsDPMessage.GenerateExceptionMessageText(ex, MethodInfo.GetCurrentMethod)
         Finally
             ' Always runs, so exit handling happens even after an exception or a failed entry.
-            If Not threadController.HandleThreadExit() AndAlso success = False Then
+            If Not threadController.HandleThreadExit() AndAlso success Then
                 success = False : failMessage = "HandleThreadExit failed."
             End If
         End Try
