@@ -437,7 +437,7 @@ Partial Class ctlDPPanel_CreateProject
                 success = False
                 message = clsDPMessage.GenerateExceptionMessageText(ex, System.Reflection.MethodBase.GetCurrentMethod(), "", "")
             Finally
-                If Not threadController.HandleThreadExit() AndAlso Not success Then
+                If Not threadController.HandleThreadExit() AndAlso success Then
                     success = False
                     message = "HandleThreadExit failed."
                 End If
