@@ -262,6 +262,10 @@ Public Class LicenceGateTests
             Assert.Equal("127.0.0.1", CStr(BehindTheGate.GetEngineField("l_Startup_DB_Server")))
             Assert.Equal("sa", CStr(BehindTheGate.GetEngineField("l_Startup_DB_Username")))
             Assert.Equal("Stand-in.1433", CStr(BehindTheGate.GetEngineField("l_Startup_DB_Password")))
+            ' a password that holds the word "server" is still the password
+            Assert.True(CommandLine.Parse("login(server=127.0.0.1,user=sa,pwd=Myserver.1)"))
+            Assert.Equal("127.0.0.1", CStr(BehindTheGate.GetEngineField("l_Startup_DB_Server")))
+            Assert.Equal("Myserver.1", CStr(BehindTheGate.GetEngineField("l_Startup_DB_Password")))
 
             Assert.True(CommandLine.Parse("restart"))
             Assert.Equal(StartupModeType.Startup_Restart, CType(BehindTheGate.GetEngineField("l_StartupMode"), StartupModeType))
