@@ -175,7 +175,7 @@ Module modDPGlobals
         SetComputerSetting = True
         Try
             ' The value is stored as the text "1" or "0", not True or False.
-            SetComputerSetting(name, IIf(value, 1, 0))
+            SetComputerSetting = SetComputerSetting(name, IIf(value, 1, 0))
         Catch ex As Exception
 
             SetComputerSetting = False
@@ -184,7 +184,7 @@ Module modDPGlobals
     Public Function SetComputerSetting(ByVal name As String, ByVal value As Integer) As Boolean
         SetComputerSetting = True
         Try
-            SetComputerSetting(name, value.ToString)
+            SetComputerSetting = SetComputerSetting(name, value.ToString)
         Catch ex As Exception
             SetComputerSetting = False
         End Try
