@@ -881,7 +881,7 @@ Public Class frmMain
         Dim ret As Boolean = True
         Try
             ' True is stored as "1" and False as "0", through the integer overload.
-            SetComputerSetting(name, IIf(value, 1, 0))
+            ret = SetComputerSetting(name, IIf(value, 1, 0))
         Catch ex As Exception
             ret = False
         End Try
@@ -892,7 +892,7 @@ Public Class frmMain
     Public Function SetComputerSetting(name As String, value As Integer) As Boolean
         Dim ret As Boolean = True
         Try
-            SetComputerSetting(name, value.ToString())
+            ret = SetComputerSetting(name, value.ToString())
         Catch ex As Exception
             ret = False
         End Try
