@@ -93,6 +93,30 @@ Public Class ImportDataTests
         End Try
     End Sub
 
+    ' A title line above the header stays out of the data when a format setting is changed.
+    <Fact>
+    Public Sub J7_TitleLineStaysSkippedAfterAFormatChange()
+        Dim fileName As String = WriteCsv("titled.csv", 40)
+        File.WriteAllText(fileName, "Sensor readings" & vbCrLf & File.ReadAllText(fileName))
+
+        Dim panel As ctlDPPanel_ImportData = ShowPanel(Of ctlDPPanel_ImportData)(ctlDPPanel.PanelTypeEnum.ImportData)
+        panel.rdoTextFile.Checked = True
+        panel.txtFileLocation.Text = fileName
+        WaitUntilSettled(panel)
+        panel.chkFirstRowHeaders.Checked = False
+        WaitUntilSettled(panel)
+        panel.chkFirstRowHeaders.Checked = True
+
+        Dim entry As clsDPExternalDataSource = ImportWhenReady(panel, "Imported titled " & Unique())
+        Try
+            Dim table As DataTable = StoredData(entry)
+            Assert.Equal(40, table.Rows.Count)
+            Assert.Equal({"Time", "Temp", "Pressure", "Label"}, ColumnNames(table))
+        Finally
+            entry.Storage_Delete("", Nothing, Nothing)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub J7_ExcelSheetImportsAsNewDataSource()
         Dim fileName As String = Path.Combine(m_Folder, "sensors.xlsx")
