@@ -162,6 +162,21 @@ Public Class ExperimentFlow
                                                   End Sub)
             RemoveHandler Application.ThreadException, onThreadException
 
+            ' J20: "Search Tree" of the Models tab's menu for a model of an evolved task, in the shown window;
+            ' the tree update finds its task below a base task.
+            Dim locateMessageID As Long = Count("SELECT MAX(ID) FROM Messages")
+            Counts("LocatedModel") = Count("SELECT MIN(Models.ID) FROM Models INNER JOIN Tasks ON Models.TaskID = Tasks.ID WHERE Models.ExperimentID = " & ExperimentID & " AND Tasks.SourceTaskID > 0")
+            BehindTheGate.WithMainFormShown(Form, Sub()
+                                                      Assert.True(Form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.ExperimentDashboard, ProjectID, ExperimentID))
+                                                      GetType(ctlDPPanel_ExperimentDashboard).GetField("m_ContextMenuID", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(dashboard, CInt(Counts("LocatedModel")))
+                                                      Dim tabs As TabControl = CType(Field(dashboard, "tctExperimentTabs"), TabControl)
+                                                      Dim shownTab As Integer = tabs.SelectedIndex
+                                                      Click(dashboard, "mnuModelsTab_SearchTree_Click")
+                                                      Pump(30, Function() dashboard.HandleTimer() AndAlso CType(Field(dashboard, "tvSearchTree"), TreeView).SelectedNode IsNot Nothing)
+                                                      tabs.SelectedIndex = shownTab
+                                                  End Sub)
+            Counts("LocateWalkBacks") = Count("SELECT COUNT(*) FROM Messages WHERE ID > " & locateMessageID & " AND [Text] LIKE '%Locate ID not found%'")
+
             ' J19: pause and resume the experiment from its dashboard.
             Click(dashboard, "btnPausePlay_Click")
             Counts("StateAfterPause") = Database_ExperimentStateForExperimentID(ExperimentID)
@@ -535,6 +550,12 @@ Public Class ProjectExperimentTests
     <Fact>
     Public Sub J20_ViewColumnsListsTheColumnsOfTheProjectThenOfTheExperiment()
         Assert.Equal({"X1,X2,X3,X4,Y", "X1,X2,X3,X4,Y"}, m_Flow.ColumnsShown)
+    End Sub
+
+    <Fact>
+    Public Sub J20_SearchTreeLocatesTheTaskOfAnEvolvedModel()
+        Assert.True(m_Flow.Counts("LocatedModel") > 0)
+        Assert.Equal(0L, m_Flow.Counts("LocateWalkBacks"))
     End Sub
 
     <Fact>
