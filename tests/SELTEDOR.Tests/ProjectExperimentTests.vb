@@ -480,6 +480,16 @@ Public Class ProjectExperimentTests
     End Sub
 
     <Fact>
+    Public Sub J13_LeaveNOutRoutingPutsEachTestingBlockInOneSegment()
+        ' The project's allocation is leave-N-out: one segment per testing-sized block of target rows in the
+        ' project's routing table (made at cleaning, before the experiments' own).
+        Dim allocation As clsDPDataAllocation = Database_ProjectForID(m_Flow.ProjectID).DataAllocation()
+        Assert.Equal(clsDPDataAllocation.AllocationTypeEnum.LeaveNOut, allocation.AllocationType)
+        Dim routing As clsDPProjectDataTable = Database_ProjectDataTableForProjectID(m_Flow.ProjectID, clsDPProjectDataTable.UsageTypeEnum.RoutingTable)
+        Assert.Equal(CLng(allocation.LeaveNOutSegments), ExperimentFlow.Count("SELECT COUNT(DISTINCT Segment) FROM [" & routing.TableName & "]"))
+    End Sub
+
+    <Fact>
     Public Sub J14_EngineGeneratesTasksWithWorkUnits()
         Assert.True(m_Flow.Counts("Tasks") > 0)
         Assert.True(m_Flow.Counts("WorkUnits") > 0)
