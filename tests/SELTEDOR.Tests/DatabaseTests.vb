@@ -98,6 +98,22 @@ Public Class DatabaseTests
         Assert.Equal(0L, Count(lockValue))
     End Sub
 
+    <Fact>
+    Public Sub ASemaphoreHeldByThisThreadIsHeldForAnotherThread()
+        BehindTheGate.Open()
+        Dim name As String = clsDPDatabaseSemaphore.SEMAPHORE_UPDATESCORES
+        Assert.True(g_DBAccess.GetSemaphore(name, Nothing, clsDPDatabaseSemaphore.SemaphoreWaitTypeEnum.NoWait))
+        Assert.False(g_DBAccess.IsSemaphoreHeldOnAnotherThreadOrComputer(name))
+
+        ' another thread of this computer sees the hold
+        Dim heldForWorker As Boolean = False
+        Dim worker As New Thread(Sub() heldForWorker = g_DBAccess.IsSemaphoreHeldOnAnotherThreadOrComputer(name))
+        worker.Start()
+        worker.Join()
+        Assert.True(g_DBAccess.ReleaseSemaphore(name))
+        Assert.True(heldForWorker)
+    End Sub
+
 End Class
 
 ' Issue 10: the statement forms of the data jobs, through the program's own import and query
