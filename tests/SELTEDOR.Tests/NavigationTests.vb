@@ -145,6 +145,31 @@ Public Class NavigationTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub J6_ProjectDashboardFollowsAChangeOfProject()
+        Dim form As frmDPMain = BehindTheGate.OpenMainForm()
+        Click(form, "btnHome_Click")
+        Dim names() As String = {"H12 first " & Guid.NewGuid().ToString("N").Substring(0, 8), "H12 second " & Guid.NewGuid().ToString("N").Substring(0, 8)}
+        Dim projects() As clsDPProject = names.Select(Function(name) New clsDPProject(name, 0)).ToArray()
+        Dim shown As New List(Of String)
+        Try
+            ' In the shown window the dashboard stays visible, so the second change finds it showing.
+            BehindTheGate.WithMainFormShown(form, Sub()
+                                                      For Each project As clsDPProject In projects
+                                                          form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.ProjectDashboard, project.ID)
+                                                          shown.Add(form.lblBreadcrumb1.Text)
+                                                      Next
+                                                  End Sub)
+            Assert.Equal(projects(1).ID, form.CurrentProjectID)
+            Assert.Equal(names, shown.ToArray())
+        Finally
+            For Each project As clsDPProject In projects
+                project.SetState(clsDPProject.ProjectStateEnum.Deleted)
+            Next
+            Click(form, "btnHome_Click")
+        End Try
+    End Sub
+
     Private Shared Function CurrentPanel(ByVal form As frmDPMain) As ctlDPPanel.PanelTypeEnum
         Return CType(GetType(frmDPMain).GetField("m_CurrentPanelSelection", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form), ctlDPPanel.PanelTypeEnum)
     End Function
