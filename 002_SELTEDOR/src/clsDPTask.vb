@@ -9,7 +9,7 @@ Partial Friend Class clsDPTask
   Implements IComparable(Of clsDPTask)
 
   ''' <summary>
-  ''' The entries follow ProcessingClassEnum order (clsDPTask.11.vb). Reordering or inserting a
+  ''' The entries follow ProcessingClassEnum order (clsDPTask.EnumsAndQueries.vb). Reordering or inserting a
   ''' member means changing this array too.
   ''' </summary>
   Public Shared ProcessingClassEnumString As String() = {
@@ -20,7 +20,7 @@ Partial Friend Class clsDPTask
     }
 
   ''' <summary>
-  ''' This array has eleven entries and follows TaskStateEnum order (clsDPTask.11.vb), Unset
+  ''' This array has eleven entries and follows TaskStateEnum order (clsDPTask.EnumsAndQueries.vb), Unset
   ''' through GarbageCollected: "Started" is Generated_FirstPass, "Paused" Paused_FirstPass,
   ''' "Removed" GarbageCollected. Any state added must keep the array and the enum in step.
   ''' </summary>
