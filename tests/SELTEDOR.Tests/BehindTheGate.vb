@@ -1,5 +1,5 @@
 ' Starts the main program BEHIND the licence gate, for the tests: it does what Engine_Initialize
-' (modDPEngine.2.vb) and frmDPMain_Load do after the licence check, through the program's own
+' (modDPEngine.Startup.vb) and frmDPMain_Load do after the licence check, through the program's own
 ' functions, and never asks for or makes a licence. Steps: engine state and application path,
 ' the licensing object the settings read (the refusing one, as Engine_Initialize makes it),
 ' computer settings, the login that the command line's "login" option would give (SQL

@@ -60,7 +60,7 @@ Public Class DatabaseTests
         Dim computerID As Integer = CInt(BehindTheGate.GetEngineField("l_MyComputerID"))
         Dim before As Date = Database_ComputerForComputerID(computerID).LastStatusTime
         Threading.Thread.Sleep(1100)
-        ' what Thread_BackgroundTimer (modDPEngine.6.vb) does on every pass
+        ' what Thread_BackgroundTimer (modDPEngine.BackgroundTimer.vb) does on every pass
         Assert.Equal(-1L, UpdateStatusOnServer())
         Dim after As clsDPComputer = Database_ComputerForComputerID(computerID)
         Assert.True(after.LastStatusTime > before)
