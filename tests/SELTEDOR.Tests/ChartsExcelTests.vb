@@ -15,6 +15,8 @@ Public Class ChartsExcelTests
         Dim allocation As clsDPDataAllocation = Database_DataAllocationForDefaults(clsDPDataAllocation.UsageTypeEnum.ProjectAllocation, clsDPDataAllocation.DefaultQualityEnum.Regular, False)
         Assert.Equal(clsDPDataAllocation.AllocationTypeEnum.LeaveNOut, allocation.AllocationType)
         Dim project As New clsDPProject("H17 chart " & DateTime.Now.Ticks, CInt(allocation.ID))
+        ' The tests share one main form: a pie that an earlier test drew on its project dashboard goes first.
+        CType(PanelOf(main, ctlDPPanel.PanelTypeEnum.ProjectDashboard), ctlDPPanel_ProjectDashboard).chtSegmentationPieChart.Series(0).Points.Clear()
         Dim message As String = ""
         Assert.True(main.ChangeDisplay(ctlDPPanel.PanelTypeEnum.ProjectDashboard, project.ID, , , message), message)
         Dim panel As ctlDPPanel_ProjectDashboard = CType(PanelOf(main, ctlDPPanel.PanelTypeEnum.ProjectDashboard), ctlDPPanel_ProjectDashboard)
