@@ -8,7 +8,7 @@ Public Class ChartsExcelTests
     ' ---- J11: the project dashboard's data allocation chart ------------------------------------------
 
     <Fact>
-    Public Sub J11_ProjectDashboardShowsTheLeaveNOutBars()
+    Public Sub ProjectDashboardShowsTheLeaveNOutBars()
         Dim main As frmDPMain = BehindTheGate.OpenMainForm()
         ' The regular project allocation (default) is leave-N-out: one 100 percent bar per segment,
         ' training/validation/testing split into the parts above (series 0-2) and below (3-5) the wrap.
@@ -33,7 +33,7 @@ Public Class ChartsExcelTests
     End Sub
 
     <Fact>
-    Public Sub J11_ProjectDashboardShowsTheSetAsidePie()
+    Public Sub ProjectDashboardShowsTheSetAsidePie()
         Dim main As frmDPMain = BehindTheGate.OpenMainForm()
         ' The fast project allocation is a set-aside split (75/0/25): one pie of three slices.
         Dim allocation As clsDPDataAllocation = Database_DataAllocationForDefaults(clsDPDataAllocation.UsageTypeEnum.ProjectAllocation, clsDPDataAllocation.DefaultQualityEnum.Fast, False)
@@ -48,7 +48,7 @@ Public Class ChartsExcelTests
     ' ---- J20: the project's raw inputs (View Columns) with the distribution chart ---------------------
 
     <Fact>
-    Public Sub J20_ViewColumnsChartsTheDistributionOfTheSelectedColumn()
+    Public Sub ViewColumnsChartsTheDistributionOfTheSelectedColumn()
         Dim main As frmDPMain = BehindTheGate.OpenMainForm()
         ' A project on imported data A, B whose raw columns got their statistics as Create Project
         ' gives them (values and distributions).
@@ -84,7 +84,7 @@ Public Class ChartsExcelTests
     ' ---- J23: the model report to Excel ----------------------------------------------------------------
 
     <Fact>
-    Public Sub J23_ModelReportWritesTheModelOverviewAndRawDataSheets()
+    Public Sub ModelReportWritesTheModelOverviewAndRawDataSheets()
         BehindTheGate.Open()
         ' A model of a project with the regular (leave-N-out) allocation, with the training
         ' statistics its work unit stores.

@@ -33,7 +33,7 @@ Public Class ImportDataTests
     ' ---- J7: import data --------------------------------------------------------------------------
 
     <Fact>
-    Public Sub J7_TextFileImportsAsNewDataSource()
+    Public Sub TextFileImportsAsNewDataSource()
         Dim entry As clsDPExternalDataSource = ImportFile(Function(p) p.rdoTextFile, WriteCsv("sensors.csv", 40), "Imported text " & Unique())
         Try
             Dim table As DataTable = StoredData(entry)
@@ -48,7 +48,7 @@ Public Class ImportDataTests
 
     ' With a shared import folder set, the file is copied there and bulk loaded by the server.
     <Fact>
-    Public Sub J7_TextFileBulkLoadsThroughTheSharedImportFolder()
+    Public Sub TextFileBulkLoadsThroughTheSharedImportFolder()
         Dim importFolder As String = Path.Combine(m_Folder, "shared")
         Directory.CreateDirectory(importFolder)
         Dim before As String = g_DBAccess.ImportSharedDirectory
@@ -72,7 +72,7 @@ Public Class ImportDataTests
 
     ' Format detection: semicolon columns, decimal comma, ISO dates, an empty value stored as NULL.
     <Fact>
-    Public Sub J7_SemicolonFileWithDecimalCommaAndDatesImports()
+    Public Sub SemicolonFileWithDecimalCommaAndDatesImports()
         Dim text As New Text.StringBuilder("Day;Level;Count" & vbCrLf)
         For row As Integer = 0 To 29
             text.Append(New Date(2024, 3, 1).AddDays(row).ToString("yyyy-MM-dd") & ";" & If(row = 5, "", (row * 0.5).ToString(Globalization.CultureInfo.GetCultureInfo("de-DE"))) & ";" & row & vbCrLf)
@@ -95,7 +95,7 @@ Public Class ImportDataTests
 
     ' A title line above the header stays out of the data when a format setting is changed.
     <Fact>
-    Public Sub J7_TitleLineStaysSkippedAfterAFormatChange()
+    Public Sub TitleLineStaysSkippedAfterAFormatChange()
         Dim fileName As String = WriteCsv("titled.csv", 40)
         File.WriteAllText(fileName, "Sensor readings" & vbCrLf & File.ReadAllText(fileName))
 
@@ -118,7 +118,7 @@ Public Class ImportDataTests
     End Sub
 
     <Fact>
-    Public Sub J7_ExcelSheetImportsAsNewDataSource()
+    Public Sub ExcelSheetImportsAsNewDataSource()
         Dim fileName As String = Path.Combine(m_Folder, "sensors.xlsx")
         Using book As New XLWorkbook()
             Dim sheet As IXLWorksheet = book.Worksheets.Add("Readings")
@@ -143,7 +143,7 @@ Public Class ImportDataTests
     End Sub
 
     <Fact>
-    Public Sub J7_TableOfAnotherDatabaseImportsAsNewDataSource()
+    Public Sub TableOfAnotherDatabaseImportsAsNewDataSource()
         Dim sourceDatabase As String = WriteSourceTable("Readings", 25)
 
         Dim panel As ctlDPPanel_ImportData = ShowPanel(Of ctlDPPanel_ImportData)(ctlDPPanel.PanelTypeEnum.ImportData)
@@ -170,7 +170,7 @@ Public Class ImportDataTests
     End Sub
 
     <Fact>
-    Public Sub J7_TableOnAnAlternateServerImportsThroughALinkedServer()
+    Public Sub TableOnAnAlternateServerImportsThroughALinkedServer()
         Dim sourceDatabase As String = WriteSourceTable("Readings", 25)
         Dim linkedBefore As Boolean = Database_LinkedServers_ServerExists(BehindTheGate.SERVER)
 
@@ -204,7 +204,7 @@ Public Class ImportDataTests
     <InlineData("empty", "Data format not valid.")>
     <InlineData("missing", "File not found.")>
     <InlineData("short", "Data format not valid.")>
-    Public Sub J7_FileThatCannotBeReadIsRefused(kind As String, message As String)
+    Public Sub FileThatCannotBeReadIsRefused(kind As String, message As String)
         Dim fileName As String = Path.Combine(m_Folder, kind & ".csv")
         If kind = "empty" Then File.WriteAllText(fileName, "")
         If kind = "short" Then WriteCsv(kind & ".csv", 5)
@@ -226,7 +226,7 @@ Public Class ImportDataTests
     ' ---- J8: manage imported data -----------------------------------------------------------------
 
     <Fact>
-    Public Sub J8_ImportedDataShowsRenamesAndDeletes()
+    Public Sub ImportedDataShowsRenamesAndDeletes()
         Dim name As String = "Imported manage " & Unique()
         Dim entry As clsDPExternalDataSource = ImportFile(Function(p) p.rdoTextFile, WriteCsv("manage.csv", 30), name)
 

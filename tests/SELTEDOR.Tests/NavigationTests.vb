@@ -11,7 +11,7 @@ Public Class NavigationTests
     End Sub
 
     <Fact>
-    Public Sub J5_HomeAndBreadcrumbsFollowThePanels()
+    Public Sub HomeAndBreadcrumbsFollowThePanels()
         Dim form As frmDPMain = BehindTheGate.OpenMainForm()
         Assert.True(form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.ErrorLog))
         Assert.Equal(ctlDPPanel.PanelTypeEnum.ErrorLog, CurrentPanel(form))
@@ -23,7 +23,7 @@ Public Class NavigationTests
     End Sub
 
     <Fact>
-    Public Sub J5_MainMenuRowsOpenTheirOwnItems()
+    Public Sub MainMenuRowsOpenTheirOwnItems()
         Dim form As frmDPMain = BehindTheGate.OpenMainForm()
         Click(form, "btnHome_Click")
         Dim rows As List(Of String) = form.lstMainMenu.Items.Cast(Of Object)().Select(Function(item) CStr(item)).ToList()
@@ -54,7 +54,7 @@ Public Class NavigationTests
     End Sub
 
     <Fact>
-    Public Sub J5_InfoBoxIsDismissedAndRestored()
+    Public Sub InfoBoxIsDismissedAndRestored()
         Dim form As frmDPMain = BehindTheGate.OpenMainForm()
         Assert.True(form.RestoreInfoBoxes())
         Assert.True(form.SetInfoBox(frmDPMain.InfoBoxIndexEnum.Main_NoProjects, frmDPMain.InfoBoxLocationEnum.TopCenter))
@@ -71,7 +71,7 @@ Public Class NavigationTests
     End Sub
 
     <Fact>
-    Public Sub J5_NewsListSaysOnlineContentIsNotAvailableOffline()
+    Public Sub NewsListSaysOnlineContentIsNotAvailableOffline()
         Dim form As frmDPMain = BehindTheGate.OpenMainForm()
         Dim dashboard As ctlDPPanel_MainDashboard = MainDashboardOf(form)
         Dim items As String() = dashboard.lvNews.Items.Cast(Of ListViewItem)().Select(Function(item) item.Text).ToArray()
@@ -79,7 +79,7 @@ Public Class NavigationTests
     End Sub
 
     <Fact>
-    Public Sub J5_NewsListReadsTheItemsAtTheConfiguredAddress()
+    Public Sub NewsListReadsTheItemsAtTheConfiguredAddress()
         Dim folder As String = Path.Combine(Path.GetTempPath(), "seltedor-tests-news-" & Process.GetCurrentProcess().Id)
         Directory.CreateDirectory(folder)
         Dim newsFile As String = Path.Combine(folder, "news.xml")
@@ -101,7 +101,7 @@ Public Class NavigationTests
     End Sub
 
     <Fact>
-    Public Sub J6_ProjectTreeShowsStatisticsKeepsNotesAndOpensTheProject()
+    Public Sub ProjectTreeShowsStatisticsKeepsNotesAndOpensTheProject()
         Dim form As frmDPMain = BehindTheGate.OpenMainForm()
         Click(form, "btnHome_Click")
         Dim dashboard As ctlDPPanel_MainDashboard = MainDashboardOf(form)
@@ -146,7 +146,7 @@ Public Class NavigationTests
     End Sub
 
     <Fact>
-    Public Sub J6_ProjectDashboardFollowsAChangeOfProject()
+    Public Sub ProjectDashboardFollowsAChangeOfProject()
         Dim form As frmDPMain = BehindTheGate.OpenMainForm()
         Click(form, "btnHome_Click")
         Dim names() As String = {"H12 first " & Guid.NewGuid().ToString("N").Substring(0, 8), "H12 second " & Guid.NewGuid().ToString("N").Substring(0, 8)}

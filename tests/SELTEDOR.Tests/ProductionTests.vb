@@ -18,7 +18,7 @@ Public Class ProductionTests
     ' ---- J25: add a model to / remove it from the production list --------------------------------------
 
     <Fact>
-    Public Sub J25_ModelProductionListCommandAddsTheModelThenRemovesIt()
+    Public Sub ModelProductionListCommandAddsTheModelThenRemovesIt()
         BehindTheGate.Open()
         Dim model As clsDPModel = MakeSumModel("J25 add")
         ' The model view's "Production List" command (a model shown for its testing data uses the
@@ -49,7 +49,7 @@ Public Class ProductionTests
     End Sub
 
     <Fact>
-    Public Sub J25_RemoveFromProductionListDeletesTheDefinitionWithItsColumnsAndOutputs()
+    Public Sub RemoveFromProductionListDeletesTheDefinitionWithItsColumnsAndOutputs()
         BehindTheGate.Open()
         Dim definition As clsDPProductionDefinition = ImportSumDefinition("J25 remove")
         Dim data As clsDPExternalDataSource = ImportRows("J25 data")
@@ -71,7 +71,7 @@ Public Class ProductionTests
     ' ---- J28: export a definition to a .nid file and import it back -------------------------------
 
     <Fact>
-    Public Sub J28_ExportedDefinitionImportsBackWithTheSameColumns()
+    Public Sub ExportedDefinitionImportsBackWithTheSameColumns()
         BehindTheGate.Open()
         Dim definition As clsDPProductionDefinition = ImportSumDefinition("J28")
         Dim fileName As String = Path.Combine(s_Work, "J28-export.nid")
@@ -86,7 +86,7 @@ Public Class ProductionTests
     End Sub
 
     <Fact>
-    Public Sub J28_AlteredDefinitionFileIsRefusedAndLeavesNothingStored()
+    Public Sub AlteredDefinitionFileIsRefusedAndLeavesNothingStored()
         BehindTheGate.Open()
         ' A network column, so that the file brings inputs, parameters and weights as well.
         Dim mlp As clsDPProcessingDefinition = Database_ProcessingDefinitionForInternalID(clsDPProcessingDefinition.ProcessingTypeEnum.Neural_Internal_CSWDLL, clsDPProcessingDefinition.InternalNeuralNetworkEnum.MLP_1, Nothing)
@@ -106,7 +106,7 @@ Public Class ProductionTests
     End Sub
 
     <Fact>
-    Public Sub J28_NeuralDefinitionScoresInTheInspectorAsInTheProductionRun()
+    Public Sub NeuralDefinitionScoresInTheInspectorAsInTheProductionRun()
         BehindTheGate.Open()
         ' An MLP_1 network (the program's registered network library) trained on the rows to give
         ' A + B, its weights in the definition file.
@@ -151,7 +151,7 @@ Public Class ProductionTests
     ' ---- J26: run production data through a definition ---------------------------------------------
 
     <Fact>
-    Public Sub J26_RunProductionWritesOneOutputRowPerInputRow()
+    Public Sub RunProductionWritesOneOutputRowPerInputRow()
         BehindTheGate.Open()
         ' A model put on the production list (J25): the data last run with its definition is the
         ' model's project data.
@@ -177,7 +177,7 @@ Public Class ProductionTests
     ' ---- J27: export production results ------------------------------------------------------------
 
     <Fact>
-    Public Sub J27_ExportToCsvWritesInputsAndOutputs()
+    Public Sub ExportToCsvWritesInputsAndOutputs()
         Dim run As ProductionRun = RunOnce()
         Dim fileName As String = Path.Combine(s_Work, "J27-export.csv")
         File.Delete(fileName)
@@ -194,7 +194,7 @@ Public Class ProductionTests
     End Sub
 
     <Fact>
-    Public Sub J27_ExportToDatabaseTableCopiesTheOutputRows()
+    Public Sub ExportToDatabaseTableCopiesTheOutputRows()
         Dim run As ProductionRun = RunOnce()
         Dim tableName As String = "ProductionExport_" & DateTime.Now.Ticks
         Dim export As New frmDPExportProduction(run.Definition, run.Data.ID)
@@ -210,7 +210,7 @@ Public Class ProductionTests
     End Sub
 
     <Fact>
-    Public Sub J27_ExportToExcelFillsASheetNamedAfterTheDefinition()
+    Public Sub ExportToExcelFillsASheetNamedAfterTheDefinition()
         Dim run As ProductionRun = RunOnce()
         Dim shown As String = Path.Combine(Path.GetTempPath(), "Excel")
         Dim before As New HashSet(Of String)(If(Directory.Exists(shown), Directory.GetFiles(shown), New String() {}))
@@ -238,7 +238,7 @@ Public Class ProductionTests
     ' ---- J29: deploy ---------------------------------------------------------------------------------
 
     <Fact>
-    Public Sub J29_DeployedModelScoresInTheLaunchedInspectorAsInTheProductionRun()
+    Public Sub DeployedModelScoresInTheLaunchedInspectorAsInTheProductionRun()
         BehindTheGate.Open()
         ' A model the program made, put on the production list (J25) and run (J26). Its project
         ' also holds a desired column Y, unary encoded as a classification's: the definition keeps
@@ -316,7 +316,7 @@ Public Class ProductionTests
     End Sub
 
     <Fact>
-    Public Sub J29_DeployWithoutTheTypeLibraryStopsAfterTheDefinitionFile()
+    Public Sub DeployWithoutTheTypeLibraryStopsAfterTheDefinitionFile()
         Dim run As ProductionRun = RunOnce()
         Assert.True(File.Exists(Path.Combine(DeploymentSourcePath(False), frmDPDeployProduction.DEPLOY_DLLNAME)), "No deployment source folder beside the tests.")
         ' The build's placeholder for the type library set aside.

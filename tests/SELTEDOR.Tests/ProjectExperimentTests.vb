@@ -456,7 +456,7 @@ Public Class ProjectExperimentTests
     End Sub
 
     <Fact>
-    Public Sub J9_ProjectIsCreatedFromImportedDataWithItsDesiredColumn()
+    Public Sub ProjectIsCreatedFromImportedDataWithItsDesiredColumn()
         Assert.True(m_Flow.ProjectID > 0)
         Assert.True(m_Flow.ProjectStateAfterCreate >= clsDPProject.ProjectStateEnum.Submitted, m_Flow.ProjectStateAfterCreate.ToString())
         Assert.Equal(1L, ExperimentFlow.Count("SELECT COUNT(*) FROM ProjectColumns INNER JOIN ProjectDataTables ON ProjectColumns.ProjectDataTableID = ProjectDataTables.ID WHERE ProjectDataTables.ProjectID = " & m_Flow.ProjectID & " AND ProjectDataTables.Usage = " & CInt(clsDPProjectDataTable.UsageTypeEnum.ExternalData_Raw) & " AND ProjectColumns.Name = 'Y' AND ProjectColumns.Usage = " & CInt(clsDPProjectColumn.UsageTypeEnum.Desired)))
@@ -465,7 +465,7 @@ Public Class ProjectExperimentTests
     End Sub
 
     <Fact>
-    Public Sub J10_EngineCleansTheProjectData()
+    Public Sub EngineCleansTheProjectData()
         Assert.Equal(clsDPProject.ProjectStateEnum.DataCleaned, m_Flow.ProjectStateAfterCleaning)
         Dim clean As clsDPProjectDataTable = Database_ProjectDataTableForProjectID(m_Flow.ProjectID, clsDPProjectDataTable.UsageTypeEnum.ExternalData_Clean)
         Assert.NotNull(clean)
@@ -473,14 +473,14 @@ Public Class ProjectExperimentTests
     End Sub
 
     <Fact>
-    Public Sub J12_J13_ExperimentIsCreatedAndItsDataRouted()
+    Public Sub ExperimentIsCreatedAndItsDataRouted()
         Assert.True(m_Flow.ExperimentID > 0)
         Assert.True(m_Flow.ExperimentStateAfterCreate >= clsDPExperiment.ExperimentStateEnum.PendingRouting, m_Flow.ExperimentStateAfterCreate.ToString())
         Assert.Equal(CLng(clsDPExperiment.ExperimentStateEnum.Processing), m_Flow.Counts("ExperimentState"))
     End Sub
 
     <Fact>
-    Public Sub J13_LeaveNOutRoutingPutsEachTestingBlockInOneSegment()
+    Public Sub LeaveNOutRoutingPutsEachTestingBlockInOneSegment()
         ' The project's allocation is leave-N-out: one segment per testing-sized block of target rows in the
         ' project's routing table (made at cleaning, before the experiments' own).
         Dim allocation As clsDPDataAllocation = Database_ProjectForID(m_Flow.ProjectID).DataAllocation()
@@ -490,19 +490,19 @@ Public Class ProjectExperimentTests
     End Sub
 
     <Fact>
-    Public Sub J14_EngineGeneratesTasksWithWorkUnits()
+    Public Sub EngineGeneratesTasksWithWorkUnits()
         Assert.True(m_Flow.Counts("Tasks") > 0)
         Assert.True(m_Flow.Counts("WorkUnits") > 0)
     End Sub
 
     <Fact>
-    Public Sub J14_AutoInitializedParametersAreKnown()
+    Public Sub AutoInitializedParametersAreKnown()
         ' Target values, offsets, projection outputs and PNN smoothing are set from the data.
         Assert.Equal(0L, ExperimentFlow.Count("SELECT COUNT(*) FROM Messages WHERE ID > " & m_Flow.FirstMessageID & " AND [Text] LIKE '%Unknown auto-initialize parameter%'"))
     End Sub
 
     <Fact>
-    Public Sub J15_WorkUnitsTrainNeuralModelsThroughTheNetworkLibrary()
+    Public Sub WorkUnitsTrainNeuralModelsThroughTheNetworkLibrary()
         Assert.Equal(clsDPExperiment.PreprocessingLevelEnum.NoPreprocessing, m_Flow.PreprocessingLevel)
         Assert.True(m_Flow.Counts("CompletedTasks") > 0)
         Assert.True(m_Flow.Counts("ModelWeights") > 0)
@@ -510,19 +510,19 @@ Public Class ProjectExperimentTests
     End Sub
 
     <Fact>
-    Public Sub J16_ModelsGetScoresAndInputsGetPotentials()
+    Public Sub ModelsGetScoresAndInputsGetPotentials()
         Assert.True(m_Flow.Counts("ScoredModels") > 0)
         Assert.True(m_Flow.Counts("ModelStatistics") > 0)
         Assert.True(m_Flow.Counts("NeuralPotentials") > 0)
     End Sub
 
     <Fact>
-    Public Sub J17_EngineEvolvesTasksFromFinishedOnes()
+    Public Sub EngineEvolvesTasksFromFinishedOnes()
         Assert.True(m_Flow.Counts("EvolvedTasks") > 0)
     End Sub
 
     <Fact>
-    Public Sub J18_HaltTriggerHaltsTheExperimentAndMailsTheReason()
+    Public Sub HaltTriggerHaltsTheExperimentAndMailsTheReason()
         Assert.Equal(CLng(clsDPExperiment.ExperimentStateEnum.Halted), m_Flow.Counts("StateAfterTrigger"))
         Assert.Contains("Early halt experiment level reached", m_Flow.HaltedReason)
         Assert.DoesNotContain("currently", m_Flow.HaltConditions)
@@ -531,13 +531,13 @@ Public Class ProjectExperimentTests
     End Sub
 
     <Fact>
-    Public Sub J19_ExperimentIsPausedAndResumedFromItsDashboard()
+    Public Sub ExperimentIsPausedAndResumedFromItsDashboard()
         Assert.Equal(CLng(clsDPExperiment.ExperimentStateEnum.Paused), m_Flow.Counts("StateAfterPause"))
         Assert.Equal(CLng(clsDPExperiment.ExperimentStateEnum.Processing), m_Flow.Counts("StateAfterResume"))
     End Sub
 
     <Fact>
-    Public Sub J20_ExperimentDashboardShowsTheBestModel()
+    Public Sub ExperimentDashboardShowsTheBestModel()
         Assert.NotNull(m_Flow.ShownModel)
         Assert.Equal(m_Flow.ExperimentID, m_Flow.ShownModel.ExperimentID)
         Assert.True(m_Flow.Counts("ModelInputs") > 0)
@@ -549,7 +549,7 @@ Public Class ProjectExperimentTests
     End Sub
 
     <Fact>
-    Public Sub J20_ModelOutputsViewShowsItsTestingRows()
+    Public Sub ModelOutputsViewShowsItsTestingRows()
         Assert.True(m_Flow.Counts("TestingRows") > 0)
         Assert.Equal(m_Flow.Counts("TestingRows"), m_Flow.Counts("OutputRows"))
         Assert.Equal(3L, m_Flow.Counts("OutputsConfusionMatrixColumns"))
@@ -558,18 +558,18 @@ Public Class ProjectExperimentTests
     End Sub
 
     <Fact>
-    Public Sub J20_ViewColumnsListsTheColumnsOfTheProjectThenOfTheExperiment()
+    Public Sub ViewColumnsListsTheColumnsOfTheProjectThenOfTheExperiment()
         Assert.Equal({"X1,X2,X3,X4,Y", "X1,X2,X3,X4,Y"}, m_Flow.ColumnsShown)
     End Sub
 
     <Fact>
-    Public Sub J20_SearchTreeLocatesTheTaskOfAnEvolvedModel()
+    Public Sub SearchTreeLocatesTheTaskOfAnEvolvedModel()
         Assert.True(m_Flow.Counts("LocatedModel") > 0)
         Assert.Equal(0L, m_Flow.Counts("LocateWalkBacks"))
     End Sub
 
     <Fact>
-    Public Sub J12_J19_J6_SecondExperimentsDashboardShowsItsOwnThenTheFirstsAgain()
+    Public Sub SecondExperimentsDashboardShowsItsOwnThenTheFirstsAgain()
         Dim seen As String = String.Join(" | ", m_Flow.SwitchSeen)
         Assert.True(m_Flow.SwitchSeen.Count = 4, seen)
         Assert.DoesNotContain("models 0,", m_Flow.SwitchSeen(0))
@@ -582,26 +582,26 @@ Public Class ProjectExperimentTests
     End Sub
 
     <Fact>
-    Public Sub J11_AnotherProjectsDashboardListsItsOwnExperimentsThenTheFirstsAgain()
+    Public Sub AnotherProjectsDashboardListsItsOwnExperimentsThenTheFirstsAgain()
         Assert.Equal({"experiments 2, of others 0", "experiments 0, of others 0", "experiments 2, of others 0", "Failed in messages 0"}, m_Flow.ProjectSwitchSeen)
     End Sub
 
     <Fact>
-    Public Sub J21_PromotedModelIsTestedOnProjectData()
+    Public Sub PromotedModelIsTestedOnProjectData()
         Dim report As String = String.Join(", ", m_Flow.Counts.Select(Function(c) c.Key & "=" & c.Value))
         Assert.True(m_Flow.Counts("PromotedModels") > 0, report)
         Assert.True(m_Flow.Counts("ProjectScoredModels") > 0, report)
     End Sub
 
     <Fact>
-    Public Sub J22_DeletedExperimentIsRemovedByTheEngine()
+    Public Sub DeletedExperimentIsRemovedByTheEngine()
         Assert.Equal(CLng(clsDPExperiment.ExperimentStateEnum.Deleted), m_Flow.Counts("StateAfterDelete"))
         Assert.Equal(0L, m_Flow.Counts("ExperimentsLeft"))
         Assert.Equal(0L, m_Flow.Counts("TasksLeft"))
     End Sub
 
     <Fact>
-    Public Sub J24_OpenModelHandsBreadboardDataAndWeightsToTheModellingProgram()
+    Public Sub OpenModelHandsBreadboardDataAndWeightsToTheModellingProgram()
         Assert.Equal(2, m_Flow.Receipts.Count)
         For Each receipt As String In m_Flow.Receipts
             Assert.Contains("Breadboard: ", receipt)

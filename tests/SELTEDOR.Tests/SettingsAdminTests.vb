@@ -10,7 +10,7 @@ Public Class SettingsAdminTests
     ' ---- J31: data allocation schemes -------------------------------------------------------------
 
     <Fact>
-    Public Sub J31_CopyEditAddSaveAndDeleteAllocations()
+    Public Sub CopyEditAddSaveAndDeleteAllocations()
         Dim panel As ctlDPPanel_ManageDataAllocations = ShowPanel(Of ctlDPPanel_ManageDataAllocations)(ctlDPPanel.PanelTypeEnum.ManageDataAllocations)
         Dim grid As DataGridView = CType(Field(panel, "dgvDataAllocations"), DataGridView)
         Assert.True(grid.Rows.Count > 0)
@@ -59,7 +59,7 @@ Public Class SettingsAdminTests
     ' ---- J32: processing lists --------------------------------------------------------------------
 
     <Fact>
-    Public Sub J32_AddRenameCopyListsModifyAndDeleteItems()
+    Public Sub AddRenameCopyListsModifyAndDeleteItems()
         Dim panel As ctlDPPanel_ManageProcessingLists = ShowPanel(Of ctlDPPanel_ManageProcessingLists)(ctlDPPanel.PanelTypeEnum.ManageProcessingLists)
         Dim grid As DataGridView = CType(Field(panel, "dgvProcessingLists"), DataGridView)
         Assert.True(grid.Rows.Count > 0)
@@ -132,7 +132,7 @@ Public Class SettingsAdminTests
     ' ---- J33: computer settings -------------------------------------------------------------------
 
     <Fact>
-    Public Sub J33_SettingsPanelStoresSettingsAndSendsTheTestMail()
+    Public Sub SettingsPanelStoresSettingsAndSendsTheTestMail()
         Dim panel As ctlDPPanel_ManageSettings = ShowPanel(Of ctlDPPanel_ManageSettings)(ctlDPPanel.PanelTypeEnum.ManageSettings)
 
         ' Processor count.
@@ -200,7 +200,7 @@ Public Class SettingsAdminTests
     ' ---- J34: error log, closing, maintenance ---------------------------------------------------
 
     <Fact>
-    Public Sub J34_ErrorLogClearsAndCopiesMaintenanceRunsAndCloseDefers()
+    Public Sub ErrorLogClearsAndCopiesMaintenanceRunsAndCloseDefers()
         Dim panel As ctlDPPanel_ErrorLog = ShowPanel(Of ctlDPPanel_ErrorLog)(ctlDPPanel.PanelTypeEnum.ErrorLog)
         General_GenerateMessage("H15 test message", clsDPMessage.MessageSeverity.Severity_Info, Nothing)
         Answering(Of frmDPPromptYesNo)(Sub(f) f.DialogResult = DialogResult.Yes, Sub() Click(panel, "btnClearLog_Click"))
@@ -271,7 +271,7 @@ Public Class SettingsAdminTests
     ' checked in the experiment flow (ProjectExperimentTests), where a trained model is at hand.
 
     <Fact>
-    Public Sub J24_ReleaseBelow7005IsRefused()
+    Public Sub ReleaseBelow7005IsRefused()
         Dim dashboard As ctlDPPanel_MainDashboard = ShowPanel(Of ctlDPPanel_MainDashboard)(ctlDPPanel.PanelTypeEnum.MainDashboard, False)
         Dim title As String = ""
         WithModellingProgramRegistered("7004",
