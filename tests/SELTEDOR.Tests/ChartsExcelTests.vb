@@ -1,11 +1,11 @@
 Imports System.Windows.Forms.DataVisualization.Charting
 
-' Charts and Excel reports behind the licence gate (issue 12): dashboards with charts opened by
-' the main form show the series the program computed (J11 project dashboard, J20 raw input
-' columns), and the model report exported to Excel (J23) is a workbook with the model's values.
+' Charts and Excel reports behind the licence gate: dashboards with charts opened by
+' the main form show the series the program computed (project dashboard, raw input
+' columns), and the model report exported to Excel is a workbook with the model's values.
 Public Class ChartsExcelTests
 
-    ' ---- J11: the project dashboard's data allocation chart ------------------------------------------
+    ' ---- the project dashboard's data allocation chart -----------------------------------------------
 
     <Fact>
     Public Sub ProjectDashboardShowsTheLeaveNOutBars()
@@ -45,7 +45,7 @@ Public Class ChartsExcelTests
         Assert.Equal({75.0, 0.0, 25.0}, panel.chtSegmentationPieChart.Series(0).Points.Select(Function(p) p.YValues(0)).ToArray())
     End Sub
 
-    ' ---- J20: the project's raw inputs (View Columns) with the distribution chart ---------------------
+    ' ---- the project's raw inputs (View Columns) with the distribution chart --------------------------
 
     <Fact>
     Public Sub ViewColumnsChartsTheDistributionOfTheSelectedColumn()
@@ -81,7 +81,7 @@ Public Class ChartsExcelTests
         Return CType(Field(main, "m_Panel"), ctlDPPanel())(type)
     End Function
 
-    ' ---- J23: the model report to Excel ----------------------------------------------------------------
+    ' ---- the model report to Excel ---------------------------------------------------------------------
 
     <Fact>
     Public Sub ModelReportWritesTheModelOverviewAndRawDataSheets()

@@ -1,5 +1,5 @@
-' J2 (connect to or create a database) and the storage layer, through the program's own database
-' functions on the SQL Server stand-in (issue 9). Each test starts behind the licence gate.
+' Connecting to or creating a database and the storage layer, through the program's own database
+' functions on the SQL Server stand-in. Each test starts behind the licence gate.
 Imports System.Reflection
 Imports System.Threading
 
@@ -116,7 +116,7 @@ Public Class DatabaseTests
 
 End Class
 
-' Issue 10: the statement forms of the data jobs, through the program's own import and query
+' The statement forms of the data jobs, through the program's own import and query
 ' functions (BULK INSERT, row inserts, SELECT INTO with ISNUMERIC and LIKE classes, ROW_NUMBER
 ' paging over three-part names, CHECKSUM_AGG/BINARY_CHECKSUM refresh, COUNT rewrite).
 Public Class DatabaseQueryTests
@@ -216,7 +216,7 @@ Public Class DatabaseQueryTests
 
 End Class
 
-' J3: Change Database (Engine_ChangeDatabase, modDPEngine.vb:167) from the settings panel of the main
+' Change Database (Engine_ChangeDatabase, modDPEngine.vb) from the settings panel of the main
 ' window, with its timer and the engine's heartbeat running, through the server selection dialog
 ' answered as a user would: another server entry, SQL Server authentication, login and password,
 ' Connect, and Yes to creating the database when the server has none; then once more, cancelled.

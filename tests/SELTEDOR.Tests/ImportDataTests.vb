@@ -1,8 +1,8 @@
 Imports System.Reflection
 Imports ClosedXML.Excel
 
-' J7 import data (text/CSV file, Excel sheet, table of another database; refusal of files it
-' can't read) and J8 manage imported data (show, rename, delete), behind the licence gate, driven
+' Import data (text/CSV file, Excel sheet, table of another database; refusal of files it
+' can't read) and manage imported data (show, rename, delete), behind the licence gate, driven
 ' through the panels' own handlers. The data files are written into a temp folder by the tests.
 Public Class ImportDataTests
     Implements IDisposable
@@ -30,7 +30,7 @@ Public Class ImportDataTests
         End Try
     End Sub
 
-    ' ---- J7: import data --------------------------------------------------------------------------
+    ' ---- import data ------------------------------------------------------------------------------
 
     <Fact>
     Public Sub TextFileImportsAsNewDataSource()
@@ -223,7 +223,7 @@ Public Class ImportDataTests
         Assert.Null(Database_GetExternalDataSourceEntryForID(entryID, Nothing))
     End Sub
 
-    ' ---- J8: manage imported data -----------------------------------------------------------------
+    ' ---- manage imported data ---------------------------------------------------------------------
 
     <Fact>
     Public Sub ImportedDataShowsRenamesAndDeletes()

@@ -1,4 +1,4 @@
-' The licence gate (J1, J4): with the refusing licence server nothing is activated, so the
+' The licence gate: with the refusing licence server nothing is activated, so the
 ' engine's start stops at the registration dialog, every registration dialog's action shows the
 ' refusal, and the level rules the other jobs rest on see an unlicensed computer. No test makes a
 ' key or passes a check. Modal dialogs are driven by ModalScript; no browser is started for a link
@@ -245,7 +245,7 @@ Public Class LicenceGateTests
         Assert.Equal(clsDPComputer.ComputerTypeEnum.Unset, MyComputerType())
     End Sub
 
-    ''' <summary>J1: the options through the program's own parser (InitializeEngine_GetCommandLine).</summary>
+    ''' <summary>The options through the program's own parser (InitializeEngine_GetCommandLine).</summary>
     <Fact>
     Public Sub CommandLineOptionsAreRead()
         Dim saved As New EngineSnapshot("l_InNDMode", "l_InitTraceActive", "l_StartupMode", "l_HaveLoginInformation",

@@ -1,5 +1,5 @@
-' Home behind the licence gate (BehindTheGate): J5 navigation (home, breadcrumbs, main menu, help
-' links, info boxes, the news list) and J6 the main dashboard's project tree, statistics and notes,
+' Home behind the licence gate (BehindTheGate): navigation (home, breadcrumbs, main menu, help
+' links, info boxes, the news list) and the main dashboard's project tree, statistics and notes,
 ' through frmDPMain's and ctlDPPanel_MainDashboard's own handlers. No browser is started here
 ' (TestBrowser), so no outside address is reached.
 Imports System.Reflection

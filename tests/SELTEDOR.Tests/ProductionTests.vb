@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports System.Threading
 Imports System.Xml
 
-' Production jobs J25-J29 behind the licence gate: the production list, a production run, the
+' Production jobs behind the licence gate: the production list, a production run, the
 ' export of its results, the .nid definition file (into GarbeNo and the inspector) and deployment.
 Public Class ProductionTests
 
@@ -15,7 +15,7 @@ Public Class ProductionTests
         Directory.CreateDirectory(s_Work)
     End Sub
 
-    ' ---- J25: add a model to / remove it from the production list --------------------------------------
+    ' ---- add a model to / remove it from the production list -------------------------------------------
 
     <Fact>
     Public Sub ModelProductionListCommandAddsTheModelThenRemovesIt()
@@ -68,7 +68,7 @@ Public Class ProductionTests
         Assert.False(g_DBAccess.TableExists(outputTable, Nothing))
     End Sub
 
-    ' ---- J28: export a definition to a .nid file and import it back -------------------------------
+    ' ---- export a definition to a .nid file and import it back ------------------------------------
 
     <Fact>
     Public Sub ExportedDefinitionImportsBackWithTheSameColumns()
@@ -125,7 +125,7 @@ Public Class ProductionTests
         network.ReleaseResources()
         Assert.NotEqual("", weights)
 
-        ' J28 import, J26 run in the program, J28 export; then the exported file with the network
+        ' Import, run in the program, export; then the exported file with the network
         ' library it needs (what deployment copies) in the inspector.
         Dim definition As clsDPProductionDefinition = ImportSumDefinition("J28 neural", mlp, weights)
         Dim outputs As List(Of Double) = RunThroughPanel(definition, ImportRows("J28 neural data"))
@@ -148,12 +148,12 @@ Public Class ProductionTests
         Next
     End Sub
 
-    ' ---- J26: run production data through a definition ---------------------------------------------
+    ' ---- run production data through a definition --------------------------------------------------
 
     <Fact>
     Public Sub RunProductionWritesOneOutputRowPerInputRow()
         BehindTheGate.Open()
-        ' A model put on the production list (J25): the data last run with its definition is the
+        ' A model put on the production list: the data last run with its definition is the
         ' model's project data.
         Dim model As clsDPModel = MakeSumModel("J26")
         Assert.True(model.CreateProductionDefinition(False, Nothing))
@@ -174,7 +174,7 @@ Public Class ProductionTests
         Assert.Equal(ExpectedSums(), outputs)
     End Sub
 
-    ' ---- J27: export production results ------------------------------------------------------------
+    ' ---- export production results -----------------------------------------------------------------
 
     <Fact>
     Public Sub ExportToCsvWritesInputsAndOutputs()
@@ -235,12 +235,12 @@ Public Class ProductionTests
         Assert.Equal(ExpectedSums(), values)
     End Sub
 
-    ' ---- J29: deploy ---------------------------------------------------------------------------------
+    ' ---- deploy --------------------------------------------------------------------------------------
 
     <Fact>
     Public Sub DeployedModelScoresInTheLaunchedInspectorAsInTheProductionRun()
         BehindTheGate.Open()
-        ' A model the program made, put on the production list (J25) and run (J26). Its project
+        ' A model the program made, put on the production list and run. Its project
         ' also holds a desired column Y, unary encoded as a classification's: the definition keeps
         ' it as an ignored source column with the support function UnaryEncoding and no inputs.
         Dim model As clsDPModel = MakeSumModel("J29 model")
@@ -348,7 +348,7 @@ Public Class ProductionTests
 
     Private Shared s_Run As ProductionRun = Nothing
 
-    ' One completed production run (J26) that the export and deployment tests start from.
+    ' One completed production run that the export and deployment tests start from.
     Private Shared Function RunOnce() As ProductionRun
         If s_Run Is Nothing Then
             BehindTheGate.Open()
@@ -541,7 +541,7 @@ Public Class ProductionTests
         Return fileName
     End Function
 
-    ' J28's import (ctlDPPanel_MainDashboard.ImportProductionDefinition): the definition file
+    ' The definition import (ctlDPPanel_MainDashboard.ImportProductionDefinition): the definition file
     ' becomes a production definition in the database.
     Private Shared Function ImportSumDefinition(name As String, Optional network As clsDPProcessingDefinition = Nothing, Optional weights As String = "") As clsDPProductionDefinition
         Dim errorMessage As String = ""
@@ -550,7 +550,7 @@ Public Class ProductionTests
         Return definition
     End Function
 
-    ' Imported data with the columns A and B (the table import of J7).
+    ' Imported data with the columns A and B (the table import).
     Friend Shared Function ImportRows(name As String) As clsDPExternalDataSource
         Dim data As New clsDPExternalDataSource(name, clsDPExternalDataSource.ExternalDataSourceTypeEnum.LocalFile, Path.Combine(s_Work, name & ".csv"), Environment.MachineName, Nothing)
         data.m_ColumnList = New List(Of clsDPExternalDataSource.Import_Column)
@@ -576,7 +576,7 @@ Public Class ProductionTests
         target.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(target, value)
     End Sub
 
-    ' J26 as the user does it: the run panel opened for the definition (Run on the home screen's
+    ' A run as the user does it: the run panel opened for the definition (Run on the home screen's
     ' production list) after the data's import, which leaves the data selected; the highlighted row
     ' is the data loaded; the data's row clicked unless it is highlighted already, "Run Data"
     ' pressed; after the production thread the panel's timer shows the output grid. Returns the

@@ -1,4 +1,4 @@
-' Projects and experiments behind the licence gate (J9-J22), in the order the engine joins them:
+' Projects and experiments behind the licence gate, in the order the engine joins them:
 ' data imported through the program's import functions, a project made on the Create Project
 ' panel, its data cleaned by the engine, an experiment made on the Create Experiment panel, then
 ' the engine's heartbeat (Engine_DoProcessingOnTimer, as tmrMain_Tick calls it) routes the data,
@@ -63,7 +63,7 @@ Public Class ExperimentFlow
             Dim previous() As Object = {computer.Notification_DefaultEmail, computer.Notification_FromEmail, computer.Notification_SMTPHostName, computer.Notification_SMTPPort, computer.Notification_SMTPRequiresAuth, computer.Notification_SMTPLoginName, computer.Notification_SMTPPassword}
             Assert.True(computer.UpdateNotificationSettings("analyst@test.example", "selraDor@test.example", "127.0.0.1", sink.Port, False, "", ""))
 
-            ' J9: the Create Project panel, data selected, statistics, desired column, Create.
+            ' The Create Project panel, data selected, statistics, desired column, Create.
             ' The imported data is the current one, as the Import Data panel leaves it, so the panel's grid highlights it.
             Form.CurrentExternalDataSourceID = DataSource.ID
             Assert.True(Form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.CreateProject, 0, 0, 0, "", True))
@@ -82,11 +82,11 @@ Public Class ExperimentFlow
             Click(projectPanel, "btnCreateProject_Click")
             ProjectStateAfterCreate = Database_ProjectStateForProjectID(ProjectID)
 
-            ' J10: the heartbeat cleans the data.
+            ' The heartbeat cleans the data.
             Heartbeat(60, Function() Database_ProjectStateForProjectID(ProjectID) >= clsDPProject.ProjectStateEnum.DataCleaned)
             ProjectStateAfterCleaning = Database_ProjectStateForProjectID(ProjectID)
 
-            ' J12: the panel the project hands on to, Create.
+            ' The panel the project hands on to, Create.
             Dim experimentPanel As ctlDPPanel_CreateExperiment = CType(Panel(ctlDPPanel.PanelTypeEnum.CreateExperiment), ctlDPPanel_CreateExperiment)
             Pump(30, Function() experimentPanel.HandleTimer() AndAlso Field(experimentPanel, "m_Experiment") IsNot Nothing)
             Dim experiment As clsDPExperiment = CType(Field(experimentPanel, "m_Experiment"), clsDPExperiment)
@@ -98,7 +98,7 @@ Public Class ExperimentFlow
             Click(experimentPanel, "btnCreateExperiment_Click")
             ExperimentStateAfterCreate = Database_ExperimentStateForExperimentID(ExperimentID)
 
-            ' J13-J22: the engine's background jobs.
+            ' The engine's background jobs.
             Heartbeat(HEARTBEAT_SECONDS, Function() Count("SELECT COUNT(*) FROM Models WHERE ExperimentID = " & ExperimentID & " AND ExperimentScore > 0") >= 10)
             Dim ofExperiment As String = " WHERE ExperimentID = " & ExperimentID
             Counts("Tasks") = Count("SELECT COUNT(*) FROM Tasks" & ofExperiment)
@@ -111,7 +111,7 @@ Public Class ExperimentFlow
             Counts("NeuralPotentials") = Count("SELECT COUNT(*) FROM NeuralPotentials")
             Counts("ExperimentState") = Database_ExperimentStateForExperimentID(ExperimentID)
 
-            ' J20: the experiment dashboard shows the best model in its model subpanel.
+            ' The experiment dashboard shows the best model in its model subpanel.
             Dim dashboard As ctlDPPanel = Panel(ctlDPPanel.PanelTypeEnum.ExperimentDashboard)
             Dim modelPanel As Object = Field(dashboard, "m_Subpanel_Model")
             Pump(30, Function() dashboard.HandleTimer() AndAlso Field(modelPanel, "m_Model") IsNot Nothing)
@@ -146,7 +146,7 @@ Public Class ExperimentFlow
                 Click(outputs, "btnClose_Click")
             End If
 
-            ' J20: View Raw Inputs of the project dashboard, Close, then of the experiment dashboard, in the shown window;
+            ' View Raw Inputs of the project dashboard, Close, then of the experiment dashboard, in the shown window;
             ' an exception while it paints is kept, as frmDPMain_Load's handler would log it.
             Dim onThreadException As ThreadExceptionEventHandler = Sub(sender, e) ColumnsShown.Add("Thread exception: " & e.Exception.Message)
             AddHandler Application.ThreadException, onThreadException
@@ -162,7 +162,7 @@ Public Class ExperimentFlow
                                                   End Sub)
             RemoveHandler Application.ThreadException, onThreadException
 
-            ' J20: "Search Tree" of the Models tab's menu for a model of an evolved task, in the shown window;
+            ' "Search Tree" of the Models tab's menu for a model of an evolved task, in the shown window;
             ' the tree update finds its task below a base task.
             Dim locateMessageID As Long = Count("SELECT MAX(ID) FROM Messages")
             Counts("LocatedModel") = Count("SELECT MIN(Models.ID) FROM Models INNER JOIN Tasks ON Models.TaskID = Tasks.ID WHERE Models.ExperimentID = " & ExperimentID & " AND Tasks.SourceTaskID > 0")
@@ -177,13 +177,13 @@ Public Class ExperimentFlow
                                                   End Sub)
             Counts("LocateWalkBacks") = Count("SELECT COUNT(*) FROM Messages WHERE ID > " & locateMessageID & " AND [Text] LIKE '%Locate ID not found%'")
 
-            ' J19: pause and resume the experiment from its dashboard.
+            ' Pause and resume the experiment from its dashboard.
             Click(dashboard, "btnPausePlay_Click")
             Counts("StateAfterPause") = Database_ExperimentStateForExperimentID(ExperimentID)
             Click(dashboard, "btnPausePlay_Click")
             Counts("StateAfterResume") = Database_ExperimentStateForExperimentID(ExperimentID)
 
-            ' J24: the model on the production list, "Open Model in ..." of the model subpanel and of the
+            ' The model on the production list, "Open Model in ..." of the model subpanel and of the
             ' main dashboard's production list, with the modelling program registered; its stand-in writes
             ' what it received beside each breadboard copy.
             If ShownModel IsNot Nothing Then
@@ -207,7 +207,7 @@ Public Class ExperimentFlow
                     End Sub)
             End If
 
-            ' J12, J19, J6: with a Best Models row selected, a second experiment made from the project dashboard
+            ' With a Best Models row selected, a second experiment made from the project dashboard
             ' opens its own dashboard, then the first's lists its best models again, in the shown window.
             Dim lastMessageID As Long = Count("SELECT MAX(ID) FROM Messages")
             Dim onSwitchException As ThreadExceptionEventHandler = Sub(sender, e) SwitchSeen.Add("Thread exception: " & e.Exception.Message)
@@ -242,7 +242,7 @@ Public Class ExperimentFlow
             RemoveHandler Application.ThreadException, onSwitchException
             SwitchSeen.Add(FailedInMessagesSince(lastMessageID))
 
-            ' J11: a second project made on the Create Project panel, opened from the main dashboard in the shown window
+            ' A second project made on the Create Project panel, opened from the main dashboard in the shown window
             ' while an Experiments row of the first project's dashboard is selected, then the first again.
             Form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.MainDashboard)
             Form.ChangeDisplay(ctlDPPanel.PanelTypeEnum.CreateProject, 0, 0, 0, "", True)
@@ -269,7 +269,7 @@ Public Class ExperimentFlow
             RemoveHandler Application.ThreadException, onProjectSwitchException
             ProjectSwitchSeen.Add(FailedInMessagesSince(lastMessageID))
 
-            ' J18: with the earliest halt trigger, the engine's alert monitor (MonitorActions) halts the
+            ' With the earliest halt trigger, the engine's alert monitor (MonitorActions) halts the
             ' experiment once its best model is explored enough (a few minutes here: the input
             ' removals of the best model come last). The halt mails its reason to the experiment's address.
             Assert.True(Database_ExperimentForID(ExperimentID).SetHaltExperimentTriggerLevel(clsDPExperiment.TriggerLevelEnum.Early))
@@ -279,7 +279,7 @@ Public Class ExperimentFlow
             HaltedReason = Database_ExperimentForID(ExperimentID).HaltReasonString()
             Mail = sink.WaitForMessages(20)
 
-            ' J21: promote it from the subpanel's menu (the engine may have promoted it already); the
+            ' Promote it from the subpanel's menu (the engine may have promoted it already); the
             ' engine then tests promoted models on the project data.
             If ShownModel IsNot Nothing AndAlso Count("SELECT PromotionState FROM Models WHERE ID = " & ShownModel.ID) = CInt(clsDPModel.PromotionStateEnum.NotPromoted) Then
                 Click(modelPanel, "mitPromote_Click")
@@ -292,7 +292,7 @@ Public Class ExperimentFlow
             Counts("PromotedModels") = Count(promoted)
             Counts("ProjectScoredModels") = Count(promoted & " AND ProjectScore > 0")
 
-            ' J22: delete the experiment from its dashboard (both prompts answered Yes); the engine
+            ' Delete the experiment from its dashboard (both prompts answered Yes); the engine
             ' removes it row by row (about a minute here, after the run up to the halt trigger).
             Click(dashboard, "btnDeleteExperiment_Click")
             Counts("StateAfterDelete") = Database_ExperimentStateForExperimentID(ExperimentID)

@@ -2,12 +2,12 @@ Imports System.Reflection
 Imports System.Threading
 
 ' Settings and administration behind the licence gate, driven through the panels' own handlers:
-' J31 data allocation schemes, J32 processing lists, J33 computer settings, J34 maintenance and the
-' error log, J24's release check for the external modelling program (its stand-in in
+' data allocation schemes, processing lists, computer settings, maintenance and the
+' error log, the release check for the external modelling program (its stand-in in
 ' stubs/ModellingProgram, found through the registry).
 Public Class SettingsAdminTests
 
-    ' ---- J31: data allocation schemes -------------------------------------------------------------
+    ' ---- data allocation schemes ------------------------------------------------------------------
 
     <Fact>
     Public Sub CopyEditAddSaveAndDeleteAllocations()
@@ -56,7 +56,7 @@ Public Class SettingsAdminTests
         Next
     End Sub
 
-    ' ---- J32: processing lists --------------------------------------------------------------------
+    ' ---- processing lists -------------------------------------------------------------------------
 
     <Fact>
     Public Sub AddRenameCopyListsModifyAndDeleteItems()
@@ -129,7 +129,7 @@ Public Class SettingsAdminTests
         Assert.Null(Database_ProcessingListForID(listID, Nothing))
     End Sub
 
-    ' ---- J33: computer settings -------------------------------------------------------------------
+    ' ---- computer settings ------------------------------------------------------------------------
 
     <Fact>
     Public Sub SettingsPanelStoresSettingsAndSendsTheTestMail()
@@ -197,7 +197,7 @@ Public Class SettingsAdminTests
         BehindTheGate.Engine("SetEngineState", state, False)
     End Sub
 
-    ' ---- J34: error log, closing, maintenance ---------------------------------------------------
+    ' ---- error log, closing, maintenance --------------------------------------------------------
 
     <Fact>
     Public Sub ErrorLogClearsAndCopiesMaintenanceRunsAndCloseDefers()
@@ -266,7 +266,7 @@ Public Class SettingsAdminTests
         BehindTheGate.Engine("SetEngineState", state, False)
     End Sub
 
-    ' ---- J24: open a model in the external modelling program --------------------------------------
+    ' ---- open a model in the external modelling program -------------------------------------------
     ' The program is found through the registry (release and folder); the files it receives are
     ' checked in the experiment flow (ProjectExperimentTests), where a trained model is at hand.
 
