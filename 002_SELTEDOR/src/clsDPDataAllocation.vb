@@ -1493,7 +1493,7 @@ Friend Class clsDPDataAllocation
     ''' </summary>
     Public ReadOnly Property TrainingPassForSubtaskNumber(Optional ByVal overrideSubtaskNumber As Integer = 0) As String
         Get
-            Dim trainingPass As String = CStr(1)
+            Dim trainingPass As String = "1"
             If (overrideSubtaskNumber = 0) Then
                 overrideSubtaskNumber = m_SubtaskNumber
             End If

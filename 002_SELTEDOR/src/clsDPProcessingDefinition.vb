@@ -1640,7 +1640,7 @@ Friend Class clsDPProcessingDefinition
 
         foundProcessingType = ProcessingTypeEnum.Unset
         Try
-            For testFunction As ProcessingTypeEnum = ProcessingTypeEnum.Unset To ProcessingTypeEnum.NumberOfProcessingTypes - CInt(1)
+            For testFunction As ProcessingTypeEnum = ProcessingTypeEnum.Unset To ProcessingTypeEnum.NumberOfProcessingTypes - 1
                 If (processingName.ToLower = ProcessingTypeEnumString(testFunction).ToLower) Then
                     foundProcessingType = testFunction
                     Exit For
@@ -1662,7 +1662,7 @@ Friend Class clsDPProcessingDefinition
 
         foundProcessingType = InternalProcessingEnum.None
         Try
-            For testFunction As InternalProcessingEnum = InternalProcessingEnum.None To InternalProcessingEnum.NumberOfDefinitions - CInt(1)
+            For testFunction As InternalProcessingEnum = InternalProcessingEnum.None To InternalProcessingEnum.NumberOfDefinitions - 1
                 If (functionName.ToLower = InternalProcessingEnumString_BriefName(testFunction).ToLower) Then
                     foundProcessingType = testFunction
                     Exit For
@@ -1684,7 +1684,7 @@ Friend Class clsDPProcessingDefinition
 
         foundNetworkType = InternalNeuralNetworkEnum.None
         Try
-            For testNetwork As InternalNeuralNetworkEnum = InternalNeuralNetworkEnum.None To InternalNeuralNetworkEnum.NumberOfDefinitions - CInt(1)
+            For testNetwork As InternalNeuralNetworkEnum = InternalNeuralNetworkEnum.None To InternalNeuralNetworkEnum.NumberOfDefinitions - 1
                 If (networkName.ToLower = InternalNeuralNetworkEnum_FileName(testNetwork).ToLower) Then
                     foundNetworkType = testNetwork
                     Exit For
@@ -1706,7 +1706,7 @@ Friend Class clsDPProcessingDefinition
 
         foundProcessingType = InternalProcessingEnum.None
         Try
-            For testFunction As InternalProductionProcessingEnum = InternalProductionProcessingEnum.None To InternalProductionProcessingEnum.NumberOfDefinitions - CInt(1)
+            For testFunction As InternalProductionProcessingEnum = InternalProductionProcessingEnum.None To InternalProductionProcessingEnum.NumberOfDefinitions - 1
                 If (functionName.ToLower = InternalProductionProcessingEnumString(testFunction).ToLower) Then
                     foundProcessingType = testFunction
                     Exit For

@@ -43,7 +43,7 @@ Partial Class clsDPTask
 
                     Dim rawImportance As Double = 0
                     Dim importance As Double = 0
-                    Dim basisString As String = CStr(0)
+                    Dim basisString As String = "0"
 
                     ' Potential tasks bypass every multiplier and rank at 100.
                     If IsNeuralPotential(Nothing) Then

@@ -317,7 +317,7 @@ Partial Module modDPDatabase
         Dim result As Boolean = True
         ' The ID is returned as a string, and "0" means no source was found. The caller converts
         ' it with CLng, so the value must stay numeric.
-        Dim externalDataID As String = CStr(0)
+        Dim externalDataID As String = "0"
 
         Dim projectDataQuery As String = clsDPProjectDataTable.QueryStringForProjectID(projectID, clsDPProjectDataTable.UsageTypeEnum.Unset)
         If projectDataQuery <> "" AndAlso g_DBAccess IsNot Nothing Then
