@@ -209,10 +209,10 @@ Friend Class clsDPComputer
     Public Overrides Function Clear() As Boolean
         Clear = Clear_Object()
         m_ComputerName = ""
-        m_Type = CType(0, ComputerTypeEnum)
-        m_State = CType(0, ComputerStateEnum)
-        m_DisplayState = CType(0, DisplayStateEnum)
-        m_RequestedState = CType(0, RequestedStateEnum)
+        m_Type = ComputerTypeEnum.Unset
+        m_State = ComputerStateEnum.Offline
+        m_DisplayState = DisplayStateEnum.Unset
+        m_RequestedState = RequestedStateEnum.None
         m_LastStatusTime = Date.FromOADate(0)
         m_LastCPUUsagePercentage = 0
         m_LastActiveThreadFlags = 0

@@ -473,7 +473,7 @@ Partial Class clsDPExperiment
         ' together.
         Return "SELECT * " & _
                "FROM (Experiments INNER JOIN ProcessingLists ON " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", clsDPExperiment.Storage_TableNameConst, clsDPExperiment.s_ProcessingListID) & " = " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingLists", s_ID) & ") " &
-               "WHERE (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingLists", "DatabaseVersion") & " < " & CStr(13) & ") " &
+               "WHERE (" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingLists", "DatabaseVersion") & " < " & CStr(DatabaseVersionEnum.dbVersion_MakeLRSigmoidDefaultForClassification) & ") " &
                "ORDER BY " & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "ProcessingLists", s_ID)
     End Function
     REM --------------------------------------------------------------------------------------------

@@ -167,8 +167,8 @@ Partial Friend Class clsDPModel
                     m_PromotionState = value
 
                     ' Matches tasks whose SourceTaskID is this model's task and whose
-                    ' EvolutionClass is 3. These are paused or resumed together with the model.
-                    Dim criteria As String = "(" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "Tasks", "EvolutionClass", False) & " = " & CStr(3) & ") AND (" &
+                    ' EvolutionClass is ProjectProcessing. These are paused or resumed together with the model.
+                    Dim criteria As String = "(" & clsDPDatabaseAccess.ConstructColumnNameForQuery("", "Tasks", "EvolutionClass", False) & " = " & CStr(clsDPTask.ProcessingClassEnum.ProjectProcessing) & ") AND (" &
                         clsDPDatabaseAccess.ConstructColumnNameForQuery("", "Tasks", "SourceTaskID", False) & " = " & CStr(m_TaskID) & ")"
 
                     If value = PromotionStateEnum.NotPromoted Then

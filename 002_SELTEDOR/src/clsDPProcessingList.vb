@@ -608,7 +608,7 @@ Friend Class clsDPProcessingList
         Get
             ' Any stored version below 13 needs an update. This includes DATABASE_VERSION_STUB
             ' (-1), which Clear sets, so a cleared object always reports RequiresUpdate.
-            Return (m_DatabaseVersion < 13)
+            Return (m_DatabaseVersion < DatabaseVersionEnum.dbVersion_MakeLRSigmoidDefaultForClassification)
         End Get
     End Property
 

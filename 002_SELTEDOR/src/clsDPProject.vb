@@ -1100,7 +1100,7 @@ Friend Class clsDPProject
              "(Projects INNER JOIN Computers ON " + clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_CreatingComputerID, False) + " = " _
              + clsDPDatabaseAccess.ConstructColumnNameForQuery("", "Computers", s_ID, False) + ") " _
              + "WHERE (" + clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_State, False) + " = " + CType(ProjectStateEnum.EntryCreated, String) + ") " _
-             + "AND (" + clsDPDatabaseAccess.ConstructColumnNameForQuery("", "Computers", s_State, False) + " = " + CType(0, String) + ")"
+             + "AND (" + clsDPDatabaseAccess.ConstructColumnNameForQuery("", "Computers", s_State, False) + " = " + CType(clsDPComputer.ComputerStateEnum.Offline, String) + ")"
         Else
             QueryStringForAbandoned = "SELECT * FROM " +
              "(Projects INNER JOIN Computers ON " + clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_CreatingComputerID, False) + " = " _
@@ -1108,7 +1108,7 @@ Friend Class clsDPProject
              + "WHERE (" + clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_State, False) + " = " + CType(ProjectStateEnum.EntryCreated, String) + ") " _
              + "AND (((" + clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_CreatingComputerID, False) + " = " + CType(computerID, String) + ") " _
              + "AND (" + clsDPDatabaseAccess.ConstructColumnNameForQuery("", Storage_TableNameConst, s_ID, False) + " <> " + CType(activeProjectID, String) + ")) " _
-             + "OR (" + clsDPDatabaseAccess.ConstructColumnNameForQuery("", "Computers", s_State, False) + " = " + CType(0, String) + "))"
+             + "OR (" + clsDPDatabaseAccess.ConstructColumnNameForQuery("", "Computers", s_State, False) + " = " + CType(clsDPComputer.ComputerStateEnum.Offline, String) + "))"
         End If
     End Function
 
