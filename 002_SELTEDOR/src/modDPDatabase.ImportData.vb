@@ -6,12 +6,10 @@ Partial Module modDPDatabase
 
         Dim result As Boolean = False
         Dim sqlString As String
+        If g_DBAccess Is Nothing Then Return result
         ' The cutoff uses the database's time, not this computer's clock.
-        sqlString = ""
-        If g_DBAccess IsNot Nothing Then
-            sqlString = clsDPComputer.QueryStringForActiveProcessingComputers( _
-              g_DBAccess.GetDatabaseTime(connection))
-        End If
+        sqlString = clsDPComputer.QueryStringForActiveProcessingComputers( _
+          g_DBAccess.GetDatabaseTime(connection))
         ' Returns False when no query is available or no database access exists.
         If sqlString <> "" Then
             If g_DBAccess IsNot Nothing Then
@@ -45,11 +43,9 @@ Partial Module modDPDatabase
 
         Dim result As Boolean = False
         Dim sqlString As String
+        If g_DBAccess Is Nothing Then Return result
         ' The overdue test uses the database's time.
-        sqlString = ""
-        If g_DBAccess IsNot Nothing Then
-            sqlString = clsDPProjectDataTable.QueryStringForDelinquent(g_DBAccess.GetDatabaseTime(connection))
-        End If
+        sqlString = clsDPProjectDataTable.QueryStringForDelinquent(g_DBAccess.GetDatabaseTime(connection))
 
         If sqlString <> "" Then
             If g_DBAccess IsNot Nothing Then
