@@ -156,10 +156,10 @@ Module modNDPerformance
 
         Dim totalPhysicalMemory As ULong = Performance_ComputerPhysicalMemory()
         If totalPhysicalMemory > 0 Then
-            Dim availableMemory As ULong = Performance_ComputerMemoryInUse()
+            Dim memoryInUse As ULong = Performance_ComputerMemoryInUse()
             ' Ratio from 0 to 1 of in-use to total memory; 4 GB of 16 GB gives 0.25. It is 0
             ' when the total cannot be read.
-            percentInUse = availableMemory / totalPhysicalMemory
+            percentInUse = memoryInUse / totalPhysicalMemory
         Else
             percentInUse = 0
         End If
