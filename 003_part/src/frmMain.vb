@@ -474,9 +474,10 @@ Public Class frmMain
             End If
 
             ' An empty m_FirstInputLine means the reader was just opened. The line just read is
-            ' kept as the header, and one recursive call reads the first data row. Callers must
-            ' reset m_FirstInputLine to "" before opening a new reader.
-            If m_FirstInputLine = "" Then
+            ' kept as the header, and a recursive call reads the first data row. At end of file
+            ' nothing is left to read and the header stays empty. Callers must reset
+            ' m_FirstInputLine to "" before opening a new reader.
+            If m_FirstInputLine = "" AndAlso Not m_EndOfFileReached Then
                 m_FirstInputLine = m_InputLine
                 If Not LoadNextInputLine(updateDisplay) Then
                     success = False

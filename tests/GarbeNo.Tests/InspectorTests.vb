@@ -97,6 +97,12 @@ Public Class InspectorTests
         End If
     End Sub
 
+    ' An empty data file has no header, so no column the model needs is found.
+    <Fact>
+    Public Sub BatchRunReportsEmptyDataFile()
+        Assert.Equal(2, RunInspector("DEF=" & Definition, "DATA=" & DataFile(), "OUTPUT=" & Path.Combine(m_Folder, "out.csv")))
+    End Sub
+
     ''' <summary>
     ''' Opens frmMain as 002's deploy dialog starts it, with DEF= (and DATA=) given.
     ''' </summary>
