@@ -541,7 +541,7 @@ Public Class frmMain
 
             Else
                 'If datafile headers same as production inputs...
-                If header.Count = inputNames.Count Then
+                If header.SequenceEqual(inputNames) Then
                     'Import values in order
                     For inputIdx = 0 To inputNames.Count - 1
                         m_HeaderArray(inputIdx) = header(inputIdx)

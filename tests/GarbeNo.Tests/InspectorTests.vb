@@ -77,6 +77,14 @@ Public Class InspectorTests
         Assert.Equal(expected.Split("|"c), File.ReadAllLines(output))
     End Sub
 
+    ' Columns are found by name, whatever their order.
+    <Fact>
+    Public Sub BatchRunMatchesColumnsByName()
+        Dim output As String = Path.Combine(m_Folder, "out.csv")
+        Assert.Equal(0, RunInspector("DEF=" & Definition, "DATA=" & DataFile("B,A", "4,3", "2,1"), "OUTPUT=" & output))
+        Assert.Equal({"Ratio,Total", "1.75,1.75", "1.5,1.5"}, File.ReadAllLines(output))
+    End Sub
+
     ' Exit codes: 1 definition file, 2 data file, 4 parameter, 5 production error.
     <Theory>
     <InlineData("missing.nid", "3,4", "", 1)>
