@@ -142,6 +142,20 @@ Public Class ProductionModelTests
         Assert.Contains("Weight string not available.", unweighted.GetLastErrorMessage())
     End Sub
 
+    <Fact>
+    Public Sub PrintsArrayByRows()
+        Dim written As New StringWriter()
+        Dim original As TextWriter = Console.Out
+        Console.SetOut(written)
+        Try
+            SELTEDOR.clsJALDATIXUtility.OutputArrayToConsole(New Double() {1, 2, 3, 4, 5, 6}, 2, 3)
+        Finally
+            Console.SetOut(original)
+        End Try
+
+        Assert.Equal("1" & vbTab & "2" & vbTab & "3" & vbTab & vbLf & "4" & vbTab & "5" & vbTab & "6" & vbTab & vbLf, written.ToString())
+    End Sub
+
     ''' <summary>
     ''' data\neural.nid: Model = MLP_1(A, B), 4 hidden PEs, whose best weights string the stand-in
     ''' network library gave after training on Y = A * B over A, B in {-1, -0.5, 0, 0.5, 1}. As the

@@ -97,8 +97,8 @@ Public Class clsJALDATIXUtility
         OutputMatrixToConsole(matCpy)
     End Sub
 
-    Public Shared Sub OutputArrayToConsole(arr As Double, nRows As Integer, nCols As Integer)
-        Dim matCpy As New clsJALDATIXMatrix(CInt(arr), nRows, CDbl(nCols))
+    Public Shared Sub OutputArrayToConsole(arr() As Double, nRows As Integer, nCols As Integer)
+        Dim matCpy As New clsJALDATIXMatrix(arr, nRows, nCols)
         OutputMatrixToConsole(matCpy)
     End Sub
 
