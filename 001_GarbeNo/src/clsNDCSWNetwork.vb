@@ -2167,8 +2167,8 @@ Friend Class clsNDCSWNetwork
         Return numberOfOutputs
     End Function
 
-    Public Function GetRegularizationAlpha() As Integer
-        Dim regularizationAlpha As Integer = -1
+    Public Function GetRegularizationAlpha() As Double
+        Dim regularizationAlpha As Double = -1
 
         If IsInitialized() AndAlso m_CSW_GetRegularizationAlpha IsNot Nothing Then
             Try
@@ -2780,7 +2780,7 @@ Friend Class clsNDCSWNetwork
         Return rc
     End Function
 
-    Public Function SetRegularizationAlpha(regularizationAlpha As Boolean) As Integer
+    Public Function SetRegularizationAlpha(regularizationAlpha As Double) As Integer
         Dim rc As Integer = -1
 
         If IsInitialized() AndAlso m_CSW_SetRegularizationAlpha IsNot Nothing Then
