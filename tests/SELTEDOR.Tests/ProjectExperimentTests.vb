@@ -9,6 +9,7 @@ Imports System.Net
 Imports System.Net.Sockets
 Imports System.Reflection
 Imports System.Threading
+Imports SELTEDOR.DimensionReduction
 
 Public Class ExperimentFlow
     Implements IDisposable
@@ -507,6 +508,38 @@ Public Class ProjectExperimentTests
         Assert.True(m_Flow.Counts("CompletedTasks") > 0)
         Assert.True(m_Flow.Counts("ModelWeights") > 0)
         Assert.Equal(0L, ExperimentFlow.Count("SELECT COUNT(*) FROM Messages WHERE ID > " & m_Flow.FirstMessageID & " AND [Text] LIKE '%parameter not found%'"))
+    End Sub
+
+    ' An input projection as a work unit fills it: sizes, then one training row per exemplar.
+    Private Shared Function NewProjection(algorithm As ProjectionAlgorithmType, rows As Double()()) As clsJALDATIXInputProjection
+        Dim projection As New clsJALDATIXInputProjection()
+        projection.SetAlgorithmType(algorithm)
+        projection.SetNumberOfInputs(rows(0).Length)
+        projection.SetNumberOfExemplars(rows.Length)
+        projection.SetNumberOfTransformedInputs(1)
+        Dim unused(0) As Double
+        For i As Integer = 0 To rows.Length - 1
+            Assert.Equal(ProjectionRC.Success, projection.FeedExemplar(rows(i), unused, i, True))
+        Next
+        Return projection
+    End Function
+
+    Private Class TestThreadController
+        Inherits clsDPThreadController
+        Public Sub New(stopped As Boolean)
+            MyBase.New(ThreadTypeEnum.Unknown)
+            If stopped Then RequestStop()
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub PrincipalComponentsTrainWithoutAProgressDelegate()
+        ' Correlated inputs, so the eigenvectors take rotations: the first component lies along (1, 1).
+        Dim projection As clsJALDATIXInputProjection = NewProjection(ProjectionAlgorithmType.PCA, {({1.0, 1.0}), ({-1.0, -1.0}), ({2.0, 2.0}), ({-2.0, -2.0}), ({0.1, -0.1}), ({-0.1, 0.1})})
+        Assert.Equal(ProjectionRC.Success, projection.Train(New TestThreadController(False), Nothing))
+        Dim output(0) As Double
+        Assert.Equal(ProjectionRC.Success, projection.FeedExemplar({3.0, 3.0}, output, 0, False))
+        Assert.Equal(3.0 * Math.Sqrt(2.0), Math.Abs(output(0)), 6)
     End Sub
 
     <Fact>

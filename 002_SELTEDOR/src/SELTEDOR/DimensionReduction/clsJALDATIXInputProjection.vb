@@ -334,7 +334,7 @@ Friend Class clsJALDATIXInputProjection
                     Next
 
                     'update progress
-                    progressDelegate(CDbl(i) / CDbl(nInputs))
+                    If progressDelegate IsNot Nothing Then progressDelegate(CDbl(i) / CDbl(nInputs))
                 Next
 
                 'build the mean vector

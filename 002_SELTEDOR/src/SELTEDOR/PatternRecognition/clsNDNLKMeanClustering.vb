@@ -169,7 +169,7 @@ Namespace SELTEDOR.PatternRecognition
 					counter = counter + 1
 
 					If counter <= iNumberOfIterations Then
-						progressDelegate(counter / iNumberOfIterations)
+						If progressDelegate IsNot Nothing Then progressDelegate(counter / iNumberOfIterations)
 					End If
 
 				End While
