@@ -543,6 +543,19 @@ Public Class ProjectExperimentTests
     End Sub
 
     <Fact>
+    Public Sub AProjectionWhoseRetrainingIsStoppedIsNoLongerTrained()
+        Dim projection As clsJALDATIXInputProjection = NewProjection(ProjectionAlgorithmType.SOM, {({1.0, 0.0}), ({-1.0, 0.0}), ({0.0, 2.0}), ({0.0, -2.0})})
+        Dim progress As clsDPWorkUnit.Delegate_UpdateSubProgress = Function(percent As Double) Nothing
+        Dim output(0) As Double
+        Assert.Equal(ProjectionRC.Success, projection.Train(New TestThreadController(False), progress))
+        Assert.Equal(ProjectionRC.Success, projection.FeedExemplar({1.0, 0.0}, output, 0, False))
+
+        Assert.Equal(ProjectionRC.ThreadStopped, projection.Train(New TestThreadController(True), progress))
+        Assert.False(projection.GetTrainedState())
+        Assert.Equal(ProjectionRC.IncorrectState, projection.FeedExemplar({1.0, 0.0}, output, 0, False))
+    End Sub
+
+    <Fact>
     Public Sub ModelsGetScoresAndInputsGetPotentials()
         Assert.True(m_Flow.Counts("ScoredModels") > 0)
         Assert.True(m_Flow.Counts("ModelStatistics") > 0)

@@ -1200,6 +1200,9 @@ Friend Class clsJALDATIXInputProjection
         Dim funcReturn As ProjectionRC = ProjectionRC.Success   'the return value of the function
 
         Try
+            ' Training overwrites the matrix, so the object counts as trained only once a run succeeds.
+            SetTrainedState(False)
+
             'project the data to the lower dimension
             Select Case GetAlgorithmType()
 
