@@ -217,7 +217,8 @@ Partial Module modDPEngine
                         'We got a datatable successfully
                         Try
                             'Load first row
-                            If Not l_DataTableWrapper.EOF AndAlso Not threadController.StopRequested Then
+                            ' A failed delinquent pass claims no table, since the cleaning below would not run.
+                            If l_Success AndAlso Not l_DataTableWrapper.EOF AndAlso Not threadController.StopRequested Then
                                 l_Table = New clsDPProjectDataTable(l_DataTableWrapper)
                                 ' Moves the table from CleanData_PendingProcessing to
                                 ' CleanData_Processing. This is the claim that the semaphore
