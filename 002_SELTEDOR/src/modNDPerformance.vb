@@ -171,10 +171,10 @@ Module modNDPerformance
         Dim retval As ULong
 
         Dim totalPhysicalMemory As ULong = Performance_ComputerPhysicalMemory()
-        Dim currentMemoryInUse As ULong = Performance_ComputerMemoryInUse()
+        Dim currentMemoryInUse As ULong = My.Computer.Info.TotalVirtualMemory - My.Computer.Info.AvailableVirtualMemory
 
-        ' Nonzero only when the in-use reading exceeds the total; either reading being 0 also
-        ' gives 0.
+        ' Nonzero only when the virtual memory in use exceeds the total physical memory; either
+        ' reading being 0 also gives 0.
         If (totalPhysicalMemory > 0) And (currentMemoryInUse > 0) And (currentMemoryInUse > totalPhysicalMemory) Then
             retval = currentMemoryInUse - totalPhysicalMemory
         Else
