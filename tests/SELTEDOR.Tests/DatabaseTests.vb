@@ -173,6 +173,25 @@ Public Class DatabaseQueryTests
     End Sub
 
     <Fact>
+    Public Sub BestNRMSEOfAnExperimentIsThatOfItsFullModels()
+        BehindTheGate.Open()
+        Dim experimentID As Long = 0
+        Assert.True(g_DBAccess.ExecuteSQL("INSERT INTO Experiments (Name) VALUES ('NRMSE')", , , , , , True, experimentID))
+        Try
+            ' the full model's error is 0.4, a partial model's 0.1
+            For Each model In {New With {.Scope = clsDPModel.ModelScopeEnum.FullExperiment, .NRMSE = "0.4"}, New With {.Scope = clsDPModel.ModelScopeEnum.Partial, .NRMSE = "0.1"}}
+                Dim modelID As Long = 0
+                Assert.True(g_DBAccess.ExecuteSQL("INSERT INTO Models (ExperimentID, SubtaskNumber, ModelScope) VALUES (" & experimentID & ", 0, " & CInt(model.Scope) & ")", , , , , , True, modelID))
+                Assert.True(g_DBAccess.ExecuteSQL("INSERT INTO ModelStatistics (ModelID, DataAllocationSet, " & clsDPModelStatistics.s_AverageNormalizedRootMeanSquaredError & ") VALUES (" & modelID & ", " & CInt(clsDPDataAllocation.DataAllocationSetEnum.Testing) & ", " & model.NRMSE & ")"))
+            Next
+            Assert.Equal(0.4, g_DBAccess.GetSingleValueAsDouble(clsDPModel.QueryStringForBestNRMSEForExperiment(CInt(experimentID)), Nothing, -1), 6)
+        Finally
+            g_DBAccess.ExecuteSQL("DELETE FROM Models WHERE ExperimentID = " & experimentID)
+            g_DBAccess.ExecuteSQL("DELETE FROM Experiments WHERE ID = " & experimentID)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub RowInsertsThenPagedCountsAndChecksums()
         Dim source = NewSource(clsDPExternalDataSource.ExternalDataSourceTypeEnum.LocalFile, clsDPDatabaseAccess.ColumnDataTypeEnum.type_float)
         Dim errorMessage As String = ""
