@@ -637,13 +637,13 @@ Friend Class clsDPExperimentColumnStatistics
 
           ' A negative desired value is written as "+abs" because "col--3" would start an SQL line
           ' comment.
-          SamplesQuery &= " WHEN ID=" & currentSample.RowID & " AND ABS(" & columnName & "+" & Math.Abs(currentSample.DesiredValue) & ")<" & currentSample.AbsoluteError & " THEN ABS(" & columnName & "+" & Math.Abs(currentSample.DesiredValue) & ")"
-          SamplesQuery &= " WHEN ID=" & currentSample.RowID & " AND ABS(" & columnName & "+" & Math.Abs(currentSample.DesiredValue) & ")>=" & currentSample.AbsoluteError & " THEN " & currentSample.AbsoluteError
+          SamplesQuery &= " WHEN ID=" & currentSample.RowID & " AND ABS(" & columnName & "+" & g_DBAccess.DatabaseValue_Double(Math.Abs(currentSample.DesiredValue)) & ")<" & g_DBAccess.DatabaseValue_Double(currentSample.AbsoluteError) & " THEN ABS(" & columnName & "+" & g_DBAccess.DatabaseValue_Double(Math.Abs(currentSample.DesiredValue)) & ")"
+          SamplesQuery &= " WHEN ID=" & currentSample.RowID & " AND ABS(" & columnName & "+" & g_DBAccess.DatabaseValue_Double(Math.Abs(currentSample.DesiredValue)) & ")>=" & g_DBAccess.DatabaseValue_Double(currentSample.AbsoluteError) & " THEN " & g_DBAccess.DatabaseValue_Double(currentSample.AbsoluteError)
 
         Else
 
-          SamplesQuery &= " WHEN ID=" & currentSample.RowID & " AND ABS(" & columnName & "-" & currentSample.DesiredValue & ")<" & currentSample.AbsoluteError & " THEN ABS(" & columnName & "-" & currentSample.DesiredValue & ")"
-          SamplesQuery &= " WHEN ID=" & currentSample.RowID & " AND ABS(" & columnName & "-" & currentSample.DesiredValue & ")>=" & currentSample.AbsoluteError & " THEN " & currentSample.AbsoluteError
+          SamplesQuery &= " WHEN ID=" & currentSample.RowID & " AND ABS(" & columnName & "-" & g_DBAccess.DatabaseValue_Double(currentSample.DesiredValue) & ")<" & g_DBAccess.DatabaseValue_Double(currentSample.AbsoluteError) & " THEN ABS(" & columnName & "-" & g_DBAccess.DatabaseValue_Double(currentSample.DesiredValue) & ")"
+          SamplesQuery &= " WHEN ID=" & currentSample.RowID & " AND ABS(" & columnName & "-" & g_DBAccess.DatabaseValue_Double(currentSample.DesiredValue) & ")>=" & g_DBAccess.DatabaseValue_Double(currentSample.AbsoluteError) & " THEN " & g_DBAccess.DatabaseValue_Double(currentSample.AbsoluteError)
 
         End If
 

@@ -192,6 +192,35 @@ Public Class DatabaseQueryTests
     End Sub
 
     <Fact>
+    Public Sub SamplesQueryScoresTheSamplesUnderACommaDecimalCulture()
+        BehindTheGate.Open()
+        Dim table As String = "SamplesQueryRows"
+        g_DBAccess.DeleteTable(table)
+        Assert.True(g_DBAccess.ExecuteSQL("CREATE TABLE " & table & " (ID int, V float)"))
+        Try
+            Assert.True(g_DBAccess.ExecuteSQL("INSERT INTO " & table & " (ID, V) VALUES (7, 0.7), (8, -0.5), (9, 5)"))
+            ' samples: row 7 desired 0.8 with error 0.3, row 8 desired -0.6 with error 0.2
+            Dim statistics As New clsDPExperimentColumnStatistics()
+            Assert.True(statistics.UpdateOutputStatisticsWithCurrentValueAndDesired(0.5, 0.8, 7))
+            Assert.True(statistics.UpdateOutputStatisticsWithCurrentValueAndDesired(-0.4, -0.6, 8))
+            Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+            Dim maxScore As Double = 0
+            Dim query As String
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Try
+                query = statistics.SamplesQuery("V", maxScore)
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = culture
+            End Try
+            Assert.Equal(0.5, maxScore, 6)
+            ' each sampled row is 0.1 from its desired value
+            Assert.Equal(0.2, g_DBAccess.GetSingleValueAsDouble(query & table, Nothing, -1), 6)
+        Finally
+            g_DBAccess.DeleteTable(table)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub RowInsertsThenPagedCountsAndChecksums()
         Dim source = NewSource(clsDPExternalDataSource.ExternalDataSourceTypeEnum.LocalFile, clsDPDatabaseAccess.ColumnDataTypeEnum.type_float)
         Dim errorMessage As String = ""
