@@ -358,10 +358,10 @@ Partial Class clsDPExperiment
             Dim intReturn As Integer = 0
 
             ' partialModelIndex is 1-based, so index 1 reads desiredColumns(0). Values of 0 or
-            ' less return 0. With 4 desired columns, indexes 1 to 3 return an ID.
+            ' less return 0. With 4 desired columns, indexes 1 to 4 return an ID.
             If partialModelIndex > 0 Then
                 Dim desiredColumns As List(Of clsDPExperimentColumn) = Columns(clsDPExperimentColumn.ColumnUsageTypeEnum.Desired, , , , connection)
-                If desiredColumns IsNot Nothing AndAlso partialModelIndex < desiredColumns.Count Then
+                If desiredColumns IsNot Nothing AndAlso partialModelIndex <= desiredColumns.Count Then
                     intReturn = CInt(desiredColumns(partialModelIndex - 1).ID)
                 End If
             End If

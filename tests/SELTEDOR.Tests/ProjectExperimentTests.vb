@@ -481,6 +481,16 @@ Public Class ProjectExperimentTests
     End Sub
 
     <Fact>
+    Public Sub PartialModelIndexReachesTheLastDesiredColumn()
+        ' The project's second experiment stays; partial model indexes count its desired columns from 1.
+        Dim experiment As clsDPExperiment = Database_ExperimentForID(CInt(ExperimentFlow.Count("SELECT MAX(ID) FROM Experiments WHERE ProjectID = " & m_Flow.ProjectID)))
+        Dim desired As List(Of clsDPExperimentColumn) = experiment.Columns(clsDPExperimentColumn.ColumnUsageTypeEnum.Desired)
+        Assert.Equal(1, desired.Count)
+        Assert.Equal(CInt(desired(0).ID), experiment.DesiredColumnIDForPartialModelIndex(1))
+        Assert.Equal(0, experiment.DesiredColumnIDForPartialModelIndex(2))
+    End Sub
+
+    <Fact>
     Public Sub LeaveNOutRoutingPutsEachTestingBlockInOneSegment()
         ' The project's allocation is leave-N-out: one segment per testing-sized block of target rows in the
         ' project's routing table (made at cleaning, before the experiments' own).
