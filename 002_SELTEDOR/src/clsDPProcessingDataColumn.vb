@@ -209,6 +209,7 @@ Friend Class clsDPProcessingDataColumn
             blnSuccess = False
             errorMessage = "Experiment column not loaded."
         ElseIf m_DataTable Is Nothing Then
+            blnSuccess = False
             errorMessage = "Data table not loaded."
         Else
             If checkAvailability Then
