@@ -34,8 +34,8 @@ Friend Class frmDPModifyParameters
         m_ListItem = m_ProcessingList.ProcessingListItemForID(listItemID)
         If (Not m_ListItem Is Nothing) Then
             ' The snapshot is taken before any edit, so Cancel can copy it back over the live
-            ' item.
-            m_OriginalListItem = New clsDPProcessingListItem(m_ListItem, clsDPObject.CopyReasonEnum.MakeBackupCopy)
+            ' item. An item not yet stored (ID 0) gets none, so Cancel deletes it.
+            If (m_ListItem.ID <> 0) Then m_OriginalListItem = New clsDPProcessingListItem(m_ListItem, clsDPObject.CopyReasonEnum.MakeBackupCopy)
             ' Edit mode is only ever enabled when the item was found. A missing item always leaves
             ' the dialog view-only.
             m_EditMode = m_ProcessingList.UserCanEdit()
