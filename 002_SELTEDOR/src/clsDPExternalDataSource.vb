@@ -357,7 +357,8 @@ Friend Class clsDPExternalDataSource
             If (m_DecimalProvider Is Nothing) Then
                 m_DecimalProvider = DirectCast(CultureInfo.InstalledUICulture.Clone(), System.Globalization.CultureInfo)
                 ' The decimal separator is copied from the text file setting when the provider is
-                ' first built. The provider is then kept until Clear sets it back to Nothing.
+                ' first built. The provider is then kept until Clear or a change of the decimal
+                ' symbol sets it back to Nothing.
                 m_DecimalProvider.NumberFormat.NumberDecimalSeparator = Me.TextFile_DecimalCharacter
             End If
             Return m_DecimalProvider
@@ -868,6 +869,7 @@ Friend Class clsDPExternalDataSource
         Next
 
         If (m_TextFile_DecimalSymbol <> oldSeparator) Then
+            m_DecimalProvider = Nothing
             success = HandleChange(connection)
         End If
 
@@ -940,6 +942,7 @@ Friend Class clsDPExternalDataSource
 
         m_TextFile_ColumnSeparator = columnSeparator
         m_TextFile_RowTerminator = rowTerminator
+        If (m_TextFile_DecimalSymbol <> decimalSymbol) Then m_DecimalProvider = Nothing
         m_TextFile_DecimalSymbol = decimalSymbol
         m_TextFile_DateFormat = dateFormat
         m_TextFile_TimeFormat = timeFormat
