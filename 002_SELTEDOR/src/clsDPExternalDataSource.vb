@@ -1055,8 +1055,8 @@ Friend Class clsDPExternalDataSource
         Dim success As Boolean = True
 
         ' The local data table is dropped before any production output is loaded. If this step
-        ' fails, no output is touched.
-        If Not Storage_Delete_DataTable(errorMessage, connection) Then
+        ' fails, no output is touched. An accessed table has no local table to drop.
+        If (m_Type <> ExternalDataSourceTypeEnum.AccessedExternalTable) AndAlso Not Storage_Delete_DataTable(errorMessage, connection) Then
             success = False
         End If
 
