@@ -208,6 +208,8 @@ Partial Friend Class ctlDPPanel_ManageProcessingLists
                 If CurrentProcessingListID = id Then
                     CurrentProcessingListID = 0
                 End If
+                ' The controls still show the deleted list until they are updated for no list.
+                UpdateModifyControls()
             Else
                 ' User selected no so do nothing.
             End If

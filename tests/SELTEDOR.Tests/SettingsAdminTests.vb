@@ -129,6 +129,26 @@ Public Class SettingsAdminTests
         Assert.Null(Database_ProcessingListForID(listID, Nothing))
     End Sub
 
+    ' Once a list chosen from the grid is deleted, the panel offers no edits of it.
+    <Fact>
+    Public Sub DeletedListIsNoLongerEditable()
+        Dim panel As ctlDPPanel_ManageProcessingLists = ShowPanel(Of ctlDPPanel_ManageProcessingLists)(ctlDPPanel.PanelTypeEnum.ManageProcessingLists)
+        Dim grid As DataGridView = CType(Field(panel, "dgvProcessingLists"), DataGridView)
+        Dim firstID As Integer = CInt(grid.Rows(0).Cells("ID").Value)
+        Assert.True(panel.HandleNewProcessingListSelection(firstID))
+        Click(panel, "btnCopySelection_Click")
+        Dim copyID As Integer = CInt(CType(Field(panel, "m_SelectedProcessingList"), clsDPProcessingList).ID)
+        Assert.True(panel.HandleNewProcessingListSelection(firstID))
+        Assert.True(panel.HandleNewProcessingListSelection(copyID))
+        Assert.True(CType(Field(panel, "btnTreeAdd"), Button).Enabled)
+
+        Answering(Of frmDPPromptYesNo)(Sub(f) f.DialogResult = DialogResult.Yes, Sub() Click(panel, "btnDeleteSelection_Click"))
+        Assert.Null(Database_ProcessingListForID(copyID, Nothing))
+        Assert.False(CType(Field(panel, "grpModifyList"), Control).Enabled)
+        Assert.False(CType(Field(panel, "btnDeleteSelection"), Button).Enabled)
+        Assert.False(CType(Field(panel, "btnTreeAdd"), Button).Enabled)
+    End Sub
+
     ' ---- computer settings ------------------------------------------------------------------------
 
     <Fact>
