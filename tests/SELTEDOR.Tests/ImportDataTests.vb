@@ -93,6 +93,30 @@ Public Class ImportDataTests
         End Try
     End Sub
 
+    ' A file chosen after one with a decimal point is read with its own decimal comma.
+    <Fact>
+    Public Sub FileChosenAfterAnotherReadsItsOwnDecimalComma()
+        Dim panel As ctlDPPanel_ImportData = ShowPanel(Of ctlDPPanel_ImportData)(ctlDPPanel.PanelTypeEnum.ImportData)
+        panel.rdoTextFile.Checked = True
+        panel.txtFileLocation.Text = WriteCsv("point.csv", 40)
+        WaitUntilSettled(panel)
+
+        Dim text As New Text.StringBuilder("Count;Level" & vbCrLf)
+        For row As Integer = 0 To 29
+            text.Append(row & ";" & (row * 0.5).ToString(Globalization.CultureInfo.GetCultureInfo("de-DE")) & vbCrLf)
+        Next
+        Dim fileName As String = Path.Combine(m_Folder, "comma.txt")
+        File.WriteAllText(fileName, text.ToString())
+        panel.txtFileLocation.Text = fileName
+
+        Dim entry As clsDPExternalDataSource = ImportWhenReady(panel, "Imported comma " & Unique())
+        Try
+            Assert.Equal(7.5, CDbl(StoredData(entry).Select("Count = 15")(0)("Level")))
+        Finally
+            entry.Storage_Delete("", Nothing, Nothing)
+        End Try
+    End Sub
+
     ' A title line above the header stays out of the data when a format setting is changed.
     <Fact>
     Public Sub TitleLineStaysSkippedAfterAFormatChange()
@@ -265,6 +289,14 @@ Public Class ImportDataTests
         Assert.DoesNotContain(list.Rows.Cast(Of DataGridViewRow), Function(r) CInt(r.Cells("ID").Value) = other.ID)
         Assert.Equal(newName, Database_GetExternalDataSourceEntryForID(entry.ID, Nothing).DisplayName)
         entry.Storage_Delete("", Nothing, Nothing)
+    End Sub
+
+    ' A source that reads its table in place has no local table to drop; it deletes all the same.
+    <Fact>
+    Public Sub AccessedTableSourceDeletes()
+        Dim entry As New clsDPExternalDataSource("Accessed " & Unique(), clsDPExternalDataSource.ExternalDataSourceTypeEnum.AccessedExternalTable, "", FileSystem_GetComputerName())
+        Assert.True(entry.Storage_Delete("", Nothing, Nothing))
+        Assert.Null(Database_GetExternalDataSourceEntryForID(entry.ID, Nothing))
     End Sub
 
 #Region " Helpers "
