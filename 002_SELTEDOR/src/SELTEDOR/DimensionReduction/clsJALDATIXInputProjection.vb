@@ -334,7 +334,7 @@ Friend Class clsJALDATIXInputProjection
                     Next
 
                     'update progress
-                    If progressDelegate IsNot Nothing Then progressDelegate(CDbl(i) / CDbl(nInputs))
+                    progressDelegate(CDbl(i) / CDbl(nInputs))
                 Next
 
                 'build the mean vector
@@ -1198,6 +1198,9 @@ Friend Class clsJALDATIXInputProjection
     Public Function Train(ByVal threadController As clsDPThreadController, ByVal progressDelegate As clsDPWorkUnit.Delegate_UpdateSubProgress) As ProjectionRC
 
         Dim funcReturn As ProjectionRC = ProjectionRC.Success   'the return value of the function
+
+        ' Nothing means no progress reports; the algorithms below call the delegate they are given.
+        If progressDelegate Is Nothing Then progressDelegate = Function(percent As Double) Nothing
 
         Try
             ' Training overwrites the matrix, so the object counts as trained only once a run succeeds.

@@ -276,7 +276,7 @@ Namespace SELTEDOR.LinearAlgebra
 					Next ip
 
 					' With Integer operands, / yields a Double, so sweep 5 of 100 reports 0.05.
-					If progressDelegate IsNot Nothing Then progressDelegate(i / m_MaxIterations)
+					progressDelegate(i / m_MaxIterations)
 
 				End If
 			Next i

@@ -240,7 +240,7 @@ Friend Class clsJALDATIXSimulatedAnnealing
                 cont += 1
             End If
 
-            If progressDelegate IsNot Nothing Then progressDelegate(i / maxi / 2)
+            progressDelegate(i / maxi / 2)
         Next i
         If cont > 0 Then avgEnergy /= cont
 
@@ -483,7 +483,7 @@ Friend Class clsJALDATIXSimulatedAnnealing
             ' Iteration 1 runs at the estimated T0, and iteration k + 1 runs at c^k * T0 floored
             ' at MinTemp.
             T = ExpCoolingTemp(m_Iter)
-            If progressDelegate IsNot Nothing Then progressDelegate(0.5 + m_Iter / m_MaxIterations / 2)
+            progressDelegate(0.5 + m_Iter / m_MaxIterations / 2)
         Loop While Not Terminate() AndAlso res = ProjectionRC.Success
 
         Return res

@@ -380,7 +380,7 @@ Friend Class clsJALDATIXSelfOrganizingMap
                         Next s
                         ' Reported after each completed epoch, so the last report is (TotalEpochs
                         ' - 1) / TotalEpochs, not 1.
-                        If progressDelegate IsNot Nothing Then progressDelegate(ep / TotalEpochs)
+                        progressDelegate(ep / TotalEpochs)
                     Else
                         res = ProjectionRC.ThreadStopped
                         Exit For

@@ -169,7 +169,7 @@ Namespace SELTEDOR.PatternRecognition
 					counter = counter + 1
 
 					If counter <= iNumberOfIterations Then
-						If progressDelegate IsNot Nothing Then progressDelegate(counter / iNumberOfIterations)
+						progressDelegate(counter / iNumberOfIterations)
 					End If
 
 				End While
