@@ -194,7 +194,6 @@ Public Class ExperimentFlow
                         If Not ShownModel.CreateProductionDefinition(setAside) Then Return
                         Dim definition As clsDPProductionDefinition = ShownModel.ProductionDefinition(setAside)
                         Dim main As ctlDPPanel = Panel(ctlDPPanel.PanelTypeEnum.MainDashboard)
-                        GetType(ctlDPPanel_MainDashboard).GetField("m_SelectedProductionDefinition", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(main, definition)
                         Dim openModel As Func(Of Object, String, String, String) =
                             Function(target, handler, folder)
                                 Dim receipt As String = Path.Combine(Folder_BreadboardTarget(), folder, definition.Name & ".nsb.received.txt")
@@ -203,6 +202,8 @@ Public Class ExperimentFlow
                                 Return SettingsAdminTests.WaitForFile(receipt, "Weights:", 20)
                             End Function
                         Receipts.Add(openModel(modelPanel, "mitNeuroSolutions_Click", definition.Name))
+                        ' Set just before the click: the grid's SelectionChanged, on the pumped timer, selects its own row.
+                        GetType(ctlDPPanel_MainDashboard).GetField("m_SelectedProductionDefinition", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(main, definition)
                         Receipts.Add(openModel(main, "mitOpenInNeuroSolutions_Click", ""))
                         ShownModel.Storage_DeleteProductionDefinition(setAside)
                     End Sub)
