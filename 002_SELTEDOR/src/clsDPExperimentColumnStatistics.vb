@@ -633,17 +633,21 @@ Friend Class clsDPExperimentColumnStatistics
 
       For Each currentSample As clsDPExperimentColumnStatisticsSample In m_NeuralStatisticsTally.Samples()
 
+        ' Each number is written once, in the invariant form the database reads, whatever the culture.
+        Dim desiredValue As String = g_DBAccess.DatabaseValue_Double(Math.Abs(currentSample.DesiredValue))
+        Dim absoluteError As String = g_DBAccess.DatabaseValue_Double(currentSample.AbsoluteError)
+
         If (currentSample.DesiredValue < 0) Then
 
           ' A negative desired value is written as "+abs" because "col--3" would start an SQL line
           ' comment.
-          SamplesQuery &= " WHEN ID=" & currentSample.RowID & " AND ABS(" & columnName & "+" & g_DBAccess.DatabaseValue_Double(Math.Abs(currentSample.DesiredValue)) & ")<" & g_DBAccess.DatabaseValue_Double(currentSample.AbsoluteError) & " THEN ABS(" & columnName & "+" & g_DBAccess.DatabaseValue_Double(Math.Abs(currentSample.DesiredValue)) & ")"
-          SamplesQuery &= " WHEN ID=" & currentSample.RowID & " AND ABS(" & columnName & "+" & g_DBAccess.DatabaseValue_Double(Math.Abs(currentSample.DesiredValue)) & ")>=" & g_DBAccess.DatabaseValue_Double(currentSample.AbsoluteError) & " THEN " & g_DBAccess.DatabaseValue_Double(currentSample.AbsoluteError)
+          SamplesQuery &= " WHEN ID=" & currentSample.RowID & " AND ABS(" & columnName & "+" & desiredValue & ")<" & absoluteError & " THEN ABS(" & columnName & "+" & desiredValue & ")"
+          SamplesQuery &= " WHEN ID=" & currentSample.RowID & " AND ABS(" & columnName & "+" & desiredValue & ")>=" & absoluteError & " THEN " & absoluteError
 
         Else
 
-          SamplesQuery &= " WHEN ID=" & currentSample.RowID & " AND ABS(" & columnName & "-" & g_DBAccess.DatabaseValue_Double(currentSample.DesiredValue) & ")<" & g_DBAccess.DatabaseValue_Double(currentSample.AbsoluteError) & " THEN ABS(" & columnName & "-" & g_DBAccess.DatabaseValue_Double(currentSample.DesiredValue) & ")"
-          SamplesQuery &= " WHEN ID=" & currentSample.RowID & " AND ABS(" & columnName & "-" & g_DBAccess.DatabaseValue_Double(currentSample.DesiredValue) & ")>=" & g_DBAccess.DatabaseValue_Double(currentSample.AbsoluteError) & " THEN " & g_DBAccess.DatabaseValue_Double(currentSample.AbsoluteError)
+          SamplesQuery &= " WHEN ID=" & currentSample.RowID & " AND ABS(" & columnName & "-" & desiredValue & ")<" & absoluteError & " THEN ABS(" & columnName & "-" & desiredValue & ")"
+          SamplesQuery &= " WHEN ID=" & currentSample.RowID & " AND ABS(" & columnName & "-" & desiredValue & ")>=" & absoluteError & " THEN " & absoluteError
 
         End If
 
