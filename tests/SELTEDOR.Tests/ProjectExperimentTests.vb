@@ -187,13 +187,16 @@ Public Class ExperimentFlow
             ' The model on the production list, "Open Model in ..." of the model subpanel and of the
             ' main dashboard's production list, with the modelling program registered; its stand-in writes
             ' what it received beside each breadboard copy.
-            If ShownModel IsNot Nothing Then
+            ' The subpanel follows the best model as the timer runs, so it may show a newer one than ShownModel by now.
+            Dim model As clsDPModel = CType(Field(modelPanel, "m_Model"), clsDPModel)
+            If model IsNot Nothing Then
                 Dim setAside As Boolean = CType(Field(modelPanel, "m_DataAllocationSet"), clsDPDataAllocation.DataAllocationSetEnum) = clsDPDataAllocation.DataAllocationSetEnum.SetAside
                 SettingsAdminTests.WithModellingProgramRegistered("7005",
                     Sub()
-                        If Not ShownModel.CreateProductionDefinition(setAside) Then Return
-                        Dim definition As clsDPProductionDefinition = ShownModel.ProductionDefinition(setAside)
+                        If Not model.CreateProductionDefinition(setAside) Then Return
+                        Dim definition As clsDPProductionDefinition = model.ProductionDefinition(setAside)
                         Dim main As ctlDPPanel = Panel(ctlDPPanel.PanelTypeEnum.MainDashboard)
+                        GetType(ctlDPPanel_MainDashboard).GetField("m_SelectedProductionDefinition", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(main, definition)
                         Dim openModel As Func(Of Object, String, String, String) =
                             Function(target, handler, folder)
                                 Dim receipt As String = Path.Combine(Folder_BreadboardTarget(), folder, definition.Name & ".nsb.received.txt")
@@ -202,10 +205,8 @@ Public Class ExperimentFlow
                                 Return SettingsAdminTests.WaitForFile(receipt, "Weights:", 20)
                             End Function
                         Receipts.Add(openModel(modelPanel, "mitNeuroSolutions_Click", definition.Name))
-                        ' Set just before the click: the grid's SelectionChanged, on the pumped timer, selects its own row.
-                        GetType(ctlDPPanel_MainDashboard).GetField("m_SelectedProductionDefinition", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(main, definition)
                         Receipts.Add(openModel(main, "mitOpenInNeuroSolutions_Click", ""))
-                        ShownModel.Storage_DeleteProductionDefinition(setAside)
+                        model.Storage_DeleteProductionDefinition(setAside)
                     End Sub)
             End If
 
